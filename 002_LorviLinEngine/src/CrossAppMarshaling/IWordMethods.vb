@@ -1,0 +1,22 @@
+Imports Microsoft.Office.Interop
+
+Namespace CrossAppMarshaling
+''' <summary>
+''' Word-side wrapper returned by IAddinFinder.GetWordAddinWrapper, with paste, toaster and
+''' link-update members like PowerPoint's.
+''' </summary>
+Public Interface IWordMethods
+    Inherits IExposedMethods
+
+    Sub ExposedPasteInWordAndResize(selection As Word.Selection, source As Object, desiredWidth As Single, destShape As Object, pictureAppearance As Microsoft.Office.Interop.Excel.XlPictureAppearance)
+    Function ExposedPasteTextInWord(selection As Word.Selection, text As String, source As Object, pictureAppearance As Microsoft.Office.Interop.Excel.XlPictureAppearance) As Word.Field
+
+    '' UpdateAll
+    Function GoToLastExport(destination As Object, uid As String, application As Word.Application) As Boolean
+
+    '' Toaster
+    Sub DisplayToaster(text As String)
+
+    Sub UpdateLinksInSelection()
+End Interface
+End Namespace

@@ -1,0 +1,14 @@
+Imports Microsoft.Office.Interop.Excel
+Imports LorviLin.Engine.ExcelToolbox.Formatting
+
+Namespace Excel.Charts.SmartFormat.ChartElementsVisibility.WaterfallAppliers
+    Public Class WaterfallCategoryAxisVisibilityApplier
+        Implements IChartElementVisibilityApplier
+
+        ''' <summary>
+        ''' Leaves the waterfall category axis as it is, whatever the style says.
+        ''' </summary>
+        Public Sub TryApplyVisibility(chart As Chart, chartStyle As ChartStyle) Implements IChartElementVisibilityApplier.TryApplyVisibility
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,45 @@
+Imports Microsoft.Office.Interop
+Imports LorviLin.Common.Attributes
+Imports LorviLin.Engine.Tools.Extensions
+
+Namespace ExcelToolbox.Formatting
+
+    ''' <summary>
+    ''' Axis line, tick-mark and tick-label settings persisted with the style library.
+    ''' </summary>
+    <Serializable, SerializedIn("StyleLibraryPersistence")>
+    Public Class AxisStyle
+        Public ChartLineStyle As GridLineStyle
+        Public LabelStyle As ChartLabelStyle
+        Public MajorTickMarks As Excel.XlTickMark
+        Public MinorTickMarks As Excel.XlTickMark
+
+        ''' <summary>
+        ''' Captures the style from an existing axis.
+        ''' </summary>
+        Friend Sub New(axis As Excel.Axis)
+            ChartLineStyle = New GridLineStyle(axis.Format.Line)
+            MajorTickMarks = axis.MajorTickMark
+            MinorTickMarks = axis.MinorTickMark
+            LabelStyle = New ChartLabelStyle(axis.TickLabels)
+        End Sub
+
+        Public Sub New(chartLineStyle As GridLineStyle, labelStyle As ChartLabelStyle, majorTickMarks As Excel.XlTickMark, minorTickMarks As Excel.XlTickMark)
+            Me.ChartLineStyle = chartLineStyle
+            Me.LabelStyle = labelStyle
+            Me.MajorTickMarks = majorTickMarks
+            Me.MinorTickMarks = minorTickMarks
+        End Sub
+
+        Public Sub ApplyToAxis(axis As Excel.Axis)
+            ' Missing or nonexistent axes are skipped without error, so one style can be applied
+            ' to charts that lack the axis.
+            If axis Is Nothing OrElse Not axis.Exists Then Return
+
+            ChartLineStyle.ApplyTo(axis.Format.Line)
+            axis.MajorTickMark = MajorTickMarks
+            axis.MinorTickMark = MinorTickMarks
+            LabelStyle.ApplyToLabel(axis.TickLabels.Font, axis.TickLabels.Format)
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,12 @@
+Imports LorviLin.Engine.Tools.LorviLinTheme.Windows.WaitWindow
+
+Namespace ExcelToolbox.Modeling.Prepare
+Public Interface IPrepareAction
+
+    ''' <summary>
+    ''' status is optional and defaults to Nothing.
+    ''' </summary>
+    Sub Prepare(obj As Object, Optional status As IStatusDisplay = Nothing)
+
+End Interface
+End Namespace

@@ -1,0 +1,12 @@
+Namespace IntegratorTools
+    Public Enum CloudCustomizationUIState
+        ''' <summary>
+        ''' Starts at 1, so an unset field (0) matches no member.
+        ''' </summary>
+        Idle = 1
+        CheckingAvailability
+        Exists
+        DoesNotExist
+        HasError
+    End Enum
+End Namespace

@@ -1,0 +1,5 @@
+Namespace JstoV2.Model
+    Public Interface IEdgeViewModel
+        ReadOnly Property Title As String
+    End Interface
+End Namespace

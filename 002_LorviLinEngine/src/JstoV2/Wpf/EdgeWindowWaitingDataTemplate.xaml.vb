@@ -1,0 +1,8 @@
+Imports System.Windows
+
+Namespace JstoV2.Wpf
+Partial Public Class EdgeWindowWaitingDataTemplate
+    Inherits ResourceDictionary
+
+End Class
+End Namespace

@@ -1,0 +1,35 @@
+Imports LorviLin.Common.Attributes
+Imports LorviLin.Engine.LibraryV2.Storage.LocalCache
+Imports LorviLin.Engine.LibraryV2.Storage.StoredContent
+
+Namespace LibraryV2.Storage.Shape
+
+    <SerializedIn("StoredContentDeserializer", Method.Json, "Library cache")>
+    Public Interface IStoredShape
+        Inherits IStoredItem
+
+        ''' <summary>
+        ''' Returns the shape's bytes and needs the cached unit that holds the shape.
+        ''' </summary>
+        Function FillShapeData(cachedstorageUnit As ICachedStorageUnit) As Byte()
+
+        ReadOnly Property DataFileName As String
+
+        ''' <summary>
+        ''' This is a nullable pair of Singles. Nothing means no position is stored.
+        ''' </summary>
+        Property PositionRelativeToSlide As Nullable(Of (Single, Single))
+
+        ''' <summary>
+        ''' Keep Excel range information in string format, use Newtonsoft-JSON internally to store them
+        ''' </summary>
+        Property ExcelImportInfo As String
+
+        ''' <summary>
+        ''' Like ExcelImportInfo, this is kept as a plain string in the stored JSON.
+        ''' </summary>
+        Property PowerBiMetadata As String
+
+    End Interface
+
+End Namespace

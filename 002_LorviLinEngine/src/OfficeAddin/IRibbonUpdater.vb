@@ -1,0 +1,10 @@
+Namespace OfficeAddin
+    Public Interface IRibbonUpdater
+
+        ''' <summary>
+        ''' forceDisable lets the caller request disabling.
+        ''' </summary>
+        Sub TryUpdateEnabling(forceDisable As Boolean)
+
+    End Interface
+End Namespace

@@ -1,0 +1,31 @@
+Imports System.ComponentModel
+Imports Microsoft.Office.Interop
+Imports LorviLin.Engine.Onboarding.Infra.Events
+Imports LorviLin.Common.Event
+
+Namespace Onboarding.Infra.EventSources
+    Partial Public Class PowerPointStartedEventSource
+        Implements IEventSource
+
+        Private ReadOnly _application As PowerPoint.Application
+        Private ReadOnly _eventDispatcher As IEventDispatcher
+
+        Public Sub New(application As PowerPoint.Application, eventDispatcher As IEventDispatcher)
+            ' Null is rejected here, so it fails at construction rather than later through the
+            ' interop object.
+            If (application Is Nothing) Then Throw New ArgumentNullException(NameOf(application))
+
+            _application = application
+            _eventDispatcher = eventDispatcher
+        End Sub
+
+        ''' <summary>
+        ''' Dispatches and then detaches, so later presentations do not raise PowerPointStarted
+        ''' again. The presentation argument is unused.
+        ''' </summary>
+        Private Sub DispatchEvent(presentation As PowerPoint.Presentation)
+            _eventDispatcher.Dispatch(New PowerPointStarted())
+            Me.RemoveHandlers()
+        End Sub
+    End Class
+End Namespace

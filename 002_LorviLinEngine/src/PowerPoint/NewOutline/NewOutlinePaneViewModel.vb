@@ -1,0 +1,40 @@
+Imports System.Windows.Input
+Imports Microsoft.Office.Interop.PowerPoint
+Imports LorviLin.Common.Wpf
+Imports LorviLin.Engine.PowerPoint.CrossReferencing.ViewModels.Outline
+Imports LorviLin.Engine.PowerPoint.CrossReferencing.ViewModels.Outline.NodeViewModelDecorators
+Imports LorviLin.Engine.Tools.LorviLinTheme.Commands
+Imports LorviLin.Engine.PowerpointToolbox.TOCV3
+
+Namespace PowerPoint.NewOutline
+    Public Class NewOutlinePaneViewModel
+        Inherits NotifyPropertyChangedBase
+
+        ''' <summary>
+        ''' Activating a presentation and toggling hidden items both refresh the outline. These
+        ''' handlers are never removed.
+        ''' </summary>
+        Public Sub New(tocProvider as ITocPresentationProvider)
+            Engine.Instance.Application.AddEventOnPresentationActivated(AddressOf Refresh)
+
+            _Outline = New OutlineViewModel(tocProvider)
+
+            AddHandler _Outline.TocVNext.ToggleShowHiddenItems, AddressOf Refresh
+        End Sub
+        Public ReadOnly Property Outline As OutlineViewModel
+        ''' <summary>
+        ''' Each read returns a new command object that calls Refresh.
+        ''' </summary>
+        Public ReadOnly Property RefreshCommand As ICommand
+            Get
+                Return New ActionCommand(AddressOf Me.Refresh, True, "New Outline pane refresh")
+            End Get
+        End Property
+
+        Private Sub Refresh()
+            Me.Outline.Refresh()
+
+        End Sub
+
+    End Class
+End Namespace

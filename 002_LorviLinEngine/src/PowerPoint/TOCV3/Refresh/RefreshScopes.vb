@@ -1,0 +1,11 @@
+Namespace PowerPoint.TOCV3.Refresh
+Public Enum RefreshScopes
+    ''' <summary>
+    ''' Preview is the first member, so an unset scope reads as Preview.
+    ''' </summary>
+    Preview
+    UpdatedContent
+    RecreateDividers
+    RecreateEverything
+End Enum
+End Namespace

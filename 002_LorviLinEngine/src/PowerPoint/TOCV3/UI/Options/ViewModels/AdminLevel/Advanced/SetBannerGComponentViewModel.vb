@@ -1,0 +1,27 @@
+Imports LorviLin.Common.Language
+Imports LorviLin.Engine.PowerPoint.TOCV3.UI.Options.Helpers
+Imports LorviLin.Engine.PowerPoint.TOCV3.UI.Options.ValueUpdateCommands
+Imports LorviLin.Engine.PowerpointToolbox.TOCV3
+
+Namespace PowerPoint.TOCV3.UI.Options.ViewModels.AdminLevel.Advanced
+    ''' <summary>
+    ''' Exposes the green component of the current-item banner fill as an integer option. It reads
+    ''' and writes TocOptions directly and keeps no copy of the value.
+    ''' </summary>
+    Public Class SetBannerGComponentViewModel
+        Inherits TocOptionViewModelBase(Of Integer)
+        Public Overrides ReadOnly Property Description As String = Messages.PowerPoint.Toc.EditAgenda.AdvancedOptions.G
+
+        Protected Overrides Sub InnerSetValue(newValue As Integer)
+            TocOptions.CustomAlgoOptions.CustomBaseAlgoOptions.currentItemFormat.BannerFillG = newValue
+        End Sub
+
+        Protected Overrides Function InnerGetValue() As Integer
+            Return TocOptions.CustomAlgoOptions.CustomBaseAlgoOptions.currentItemFormat.BannerFillG
+        End Function
+
+        Public Sub New(updateCommand As IValueUpdateCommand(Of Integer), tocOptions As TocContentOptions)
+            MyBase.New(updateCommand, tocOptions)
+        End Sub
+    End Class
+End Namespace

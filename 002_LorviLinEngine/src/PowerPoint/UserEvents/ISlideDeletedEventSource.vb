@@ -1,0 +1,8 @@
+Namespace PowerPoint.UserEvents
+    Public Interface ISlideDeletedEventSource
+        ''' <summary>
+        ''' The handler gets no arguments, so the deleted slide is not identified.
+        ''' </summary>
+        Delegate Sub SlideDeletedEventHandler()
+    End Interface
+End Namespace

@@ -1,0 +1,4 @@
+Namespace Tools.LorviLinTheme.Controls
+Public Partial Class LorviLinTab
+End Class
+End Namespace

@@ -1,0 +1,25 @@
+Imports System.Windows
+Imports LorviLin.Engine.Tools.Extensions
+
+Namespace Tools.LorviLinTheme.Windows
+Public Class WindowBase
+    Inherits Window
+
+    ''' <summary>
+    ''' Shows modally with the engine instance as owner.
+    ''' </summary>
+    Public Function SaferShowDialogWithOwner(Optional exceptionTextIfRunningFromTests As String = Nothing) As Boolean?
+      Return WindowExtensions.SaferShowDialogWithOwner(Me, Engine.Instance, exceptionTextIfRunningFromTests)
+    End Function
+
+    ''' <summary>
+    ''' Overloads hides by signature only; through a Window-typed reference the base ShowDialog
+    ''' still runs.
+    ''' </summary>
+    <Obsolete("Use ShowDialogWithOwner for a modal window")>
+    Public Overloads Function ShowDialog() As Boolean?
+        Return Nothing
+    End Function
+
+End Class
+End Namespace

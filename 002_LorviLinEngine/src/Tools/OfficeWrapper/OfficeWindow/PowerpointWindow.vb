@@ -1,0 +1,47 @@
+Imports LorviLin.Engine.Tools.OfficeWrapper.OfficeApplication
+
+Namespace Tools.OfficeWrapper.OfficeWindow
+    Public Class PowerpointWindow
+        Implements IOfficeWindow
+        Private ReadOnly _window As Microsoft.Office.Interop.PowerPoint.DocumentWindow
+        Public ReadOnly Property Key As Object Implements IOfficeWindow.Key
+            Get
+                Return PptApplication.WindowToKey(_window)
+            End Get
+        End Property
+
+        Public ReadOnly Property HWND As IntPtr Implements IOfficeWindow.HWND
+            Get
+                Return CType(_window.HWND, IntPtr)
+            End Get
+        End Property
+
+        Public ReadOnly Property Left As Single Implements IOfficeWindow.Left
+            Get
+                Return _window.Left
+            End Get
+        End Property
+
+        Public ReadOnly Property Top As Single Implements IOfficeWindow.Top
+            Get
+                Return _window.Top
+            End Get
+        End Property
+
+        Public ReadOnly Property Width As Single Implements IOfficeWindow.Width
+            Get
+                Return _window.Width
+            End Get
+        End Property
+
+        Public ReadOnly Property Height As Single Implements IOfficeWindow.Height
+            Get
+                Return _window.Height
+            End Get
+        End Property
+
+        Public Sub New(window As Microsoft.Office.Interop.PowerPoint.DocumentWindow)
+            _window = window
+        End Sub
+    End Class
+End Namespace

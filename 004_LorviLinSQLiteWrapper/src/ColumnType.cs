@@ -1,0 +1,17 @@
+namespace LorviLin.SQLiteWrapper
+{
+    /// <summary>
+    /// Turned into an SQL type name by ToSQLString before use in schema statements.
+    /// </summary>
+    public enum ColumnType
+    {
+        Text,
+        Boolean,
+        Double,
+        Date,
+        Blob,
+        IntegerID,
+        TextID,
+        Integer
+    }
+}

@@ -1,0 +1,7 @@
+namespace LorviLin.SQLiteWrapper
+{
+    public enum DynamicFormatType
+    {
+        Path
+    }
+}

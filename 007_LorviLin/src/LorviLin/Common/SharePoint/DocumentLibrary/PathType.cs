@@ -1,0 +1,38 @@
+using System;
+using LorviLin.Common.Attributes;
+
+namespace LorviLin.Common.SharePoint.DocumentLibrary
+{
+    /// <summary>
+    /// Storage type
+    /// </summary>
+    [Serializable]
+    [SerializedIn("Settings and between the client and the server", Method.JSON)]
+    internal enum PathType
+    {
+        /// <summary>
+        /// Type of the location on disk, SharePoint or Azure Blob
+        /// </summary>
+        Automatic = 1,
+
+        /// <summary>
+        /// UNC path
+        /// </summary>
+        UNC,
+
+        /// <summary>
+        /// SharePoint
+        /// </summary>
+        SharePoint,
+
+        /// <summary>
+        /// SharePoint On Premises
+        /// </summary>
+        SharePointOnPremises,
+
+        /// <summary>
+        /// Azure Blob Storage
+        /// </summary>
+        AzureBlob,
+    }
+}

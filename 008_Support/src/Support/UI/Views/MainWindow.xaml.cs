@@ -1,0 +1,8 @@
+using System.Windows;
+
+namespace Support.UI.Views
+{
+    public partial class MainWindow : Window
+    {
+    }
+}
