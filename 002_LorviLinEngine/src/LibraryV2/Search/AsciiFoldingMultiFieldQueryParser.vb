@@ -1,5 +1,5 @@
 Imports Lucene.Net.Search
-Imports Lucene.Net.QueryParsers
+Imports Lucene.Net.QueryParsers.Classic
 Imports Lucene.Net.Analysis
 Imports Lucene.Net.Util
 Imports LorviLin.Common.Logging
@@ -10,7 +10,7 @@ Namespace LibraryV2.Search
         Inherits MultiFieldQueryParser
 
         Private ReadOnly _analyzer As Analyzer
-        Public Sub New(matchVersion As Lucene.Net.Util.Version, fields As String(), analyzer As Analyzer)
+        Public Sub New(matchVersion As LuceneVersion, fields As String(), analyzer As Analyzer)
             MyBase.New(matchVersion, fields, analyzer)
             _analyzer = analyzer
         End Sub
@@ -24,12 +24,12 @@ Namespace LibraryV2.Search
             Dim tokenized = termStr
             Dim tokenStream As TokenStream = Nothing
             Try
-                tokenStream = _analyzer.TokenStream([field], New StringReader(tokenized))
-                Dim termAttribute = tokenStream.AddAttribute(Of Tokenattributes.ITermAttribute)()
+                tokenStream = _analyzer.GetTokenStream([field], New StringReader(tokenized))
+                Dim termAttribute = tokenStream.AddAttribute(Of TokenAttributes.ICharTermAttribute)()
                 tokenStream.Reset()
                 ' If the term splits into several tokens, only the last is kept.
                 While tokenStream.IncrementToken()
-                    tokenized = termAttribute.Term
+                    tokenized = termAttribute.ToString()
                 End While
             Catch ex As IOException
                 Log.[Error]($"Failed to filter search query token {tokenized}", ex)

@@ -27,7 +27,7 @@ Namespace LibraryV2.Search
         ''' The analyzer and both parsers share this version, so text is tokenized the same way at
         ''' indexing and at search time.
         ''' </summary>
-        Private ReadOnly _version As Lucene.Net.Util.Version = Lucene.Net.Util.Version.LUCENE_30
+        Private ReadOnly _version As LuceneVersion = LuceneVersion.LUCENE_30
 
         Private ReadOnly _directory As FSDirectory
 
@@ -39,19 +39,19 @@ Namespace LibraryV2.Search
             _directory = FSDirectory.Open(indexFolder)
             ' An empty stop-word set keeps common words such as "the" searchable instead of
             ' dropping them.
-            _analyzer = New AsciiFoldingAnalyzer(New StandardAnalyzer(_version, New HashSet(Of String)))
+            _analyzer = New AsciiFoldingAnalyzer(New StandardAnalyzer(_version, Lucene.Net.Analysis.Util.CharArraySet.EMPTY_SET))
         End Sub
 
 
         Public Function GetIndexWriter() As IndexWriter
             ' Opening a writer takes the index write lock, so only one writer can be open on this
-            ' folder at a time. UNLIMITED keeps long texts from being truncated.
-            Return New IndexWriter(_directory, _analyzer, IndexWriter.MaxFieldLength.UNLIMITED)
+            ' folder at a time. No field length limit is set, so long texts are not truncated.
+            Return New IndexWriter(_directory, New IndexWriterConfig(_version, _analyzer))
         End Function
 
 
         Public Function GetIndexSearcher() As IndexSearcher
-            Return New IndexSearcher(_directory, True)
+            Return New IndexSearcher(DirectoryReader.Open(_directory))
         End Function
 
 
@@ -62,7 +62,7 @@ Namespace LibraryV2.Search
                 ' With AND, every query term is required. The scoring rewrite ranks wildcard and
                 ' prefix matches, but it throws TooManyClauses if they expand past the boolean
                 ' clause limit.
-                .DefaultOperator = QueryParser.Operator.AND
+                .DefaultOperator = Classic.Operator.AND
                 .MultiTermRewriteMethod = MultiTermQuery.SCORING_BOOLEAN_QUERY_REWRITE
             End With
             Return multiFieldQueryParser
