@@ -11,13 +11,13 @@ Imports Word = Microsoft.Office.Interop.Word
 Public Interface IWordEngine
     Inherits IEngine
 
-    Property Application As Word.Application
+    Property Application As MsWord.Application
 
     ''' <summary>
     ''' The window argument defaults to Nothing. Windows Forms can use the returned IWin32Window
     ''' as a dialog owner.
     ''' </summary>
-    Function GetOffice2010ManagedWindow(Optional window As Word.Window = Nothing) As IWin32Window
+    Function GetOffice2010ManagedWindow(Optional window As MsWord.Window = Nothing) As IWin32Window
 
 #Region " Risk Management "
     Sub AnonymizeDocument()

@@ -10,9 +10,9 @@ Imports LorviLin.Engine.Tools.OfficeWrapper
 Public Class WordFloatingShapeFormat
     Implements OfficeShape.IShapeFormat
 
-    Private ReadOnly _shape As Word.Shape
+    Private ReadOnly _shape As MsWord.Shape
 
-    Public Sub New(shape As Word.Shape)
+    Public Sub New(shape As MsWord.Shape)
         _shape = shape
     End Sub
 

@@ -9,9 +9,9 @@ Imports LorviLin.Engine.Tools.OfficeWrapper
 Public Class WordInlineShapeFormat
     Implements OfficeShape.IShapeFormat
 
-    Private ReadOnly _shape As Word.InlineShape
+    Private ReadOnly _shape As MsWord.InlineShape
 
-    Public Sub New(shape As Word.InlineShape)
+    Public Sub New(shape As MsWord.InlineShape)
         _shape = shape
     End Sub
 

@@ -9,11 +9,11 @@ Public Interface IPptMethods
 
 
     '' Shape Resize
-    Sub ExposedPasteImageInPptAndResize(source As Object, destSlide As PowerPoint.Slide, destShapeSnapshot As Object, desiredWidth As Single, pictureAppearance As Microsoft.Office.Interop.Excel.XlPictureAppearance)
-    Sub ExposedPasteTableInPpt(source As Object, destinationSelection As PowerPoint.Selection)
+    Sub ExposedPasteImageInPptAndResize(source As Object, destSlide As MsPowerPoint.Slide, destShapeSnapshot As Object, desiredWidth As Single, pictureAppearance As Microsoft.Office.Interop.Excel.XlPictureAppearance)
+    Sub ExposedPasteTableInPpt(source As Object, destinationSelection As MsPowerPoint.Selection)
 
     '' Hyperlink
-    Function ExposedInsertHyperlinkInPpt(destTextRange As PowerPoint.TextRange, destActiveSlide As PowerPoint.Slide, text As String, source As Object, pictureAppearance As Microsoft.Office.Interop.Excel.XlPictureAppearance) As PowerPoint.Hyperlink
+    Function ExposedInsertHyperlinkInPpt(destTextRange As MsPowerPoint.TextRange, destActiveSlide As MsPowerPoint.Slide, text As String, source As Object, pictureAppearance As Microsoft.Office.Interop.Excel.XlPictureAppearance) As MsPowerPoint.Hyperlink
 
 
     ''----------------------------------------------
@@ -21,13 +21,13 @@ Public Interface IPptMethods
     ''----------------------------------------------
 
     ''Test
-    Function ExposedGetSelectedShape(sli As PowerPoint.Slide) As PowerPoint.Shape
+    Function ExposedGetSelectedShape(sli As MsPowerPoint.Slide) As MsPowerPoint.Shape
 
     ''' <summary>
     ''' IWordMethods declares a matching GoToLastExport, with the application parameter typed for
     ''' each host.
     ''' </summary>
-    Function GoToLastExport(destination As Object, uid As String, application As PowerPoint.Application) As Boolean
+    Function GoToLastExport(destination As Object, uid As String, application As MsPowerPoint.Application) As Boolean
 
     '' Reply
     Sub DisplayToaster(text As String)

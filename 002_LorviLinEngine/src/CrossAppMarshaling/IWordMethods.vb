@@ -8,11 +8,11 @@ Namespace CrossAppMarshaling
 Public Interface IWordMethods
     Inherits IExposedMethods
 
-    Sub ExposedPasteInWordAndResize(selection As Word.Selection, source As Object, desiredWidth As Single, destShape As Object, pictureAppearance As Microsoft.Office.Interop.Excel.XlPictureAppearance)
-    Function ExposedPasteTextInWord(selection As Word.Selection, text As String, source As Object, pictureAppearance As Microsoft.Office.Interop.Excel.XlPictureAppearance) As Word.Field
+    Sub ExposedPasteInWordAndResize(selection As MsWord.Selection, source As Object, desiredWidth As Single, destShape As Object, pictureAppearance As Microsoft.Office.Interop.Excel.XlPictureAppearance)
+    Function ExposedPasteTextInWord(selection As MsWord.Selection, text As String, source As Object, pictureAppearance As Microsoft.Office.Interop.Excel.XlPictureAppearance) As MsWord.Field
 
     '' UpdateAll
-    Function GoToLastExport(destination As Object, uid As String, application As Word.Application) As Boolean
+    Function GoToLastExport(destination As Object, uid As String, application As MsWord.Application) As Boolean
 
     '' Toaster
     Sub DisplayToaster(text As String)

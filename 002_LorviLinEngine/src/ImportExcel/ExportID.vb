@@ -260,7 +260,7 @@ Namespace ImportExcel
             Return storageShape.AlternativeText = newAlternativeText
         End Function
 
-        Private Shared Sub SetAlternativeTextBeforeInsertingInChart(chart As Excel.Chart, alternativeText As String, oldStorageShape As Excel.Shape)
+        Private Shared Sub SetAlternativeTextBeforeInsertingInChart(chart As MsExcel.Chart, alternativeText As String, oldStorageShape As MsExcel.Shape)
             Try
                 Log.Info("Office version does not allow to modify storage shape alternative text, trying the workaround")
                 ' This path never returns normally on failure. Any exception, including these two,
@@ -286,12 +286,12 @@ Namespace ImportExcel
             End Try
         End Sub
 
-        Private Shared Function WorkbookIsInLegacySharedMode(chart As Excel.Chart) As Boolean
+        Private Shared Function WorkbookIsInLegacySharedMode(chart As MsExcel.Chart) As Boolean
             Dim workbook = ToolsExcel.GetWorkbook(chart)
             Return workbook.MultiUserEditing
         End Function
 
-        Private Shared Function GetWorksheetForNewShape(chart As Excel.Chart) As Excel.Worksheet
+        Private Shared Function GetWorksheetForNewShape(chart As MsExcel.Chart) As MsExcel.Worksheet
             Dim workbook = ToolsExcel.GetWorkbook(chart)
             Dim unprotectedWorksheet = workbook.WorksheetsList().FirstOrDefault(Function(sheet) Not sheet.IsProtected())
             Return unprotectedWorksheet
@@ -320,8 +320,8 @@ Namespace ImportExcel
             End Try
         End Sub
 
-        Private Shared Sub SendLastMatchingShapeToBack(chart As Excel.Chart, newAlternativeText As String)
-            Dim oChartShapes = chart.Shapes.Cast(Of Excel.Shape)()
+        Private Shared Sub SendLastMatchingShapeToBack(chart As MsExcel.Chart, newAlternativeText As String)
+            Dim oChartShapes = chart.Shapes.Cast(Of MsExcel.Shape)()
             Dim pastedShape = oChartShapes.FirstOrDefault(Function(s) s.AlternativeText = newAlternativeText)
 
             If pastedShape Is Nothing Then
@@ -528,7 +528,7 @@ Namespace ImportExcel
                 ' ChartObject, so no ID can be stored. It is refused before anything is changed.
                 If Not ch.IsChartShapesAvailable() Then
                     Log.Info("chart is a new Excel 2016 chart type")
-                    If TypeOf ch.Parent Is Excel.Workbook Then
+                    If TypeOf ch.Parent Is MsExcel.Workbook Then
                         Throw New ErrorMessageException(Language.Messages.Instance.ExcelWordPptLink.IncompatibleChartInChartSheet)
                     End If
                 End If
@@ -548,9 +548,9 @@ Namespace ImportExcel
         ''' <summary>
         ''' Failures here are only logged, so they never replace an exception raised by SaveExport.
         ''' </summary>
-        Private Shared Sub SaveExportFinally(ch As Excel.Chart)
+        Private Shared Sub SaveExportFinally(ch As MsExcel.Chart)
             Try
-                Dim wbParent As Excel.Workbook
+                Dim wbParent As MsExcel.Workbook
 
                 Dim chObject = TryCast(ch.Parent, Microsoft.Office.Interop.Excel.ChartObject)
                 If chObject IsNot Nothing Then
@@ -753,10 +753,10 @@ Namespace ImportExcel
         End Sub
 
         <DebuggerNonUserCode>
-        Private Shared Function GetStorageShape(chart As Excel.Chart) As Excel.Shape
+        Private Shared Function GetStorageShape(chart As MsExcel.Chart) As MsExcel.Shape
             ' Item throws when no shape has the name, which is mapped to Nothing. Only the Shapes
             ' collection is released here, not the returned shape.
-            Dim chartShapes As Excel.Shapes = Nothing
+            Dim chartShapes As MsExcel.Shapes = Nothing
             Try
                 chartShapes = chart.Shapes
                 Dim storageShape = chartShapes.Item(ChartStorageShapeName)
@@ -770,7 +770,7 @@ Namespace ImportExcel
             End Try
         End Function
 
-        Private Shared Sub TryRemoveDuplicateStorageShapes(shapes As Excel.Shapes)
+        Private Shared Sub TryRemoveDuplicateStorageShapes(shapes As MsExcel.Shapes)
             Try
                 Dim shapesCount = shapes.Count
                 ' The threshold counts all shapes in the chart, not only storage shapes. Below 51
@@ -786,7 +786,7 @@ Namespace ImportExcel
             End Try
         End Sub
 
-        Private Shared Sub RemoveDuplicateStorageShapes(shapes As Excel.Shapes, shapesCount As Integer)
+        Private Shared Sub RemoveDuplicateStorageShapes(shapes As MsExcel.Shapes, shapesCount As Integer)
             Log.Info("Trying to remove duplicate storage shapes if any")
             Dim successfullyDeleted As Integer
             Dim failedToDelete As Integer
@@ -794,7 +794,7 @@ Namespace ImportExcel
             ' The loop runs backwards so that deleting a shape does not shift the zero-based
             ' positions of shapes not yet visited.
             For i = shapesCount - 1 To 0 Step -1
-                Dim sh = New Common.Helpers.Tools.RetryWrapper().RetryFunction(Function() CType(shapes.Cast(Of Object)().ElementAtOrDefault(i), Excel.Shape), True)
+                Dim sh = New Common.Helpers.Tools.RetryWrapper().RetryFunction(Function() CType(shapes.Cast(Of Object)().ElementAtOrDefault(i), MsExcel.Shape), True)
                 Delete(sh, successfullyDeleted, failedToDelete)
             Next
 
@@ -804,7 +804,7 @@ Namespace ImportExcel
         ''' <summary>
         ''' Every shape passed in is released, whether it matched the name or not.
         ''' </summary>
-        Private Shared Sub Delete(shape As Excel.Shape, ByRef successfullyDeletedCount As Integer, ByRef failedToDeleteCount As Integer)
+        Private Shared Sub Delete(shape As MsExcel.Shape, ByRef successfullyDeletedCount As Integer, ByRef failedToDeleteCount As Integer)
             Try
                 If shape.Name <> ChartStorageShapeName Then
                     Return
@@ -823,7 +823,7 @@ Namespace ImportExcel
             End Try
         End Sub
 
-        Public Shared Function GetOrCreateChartStorageShape(chart As Excel.Chart) As Excel.Shape
+        Public Shared Function GetOrCreateChartStorageShape(chart As MsExcel.Chart) As MsExcel.Shape
             Dim storageShape = GetStorageShape(chart)
             If storageShape Is Nothing Then
                 Return CreateChartStorageShape(chart)
@@ -832,7 +832,7 @@ Namespace ImportExcel
             Return storageShape
         End Function
 
-        Private Shared Sub TryHideShape(shape As Excel.Shape)
+        Private Shared Sub TryHideShape(shape As MsExcel.Shape)
             Try
                 shape.Visible = Office.Core.MsoTriState.msoFalse
                 shape.Fill.Visible = Office.Core.MsoTriState.msoFalse
@@ -841,13 +841,13 @@ Namespace ImportExcel
             End Try
         End Sub
 
-        Private Shared Function CreateChartStorageShape(chart As Excel.Chart) As Excel.Shape
+        Private Shared Function CreateChartStorageShape(chart As MsExcel.Chart) As MsExcel.Shape
             Dim shapes = chart.Shapes
 
             Return CreateStorageShape(shapes)
         End Function
 
-        Private Shared Function CreateStorageShape(shapes As Excel.Shapes) As Excel.Shape
+        Private Shared Function CreateStorageShape(shapes As MsExcel.Shapes) As MsExcel.Shape
             ' The shape is a zero-size rectangle at the top-left corner. Only its name and
             ' alternative text are used.
             Const topCorner As Single = 0
@@ -864,7 +864,7 @@ Namespace ImportExcel
             Return GetChartID(chart) IsNot Nothing
         End Function
 
-        Public Shared Function HasLink(range As Excel.Range) As Boolean
+        Public Shared Function HasLink(range As MsExcel.Range) As Boolean
             Return If(range Is Nothing, False, GetIdString(range) IsNot Nothing)
         End Function
 #End Region
@@ -891,7 +891,7 @@ Namespace ImportExcel
         ''' <summary>
         ''' Save lastSourceInfo into ID without changing it's ID : no search for a free ID is run (different from Save(rg, source, lastSourceInfo)) 
         ''' </summary>
-        Friend Sub ForceLink(shape As IExportedShape, source As IImportSource, pictureAppearance As Excel.XlPictureAppearance)
+        Friend Sub ForceLink(shape As IExportedShape, source As IImportSource, pictureAppearance As MsExcel.XlPictureAppearance)
             UpdateSource(source)
 
             Dim storedInfo = New LinkStoredInformation(source, pictureAppearance)
@@ -901,14 +901,14 @@ Namespace ImportExcel
         ''' <summary>
         ''' Save lastSourceInfo into ID without changing it's ID : no search for a free ID is run (different from Save(rg, source, lastSourceInfo) 
         ''' </summary>
-        Friend Sub ForceLink(hw As OfficeObjectsWrappers.PptHyperlinkWrapper, source As IImportSource, pictureAppearance As Excel.XlPictureAppearance)
+        Friend Sub ForceLink(hw As OfficeObjectsWrappers.PptHyperlinkWrapper, source As IImportSource, pictureAppearance As MsExcel.XlPictureAppearance)
             UpdateSource(source)
 
             Dim storeInfo = New LinkStoredInformation(source, pictureAppearance)
             storeInfo.RecordImportSource(DirectCast(hw, ExportedPowerPointHyperlink))
         End Sub
 
-        Friend Sub ForceLink(fd As ExportedWordField, source As IImportSource, pictureAppearance As Excel.XlPictureAppearance)
+        Friend Sub ForceLink(fd As ExportedWordField, source As IImportSource, pictureAppearance As MsExcel.XlPictureAppearance)
             UpdateSource(source)
 
             Dim storeInfo = New LinkStoredInformation(source, pictureAppearance)
@@ -1026,7 +1026,7 @@ Namespace ImportExcel
             End Select
         End Sub
 
-        Private Shared Function NeedToWarnUser(wb As Excel.Workbook) As Boolean
+        Private Shared Function NeedToWarnUser(wb As MsExcel.Workbook) As Boolean
             ' With AutoSave on, the workbook is saved continuously, so no warning is shown.
             Return WorkbookNeedSavingMarker.IsTagged(wb) AndAlso Not wb.SafeGetAutoSave()
         End Function
@@ -1043,7 +1043,7 @@ Namespace ImportExcel
             Private Const CustomPropertyname As String = "_EXPORT31_UnSavedTag"
 
             <DebuggerNonUserCode()>
-            Public Shared Sub Tag(wb As Excel.Workbook)
+            Public Shared Sub Tag(wb As MsExcel.Workbook)
                 Dim docProp As Object = Nothing
                 Dim wbNeedSavingProp As Object = Nothing
 
@@ -1063,7 +1063,7 @@ Namespace ImportExcel
             End Sub
 
             <DebuggerNonUserCode()>
-            Public Shared Sub UnTag(wb As Excel.Workbook)
+            Public Shared Sub UnTag(wb As MsExcel.Workbook)
                 Dim docProp As Object = Nothing
                 Dim wbNeedSavingProp As Object = Nothing
                 Try
@@ -1078,7 +1078,7 @@ Namespace ImportExcel
             End Sub
 
             <DebuggerNonUserCode()>
-            Public Shared Function IsTagged(wb As Excel.Workbook) As Boolean
+            Public Shared Function IsTagged(wb As MsExcel.Workbook) As Boolean
                 Dim docProp As Object = Nothing
                 Dim wbNeedSavingProp As Object = Nothing
                 Try
@@ -1096,7 +1096,7 @@ Namespace ImportExcel
             End Function
         End Class
 
-        Private Shared Sub TryMarkWbAsNeedSaving(wb As Excel.Workbook)
+        Private Shared Sub TryMarkWbAsNeedSaving(wb As MsExcel.Workbook)
             Try
                 WorkbookNeedSavingMarker.Tag(wb)
             Catch ex As Exception
@@ -1104,20 +1104,20 @@ Namespace ImportExcel
             End Try
         End Sub
 
-        Private Shared Sub WorkbookBeforeSaveHandler(workB As Excel.Workbook, saveAsUi As Boolean, ByRef cancel As Boolean)
+        Private Shared Sub WorkbookBeforeSaveHandler(workB As MsExcel.Workbook, saveAsUi As Boolean, ByRef cancel As Boolean)
             ' Removing the tag before every save keeps it out of saved files, so it only marks
             ' changes made since the last save.
             CleanWbOfWarningTag(workB)
         End Sub
 
-        Private Shared Sub WorkbookOpenHandler(wb As Excel.Workbook)
+        Private Shared Sub WorkbookOpenHandler(wb As MsExcel.Workbook)
             ' A tag found in a file being opened is dropped, so opening alone never triggers the
             ' close warning. The workbook reference passed in is released here.
             WorkbookNeedSavingMarker.UnTag(wb)
             Marshal.ReleaseComObject(wb)
         End Sub
 
-        Friend Shared Sub CleanWbOfWarningTag(wb As Excel.Workbook)
+        Friend Shared Sub CleanWbOfWarningTag(wb As MsExcel.Workbook)
             WorkbookNeedSavingMarker.UnTag(wb)
         End Sub
 

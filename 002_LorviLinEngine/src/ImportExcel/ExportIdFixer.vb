@@ -128,7 +128,7 @@ Namespace ImportExcel
             Return name.Contains(HiddenRangeNameBase)
         End Function
 
-        Friend Shared Function NameMatchesBothHiddenRangeGuidAndWorksheet(name As Excel.Name, hiddenRangeGuid As String, worksheet As Excel.Worksheet) As Boolean
+        Friend Shared Function NameMatchesBothHiddenRangeGuidAndWorksheet(name As MsExcel.Name, hiddenRangeGuid As String, worksheet As MsExcel.Worksheet) As Boolean
             Dim fullName As String = name.Name
             Dim hiddenRangeIdentifier As HiddenRangeIdentifier = HiddenRangeIdentifier.FromName(fullName)
             If hiddenRangeIdentifier Is Nothing Then Return False

@@ -24,7 +24,7 @@ Namespace ImportExcel
     ''' the source(s) LorviLin will launch the source finder
     ''' </summary>
     ''' <param name="selection">Current selection to search a link in</param>
-    Friend Sub DisplaySourceIfUniqueOrLaunchSourceFinder(ByVal selection As PowerPoint.Selection)
+    Friend Sub DisplaySourceIfUniqueOrLaunchSourceFinder(ByVal selection As MsPowerPoint.Selection)
       ' Only the first link of the selection is used. With no linked shape this is Nothing, and
       ' the shared overload then throws DataIsNoImport.
       Dim firstPptLink = New OfficeObjectsWrappers.PptSelectionWrapper(selection).GetSelectedLinks().FirstOrDefault()
@@ -37,7 +37,7 @@ Namespace ImportExcel
     ''' the source(s) LorviLin will launch the source finder
     ''' </summary>
     ''' <param name="selection">Current selection to search a link in</param>
-    Friend Sub DisplaySourceIfUniqueOrLaunchSourceFinder(ByVal selection As Word.Selection)
+    Friend Sub DisplaySourceIfUniqueOrLaunchSourceFinder(ByVal selection As MsWord.Selection)
       Dim uniqueLink As ILorviLinLink = Me.GetLinkInSelection(selection)
 
       Me.DisplaySourceIfUniqueOrLaunchSourceFinder(uniqueLink)
@@ -49,7 +49,7 @@ Namespace ImportExcel
     ''' </summary>
     ''' <param name="selection">Current selection to search a link in</param>
     ''' <param name="failedCallBack">Action to be executed in failure case</param>
-    Friend Sub TryDisplaySource(ByVal selection As PowerPoint.Selection, ByVal failedCallBack As Action(Of ILorviLinLink, Integer, OpenSourceFileResult))
+    Friend Sub TryDisplaySource(ByVal selection As MsPowerPoint.Selection, ByVal failedCallBack As Action(Of ILorviLinLink, Integer, OpenSourceFileResult))
       Dim firstPptLink = New OfficeObjectsWrappers.PptSelectionWrapper(selection).GetSelectedLinks().FirstOrDefault()
 
       ' Wraps the caller's callback so that it also receives the link that was looked up here.
@@ -61,7 +61,7 @@ Namespace ImportExcel
     ''' Launches the source finder if a unique link is selected and the source finder
     ''' </summary>
     ''' <param name="selection">Current selection to search a link in</param>
-    Friend Sub LaunchSourceFinder(ByVal selection As Word.Selection)
+    Friend Sub LaunchSourceFinder(ByVal selection As MsWord.Selection)
       Dim uniqueLink As ILorviLinLink = Me.GetLinkInSelection(selection)
       Me.LaunchSourceFinder(uniqueLink)
     End Sub

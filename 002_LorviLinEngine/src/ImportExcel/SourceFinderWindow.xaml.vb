@@ -187,7 +187,7 @@ Friend Class SourceFinderViewModel
     ''' With no running Excel instance, a message is shown and the current list is left unchanged.
     ''' </summary>
     Private Sub RefreshButton_click()
-        Dim lstApps As List(Of Excel.Application) = ExcelAppFinder.GetExcelObjects()
+        Dim lstApps As List(Of MsExcel.Application) = ExcelAppFinder.GetExcelObjects()
         If lstApps.Count = 0 Then
             UserDialog.ShowMsgBox(Messages.Instance.Excel.ExcelMissing,
                                   MsgBoxStyle.Question Or MsgBoxStyle.OkOnly Or MsgBoxStyle.MsgBoxSetForeground Or MsgBoxStyle.Critical,
@@ -277,10 +277,10 @@ Friend Class SourceFinderViewModel
     ''' </summary>
     Private Sub AssertWorkbookAndApplicationStillExist(source As IImportSource)
         Try
-            Dim application As Excel.Application = source.Wb.Application
+            Dim application As MsExcel.Application = source.Wb.Application
         Catch
             Try
-                Dim lstApps As List(Of Excel.Application) = ExcelAppFinder.GetExcelObjects()
+                Dim lstApps As List(Of MsExcel.Application) = ExcelAppFinder.GetExcelObjects()
                 If lstApps.Count = 0 Then
                     Throw New ErrorMessageException(Messages.Instance.Excel.ExcelMissing)
                 End If

@@ -18,9 +18,9 @@ Namespace Jsto
     ''' </summary>
     Class WebPaneManager : Implements IDisposable
         Private ReadOnly _customTaskPaneCollection As CustomTaskPaneCollection = PowerPoint.TaskPanes
-        Private ReadOnly _panes As New Dictionary(Of PowerPoint.DocumentWindow, CustomTaskPane)
-        Private ReadOnly _browsers As New Dictionary(Of PowerPoint.DocumentWindow, Browser)
-        Private ReadOnly _updatePanesControllers As New Dictionary(Of PowerPoint.DocumentWindow, UpdatePaneController)
+        Private ReadOnly _panes As New Dictionary(Of MsPowerPoint.DocumentWindow, CustomTaskPane)
+        Private ReadOnly _browsers As New Dictionary(Of MsPowerPoint.DocumentWindow, Browser)
+        Private ReadOnly _updatePanesControllers As New Dictionary(Of MsPowerPoint.DocumentWindow, UpdatePaneController)
         Private ReadOnly _url As String
         Private ReadOnly _title As String
         Private ReadOnly _width As Integer
@@ -90,7 +90,7 @@ Namespace Jsto
 
         Private Sub ClearPanesAndGarbageCollect()
             ' Iterates over a copy because RemovePane modifies _panes.
-            For Each kvp In New Dictionary(Of PowerPoint.DocumentWindow, CustomTaskPane)(_panes)
+            For Each kvp In New Dictionary(Of MsPowerPoint.DocumentWindow, CustomTaskPane)(_panes)
                 If TaskPaneWrapper.CustomTaskPaneCollection.NeedToDeleteWindow(kvp.Key) OrElse
                     TaskPaneWrapper.CustomTaskPaneCollection.NeedToDeletePane(kvp.Value) Then
                     RemovePane(kvp.Value)
@@ -115,7 +115,7 @@ Namespace Jsto
 
         End Sub
 
-        Private Sub RemoveUpdatePaneController(window As PowerPoint.DocumentWindow)
+        Private Sub RemoveUpdatePaneController(window As MsPowerPoint.DocumentWindow)
             Dim updatePaneController As UpdatePaneController = Nothing
             _updatePanesControllers.TryGetValue(window, updatePaneController)
             If updatePaneController Is Nothing Then
@@ -126,13 +126,13 @@ Namespace Jsto
 
         End Sub
 
-        Private Function TryGetPane(window As PowerPoint.DocumentWindow) As CustomTaskPane
+        Private Function TryGetPane(window As MsPowerPoint.DocumentWindow) As CustomTaskPane
             Dim pane As CustomTaskPane = Nothing
             _panes.TryGetValue(window, pane)
             Return pane
         End Function
 
-        Private Function TryGetBrowser(window As PowerPoint.DocumentWindow) As Browser
+        Private Function TryGetBrowser(window As MsPowerPoint.DocumentWindow) As Browser
             Dim browser As Browser = Nothing
             _browsers.TryGetValue(window, browser)
             Return browser

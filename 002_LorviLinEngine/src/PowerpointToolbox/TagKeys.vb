@@ -23,7 +23,7 @@ Namespace PowerpointToolbox
             ''' <summary>
             ''' False for a Nothing shape or when its tags cannot be read. tag must not be Nothing.
             ''' </summary>
-            Public Shared Function IsFoundOnShape(ByVal shape As PowerPoint.Shape, ByVal tag As String) As Boolean
+            Public Shared Function IsFoundOnShape(ByVal shape As MsPowerPoint.Shape, ByVal tag As String) As Boolean
                 If shape Is Nothing Then Return False
                 Dim tags = TryGetTagsOrNothing(shape)
                 If tags Is Nothing Then Return False
@@ -48,7 +48,7 @@ Namespace PowerpointToolbox
             ''' Nothing when the shape is Nothing or its tags cannot be read, because
             ''' TryGetTagsOrNothing absorbs the error.
             ''' </summary>
-            Public Shared Function GetTagOrNothing(shape As PowerPoint.Shape, tag As String) _
+            Public Shared Function GetTagOrNothing(shape As MsPowerPoint.Shape, tag As String) _
                 As String
                 Dim tags = TryGetTagsOrNothing(shape)
                 Return If(tags Is Nothing, Nothing, tags(tag))
@@ -59,8 +59,8 @@ Namespace PowerpointToolbox
             ''' into this method.
             ''' </summary>
             <DebuggerNonUserCode()>
-            Private Shared Function TryGetTagsOrNothing(shape As PowerPoint.Shape) _
-                As PowerPoint.Tags
+            Private Shared Function TryGetTagsOrNothing(shape As MsPowerPoint.Shape) _
+                As MsPowerPoint.Tags
                 Try
                     Return shape.Tags
                 Catch
@@ -144,7 +144,7 @@ Namespace PowerpointToolbox
                 ''' Deletes the export tags from the shape. NoResizeOnUpdate and TemporaryShape are
                 ''' not in the list and stay. shape must not be Nothing.
                 ''' </summary>
-                Public Shared Sub RemoveAllExportTags(shape As PowerPoint.Shape)
+                Public Shared Sub RemoveAllExportTags(shape As MsPowerPoint.Shape)
                     Dim listOfTags As List(Of String) = New List(Of String) _
                         From {
                             ImportIdTag, AdditionalInfoTag, ExportType, LastUserNameTag, LastWbTag,
@@ -180,7 +180,7 @@ Namespace PowerpointToolbox
             ''' True only when the tag holds a non-empty value. An empty value or any error counts
             ''' as absent.
             ''' </summary>
-            Public Shared Function IsFoundOnPres(pres As PowerPoint.Presentation, tagKey As String) As Boolean
+            Public Shared Function IsFoundOnPres(pres As MsPowerPoint.Presentation, tagKey As String) As Boolean
                 Try
                     Dim tags = pres.Tags
                     Dim existingtag = tags(tagKey)
@@ -200,7 +200,7 @@ Namespace PowerpointToolbox
             ''' Returns an empty string on error, whereas ShapesTags.GetTagOrNothing returns
             ''' Nothing.
             ''' </summary>
-            Public Shared Function GetFromPres(pres As PowerPoint.Presentation, tagKey As String) As String
+            Public Shared Function GetFromPres(pres As MsPowerPoint.Presentation, tagKey As String) As String
                 Try
                     Dim tags = pres.Tags
                     Return tags(tagKey)
@@ -289,11 +289,11 @@ Namespace PowerpointToolbox
             ''' not caught here.
             ''' </summary>
             Public Shared Function SlideHasTag _
-                (ByRef sli As PowerPoint.Slide, ByVal tagName As String) _
+                (ByRef sli As MsPowerPoint.Slide, ByVal tagName As String) _
                 As Boolean
                 If sli Is Nothing OrElse tagName Is Nothing Then Return False
                 Dim VariTag As String
-                Dim TagsMain As PowerPoint.Tags
+                Dim TagsMain As MsPowerPoint.Tags
 
                 tagName = tagName.ToUpper()
                 TagsMain = sli.Tags
@@ -313,10 +313,10 @@ Namespace PowerpointToolbox
             ''' Does nothing when the slide or the name is Nothing.
             ''' </summary>
             Public Shared Sub RemoveTag _
-                (ByRef sli As PowerPoint.Slide, ByVal tagName As String)
+                (ByRef sli As MsPowerPoint.Slide, ByVal tagName As String)
                 If sli Is Nothing OrElse tagName Is Nothing Then Return
 
-                Dim TagsMain As PowerPoint.Tags
+                Dim TagsMain As MsPowerPoint.Tags
 
                 tagName = tagName.ToUpper()
 

@@ -29,15 +29,15 @@ Namespace Tools
         ''' GetData returns Nothing when no bitmap is available.
         ''' </summary>
         Friend Shared Function RngOrChartToImg(ByVal rngOrChart As Object, ByVal type As ImportExcel.ExportTypes) As Drawing.Image
-            Dim appE = CType(rngOrChart.application, Excel.Application)
+            Dim appE = CType(rngOrChart.application, MsExcel.Application)
             Dim InitialisedValue = appE.ScreenUpdating
             Try
                 appE.ScreenUpdating = True
                 If type = ImportExcel.ExportTypes.Range Then
-                    Dim rng As Excel.Range = CType(rngOrChart, Excel.Range)
-                    rng.CopyPicture(Excel.XlPictureAppearance.xlScreen, Excel.XlCopyPictureFormat.xlBitmap)
+                    Dim rng As MsExcel.Range = CType(rngOrChart, MsExcel.Range)
+                    rng.CopyPicture(MsExcel.XlPictureAppearance.xlScreen, Excel.XlCopyPictureFormat.xlBitmap)
                 Else
-                    Dim chart As Excel.Chart = CType(rngOrChart, Excel.Chart)
+                    Dim chart As MsExcel.Chart = CType(rngOrChart, MsExcel.Chart)
                     chart.ChartArea.Copy()
                 End If
                 Dim clpdtImage As Windows.Forms.IDataObject = Windows.Forms.Clipboard.GetDataObject()
@@ -48,12 +48,12 @@ Namespace Tools
             End Try
         End Function
 
-        Friend Shared Sub CopyRangeToSheet(ByVal rng As Excel.Range, ByVal destSheet As Excel.Worksheet)
+        Friend Shared Sub CopyRangeToSheet(ByVal rng As MsExcel.Range, ByVal destSheet As MsExcel.Worksheet)
             ' Copy range
             ' Sources: Plenty, and notably:
             'http://www.thespreadsheetguru.com/Blog/Lists/Posts/Post.aspx?ID=37
-            Dim destRng As Excel.Range = Nothing
-            Dim areaRng As Excel.Range
+            Dim destRng As MsExcel.Range = Nothing
+            Dim areaRng As MsExcel.Range
             Dim startRow As Integer = rng.Row
             Dim startCol As Integer = rng.Column
             Dim uperLeftRow As Integer = rng.Top
@@ -81,19 +81,19 @@ Namespace Tools
                 ' with the source theme, then unmerge, then values and formats. Each auxiliary
                 ' paste is followed by ClearFormats so its cell formats do not carry into the full
                 ' paste.
-                destRng.PasteSpecial(Excel.XlPasteType.xlPasteColumnWidths,
-                                     Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone,
+                destRng.PasteSpecial(MsExcel.XlPasteType.xlPasteColumnWidths,
+                                     MsExcel.XlPasteSpecialOperation.xlPasteSpecialOperationNone,
                                      Missing.Value, Missing.Value)
                 destRng.ClearFormats()
 
                 areaRng.EntireRow.Copy()
-                destRng.EntireRow.PasteSpecial(Excel.XlPasteType.xlPasteFormats,
-                                               Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone,
+                destRng.EntireRow.PasteSpecial(MsExcel.XlPasteType.xlPasteFormats,
+                                               MsExcel.XlPasteSpecialOperation.xlPasteSpecialOperationNone,
                                                Missing.Value, Missing.Value)
                 destRng.EntireRow.ClearFormats()
                 areaRng.Copy()
-                destRng.PasteSpecial(Excel.XlPasteType.xlPasteAllUsingSourceTheme,
-                                     Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone,
+                destRng.PasteSpecial(MsExcel.XlPasteType.xlPasteAllUsingSourceTheme,
+                                     MsExcel.XlPasteSpecialOperation.xlPasteSpecialOperationNone,
                                      Missing.Value, Missing.Value)
                 Try
                     ' Merged cells are not allowed in the destination. A failed unmerge becomes an
@@ -104,17 +104,17 @@ Namespace Tools
                     Throw New ErrorMessageException(Common.Language.Messages.Instance.Excel.RangeCannotContainMergedCells)
                 End Try
                 areaRng.Copy()
-                destRng.PasteSpecial(Excel.XlPasteType.xlPasteValues,
-                                     Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone,
+                destRng.PasteSpecial(MsExcel.XlPasteType.xlPasteValues,
+                                     MsExcel.XlPasteSpecialOperation.xlPasteSpecialOperationNone,
                                      Missing.Value, Missing.Value)
                 ' The clipboard still holds areaRng from the values paste, so this paste reuses it
                 ' without another Copy.
-                destRng.PasteSpecial(Excel.XlPasteType.xlPasteFormats,
-                                     Excel.XlPasteSpecialOperation.xlPasteSpecialOperationNone,
+                destRng.PasteSpecial(MsExcel.XlPasteType.xlPasteFormats,
+                                     MsExcel.XlPasteSpecialOperation.xlPasteSpecialOperationNone,
                                      Missing.Value, Missing.Value) 'format should be on for sure
                 ' Every shape on the source sheet is checked once per area. Comments, shapes with
                 ' both corner cells hidden, and types outside the list below are skipped.
-                For Each shp As Excel.Shape In areaRng.Worksheet.Shapes
+                For Each shp As MsExcel.Shape In areaRng.Worksheet.Shapes
                     If shp.Type = MsoShapeType.msoComment Then
                         Log.Info(String.Format("Should not copy {0}", shp.Name))
                         Continue For
@@ -134,10 +134,10 @@ Namespace Tools
                             destSheet.Select()
                             destSheet.Cells(1, 1).select()
                             destSheet.Paste()
-                            Dim newShp As Excel.Shape
+                            Dim newShp As MsExcel.Shape
                             ' A pasted chart leaves its ChartArea selected. Two Parent steps reach
                             ' the ChartObject, whose ShapeRange gives the new shape.
-                            If TypeOf destSheet.Application.Selection Is Excel.ChartArea Then
+                            If TypeOf destSheet.Application.Selection Is MsExcel.ChartArea Then
                                 newShp = destSheet.Application.Selection.parent.parent.shaperange(1)
                             Else
                                 newShp = destSheet.Application.Selection.shaperange(1)
@@ -156,7 +156,7 @@ Namespace Tools
 
         End Sub
 
-        Public Shared Sub ApplyFont(ByRef startFont As Excel.Font, ByRef targetFont As Excel.Font)
+        Public Shared Sub ApplyFont(ByRef startFont As MsExcel.Font, ByRef targetFont As MsExcel.Font)
             With targetFont
                 ' Values flow from targetFont onto startFont.
                 startFont.Name = .Name
@@ -170,9 +170,9 @@ Namespace Tools
             End With
         End Sub
 
-        Friend Shared Function OpenInReadOnly(ByVal wbInfo As IO.FileInfo, ByVal tempWbFile As IO.FileInfo) As Excel.Workbook
-            Dim srcWb As Excel.Workbook = Nothing
-            Dim appE = CType(Engine.Excel.Application, Excel.Application)
+        Friend Shared Function OpenInReadOnly(ByVal wbInfo As IO.FileInfo, ByVal tempWbFile As IO.FileInfo) As MsExcel.Workbook
+            Dim srcWb As MsExcel.Workbook = Nothing
+            Dim appE = CType(Engine.Excel.Application, MsExcel.Application)
             Try
                 ' in this case we do not need to reopen still a different copy
                 srcWb = appE.Workbooks.Item(wbInfo.Name)
@@ -191,7 +191,7 @@ Namespace Tools
             Return srcWb
         End Function
 
-        Public Shared Sub TryCopyThemeAcrossWBs(ByVal sourceWb As Excel.Workbook, ByVal destWb As Excel.Workbook)
+        Public Shared Sub TryCopyThemeAcrossWBs(ByVal sourceWb As MsExcel.Workbook, ByVal destWb As MsExcel.Workbook)
             Try
                 If IsColorThemesMatch(sourceWb, destWb) Then Return
                 ' Ticks in the name give each call its own temp file. The same file is written
@@ -211,7 +211,7 @@ Namespace Tools
 
         End Sub
 
-        Private Shared Function IsColorThemesMatch(ByVal sourceWb As Excel.Workbook, ByVal destWb As Excel.Workbook) As Boolean
+        Private Shared Function IsColorThemesMatch(ByVal sourceWb As MsExcel.Workbook, ByVal destWb As MsExcel.Workbook) As Boolean
             Try
                 Dim msoTheem = sourceWb.Theme.ThemeColorScheme
                 Dim ptTm = destWb.Theme.ThemeColorScheme
@@ -235,11 +235,11 @@ Namespace Tools
         ''' <param name="appE"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Shared Function AddXlsxWorkbook(ByVal appE As Excel.Application) As Excel.Workbook
+        Public Shared Function AddXlsxWorkbook(ByVal appE As MsExcel.Application) As MsExcel.Workbook
             Dim wb = appE.Workbooks.Add
             ' If the new default workbook is not xlsx, it is saved as xlsx and used as a template.
             ' The returned workbook is then always based on an xlsx file.
-            If wb.FileFormat = Excel.XlFileFormat.xlOpenXMLWorkbook Then Return wb
+            If wb.FileFormat = MsExcel.XlFileFormat.xlOpenXMLWorkbook Then Return wb
             Dim tempFileForWb = New IO.FileInfo(IO.Path.Combine(Common.Config.FileSystem.Temp, "LorviLin.xlsx"))
             Dim numTempFile = 1
             ' Candidate names run LorviLin.xlsx, LorviLin1.xlsx, LorviLin2.xlsx and so on. The
@@ -268,7 +268,7 @@ Namespace Tools
             End Try
         End Function
 
-        Public Shared Function IsValidAfterSheetMoved(name As Excel.Name) As Boolean
+        Public Shared Function IsValidAfterSheetMoved(name As MsExcel.Name) As Boolean
             Try
                 Dim nameRefersTo As String = name.RefersTo
                 ' "#REF!" means a broken reference. "'[" means the name now points into another
@@ -284,12 +284,12 @@ Namespace Tools
         ''' path.
         ''' </summary>
         <DebuggerNonUserCode()>
-        Public Shared Function IsPartOfShapeGroup(ByVal chartobj As Excel.ChartObject) As Boolean
+        Public Shared Function IsPartOfShapeGroup(ByVal chartobj As MsExcel.ChartObject) As Boolean
             Try
                 '1 pick the chartobject and transform it to a shape range:
-                Dim shranChart As Excel.ShapeRange = chartobj.ShapeRange
+                Dim shranChart As MsExcel.ShapeRange = chartobj.ShapeRange
                 '2 try to access the group of the shape range:
-                Dim shChartGroup As Excel.Shape = shranChart.ParentGroup
+                Dim shChartGroup As MsExcel.Shape = shranChart.ParentGroup
                 'Here: the ParentGroup function was successful so we found a group with that chart.
                 Return True
             Catch
@@ -298,10 +298,10 @@ Namespace Tools
             End Try
         End Function
 
-        Public Shared Function GetWorkbook(chart As Excel.Chart) As Excel.Workbook
-            Dim wb As Excel.Workbook = Nothing
-            If TypeOf chart.Parent Is Excel.Workbook Then
-                wb = CType(chart.Parent, Excel.Workbook)
+        Public Shared Function GetWorkbook(chart As MsExcel.Chart) As MsExcel.Workbook
+            Dim wb As MsExcel.Workbook = Nothing
+            If TypeOf chart.Parent Is MsExcel.Workbook Then
+                wb = CType(chart.Parent, MsExcel.Workbook)
             Else
                 Dim action As New RpcRetryWrapper()
                 action.RetryAction(
@@ -310,14 +310,14 @@ Namespace Tools
                         ' then Workbook. For a chart sheet, the workbook is the direct parent.
                         Dim parent = chart.Parent
                         Dim parent2 = parent.Parent
-                        wb = CType(parent2.Parent, Excel.Workbook)
+                        wb = CType(parent2.Parent, MsExcel.Workbook)
                     End Sub)
             End If
             Return wb
         End Function
 
 
-        Public Shared Function GetWorkbook(rng As Excel.Range) As Excel.Workbook
+        Public Shared Function GetWorkbook(rng As MsExcel.Range) As MsExcel.Workbook
             ' Range to Worksheet to Workbook, resolved late-bound.
             Return rng.Parent.Parent
         End Function
@@ -327,10 +327,10 @@ Namespace Tools
         ''' </summary>
         ''' <param name="rng"></param>
         ''' <returns></returns>
-        Public Shared Function GetNonHiddenCellsCount(ByRef rng As Excel.Range) As Integer
+        Public Shared Function GetNonHiddenCellsCount(ByRef rng As MsExcel.Range) As Integer
             ' A cell counts only if neither its row nor its column is hidden. Every cell is
             ' visited, so the cost grows with the range size. An empty range gives 0.
-            For Each eCell As Excel.Range In rng.Cells
+            For Each eCell As MsExcel.Range In rng.Cells
                 Dim eCellEntireColumn = eCell.EntireColumn
                 Dim eCellEntireRow = eCell.EntireRow
                 If Not (eCellEntireColumn.Hidden OrElse eCellEntireRow.Hidden) Then
@@ -345,11 +345,11 @@ Namespace Tools
         ''' <param name="wsName"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Shared Function IsExistingWs(ByVal wb As Excel.Workbook, wsName As String) As Boolean
+        Public Shared Function IsExistingWs(ByVal wb As MsExcel.Workbook, wsName As String) As Boolean
 
-            Dim ws As Excel.Sheets = wb.Worksheets
+            Dim ws As MsExcel.Sheets = wb.Worksheets
             For Each sht As Object In ws
-                Dim currentSht As Excel.Worksheet = CType(sht, Excel.Worksheet)
+                Dim currentSht As MsExcel.Worksheet = CType(sht, MsExcel.Worksheet)
                 ' The comparison ignores case. Only worksheets are searched, not chart sheets.
                 If wsName.ToLower = currentSht.Name.ToLower Then Return True
             Next
@@ -396,15 +396,15 @@ Namespace Tools
             Array = 64
         End Enum
 
-        Public Shared Function GetSourceRangeFromUser() As Excel.Range
+        Public Shared Function GetSourceRangeFromUser() As MsExcel.Range
             Dim InitialisedValue As Boolean = Engine.Excel.Application.ScreenUpdating
-            Dim appExcel As Excel.Application = CType(Engine.Excel.Application, Excel.Application)
+            Dim appExcel As MsExcel.Application = CType(Engine.Excel.Application, MsExcel.Application)
             Engine.Excel.Application.ScreenUpdating = True
             Try
                 ' Cancelling the box returns False rather than a Range, so TryCast yields Nothing.
                 ' Screen updating is forced on while the user picks and is restored afterwards.
                 Dim getRng As Object = appExcel.InputBox("", Common.Language.Messages.Instance.Excel.PleaseSelectRange, Type:=InputBoxTypes.Range)
-                Dim Rng As Excel.Range = TryCast(getRng, Excel.Range)
+                Dim Rng As MsExcel.Range = TryCast(getRng, MsExcel.Range)
                 Return Rng
             Catch
                 Return Nothing
@@ -420,17 +420,17 @@ Namespace Tools
             Private Sub New()
             End Sub
 
-            Public Shared Function GetSelectionType(ByRef appXls As Excel.Application) As ExcelSelectionType
+            Public Shared Function GetSelectionType(ByRef appXls As MsExcel.Application) As ExcelSelectionType
 
                 If appXls Is Nothing Then Return ExcelSelectionType.SelTypeNothing
 
                 ' Order matters: a Range selection wins, then an active chart, whatever element of
                 ' it is selected.
-                If TypeOf (appXls.Selection) Is Excel.Range Then
+                If TypeOf (appXls.Selection) Is MsExcel.Range Then
                     Return ExcelSelectionType.SelTypeRange
                 ElseIf appXls.ActiveChart IsNot Nothing Then
                     Return ExcelSelectionType.SelTypeChartContent
-                ElseIf TypeOf (appXls.Selection) Is Excel.DrawingObjects Then
+                ElseIf TypeOf (appXls.Selection) Is MsExcel.DrawingObjects Then
                     Return ExcelSelectionType.SelTypeShapeRange
                 ElseIf appXls.Selection Is Nothing Then
                     Return ExcelSelectionType.SelTypeNothing
@@ -444,10 +444,10 @@ Namespace Tools
             ' Procedure : ExcelIsInEditMode
             ' Purpose   : Returns TRUE if Excel is in Edit Mode and not interactive
             '---------------------------------------------------------------------------------------
-            Public Shared Function ExcelIsInEditMode(ByVal appE As Excel.Application, Optional ByVal doNotImpactUI As Boolean = False) As Boolean
+            Public Shared Function ExcelIsInEditMode(ByVal appE As MsExcel.Application, Optional ByVal doNotImpactUI As Boolean = False) As Boolean
                 Try
                     If Not doNotImpactUI Then
-                        Dim activeWin As Excel.Window = appE.ActiveWindow
+                        Dim activeWin As MsExcel.Window = appE.ActiveWindow
                         If activeWin Is Nothing Then Return False
                         ' With several sheets selected, Interactive is not toggled; the button
                         ' check below is used instead.

@@ -13,14 +13,14 @@ Namespace Tools
         End Sub
 
 #Region "Window Focus"
-        Public Shared Sub SetFocus(appW As Word.Application)
+        Public Shared Sub SetFocus(appW As MsWord.Application)
             Try
                 If appW Is Nothing Then Return
-                Dim appW_WDw As Word.Window = appW.ActiveWindow
+                Dim appW_WDw As MsWord.Window = appW.ActiveWindow
                 ' A minimized window is maximized before activation.
-                If appW_WDw.WindowState = Word.WdWindowState.wdWindowStateMinimize Then
+                If appW_WDw.WindowState = MsWord.WdWindowState.wdWindowStateMinimize Then
 
-                    appW_WDw.WindowState = Word.WdWindowState.wdWindowStateMaximize
+                    appW_WDw.WindowState = MsWord.WdWindowState.wdWindowStateMaximize
 
                 End If
                 ' AppActivate matches the window caption; any failure is swallowed, since focusing
@@ -40,7 +40,7 @@ Namespace Tools
 
 #Region "UndoRecord"
 
-        Public Shared Sub TryToStartCustomRecord(wordApp As Word.Application, name As String)
+        Public Shared Sub TryToStartCustomRecord(wordApp As MsWord.Application, name As String)
             If wordApp Is Nothing Then Return
             ' Reflection checks whether the interop type exposes UndoRecord; without it nothing is
             ' recorded and the call is a no-op.
@@ -53,7 +53,7 @@ Namespace Tools
             wordApp.UndoRecord.StartCustomRecord(name)
         End Sub
 
-        Public Shared Sub TryToEndCustomRecord(wordApp As Word.Application, Optional clearStackOnFail As Boolean = False, Optional nameMatch As String = "")
+        Public Shared Sub TryToEndCustomRecord(wordApp As MsWord.Application, Optional clearStackOnFail As Boolean = False, Optional nameMatch As String = "")
             If wordApp Is Nothing Then Return
             If wordApp.GetType().GetProperty("UndoRecord") Is Nothing Then
 
@@ -72,7 +72,7 @@ Namespace Tools
         End Sub
 
         Public Shared Sub CustomRecordWrapper(actionName As String, action As Action)
-            Dim app As Word.Application = Engine.Word.Application
+            Dim app As MsWord.Application = Engine.Word.Application
             Try
                 TryToStartCustomRecord(app, actionName)
                 action.Invoke()
@@ -88,21 +88,21 @@ Namespace Tools
         End Sub
 #End Region
 
-        Private Shared Function IsRangeSelection(sel As Word.Selection) As Boolean
+        Private Shared Function IsRangeSelection(sel As MsWord.Selection) As Boolean
             Select Case sel.Type
                 ' An insertion point counts as a range selection.
-                Case Word.WdSelectionType.wdSelectionNormal, Word.WdSelectionType.wdSelectionIP
+                Case MsWord.WdSelectionType.wdSelectionNormal, MsWord.WdSelectionType.wdSelectionIP
                     Return True
                 Case Else
                     Return False
             End Select
         End Function
 
-        Private Shared Function RangesIntersect(r1 As Word.Range, r2 As Word.Range) As Boolean
+        Private Shared Function RangesIntersect(r1 As MsWord.Range, r2 As MsWord.Range) As Boolean
             Dim startRange = r1.Duplicate
             Dim endRange = r1.Duplicate
-            startRange.Collapse(Word.WdCollapseDirection.wdCollapseStart)
-            endRange.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+            startRange.Collapse(MsWord.WdCollapseDirection.wdCollapseStart)
+            endRange.Collapse(MsWord.WdCollapseDirection.wdCollapseEnd)
 
             ' True when either range contains the other or when r1's start or end point lies
             ' inside r2, which also catches partial overlaps. Example: r1 = 10–20 and r2 = 15–30
@@ -114,7 +114,7 @@ Namespace Tools
             End If
         End Function
 
-        Public Shared Function GetOtherAuthorsOnDocument(doc As Word.Document) As ICollection(Of String)
+        Public Shared Function GetOtherAuthorsOnDocument(doc As MsWord.Document) As ICollection(Of String)
             ' A set, so an author holding several locks is listed once.
             Dim otherAuthorsOnDocument As New HashSet(Of String)
             For Each lock In doc.CoAuthoring.Locks
@@ -126,7 +126,7 @@ Namespace Tools
             Return otherAuthorsOnDocument
         End Function
 
-        Public Shared Function GetOtherAuthorsLockingRangeOrShapes(doc As Word.Document, rng As Word.Range, shRng As Word.ShapeRange) As ICollection(Of String)
+        Public Shared Function GetOtherAuthorsLockingRangeOrShapes(doc As MsWord.Document, rng As MsWord.Range, shRng As MsWord.ShapeRange) As ICollection(Of String)
             Dim otherAuthorsLockingRangeOrShapes As New HashSet(Of String)
             ' With neither a range nor shapes, the locks are not read at all.
             If rng Is Nothing AndAlso shRng Is Nothing Then Return otherAuthorsLockingRangeOrShapes
@@ -136,7 +136,7 @@ Namespace Tools
                 End If
 
                 If Not shRng Is Nothing Then
-                    For Each shp As Word.Shape In shRng
+                    For Each shp As MsWord.Shape In shRng
                         If RangesIntersect(lock.Range, shp.Anchor) AndAlso Not CBool(lock.Owner.IsMe) Then
                             otherAuthorsLockingRangeOrShapes.Add(lock.Owner.Name)
                         End If
@@ -152,18 +152,18 @@ Namespace Tools
         ''' </summary>
         ''' <param name="doc"></param>
         ''' <param name="act">Action to do on a field</param>
-        Public Shared Sub LoopOnFields(doc As Word.Document, act As Action(Of Word.Field))
-            For Each _rngStory As Word.Range In doc.StoryRanges
+        Public Shared Sub LoopOnFields(doc As MsWord.Document, act As Action(Of MsWord.Field))
+            For Each _rngStory As MsWord.Range In doc.StoryRanges
                 ' The local is reassigned by NextStoryRange below, so it is kept apart from the
                 ' For Each variable.
-                Dim rngStory As Word.Range = _rngStory ' vs Copie Bug
+                Dim rngStory As MsWord.Range = _rngStory ' vs Copie Bug
 
                 ' StoryRanges yields only the first story of each type; NextStoryRange walks the
                 ' same story in later sections, such as other headers and footers, and returns
                 ' Nothing at the end.
                 While rngStory IsNot Nothing 'Browse each object both in the body and in headers/footers
 
-                    For Each objField As Word.Field In rngStory.Fields
+                    For Each objField As MsWord.Field In rngStory.Fields
                         act.Invoke(objField)
 
                     Next
@@ -171,7 +171,7 @@ Namespace Tools
                     ' Fields inside shapes are visited only for header and footer stories.
                     If RangeStoryTypeIsHeaderOrFooter(rngStory.StoryType) Then
 
-                        For Each smShape As Word.Shape In rngStory.ShapeRange
+                        For Each smShape As MsWord.Shape In rngStory.ShapeRange
                             LoopOnShapeFields(smShape, Sub(f) act.Invoke(f))
                         Next
                     End If
@@ -187,16 +187,16 @@ Namespace Tools
         ''' <param name="doc"></param>
         ''' <param name="shapeAction">action for the shapes</param>
         ''' <param name="inlineShapeAction">action for the inline shapes</param>
-        Public Shared Sub LoopOnShapes(doc As Word.Document, shapeAction As Action(Of Word.Shape), inlineShapeAction As Action(Of Word.InlineShape))
-            For Each _rngStory As Word.Range In doc.StoryRanges
-                Dim rngStory As Word.Range = _rngStory ' vs Copie Bug
+        Public Shared Sub LoopOnShapes(doc As MsWord.Document, shapeAction As Action(Of MsWord.Shape), inlineShapeAction As Action(Of MsWord.InlineShape))
+            For Each _rngStory As MsWord.Range In doc.StoryRanges
+                Dim rngStory As MsWord.Range = _rngStory ' vs Copie Bug
                 While rngStory IsNot Nothing 'Browse each object both in the body and in headers/footers
 
-                    Dim cn As Word.ShapeRange = rngStory.ShapeRange
+                    Dim cn As MsWord.ShapeRange = rngStory.ShapeRange
                     For Each obj In cn
                         shapeAction.Invoke(obj)
                     Next
-                    Dim inlineShapes As Word.InlineShapes = rngStory.InlineShapes
+                    Dim inlineShapes As MsWord.InlineShapes = rngStory.InlineShapes
                     For Each obj As Object In inlineShapes
                         inlineShapeAction.Invoke(obj)
                     Next
@@ -206,13 +206,13 @@ Namespace Tools
             Next
         End Sub
 
-        Public Shared Function RangeStoryTypeIsHeaderOrFooter(type As Word.WdStoryType) As Boolean
-            Return type = Word.WdStoryType.wdPrimaryHeaderStory OrElse
-                    type = Word.WdStoryType.wdEvenPagesHeaderStory OrElse
-                    type = Word.WdStoryType.wdFirstPageHeaderStory OrElse
-                    type = Word.WdStoryType.wdEvenPagesFooterStory OrElse
-                    type = Word.WdStoryType.wdPrimaryFooterStory OrElse
-                    type = Word.WdStoryType.wdFirstPageFooterStory
+        Public Shared Function RangeStoryTypeIsHeaderOrFooter(type As MsWord.WdStoryType) As Boolean
+            Return type = MsWord.WdStoryType.wdPrimaryHeaderStory OrElse
+                    type = MsWord.WdStoryType.wdEvenPagesHeaderStory OrElse
+                    type = MsWord.WdStoryType.wdFirstPageHeaderStory OrElse
+                    type = MsWord.WdStoryType.wdEvenPagesFooterStory OrElse
+                    type = MsWord.WdStoryType.wdPrimaryFooterStory OrElse
+                    type = MsWord.WdStoryType.wdFirstPageFooterStory
         End Function
 
         ''' <summary>
@@ -221,17 +221,17 @@ Namespace Tools
         ''' </summary>
         ''' <param name="selection">Word selection</param>
         ''' <returns>must be not nothing but empty list if there's no selection</returns>
-        Public Shared Function GetSelectedFields(selection As Word.Selection) As List(Of Word.Field)
-            Dim listOfFields = New List(Of Word.Field)
+        Public Shared Function GetSelectedFields(selection As MsWord.Selection) As List(Of MsWord.Field)
+            Dim listOfFields = New List(Of MsWord.Field)
             Select Case selection.Type
-                Case Word.WdSelectionType.wdSelectionNormal,
-                     Word.WdSelectionType.wdSelectionColumn,
-                     Word.WdSelectionType.wdSelectionRow,
-                     Word.WdSelectionType.wdSelectionBlock,
-                     Word.WdSelectionType.wdSelectionIP
-                    Dim selectedShapes As Word.ShapeRange = selection.TryGetShapesInRange()
-                    Dim selectedFieldsWithSelectionFields As List(Of Word.Field) = GetFields(selection.Fields)
-                    Dim selectedFieldsShapes As List(Of Word.Field) = GetFieldsInShapes(selectedShapes)
+                Case MsWord.WdSelectionType.wdSelectionNormal,
+                     MsWord.WdSelectionType.wdSelectionColumn,
+                     MsWord.WdSelectionType.wdSelectionRow,
+                     MsWord.WdSelectionType.wdSelectionBlock,
+                     MsWord.WdSelectionType.wdSelectionIP
+                    Dim selectedShapes As MsWord.ShapeRange = selection.TryGetShapesInRange()
+                    Dim selectedFieldsWithSelectionFields As List(Of MsWord.Field) = GetFields(selection.Fields)
+                    Dim selectedFieldsShapes As List(Of MsWord.Field) = GetFieldsInShapes(selectedShapes)
                     listOfFields.AddRange(selectedFieldsWithSelectionFields)
                     listOfFields.AddRange(selectedFieldsShapes)
                     ' Fields inside the selection or its shapes win; the fallbacks below run only
@@ -240,12 +240,12 @@ Namespace Tools
                         Return listOfFields
                     End If
                     'Two cases, fields entirely selected
-                    Dim thisRange As Word.Range = selection.Range
-                    If selection.Type = Word.WdSelectionType.wdSelectionIP Then
-                        Dim duplicatedRange As Word.Range = thisRange.Duplicate
+                    Dim thisRange As MsWord.Range = selection.Range
+                    If selection.Type = MsWord.WdSelectionType.wdSelectionIP Then
+                        Dim duplicatedRange As MsWord.Range = thisRange.Duplicate
                         ' For a bare insertion point, the range is widened one character to the
                         ' right, so a field starting at the caret is found.
-                        duplicatedRange.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                        duplicatedRange.MoveEnd(MsWord.WdUnits.wdCharacter, 1)
                         listOfFields = GetFields(duplicatedRange.Fields)
                         If listOfFields.Any Then
                             Return listOfFields
@@ -259,20 +259,20 @@ Namespace Tools
                     End If
                     'If field is partially selected, we don't know where to put the link in this case we cancel.
                     'Fields in headers/footers or body!
-                Case Word.WdSelectionType.wdSelectionInlineShape, Word.WdSelectionType.wdSelectionShape
+                Case MsWord.WdSelectionType.wdSelectionInlineShape, MsWord.WdSelectionType.wdSelectionShape
                     Dim selectedShapeRange = TryGetShapeRange(selection)
-                    Dim selectedFieldShapes As List(Of Word.Field) = GetFieldsInShapes(selectedShapeRange)
+                    Dim selectedFieldShapes As List(Of MsWord.Field) = GetFieldsInShapes(selectedShapeRange)
                     listOfFields.AddRange(selectedFieldShapes)
                 Case Else
             End Select
             Return listOfFields
         End Function
 
-        Public Shared Function GetSelectedFieldsAsArray(sel As Word.Selection) As Word.Field()
+        Public Shared Function GetSelectedFieldsAsArray(sel As MsWord.Selection) As MsWord.Field()
             Return GetSelectedFields(sel).ToArray()
         End Function
 
-        Public Shared Function TryGetShapeRange(sel As Word.Selection) As Word.ShapeRange
+        Public Shared Function TryGetShapeRange(sel As MsWord.Selection) As MsWord.ShapeRange
             Try
                 Return sel.ShapeRange
             Catch ex As Exception
@@ -282,35 +282,35 @@ Namespace Tools
             End Try
         End Function
 
-        Private Shared Function GetFields(fs As Word.Fields) As List(Of Word.Field)
-            Dim list = New List(Of Word.Field)
+        Private Shared Function GetFields(fs As MsWord.Fields) As List(Of MsWord.Field)
+            Dim list = New List(Of MsWord.Field)
             ' An empty collection returns an empty list without enumerating.
             If fs.Count <= 0 Then Return list
-            For Each field As Word.Field In fs
+            For Each field As MsWord.Field In fs
                 list.Add(field)
             Next
             Return list
         End Function
 
-        Private Shared Function GetFieldsInShapes(shapeRange As Word.ShapeRange) As List(Of Word.Field)
-            Dim fieldList = New List(Of Word.Field)
+        Private Shared Function GetFieldsInShapes(shapeRange As MsWord.ShapeRange) As List(Of MsWord.Field)
+            Dim fieldList = New List(Of MsWord.Field)
             ' Nothing or an empty range yields an empty list.
             If shapeRange Is Nothing OrElse shapeRange.Count <= 0 Then Return fieldList
-            For Each shape As Word.Shape In shapeRange
+            For Each shape As MsWord.Shape In shapeRange
                 LoopOnShapeFields(shape, Sub(f) fieldList.Add(f))
             Next
             Return fieldList
         End Function
 
-        Public Shared Function GetContainingField(sel As Word.Selection) As Word.Field
+        Public Shared Function GetContainingField(sel As MsWord.Selection) As MsWord.Field
             'Different approach, check which fields are in the paragraph.
             If Not IsRangeSelection(sel) Then Return Nothing
-            Dim selRng As Word.Range = sel.Range
+            Dim selRng As MsWord.Range = sel.Range
             ' Only fields of the selection's first paragraph are checked.
             Dim foundPara = selRng.Paragraphs(1)
-            Dim paraRngFields As Word.Fields = foundPara.Range.Fields
+            Dim paraRngFields As MsWord.Fields = foundPara.Range.Fields
             If paraRngFields.Count > 0 Then
-                For Each field As Word.Field In paraRngFields
+                For Each field As MsWord.Field In paraRngFields
                     Dim fRng = field.Result
                     ' The selection must lie fully inside the field's displayed result.
                     If selRng.InRange(fRng) Then
@@ -348,7 +348,7 @@ Namespace Tools
                 Return (Nothing, GetApplicationResult.ErrorModalWindows)
             End If
             Log.Info("Connecting to word process")
-            Dim app As Word.Application = WordAppFinder.Connect(proc.MainWindowHandle.ToInt32)
+            Dim app As MsWord.Application = WordAppFinder.Connect(proc.MainWindowHandle.ToInt32)
             ' A failed connection is reported as no document opened.
             If app Is Nothing Then
                 Return (Nothing, GetApplicationResult.ErrorNoDocumentOpened)
@@ -356,7 +356,7 @@ Namespace Tools
             Return (app, GetApplicationResult.Ok)
         End Function
 
-        Friend Shared Function PromptSaveAsIfNeverSaved(doc As Word.Document) As Boolean
+        Friend Shared Function PromptSaveAsIfNeverSaved(doc As MsWord.Document) As Boolean
             ' An empty Path means the document has never been saved.
             If String.IsNullOrEmpty(doc.Path) Then
                 Return SaveAs(doc)
@@ -364,7 +364,7 @@ Namespace Tools
             Return True
         End Function
 
-        Friend Shared Function SaveAs(doc As Word.Document, Optional newFileFullName As String = Nothing) As Boolean
+        Friend Shared Function SaveAs(doc As MsWord.Document, Optional newFileFullName As String = Nothing) As Boolean
             If newFileFullName Is Nothing Then
                 ' The default suggestion is the desktop with the document's current name.
                 newFileFullName = IO.Path.Combine(Common.Config.FileSystem.DesktopPath, doc.Name)

@@ -28,8 +28,8 @@ Public Interface IAddinFinder
     ''' matching typed wrapper interface.
     ''' </summary>
     Function GetExcelAddinWrapper(application As Microsoft.Office.Interop.Excel.Application) As IExcelMethods
-    Function GetPowerPointAddinWrapper(application As PowerPoint.Application) As IPptMethods
-    Function GetWordAddinWrapper(application As Word.Application) As IWordMethods
+    Function GetPowerPointAddinWrapper(application As MsPowerPoint.Application) As IPptMethods
+    Function GetWordAddinWrapper(application As MsWord.Application) As IWordMethods
 
 End Interface
 

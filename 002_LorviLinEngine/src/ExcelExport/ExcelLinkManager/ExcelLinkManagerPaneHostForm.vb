@@ -82,7 +82,7 @@ Namespace ExcelExport.ExcelLinkManager
             Dim pane = simpleHost.AddPane(Panes, activeWindow, PaneWidth, ExcelCommonMessages.ExcelLinkManager.ExcelLinkManagerPaneTitle)
 
             ' The pane is paired with the presentation that is active at creation time.
-            excelLinkManagerPaneWatcher.AddPaneToWatch(pane, PowerPoint.Application.ActivePresentation)
+            excelLinkManagerPaneWatcher.AddPaneToWatch(pane, MsPowerPoint.Application.ActivePresentation)
 
             ' The lambda captures this pane's view model, so each pane disposes only its own.
             AddHandler pane.VisibleChanged, Sub(sender, args) DisposePaneViewModelIfIsClosed(sender, excelLinkManagerViewModel)

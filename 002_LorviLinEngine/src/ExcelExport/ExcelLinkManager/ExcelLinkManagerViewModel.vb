@@ -11,20 +11,20 @@ Namespace ExcelExport.ExcelLinkManager
         Inherits NotifyPropertyChangedBase
         Implements IDisposable
 
-        Private ReadOnly _application As PowerPoint.Application
+        Private ReadOnly _application As MsPowerPoint.Application
         Private ReadOnly _cachingLinkRepository As Repository.ICachingLinkRepository
         Private ReadOnly _settings As IExcelLinkManagerSettings
         Private ReadOnly _presentationViewTypeWatcher As PowerPoint.IPresentationViewTypeWatcher
-        Private ReadOnly _presentation As PowerPoint.Presentation
+        Private ReadOnly _presentation As MsPowerPoint.Presentation
         Private ReadOnly _excelLinkManagerNavigationService As IExcelLinkManagerNavigationService
         Private ReadOnly _openedExcelLinkManagers As OpenedExcelLinkManagers
 
         Private _isWrongViewOverlayVisible As Boolean
-        Public Sub New(application As PowerPoint.Application,
+        Public Sub New(application As MsPowerPoint.Application,
                        cachingLinkRepository As Repository.ICachingLinkRepository,
                        settings As IExcelLinkManagerSettings,
                        presentationViewTypeWatcher As PowerPoint.IPresentationViewTypeWatcher,
-                       presentation As PowerPoint.Presentation,
+                       presentation As MsPowerPoint.Presentation,
                        excelLinkManagerNavigationService As IExcelLinkManagerNavigationService,
                        openedExcelLinkManagers As OpenedExcelLinkManagers)
             _application = application
@@ -64,7 +64,7 @@ Namespace ExcelExport.ExcelLinkManager
             RemoveHandler _presentationViewTypeWatcher.PresentationViewTypeChanged, AddressOf OnPresentationViewTypeChanged
         End Sub
 
-        Public ReadOnly Property Presentation As PowerPoint.Presentation
+        Public ReadOnly Property Presentation As MsPowerPoint.Presentation
             Get
                 Return _presentation
             End Get
@@ -169,7 +169,7 @@ Namespace ExcelExport.ExcelLinkManager
             switchBackWindow.SaferShowDialogWithOwner
         End Sub
 
-        Private Sub OnPresentationViewTypeChanged(currentPresentation As PowerPoint.Presentation, from As PowerPoint.PpViewType, [to] As PowerPoint.PpViewType)
+        Private Sub OnPresentationViewTypeChanged(currentPresentation As MsPowerPoint.Presentation, from As MsPowerPoint.PpViewType, [to] As MsPowerPoint.PpViewType)
             ' The watcher reports view changes for any presentation; only this pane's presentation
             ' may affect its overlay.
             If currentPresentation IsNot _presentation Then Return
@@ -179,14 +179,14 @@ Namespace ExcelExport.ExcelLinkManager
         ''' <summary>
         ''' The overlay is shown when the view type is in this list; every other view hides it.
         ''' </summary>
-        Private Sub SetWrongViewOverlayVisibility(actualPptViewType As PowerPoint.PpViewType)
-            Dim whiteListViewTypes As New List(Of PowerPoint.PpViewType) From {PowerPoint.PpViewType.ppViewSlideMaster,
-                                                                                PowerPoint.PpViewType.ppViewMasterThumbnails,
-                                                                                PowerPoint.PpViewType.ppViewHandoutMaster,
-                                                                                PowerPoint.PpViewType.ppViewNotesMaster,
-                                                                                PowerPoint.PpViewType.ppViewSlideSorter,
-                                                                                PowerPoint.PpViewType.ppViewHandoutMaster,
-                                                                                PowerPoint.PpViewType.ppViewNotesPage,
+        Private Sub SetWrongViewOverlayVisibility(actualPptViewType As MsPowerPoint.PpViewType)
+            Dim whiteListViewTypes As New List(Of MsPowerPoint.PpViewType) From {MsPowerPoint.PpViewType.ppViewSlideMaster,
+                                                                                MsPowerPoint.PpViewType.ppViewMasterThumbnails,
+                                                                                MsPowerPoint.PpViewType.ppViewHandoutMaster,
+                                                                                MsPowerPoint.PpViewType.ppViewNotesMaster,
+                                                                                MsPowerPoint.PpViewType.ppViewSlideSorter,
+                                                                                MsPowerPoint.PpViewType.ppViewHandoutMaster,
+                                                                                MsPowerPoint.PpViewType.ppViewNotesPage,
                                                                                 Nothing}
             IsWrongViewOverlayVisible = whiteListViewTypes.Contains(actualPptViewType)
         End Sub

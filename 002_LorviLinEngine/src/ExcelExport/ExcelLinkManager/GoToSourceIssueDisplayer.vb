@@ -15,13 +15,13 @@ Namespace ExcelExport.ExcelLinkManager
 
         Public Sub New(openExcelLinkManagerCommand As OpenExcelLinkManagerCommand,
                        openedExcelLinkManagers As OpenedExcelLinkManagers,
-                       application As PowerPoint.Application)
+                       application As MsPowerPoint.Application)
             Me._openExcelLinkManagerCommand = openExcelLinkManagerCommand
             Me._openedExcelLinkManagers = openedExcelLinkManagers
             Me._application = application
         End Sub
 
-        Private ReadOnly _application As PowerPoint.Application
+        Private ReadOnly _application As MsPowerPoint.Application
         Private ReadOnly _openExcelLinkManagerCommand As OpenExcelLinkManagerCommand
         Private ReadOnly _openedExcelLinkManagers As OpenedExcelLinkManagers
 
@@ -29,7 +29,7 @@ Namespace ExcelExport.ExcelLinkManager
             ' Results not in the list are ignored.
             If Not IssueIsHandledByExcelLinkManager(openResult) Then Return
 
-            Dim pptPresentation As PowerPoint.Presentation = Me._application.TryGetActivePresentation()
+            Dim pptPresentation As MsPowerPoint.Presentation = Me._application.TryGetActivePresentation()
             If pptPresentation Is Nothing Then Return
 
             ' An already open manager for this presentation is reused. Otherwise a new one is

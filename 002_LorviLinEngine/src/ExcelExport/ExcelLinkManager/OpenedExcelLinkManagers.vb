@@ -10,7 +10,7 @@ Namespace ExcelExport.ExcelLinkManager
         ''' Matches by object identity on the Presentation. Returns Nothing when no manager is open
         ''' for that deck.
         ''' </summary>
-        Public Function TryGetExcelLinkManagerAssociatedTo(presentation As PowerPoint.Presentation) As ExcelLinkManagerViewModel
+        Public Function TryGetExcelLinkManagerAssociatedTo(presentation As MsPowerPoint.Presentation) As ExcelLinkManagerViewModel
             Return _openedExcelLinkManagers.FirstOrDefault(Function(excelLinkManagerViewModel) excelLinkManagerViewModel.Presentation Is presentation)
         End Function
 

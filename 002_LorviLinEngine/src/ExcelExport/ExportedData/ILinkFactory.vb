@@ -7,7 +7,7 @@ Public Interface ILinkFactory
     ''' <summary>
     ''' Not the LinkItem ILinkFactory: this one builds links from PowerPoint shapes.
     ''' </summary>
-    Function CreateFrom(shape As PowerPoint.Shape) As LorviLinLinkBaseShape
+    Function CreateFrom(shape As MsPowerPoint.Shape) As LorviLinLinkBaseShape
 
 End Interface
 End Namespace

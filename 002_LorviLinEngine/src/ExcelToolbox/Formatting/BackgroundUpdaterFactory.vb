@@ -9,13 +9,13 @@ Namespace ExcelToolbox.Formatting
         ''' </summary>
         Public Shared Function BuildBackgroundUpdater(selection As Object) As IBackgroundUpdater
             If IsSeries(selection) Then
-                Dim selectedSeries = DirectCast(selection, Excel.Series)
+                Dim selectedSeries = DirectCast(selection, MsExcel.Series)
                 If IsRadarOrScatterOrLine(selectedSeries.ChartType) Then
                     Return New SeriesBackgroundUpdater(selection)
                 End If
             ElseIf IsPoint(selection) Then
                 ' A point has no chart type of its own, so it is read from the parent series.
-                Dim parentSeries = DirectCast(DirectCast(selection, Excel.Point).Parent, Excel.Series)
+                Dim parentSeries = DirectCast(DirectCast(selection, MsExcel.Point).Parent, MsExcel.Series)
                 If IsRadarOrScatterOrLine(parentSeries.ChartType) Then
                     Return New PointBackgroundUpdater(selection)
                 End If
@@ -38,13 +38,13 @@ Namespace ExcelToolbox.Formatting
         ''' This list alone decides whether a series or point gets its own updater. A chart type
         ''' left out here goes to the chart-part path.
         ''' </summary>
-        Private Shared Function IsRadarOrScatterOrLine(chartType As Excel.XlChartType) As Boolean
+        Private Shared Function IsRadarOrScatterOrLine(chartType As MsExcel.XlChartType) As Boolean
             Select Case chartType
-                Case Excel.XlChartType.xl3DLine, Excel.XlChartType.xlLine, Excel.XlChartType.xlLineMarkers,
-                     Excel.XlChartType.xlXYScatterSmooth, Excel.XlChartType.xlXYScatterLines, Excel.XlChartType.xlLineStacked,
-                     Excel.XlChartType.xlLineMarkersStacked, Excel.XlChartType.xlLineStacked100, Excel.XlChartType.xlLineMarkersStacked100,
-                     Excel.XlChartType.xlXYScatterLinesNoMarkers, Excel.XlChartType.xlXYScatterSmoothNoMarkers, Excel.XlChartType.xlXYScatter,
-                     Excel.XlChartType.xlRadar, Excel.XlChartType.xlRadarMarkers, Excel.XlChartType.xlRadarFilled
+                Case MsExcel.XlChartType.xl3DLine, MsExcel.XlChartType.xlLine, MsExcel.XlChartType.xlLineMarkers,
+                     MsExcel.XlChartType.xlXYScatterSmooth, MsExcel.XlChartType.xlXYScatterLines, MsExcel.XlChartType.xlLineStacked,
+                     MsExcel.XlChartType.xlLineMarkersStacked, MsExcel.XlChartType.xlLineStacked100, MsExcel.XlChartType.xlLineMarkersStacked100,
+                     MsExcel.XlChartType.xlXYScatterLinesNoMarkers, MsExcel.XlChartType.xlXYScatterSmoothNoMarkers, MsExcel.XlChartType.xlXYScatter,
+                     MsExcel.XlChartType.xlRadar, MsExcel.XlChartType.xlRadarMarkers, MsExcel.XlChartType.xlRadarFilled
                     Return True
                 Case Else
                     Return False

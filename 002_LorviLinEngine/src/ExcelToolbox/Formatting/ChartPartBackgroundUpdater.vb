@@ -13,14 +13,14 @@ Namespace ExcelToolbox.Formatting
             MyBase.New(selection)
         End Sub
 
-        Protected Overrides Function GetPartToFormat(selection As Object) As Excel.ChartFormat
+        Protected Overrides Function GetPartToFormat(selection As Object) As MsExcel.ChartFormat
             Return ChartFormatter.GetChartPartFormat(selection)
         End Function
 
         ''' <summary>
         ''' Removal only hides the fill. Its colour settings are left as they were.
         ''' </summary>
-        Protected Overrides Sub RemoveBackground(element As Excel.ChartFormat)
+        Protected Overrides Sub RemoveBackground(element As MsExcel.ChartFormat)
             element.Fill.Visible = Microsoft.Office.Core.MsoTriState.msoFalse
         End Sub
     End Class

@@ -12,10 +12,10 @@ Namespace ExcelToolbox.Formatting
     Friend Class ColorFinder
         Private ReadOnly _linkedToTheme As Boolean
         Private ReadOnly _color As Double
-        Private ReadOnly _themeColor As Excel.XlThemeColor
+        Private ReadOnly _themeColor As MsExcel.XlThemeColor
         Private ReadOnly _tintAndShade As Double
 
-        Public Sub New(linkedToTheme As Boolean, color As Double, themeColor As Excel.XlThemeColor, tintAndShade As Double)
+        Public Sub New(linkedToTheme As Boolean, color As Double, themeColor As MsExcel.XlThemeColor, tintAndShade As Double)
             _linkedToTheme = linkedToTheme
             _color = color
             _themeColor = themeColor
@@ -42,7 +42,7 @@ Namespace ExcelToolbox.Formatting
         ''' The theme scheme is tried first. The temp-worksheet route is the fallback when the
         ''' scheme cannot be read.
         ''' </summary>
-        Private Function TryGetColorFromThemeColor(activeWorkbook As Excel.Workbook) As Color?
+        Private Function TryGetColorFromThemeColor(activeWorkbook As MsExcel.Workbook) As Color?
             Dim themeColorScheme = TryGetThemeColorScheme(activeWorkbook)
             If themeColorScheme IsNot Nothing Then Return ColorConverter.ThemeToRgbColor(themeColorScheme, _themeColor, _tintAndShade)
 
@@ -53,10 +53,10 @@ Namespace ExcelToolbox.Formatting
         ''' Lets Excel compute the tinted theme colour on a hidden sheet's cell, then reads the
         ''' result back. Returns Nothing if the structure is protected or any step fails.
         ''' </summary>
-        Private Function TryGetColorUsingTempWorksheet(activeWorkbook As Excel.Workbook) As Color?
+        Private Function TryGetColorUsingTempWorksheet(activeWorkbook As MsExcel.Workbook) As Color?
             Const errorMessage As String = "Couldn't retrieve OLE color by applying the theme color to a cell on a temp worksheet"
             Try
-                Dim tempWorksheet As Excel.Worksheet = Nothing
+                Dim tempWorksheet As MsExcel.Worksheet = Nothing
                 Try
                     ' Adding a sheet fails when the workbook structure is protected, so this is
                     ' checked before inserting.
@@ -66,7 +66,7 @@ Namespace ExcelToolbox.Formatting
                     End If
 
                     tempWorksheet = InsertTempWorksheet(activeWorkbook)
-                    Dim tempCell As Excel.Range = tempWorksheet.Cells(1, 1)
+                    Dim tempCell As MsExcel.Range = tempWorksheet.Cells(1, 1)
                     Dim tempInterior = tempCell.Interior
                     tempInterior.ThemeColor = _themeColor
                     tempInterior.TintAndShade = _tintAndShade
@@ -84,7 +84,7 @@ Namespace ExcelToolbox.Formatting
             End Try
         End Function
 
-        Private Shared Sub DeleteTempWorksheet(tempWorksheet As Excel.Worksheet)
+        Private Shared Sub DeleteTempWorksheet(tempWorksheet As MsExcel.Worksheet)
             If tempWorksheet Is Nothing Then Return
             Dim excelApp = tempWorksheet.Application
             Dim displayAlerts = excelApp.DisplayAlerts
@@ -98,15 +98,15 @@ Namespace ExcelToolbox.Formatting
             End Try
         End Sub
 
-        Private Shared Function InsertTempWorksheet(activeWorkbook As Excel.Workbook) As Excel.Worksheet
+        Private Shared Function InsertTempWorksheet(activeWorkbook As MsExcel.Workbook) As MsExcel.Worksheet
             Dim worksheets = activeWorkbook.Sheets
-            Dim tempWorksheet = CType(worksheets.Add(Before:=System.Reflection.Missing.Value, After:=System.Reflection.Missing.Value, Count:=System.Reflection.Missing.Value, Type:=Excel.XlSheetType.xlWorksheet), Excel.Worksheet)
+            Dim tempWorksheet = CType(worksheets.Add(Before:=System.Reflection.Missing.Value, After:=System.Reflection.Missing.Value, Count:=System.Reflection.Missing.Value, Type:=MsExcel.XlSheetType.xlWorksheet), MsExcel.Worksheet)
             ' Hidden so the sheet does not appear while the colour is read.
-            tempWorksheet.Visible = Excel.XlSheetVisibility.xlSheetHidden
+            tempWorksheet.Visible = MsExcel.XlSheetVisibility.xlSheetHidden
             Return tempWorksheet
         End Function
 
-        Private Shared Function TryGetThemeColorScheme(activeWorkbook As Excel.Workbook) As Microsoft.Office.Core.ThemeColorScheme
+        Private Shared Function TryGetThemeColorScheme(activeWorkbook As MsExcel.Workbook) As Microsoft.Office.Core.ThemeColorScheme
             Try
                 ' Any protected sheet makes this return Nothing, which sends the caller to the
                 ' temp-sheet path.

@@ -6,21 +6,21 @@ Namespace ExcelToolbox.Formatting
     ''' is formatted directly.
     ''' </summary>
     Friend Class PointBackgroundUpdater
-        Inherits BackgroundUpdaterBase(Of Excel.Point)
+        Inherits BackgroundUpdaterBase(Of MsExcel.Point)
 
         Public Sub New(selection As Object)
             MyBase.New(selection)
         End Sub
 
-        Protected Overrides Function GetPartToFormat(selection As Object) As Excel.Point
+        Protected Overrides Function GetPartToFormat(selection As Object) As MsExcel.Point
             Return selection
         End Function
 
-        Protected Overrides Sub RemoveBackground(element As Excel.Point)
+        Protected Overrides Sub RemoveBackground(element As MsExcel.Point)
             ' We can't have a fill pattern for a data point. Setting the marker foreground or background, sets the marker style with all of them
-            element.MarkerForegroundColorIndex = Excel.XlColorIndex.xlColorIndexNone
+            element.MarkerForegroundColorIndex = MsExcel.XlColorIndex.xlColorIndexNone
             ' Both marker colours are cleared, so neither is left over when the cycle ends.
-            element.MarkerBackgroundColorIndex = Excel.XlColorIndex.xlColorIndexNone
+            element.MarkerBackgroundColorIndex = MsExcel.XlColorIndex.xlColorIndexNone
         End Sub
     End Class
 End Namespace

@@ -74,7 +74,7 @@ Namespace ExcelToolbox.Formatting
             ''' Returns Nothing when the slot has no file name or no matching VML image. Interop
             ''' does not expose the image bytes, so they are read from the package copy.
             ''' </summary>
-            Friend Shared Function BuildFromGraphicObject(pic As Excel.Graphic, smartPws As WorksheetPart,
+            Friend Shared Function BuildFromGraphicObject(pic As MsExcel.Graphic, smartPws As WorksheetPart,
                                                           filename As String) As PrintPicture
 
                 Dim OriginalPathFile = ""
@@ -160,10 +160,10 @@ Namespace ExcelToolbox.Formatting
         ''' Images come from a temporary copy of the saved workbook file opened read-only, so
         ''' unsaved changes are not seen. Margins and texts come from interop afterwards.
         ''' </summary>
-        Friend Sub BuildFromPageSetup(pageSetup As Excel.PageSetup, filename As String)
+        Friend Sub BuildFromPageSetup(pageSetup As MsExcel.PageSetup, filename As String)
 
             Dim filenameWorkbook = System.IO.Path.Combine(Config.FileSystem.Temp, System.IO.Path.GetRandomFileName() + ".xlsm")
-            Dim workbook As Excel.Workbook = pageSetup.Parent.parent
+            Dim workbook As MsExcel.Workbook = pageSetup.Parent.parent
             System.IO.File.Copy(workbook.FullName, filenameWorkbook)
 
             Dim spreadSheetDocument As SpreadsheetDocument = SpreadsheetDocument.Open(filenameWorkbook, False)
@@ -189,7 +189,7 @@ Namespace ExcelToolbox.Formatting
             SetHeadersAndFOoters(pageSetup)
         End Sub
 
-        Private Sub ExtractImagesFromWorksheet(pageSetup As Excel.PageSetup, smartPSh As WorksheetPart, filename As String)
+        Private Sub ExtractImagesFromWorksheet(pageSetup As MsExcel.PageSetup, smartPSh As WorksheetPart, filename As String)
             CenterFooterPicture = PrintPicture.BuildFromGraphicObject(pageSetup.CenterFooterPicture, smartPSh, filename)
 
             CenterHeaderPicture = PrintPicture.BuildFromGraphicObject(pageSetup.CenterHeaderPicture, smartPSh, filename)
@@ -200,7 +200,7 @@ Namespace ExcelToolbox.Formatting
             RightHeaderPicture = PrintPicture.BuildFromGraphicObject(pageSetup.RightHeaderPicture, smartPSh, filename)
         End Sub
 
-        Private Sub SetMargins(pageSetup As Excel.PageSetup)
+        Private Sub SetMargins(pageSetup As MsExcel.PageSetup)
             BottomMargin = pageSetup.BottomMargin
             TopMargin = pageSetup.TopMargin
             HeaderMargin = pageSetup.HeaderMargin
@@ -209,7 +209,7 @@ Namespace ExcelToolbox.Formatting
             RightMargin = pageSetup.RightMargin
         End Sub
 
-        Private Sub SetHeadersAndFOoters(ps As Excel.PageSetup)
+        Private Sub SetHeadersAndFOoters(ps As MsExcel.PageSetup)
 
             ' A null or empty text is stored as "" rather than Nothing. XmlSerializer omits null
             ' strings, so on load the field initializer default would come back.

@@ -11,7 +11,7 @@ Namespace ExcelToolbox.Formatting
 
 #Region "Smart format detection"
 
-        Friend Shared Sub SmartFormatRanges(selection As Excel.Range, Optional userConfirmation As RangeUndo.UserRangeConfirmation = RangeUndo.UserRangeConfirmation.None, Optional entireRows As Boolean = True)
+        Friend Shared Sub SmartFormatRanges(selection As MsExcel.Range, Optional userConfirmation As RangeUndo.UserRangeConfirmation = RangeUndo.UserRangeConfirmation.None, Optional entireRows As Boolean = True)
             Log.Info("Smart format table: start")
             Dim activeStyle = StyleLibrary.GetInstance(True).ActiveStyle
             ' Smart format stores its undo state with no format attached (see the StoreFormatting
@@ -55,7 +55,7 @@ Namespace ExcelToolbox.Formatting
 
         End Sub
 
-        Private Shared Function IsSmartFormatDetected(continuousRange As Excel.Range, style As TableStyle) As Boolean
+        Private Shared Function IsSmartFormatDetected(continuousRange As MsExcel.Range, style As TableStyle) As Boolean
             Dim rngIsAlreadySmartFormatted = True
             ' All items must match for the range to count as formatted. Categories skipped because
             ' the range is too small count as matched, and a style with no actions always reads as
@@ -112,7 +112,7 @@ Namespace ExcelToolbox.Formatting
             Return rngIsAlreadySmartFormatted
         End Function
 
-        Private Shared Sub SmartFormatTable(continuousRange As Excel.Range, style As TableStyle)
+        Private Shared Sub SmartFormatTable(continuousRange As MsExcel.Range, style As TableStyle)
 
             ' Categories are applied in key order, and the first column overlaps every row region,
             ' so a later category wins on shared cells.
@@ -163,7 +163,7 @@ Namespace ExcelToolbox.Formatting
 
 #End Region
 
-        Friend Shared Sub ApplyBorders(range As Excel.Range, borderFormatList As LineStyle)
+        Friend Shared Sub ApplyBorders(range As MsExcel.Range, borderFormatList As LineStyle)
             ' Direct formatting makes the stored original out of date for any running cycle, so it
             ' is dropped.
             TableStyle.UndoFormatting.Value.Clear()
@@ -177,7 +177,7 @@ Namespace ExcelToolbox.Formatting
             Next
         End Sub
 
-        Friend Shared Sub ApplyNoBorder(range As Excel.Range)
+        Friend Shared Sub ApplyNoBorder(range As MsExcel.Range)
             TableStyle.UndoFormatting.Value.Clear()
             Dim rngList = GetUnprotectedRanges(range)
             For Each rng In rngList
@@ -185,7 +185,7 @@ Namespace ExcelToolbox.Formatting
             Next
         End Sub
 
-        Friend Shared Sub ApplyLineStyle(style As LineStyle, range As Excel.Range)
+        Friend Shared Sub ApplyLineStyle(style As LineStyle, range As MsExcel.Range)
             TableStyle.UndoFormatting.Value.Clear()
             Dim rngList = GetUnprotectedRanges(range)
             For Each rng In rngList
@@ -193,7 +193,7 @@ Namespace ExcelToolbox.Formatting
             Next
         End Sub
 
-        Public Shared Function ApplyLineStyleFromList(range As Excel.Range, lineStyles As IEnumerable(Of LineStyle), userRangeConfirmation As RangeUndo.UserRangeConfirmation, Optional entireRows As Boolean = False) As LineStyle
+        Public Shared Function ApplyLineStyleFromList(range As MsExcel.Range, lineStyles As IEnumerable(Of LineStyle), userRangeConfirmation As RangeUndo.UserRangeConfirmation, Optional entireRows As Boolean = False) As LineStyle
             ' Undo state is kept only while the same list keeps being cycled. Any other last
             ' action discards it, so a later Restore never brings back formatting saved by a
             ' different command.
@@ -255,7 +255,7 @@ Namespace ExcelToolbox.Formatting
             Return Nothing
         End Function
 
-        Private Shared Function ApplyToAllRanges(rngList As List(Of Excel.Range), unAppliedStyle As LineStyle, appliedStyle As LineStyle) As LineStyle
+        Private Shared Function ApplyToAllRanges(rngList As List(Of MsExcel.Range), unAppliedStyle As LineStyle, appliedStyle As LineStyle) As LineStyle
             ' Removing the previous style first keeps parts it set that the next style does not
             ' cover from staying on the range.
             For i = 0 To rngList.Count - 1
@@ -281,14 +281,14 @@ Namespace ExcelToolbox.Formatting
             End If
         End Sub
 
-        Friend Shared Sub ApplyDefaultFontToRange(range As Excel.Range)
+        Friend Shared Sub ApplyDefaultFontToRange(range As MsExcel.Range)
             ' Only the given range is formatted; the undo state and other selected sheets are left
             ' untouched.
             Dim defaultFonrmat = RngFont.GetDefaultFont
             defaultFonrmat.ApplyFormat(range)
         End Sub
 
-        Friend Shared Sub ApplyFontToRange(range As Excel.Range, fontStyle As RngFormatItem)
+        Friend Shared Sub ApplyFontToRange(range As MsExcel.Range, fontStyle As RngFormatItem)
             TableStyle.UndoFormatting.Value.Clear()
             Dim rngList = GetUnprotectedRanges(range)
 
@@ -301,17 +301,17 @@ Namespace ExcelToolbox.Formatting
             Return If(userConfirmedRangeSize, RangeUndo.UserRangeConfirmation.None, RangeUndo.UserRangeConfirmation.UserConfirmedFormatLossWarning)
         End Function
 
-        Public Shared Function GetUnprotectedRanges(rng As Excel.Range) As List(Of Excel.Range)
-            Dim app As Excel.Application = Engine.Excel.Application
-            Dim wksht As Excel.Worksheet
+        Public Shared Function GetUnprotectedRanges(rng As MsExcel.Range) As List(Of MsExcel.Range)
+            Dim app As MsExcel.Application = Engine.Excel.Application
+            Dim wksht As MsExcel.Worksheet
 
-            Dim rngList As New List(Of Excel.Range)
+            Dim rngList As New List(Of MsExcel.Range)
             ' With several sheets selected, each unprotected worksheet gets a range at the same
             ' address as the selection, so one call formats every selected sheet.
             If app.ActiveWindow.GetSelectedSheetsCount > 1 Then
                 For Each sheet In app.ActiveWindow.SelectedSheets
-                    If TypeOf sheet Is Excel.Worksheet Then
-                        wksht = CType(sheet, Excel.Worksheet)
+                    If TypeOf sheet Is MsExcel.Worksheet Then
+                        wksht = CType(sheet, MsExcel.Worksheet)
                         If Not wksht.ProtectContents Then
                             rngList.Add(wksht.Range(rng.AddressLocal))
                             ' Reverse the position of active worksheet so that it is first in the list.
@@ -331,7 +331,7 @@ Namespace ExcelToolbox.Formatting
             Return rngList
         End Function
 
-        Public Shared Sub ApplyFormatingItem(range As Excel.Range, formatItem As RngFormatItem)
+        Public Shared Sub ApplyFormatingItem(range As MsExcel.Range, formatItem As RngFormatItem)
             TableStyle.UndoFormatting.Value.Clear()
             Dim rngList = GetUnprotectedRanges(range)
             For Each rng In rngList
@@ -339,7 +339,7 @@ Namespace ExcelToolbox.Formatting
             Next
         End Sub
 
-        Public Shared Function ApplyFormattingItemFromList(range As Excel.Range, rangeFormattingList As List(Of RngFormatItem), userRangeConfirmation As RangeUndo.UserRangeConfirmation, Optional entireRows As Boolean = False) As RngFormatItem
+        Public Shared Function ApplyFormattingItemFromList(range As MsExcel.Range, rangeFormattingList As List(Of RngFormatItem), userRangeConfirmation As RangeUndo.UserRangeConfirmation, Optional entireRows As Boolean = False) As RngFormatItem
             ' The list must not be empty; indexing element 0 throws otherwise.
             If Not TableStyle.UndoFormatting.Value.FormatAppliedDuringLastSave Is rangeFormattingList(0) Then
                 TableStyle.UndoFormatting.Value.Clear()
@@ -381,10 +381,10 @@ Namespace ExcelToolbox.Formatting
             Return newRngFormatting
         End Function
 
-        Private Shared Function GetRangeToDetectFormatFrom(targetRange As Excel.Range) As Excel.Range
+        Private Shared Function GetRangeToDetectFormatFrom(targetRange As MsExcel.Range) As MsExcel.Range
             Try
                 'We won't try to restore hidden cells. Otherwise the range formatting may stay merged
-                If targetRange.CountLarge <> 1 Then Return targetRange.SpecialCells(Excel.XlCellType.xlCellTypeVisible)
+                If targetRange.CountLarge <> 1 Then Return targetRange.SpecialCells(MsExcel.XlCellType.xlCellTypeVisible)
             Catch
             End Try
             Return targetRange

@@ -10,19 +10,19 @@ Namespace ExcelToolbox.Formatting
     Public Class RngAlignment
         Inherits RngFormatItem
 
-        Private ReadOnly _alignmentFirstColumns As Excel.XlHAlign
-        Private ReadOnly _alignmentOtherColumns As Excel.XlHAlign
+        Private ReadOnly _alignmentFirstColumns As MsExcel.XlHAlign
+        Private ReadOnly _alignmentOtherColumns As MsExcel.XlHAlign
         Private ReadOnly _indentFirstColumn As Integer
         Private ReadOnly _indentOtherColumns As Integer
-        Private ReadOnly _verticalAlign As Excel.XlVAlign
+        Private ReadOnly _verticalAlign As MsExcel.XlVAlign
 
-        Public ReadOnly Property AlignmentFirstColumns As Excel.XlHAlign
+        Public ReadOnly Property AlignmentFirstColumns As MsExcel.XlHAlign
             Get
                 Return _alignmentFirstColumns
             End Get
         End Property
 
-        Public ReadOnly Property AlignmentOtherColumns As Excel.XlHAlign
+        Public ReadOnly Property AlignmentOtherColumns As MsExcel.XlHAlign
             Get
                 Return _alignmentOtherColumns
             End Get
@@ -40,14 +40,14 @@ Namespace ExcelToolbox.Formatting
             End Get
         End Property
 
-        Public ReadOnly Property VerticalAlign As Excel.XlVAlign
+        Public ReadOnly Property VerticalAlign As MsExcel.XlVAlign
             Get
                 Return _verticalAlign
             End Get
         End Property
 
-        Public Sub New(alignFirstColumn As Excel.XlHAlign, alignOthers As Excel.XlHAlign, indentFirst As Integer, indentOthers As Integer,
-                       Optional vertAlign As Excel.XlVAlign = Excel.XlVAlign.xlVAlignCenter)
+        Public Sub New(alignFirstColumn As MsExcel.XlHAlign, alignOthers As MsExcel.XlHAlign, indentFirst As Integer, indentOthers As Integer,
+                       Optional vertAlign As MsExcel.XlVAlign = MsExcel.XlVAlign.xlVAlignCenter)
             _alignmentFirstColumns = alignFirstColumn
             _alignmentOtherColumns = alignOthers
             _indentFirstColumn = indentFirst
@@ -59,8 +59,8 @@ Namespace ExcelToolbox.Formatting
         ''' Reads cell (1,1) for the first column and the vertical alignment, and cell (1,2) for the
         ''' other columns. A one-column range still reads the cell to its right.
         ''' </summary>
-        Friend Sub New(rng As Excel.Range)
-            Dim cell As Excel.Range = rng.Cells(1, 1)
+        Friend Sub New(rng As MsExcel.Range)
+            Dim cell As MsExcel.Range = rng.Cells(1, 1)
             _alignmentFirstColumns = cell.HorizontalAlignment
             _indentFirstColumn = cell.IndentLevel
             _verticalAlign = cell.VerticalAlignment
@@ -96,9 +96,9 @@ Namespace ExcelToolbox.Formatting
         ''' overwritten. Swapping the order would let the other-columns values win on the first
         ''' column.
         ''' </summary>
-        Public Overrides Sub ApplyFormat(rng As Excel.Range)
+        Public Overrides Sub ApplyFormat(rng As MsExcel.Range)
             rng.VerticalAlignment = _verticalAlign
-            For Each a As Excel.Range In rng.Areas
+            For Each a As MsExcel.Range In rng.Areas
                 With a
                     .HorizontalAlignment = _alignmentOtherColumns
                     .IndentLevel = _indentOtherColumns
@@ -115,8 +115,8 @@ Namespace ExcelToolbox.Formatting
         ''' When merged, selecting the column makes Excel widen the selection to the whole merged
         ''' areas, so the returned range covers them.
         ''' </summary>
-        Private Shared Function GetFirstColumn(r As Excel.Range) As Excel.Range
-            Dim column As Excel.Range = r.Columns(1)
+        Private Shared Function GetFirstColumn(r As MsExcel.Range) As MsExcel.Range
+            Dim column As MsExcel.Range = r.Columns(1)
             Dim col = TypeOf column.MergeCells IsNot DBNull AndAlso CBool(column.MergeCells)
             If col Then
                 ' This changes the workbook's current selection.
@@ -129,12 +129,12 @@ Namespace ExcelToolbox.Formatting
         ''' <summary>
         ''' Check format of first column and first line of the other columns of the range
         ''' </summary>
-        Public Overrides Function IsAlreadyAppliedToRange(rng As Excel.Range) As Boolean
+        Public Overrides Function IsAlreadyAppliedToRange(rng As MsExcel.Range) As Boolean
             Dim isEqual = True
             ' Excel returns DBNull when the cells hold mixed values, which counts as not applied.
             If TypeOf rng.VerticalAlignment Is DBNull Then Return False
             isEqual = isEqual AndAlso rng.VerticalAlignment = _verticalAlign
-            For Each a As Excel.Range In rng.Areas
+            For Each a As MsExcel.Range In rng.Areas
                 If TypeOf a.Columns(1).HorizontalAlignment Is DBNull OrElse
                         TypeOf a.Columns(1).IndentLevel Is DBNull Then Return False
                 isEqual = isEqual AndAlso a.Columns(1).HorizontalAlignment = _alignmentFirstColumns

@@ -29,7 +29,7 @@ Namespace ExcelToolbox.Formatting
         ''' Returns False and leaves FormatAppliedDuringLastSave unchanged when CanBeSaved refuses.
         ''' Otherwise the format is recorded even if Save then fails.
         ''' </summary>
-        Public Function StoreFormatting(rng As Excel.Range, appliedFormat As RngFormatItem,
+        Public Function StoreFormatting(rng As MsExcel.Range, appliedFormat As RngFormatItem,
                                         userRangeConfirmation As UserRangeConfirmation, entireRows As Boolean) _
             As Boolean
 

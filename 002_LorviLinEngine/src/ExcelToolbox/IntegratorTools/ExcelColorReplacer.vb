@@ -30,7 +30,7 @@ Namespace ExcelToolbox.IntegratorTools
             Dim restultSuccess As Integer
             Dim resultFailure As Integer
             For Each file As FileInfo In ListAllOfficeDocuments(folderPath, OfficeAppType.Excel)
-                Dim wb As Excel.Workbook = Nothing
+                Dim wb As MsExcel.Workbook = Nothing
                 Try
                     ' If Open throws, wb is still Nothing; the empty Catch around Close absorbs
                     ' the resulting error.
@@ -52,22 +52,22 @@ Namespace ExcelToolbox.IntegratorTools
             UserDialog.ShowMsgBox("Successfully edited " & restultSuccess & " files. " & resultFailure & " failed.", MsgBoxStyle.Information Or MsgBoxStyle.MsgBoxSetForeground, Language.Messages.Instance.Common.TitleSuccess)
         End Sub
 
-        Private Sub ReplaceColorInWb(wb As Excel.Workbook)
+        Private Sub ReplaceColorInWb(wb As MsExcel.Workbook)
             ' Each workbook shows its own wait form; the Finally closes it even when an exception
             ' escapes to the folder loop.
             Dim frm As WaitForm = WaitForm.GetInstance(True, True)
             frm.SetTitle("Replacing colors in " & wb.Name)
             frm.ShowM(500)
             Try
-                Dim sheets As Excel.Sheets = wb.Sheets
+                Dim sheets As MsExcel.Sheets = wb.Sheets
 
                 ' Sheets holds both worksheets and chart sheets; any other sheet type is passed
                 ' over.
                 For Each s In sheets
-                    If TypeOf s Is Excel.Worksheet Then
-                        ReplaceColorInWorksheet(DirectCast(s, Excel.Worksheet))
-                    ElseIf TypeOf s Is Excel.Chart Then
-                        ReplaceColorInChart(DirectCast(s, Excel.Chart))
+                    If TypeOf s Is MsExcel.Worksheet Then
+                        ReplaceColorInWorksheet(DirectCast(s, MsExcel.Worksheet))
+                    ElseIf TypeOf s Is MsExcel.Chart Then
+                        ReplaceColorInChart(DirectCast(s, MsExcel.Chart))
                     End If
                 Next
             Finally
@@ -75,24 +75,24 @@ Namespace ExcelToolbox.IntegratorTools
             End Try
         End Sub
 
-        Private Sub ReplaceColorInWorksheet(ws As Excel.Worksheet)
+        Private Sub ReplaceColorInWorksheet(ws As MsExcel.Worksheet)
             WaitForm.GetInstance(True, True).SetLabel(ws.Name)
             ' This Try covers only the cell formats: one failing cell ends the cell loop for this
             ' sheet, but its charts and shapes are still processed.
             Try
-                Dim rg As Excel.Range = ws.UsedRange
-                Dim cells As Excel.Range = rg.Cells
+                Dim rg As MsExcel.Range = ws.UsedRange
+                Dim cells As MsExcel.Range = rg.Cells
 
                 ' A UsedRange of exactly one cell, which is what an empty sheet reports, is left
                 ' untouched.
                 If cells.Count <> 1 Then
-                    For Each c As Excel.Range In cells
+                    For Each c As MsExcel.Range In cells
                         'Font                                   
-                        Dim f As Excel.Font = c.Font
+                        Dim f As MsExcel.Font = c.Font
                         ApplyInColorProperty(f)
 
                         'Interior                                
-                        Dim i As Excel.Interior = c.Interior
+                        Dim i As MsExcel.Interior = c.Interior
                         ApplyInColorProperty(i)
 
                         'Borders                               
@@ -105,15 +105,15 @@ Namespace ExcelToolbox.IntegratorTools
 
             ' Chart and shape errors are not caught here and propagate, so in folder mode the
             ' whole file counts as failed.
-            For Each co As Excel.ChartObject In ws.ChartObjects
+            For Each co As MsExcel.ChartObject In ws.ChartObjects
 
                 WaitForm.GetInstance(True, True).SetLabel(ws.Name & " : " & co.Name)
                 ReplaceColorInChart(co.Chart)
             Next
 
-            Dim shapes As Excel.Shapes = ws.Shapes
+            Dim shapes As MsExcel.Shapes = ws.Shapes
 
-            For Each s As Excel.Shape In shapes
+            For Each s As MsExcel.Shape In shapes
                 WaitForm.GetInstance(True, True).SetLabel(ws.Name & " : " & s.Name)
 
                 ReplaceColorInShape(s)
@@ -124,7 +124,7 @@ Namespace ExcelToolbox.IntegratorTools
         ''' Title, legend and data table are read only when present, since their properties are not
         ''' available otherwise.
         ''' </summary>
-        Private Sub ReplaceColorInChart(ch As Excel.Chart)
+        Private Sub ReplaceColorInChart(ch As MsExcel.Chart)
             'Chart Title
             If ch.HasTitle Then ReplaceInBorderFillFontObject(ch.ChartTitle)
 
@@ -138,31 +138,31 @@ Namespace ExcelToolbox.IntegratorTools
             ReplaceInBorderFillFontObject(ch.ChartArea)
 
             'Plot Area
-            Dim pa As Excel.PlotArea = ch.PlotArea
+            Dim pa As MsExcel.PlotArea = ch.PlotArea
 
             'Fill
-            Dim paFormat As Excel.ChartFormat = pa.Format
-            Dim paFill As Excel.FillFormat = paFormat.Fill
+            Dim paFormat As MsExcel.ChartFormat = pa.Format
+            Dim paFill As MsExcel.FillFormat = paFormat.Fill
             'Fill
             ApplyInForeColorAndBackColorProperties(paFill)
 
             'Borders
-            Dim paBorder As Excel.Border = pa.Border
+            Dim paBorder As MsExcel.Border = pa.Border
             ReplaceInBorders(paBorder)
 
-            Dim series As Excel.SeriesCollection = ch.SeriesCollection()
-            For Each ser As Excel.Series In series
+            Dim series As MsExcel.SeriesCollection = ch.SeriesCollection()
+            For Each ser As MsExcel.Series In series
                 'Fill
-                Dim serFormat As Excel.ChartFormat = ser.Format
-                Dim serFill As Excel.FillFormat = serFormat.Fill
+                Dim serFormat As MsExcel.ChartFormat = ser.Format
+                Dim serFill As MsExcel.FillFormat = serFormat.Fill
                 ApplyInForeColorAndBackColorProperties(serFill)
 
                 'Borders
-                Dim serBorder As Excel.Border = ser.Border
+                Dim serBorder As MsExcel.Border = ser.Border
                 ReplaceInBorders(serBorder)
 
                 'Points formatting
-                For Each p As Excel.Point In ser.Points()
+                For Each p As MsExcel.Point In ser.Points()
                     ReplaceInPoint(p)
                 Next
 
@@ -170,10 +170,10 @@ Namespace ExcelToolbox.IntegratorTools
                 Try
                     ' Each part of a label has its own Try, so one property that fails does not
                     ' skip the rest of that label.
-                    Dim dataLabels As Excel.DataLabels = ser.DataLabels()
-                    For Each dl As Excel.DataLabel In dataLabels
+                    Dim dataLabels As MsExcel.DataLabels = ser.DataLabels()
+                    For Each dl As MsExcel.DataLabel In dataLabels
 
-                        Dim f As Excel.ChartFormat = dl.Format
+                        Dim f As MsExcel.ChartFormat = dl.Format
                         Try
                             'Fill
                             ApplyInForeColorAndBackColorProperties(f.Fill)
@@ -197,26 +197,26 @@ Namespace ExcelToolbox.IntegratorTools
                 End Try
             Next
 
-            Dim axes As Excel.Axes = ch.Axes
-            For Each ax As Excel.Axis In axes
+            Dim axes As MsExcel.Axes = ch.Axes
+            For Each ax As MsExcel.Axis In axes
                 ReplaceInAxis(ax)
             Next
 
-            Dim shapes As Excel.Shapes = ch.Shapes
+            Dim shapes As MsExcel.Shapes = ch.Shapes
 
-            For Each s As Excel.Shape In shapes
+            For Each s As MsExcel.Shape In shapes
                 ReplaceColorInShape(s)
             Next
         End Sub
 
-        Private Sub ReplaceInAxis(axis As Excel.Axis)
-            Dim tcl As Excel.TickLabels = axis.TickLabels
+        Private Sub ReplaceInAxis(axis As MsExcel.Axis)
+            Dim tcl As MsExcel.TickLabels = axis.TickLabels
             'Font
             ApplyInColorProperty(tcl.Font)
 
-            Dim f As Excel.ChartFormat = axis.Format
+            Dim f As MsExcel.ChartFormat = axis.Format
 
-            Dim l As Excel.LineFormat = f.Line
+            Dim l As MsExcel.LineFormat = f.Line
             ApplyInForeColorAndBackColorProperties(l)
 
             ' Failures on the display unit label and axis title are ignored so the gridlines are
@@ -238,21 +238,21 @@ Namespace ExcelToolbox.IntegratorTools
             'GridLines
             'Major
             If axis.HasMajorGridlines Then
-                Dim gl As Excel.Gridlines = axis.MajorGridlines
+                Dim gl As MsExcel.Gridlines = axis.MajorGridlines
                 ' Gridline borders go straight to ApplyInColorProperty, without the line style
                 ' check in ReplaceInBorders.
                 ApplyInColorProperty(gl.Border)
             End If
             'Minor
             If axis.HasMinorGridlines Then
-                Dim gl As Excel.Gridlines = axis.MinorGridlines
+                Dim gl As MsExcel.Gridlines = axis.MinorGridlines
                 ApplyInColorProperty(gl.Border)
             End If
         End Sub
 
-        Private Sub ReplaceInPoint(point As Excel.Point)
+        Private Sub ReplaceInPoint(point As MsExcel.Point)
             ' Marker colours are touched only when the point draws a marker.
-            If point.MarkerStyle <> Excel.XlMarkerStyle.xlMarkerStyleNone Then
+            If point.MarkerStyle <> MsExcel.XlMarkerStyle.xlMarkerStyleNone Then
 
                 Try
                     Dim color As Integer
@@ -279,7 +279,7 @@ Namespace ExcelToolbox.IntegratorTools
 
             End If
 
-            Dim f As Excel.ChartFormat = point.Format
+            Dim f As MsExcel.ChartFormat = point.Format
             'Fill
             ApplyInForeColorAndBackColorProperties(f.Fill)
 
@@ -305,19 +305,19 @@ Namespace ExcelToolbox.IntegratorTools
         Private Sub ReplaceInBorderFillFontObject(borderFillFont As Object)
             'Borders
             ApplyInColorProperty(borderFillFont.Border)
-            Dim f As Excel.ChartFormat = borderFillFont.Format
+            Dim f As MsExcel.ChartFormat = borderFillFont.Format
             'Fill
             ApplyInForeColorAndBackColorProperties(f.Fill)
             'Font
             ApplyInColorProperty(borderFillFont.Font)
         End Sub
 
-        Private Sub ReplaceColorInShape(sh As Excel.Shape)
+        Private Sub ReplaceColorInShape(sh As MsExcel.Shape)
             ' A group is not recoloured itself; its members are handled one by one, recursing into
             ' nested groups.
             If sh.Type = Office.MsoShapeType.msoGroup Then
-                Dim items As Excel.GroupShapes = sh.GroupItems
-                For Each s As Excel.Shape In items
+                Dim items As MsExcel.GroupShapes = sh.GroupItems
+                For Each s As MsExcel.Shape In items
                     ReplaceColorInShape(s)
                 Next
             Else
@@ -336,15 +336,15 @@ Namespace ExcelToolbox.IntegratorTools
             End If
         End Sub
 
-        Private Sub ReplaceInBorders(b As Excel.Borders)
+        Private Sub ReplaceInBorders(b As MsExcel.Borders)
             ' Indexes 5 to 12 of XlBordersIndex are the two diagonals, the four outer edges and
             ' the two inside borders.
             For x As Integer = 5 To 12
-                ReplaceInBorders(b(CType(x, Excel.XlBordersIndex)))
+                ReplaceInBorders(b(CType(x, MsExcel.XlBordersIndex)))
             Next
         End Sub
 
-        Private Sub ReplaceInBorders(b As Excel.Border)
+        Private Sub ReplaceInBorders(b As MsExcel.Border)
             ' -4142 is xlLineStyleNone; borders that are not drawn keep their colour.
             If CInt(b.LineStyle) <> -4142 Then
                 ApplyInColorProperty(b)

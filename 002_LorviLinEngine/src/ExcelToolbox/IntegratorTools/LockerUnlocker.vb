@@ -38,7 +38,7 @@ Namespace ExcelToolbox.IntegratorTools
                 .AllowFormattingRows = True}}
         }
 
-        Private Shared ReadOnly Property ActiveWorkbook As Excel.Workbook
+        Private Shared ReadOnly Property ActiveWorkbook As MsExcel.Workbook
             Get
                 Return Engine.Excel.Application.ActiveWorkbook
             End Get
@@ -50,23 +50,23 @@ Namespace ExcelToolbox.IntegratorTools
         Public Shared Sub Lock()
             ' Lock and Unlock must use the same passwords, or Unlock fails.
             ActiveWorkbook.Protect(WorkbookPassword)
-            For Each ws As Excel.Worksheet In ActiveWorkbook.Worksheets
+            For Each ws As MsExcel.Worksheet In ActiveWorkbook.Worksheets
                 Lock(ws)
             Next
         End Sub
 
-        Private Shared Sub Lock(worksheet As Excel.Worksheet)
+        Private Shared Sub Lock(worksheet As MsExcel.Worksheet)
             Lock(worksheet, GetProtection(worksheet))
         End Sub
 
-        Private Shared Function GetProtection(worksheet As Excel.Worksheet) As Protection
+        Private Shared Function GetProtection(worksheet As MsExcel.Worksheet) As Protection
             Dim protection As New Protection
             ' When the name is absent, TryGetValue resets protection to its default value.
             WorksheetsProtections.TryGetValue(worksheet.Name, protection)
             Return protection
         End Function
 
-        Private Shared Sub Lock(worksheet As Excel.Worksheet, ByVal protection As Protection)
+        Private Shared Sub Lock(worksheet As MsExcel.Worksheet, ByVal protection As Protection)
             ' DrawingObjects means protect, so it is the negation of AllowDrawingObjects.
             ' UserInterfaceOnly lets code edit the sheet, but Excel does not keep that setting
             ' after the file is reopened.
@@ -78,7 +78,7 @@ Namespace ExcelToolbox.IntegratorTools
         ''' </summary>
         Public Shared Sub Unlock()
             ActiveWorkbook.Unprotect(WorkbookPassword)
-            For Each ws As Excel.Worksheet In ActiveWorkbook.Worksheets
+            For Each ws As MsExcel.Worksheet In ActiveWorkbook.Worksheets
                 ' A sheet protected with another password throws here and stops the loop for the
                 ' remaining sheets.
                 ws.Unprotect(WorksheetPassword)

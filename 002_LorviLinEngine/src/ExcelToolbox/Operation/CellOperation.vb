@@ -15,7 +15,7 @@ Namespace ExcelToolbox.Operation
             _applyToFormulas = applyToFormulas
         End Sub
 
-        Public Sub Multiply(cell As Excel.Range)
+        Public Sub Multiply(cell As MsExcel.Range)
             If Not CellIsOperationsCompatible(cell) Then Exit Sub
             If CBool(cell.HasFormula) Then
                 If Not _applyToFormulas Then Exit Sub
@@ -28,7 +28,7 @@ Namespace ExcelToolbox.Operation
             End If
         End Sub
 
-        Public Sub Divide(cell As Excel.Range)
+        Public Sub Divide(cell As MsExcel.Range)
             If Not CellIsOperationsCompatible(cell) Then Exit Sub
             If CBool(cell.HasFormula) Then
                 If Not _applyToFormulas Then Exit Sub
@@ -38,7 +38,7 @@ Namespace ExcelToolbox.Operation
             End If
         End Sub
 
-        Public Sub ChangeSign(cell As Excel.Range)
+        Public Sub ChangeSign(cell As MsExcel.Range)
             If Not CellIsOperationsCompatible(cell) Then Exit Sub
             If CBool(cell.HasFormula) Then
                 If Not _applyToFormulas Then Exit Sub
@@ -48,7 +48,7 @@ Namespace ExcelToolbox.Operation
             End If
         End Sub
 
-        Private Shared Function CellIsOperationsCompatible(cell As Excel.Range) As Boolean
+        Private Shared Function CellIsOperationsCompatible(cell As MsExcel.Range) As Boolean
             ' Text and time cells are left alone, since scaling a time value would move it to
             ' another time.
             If CellValueIsNotANumber(cell) OrElse CellHasTimeFormat(cell) Then
@@ -57,7 +57,7 @@ Namespace ExcelToolbox.Operation
             Return True
         End Function
 
-        Private Shared Function CellHasTimeFormat(cell As Excel.Range) As Boolean
+        Private Shared Function CellHasTimeFormat(cell As MsExcel.Range) As Boolean
             ' Any number format containing ":" counts as a time format, for example "h:mm".
             Dim t As String = CStr(cell.NumberFormat)
             Return t.Contains(":")

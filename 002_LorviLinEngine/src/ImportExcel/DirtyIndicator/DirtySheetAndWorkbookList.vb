@@ -38,7 +38,7 @@ Namespace ImportExcel.DirtyIndicator
             End If
         End Sub
 
-        Public Function ContainsWorkbook(workbook As Excel.Workbook) As Boolean
+        Public Function ContainsWorkbook(workbook As MsExcel.Workbook) As Boolean
             Return _dirtySheetsByWorkbook.ContainsKey(workbook.FullName)
         End Function
 
@@ -56,19 +56,19 @@ Namespace ImportExcel.DirtyIndicator
         ''' </summary>
         Private Shared Function GetWorkbookPathAndSheetName(activeSheet As Object) As (String, String)
             Dim result As (String, String)
-            Dim worksheet = TryCast(activeSheet, Excel.Worksheet)
-            Dim chart = TryCast(activeSheet, Excel.Chart)
+            Dim worksheet = TryCast(activeSheet, MsExcel.Worksheet)
+            Dim chart = TryCast(activeSheet, MsExcel.Chart)
             Dim sheetName As String = ""
             Dim workbookPath As String = ""
 
             If worksheet IsNot Nothing Then
                 ' A sheet's Parent is its workbook. Keying on FullName keeps same-named workbooks
                 ' from different folders apart.
-                Dim worksheetWorkbook = DirectCast(worksheet.Parent, Excel.Workbook)
+                Dim worksheetWorkbook = DirectCast(worksheet.Parent, MsExcel.Workbook)
                 sheetName = worksheet.Name
                 workbookPath = worksheetWorkbook.FullName
             ElseIf chart IsNot Nothing Then
-                Dim chartWorkbook = DirectCast(chart.Parent, Excel.Workbook)
+                Dim chartWorkbook = DirectCast(chart.Parent, MsExcel.Workbook)
                 sheetName = chart.Name
                 workbookPath = chartWorkbook.FullName
             Else

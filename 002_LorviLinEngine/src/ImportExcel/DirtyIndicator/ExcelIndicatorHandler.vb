@@ -10,7 +10,7 @@ Namespace ImportExcel.DirtyIndicator
     ''' </summary>
     ''' <typeparam name="TFactory">A legit <see cref="IExcelIndicatorFactory"/></typeparam>
     Partial Public Class ExcelIndicatorHandler(Of TFactory As {IExcelIndicatorFactory, New})
-        Private Shared ReadOnly Property Application As Excel.Application
+        Private Shared ReadOnly Property Application As MsExcel.Application
             Get
                 Return Engine.Excel.Application
             End Get
@@ -119,15 +119,15 @@ Namespace ImportExcel.DirtyIndicator
         ''' <summary>
         ''' Printing is never cancelled here; cancel is left as Excel passed it.
         ''' </summary>
-        Private Shared Sub TryHideBeforePrint(workbook As Excel.Workbook, ByRef cancel As Boolean)
+        Private Shared Sub TryHideBeforePrint(workbook As MsExcel.Workbook, ByRef cancel As Boolean)
             TryHideInSheet(workbook.ActiveSheet)
         End Sub
 
-        Private Shared Sub TryHideBeforeClose(workbook As Excel.Workbook, ByRef cancel As Boolean)
+        Private Shared Sub TryHideBeforeClose(workbook As MsExcel.Workbook, ByRef cancel As Boolean)
             TryHideInActiveSheetOnSaveOrClose(workbook, cancel, duringSave:=False)
         End Sub
 
-        Private Shared Sub HideBeforeSave(workbook As Excel.Workbook, saveAsUI As Boolean, ByRef cancel As Boolean)
+        Private Shared Sub HideBeforeSave(workbook As MsExcel.Workbook, saveAsUI As Boolean, ByRef cancel As Boolean)
             TryHideInActiveSheetOnSaveOrClose(workbook, cancel, duringSave:=True)
         End Sub
 
@@ -137,7 +137,7 @@ Namespace ImportExcel.DirtyIndicator
         ''' (only if the user didn't want to force save/close of the file).
         ''' </summary>
         ''' <param name="duringSave">Whether a warning should be displayed to complete a refresh, or just to warn that something might come out dirty.</param>
-        Private Shared Sub TryHideInActiveSheetOnSaveOrClose(workbook As Excel.Workbook, ByRef cancel As Boolean, duringSave As Boolean)
+        Private Shared Sub TryHideInActiveSheetOnSaveOrClose(workbook As MsExcel.Workbook, ByRef cancel As Boolean, duringSave As Boolean)
             Dim activeSheet = workbook.ActiveSheet
             Try
                 ' The check in Finally runs even when Hide throws, so a failed hide still reaches

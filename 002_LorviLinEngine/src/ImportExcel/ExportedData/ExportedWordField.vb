@@ -12,9 +12,9 @@ Partial Public Class ExportedWordField
     ''' </summary>
     Private Const DummyVariableName As String = "LorviLinExportField"
     Private Const StorageFieldMarker As String = "LORVILIN"
-    Private ReadOnly _storageField As Word.Field
+    Private ReadOnly _storageField As MsWord.Field
 
-    Private Sub New(field As Word.Field, storageField As Word.Field)
+    Private Sub New(field As MsWord.Field, storageField As MsWord.Field)
         ResultField = field
         _storageField = storageField
         ' ID is story type, start position and document FullName, e.g. "1_120_Report.docx", so it
@@ -26,14 +26,14 @@ Partial Public Class ExportedWordField
         'Nothing to release
     End Sub
 
-    Private Shared Function BuildID(resultField As Word.Field) As String
+    Private Shared Function BuildID(resultField As MsWord.Field) As String
         Dim rng = resultField.Result
-        Dim doc As Word.Document = rng.Parent
+        Dim doc As MsWord.Document = rng.Parent
         Return rng.StoryType & "_" & rng.Start & "_" & doc.FullName
     End Function
 
-    Public Shared Function CreateLorviLinField(rng As Word.Range, initialText As String, id As String) As ExportedWordField
-        Dim doc As Word.Document = rng.Document ' Every action made on this field is valid only if containing a doc is activated
+    Public Shared Function CreateLorviLinField(rng As MsWord.Range, initialText As String, id As String) As ExportedWordField
+        Dim doc As MsWord.Document = rng.Document ' Every action made on this field is valid only if containing a doc is activated
         Try
             rng.Application.ActiveWindow.View.ShowFieldCodes = False
         Catch
@@ -42,39 +42,39 @@ Partial Public Class ExportedWordField
 
         If String.IsNullOrEmpty(initialText) Then initialText = Common.Language.Messages.Instance.ExcelWordPptLink.EmptyTextExportString
         initialText = initialText.Trim(" "c)
-        Dim dummyVariable As Word.Variable = GetDummyVariable(rng.Document)
+        Dim dummyVariable As MsWord.Variable = GetDummyVariable(rng.Document)
         ' Set before the field is added so the new field's first result shows this text.
         dummyVariable.Value = initialText
 
-        Dim resultField As Word.Field = doc.Fields.Add(rng, Word.WdFieldType.wdFieldDocVariable, """" & DummyVariableName & """")
+        Dim resultField As MsWord.Field = doc.Fields.Add(rng, MsWord.WdFieldType.wdFieldDocVariable, """" & DummyVariableName & """")
 
         resultField.Locked = True
 
-        Dim storageField As Word.Field = InsertStorageField(resultField, id)
+        Dim storageField As MsWord.Field = InsertStorageField(resultField, id)
         Return New ExportedWordField(resultField, storageField)
 
     End Function
 
-    Public Shared Function ConvertToLorvilinField(f As Word.Field) As ExportedWordField
+    Public Shared Function ConvertToLorvilinField(f As MsWord.Field) As ExportedWordField
         If Not IsLorviLinField(f) Then Return Nothing
-        Dim storageField As Word.Field = GetStorageField(f)
+        Dim storageField As MsWord.Field = GetStorageField(f)
         ' A matching DOCVARIABLE without a nested storage field is not treated as exported.
         If storageField Is Nothing Then Return Nothing
         Return New ExportedWordField(f, storageField)
     End Function
 
-    Public Shared Function IsLorviLinField([field] As Word.Field) As Boolean
+    Public Shared Function IsLorviLinField([field] As MsWord.Field) As Boolean
         Return String.Equals(GetVariableName([field]), DummyVariableName, StringComparison.OrdinalIgnoreCase)
     End Function
 
     Friend Function GetStoredInformationString() As String 'Bug Report ID 40297 - Information string contained in a table are stored into a text inside the word document.
         Dim rng = _storageField.Code
-        Dim rvs As Word.Revisions = rng.Revisions
+        Dim rvs As MsWord.Revisions = rng.Revisions
         ' With track changes on, the code text can mix deleted and inserted versions; the first
         ' non-deleted revision starting with the marker is used, else the whole code.
         If rvs.Count > 1 Then 'Search for the storage information if 'track changes' mode activated
-            For Each rev As Word.Revision In rvs
-                If rev.Type = Word.WdRevisionType.wdRevisionDelete Then Continue For ' deleted content won't be taken into account (we are focused on modification done during the export process )
+            For Each rev As MsWord.Revision In rvs
+                If rev.Type = MsWord.WdRevisionType.wdRevisionDelete Then Continue For ' deleted content won't be taken into account (we are focused on modification done during the export process )
                 If rev.Range.Text?.StartsWith(StorageFieldMarker) Then
                     rng = rev.Range
                     Exit For
@@ -87,8 +87,8 @@ Partial Public Class ExportedWordField
         Return rng.Text.Trim(" "c)
     End Function
 
-    Private Shared Function GetVariableName([field] As Word.Field) As String
-        If [field] Is Nothing OrElse [field].Type <> Word.WdFieldType.wdFieldDocVariable Then Return ""
+    Private Shared Function GetVariableName([field] As MsWord.Field) As String
+        If [field] Is Nothing OrElse [field].Type <> MsWord.WdFieldType.wdFieldDocVariable Then Return ""
 
         Dim rng = [field].Code
         Dim [text] As String = rng.Text
@@ -101,9 +101,9 @@ Partial Public Class ExportedWordField
         Return words(1)
     End Function
 
-    Private Shared Function GetStorageField(f As Word.Field) As Word.Field
+    Private Shared Function GetStorageField(f As MsWord.Field) As MsWord.Field
 
-        For Each wf As Word.Field In f.Code.Fields
+        For Each wf As MsWord.Field In f.Code.Fields
             ' First nested field whose code contains the marker, ignoring case.
             If wf.Code.Text.ContainsWithStringComparison(StorageFieldMarker, StringComparison.OrdinalIgnoreCase) Then Return wf
         Next
@@ -111,12 +111,12 @@ Partial Public Class ExportedWordField
         Return Nothing
     End Function
 
-    Private Shared Function InsertStorageField(f As Word.Field, initialId As String) As Word.Field
-        Dim rng As Word.Range = f.Code
+    Private Shared Function InsertStorageField(f As MsWord.Field, initialId As String) As MsWord.Field
+        Dim rng As MsWord.Range = f.Code
         ' Collapsed to the end of the code so the storage field is nested inside the DOCVARIABLE
         ' code, after the variable name.
-        rng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
-        Dim storageField As Word.Field = rng.Fields.Add(rng, Word.WdFieldType.wdFieldEmpty, " " & StorageFieldMarker & " " & initialId, False)
+        rng.Collapse(MsWord.WdCollapseDirection.wdCollapseEnd)
+        Dim storageField As MsWord.Field = rng.Fields.Add(rng, MsWord.WdFieldType.wdFieldEmpty, " " & StorageFieldMarker & " " & initialId, False)
         Return storageField
     End Function
 
@@ -129,7 +129,7 @@ Partial Public Class ExportedWordField
             ' Doc should be the ActiveOne. However it can still crash if a macro module is installed -> Not caring about it
         End Try
 
-        Dim dummyVariable As Word.Variable = GetDummyVariable(rng.Document)
+        Dim dummyVariable As MsWord.Variable = GetDummyVariable(rng.Document)
 
         ' Written without the leading space used at insertion; readers trim, so both forms read
         ' the same.
@@ -163,7 +163,7 @@ Partial Public Class ExportedWordField
         Return LorviLinLinkWordText.TryToCastAsLink(ResultField)
     End Function
 
-    Public ReadOnly Property ResultField As Word.Field
+    Public ReadOnly Property ResultField As MsWord.Field
 
     Public ReadOnly Property ID As String Implements IExportedData.ID
 

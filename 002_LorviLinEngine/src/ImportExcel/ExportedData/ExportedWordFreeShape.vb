@@ -9,14 +9,14 @@ Namespace ImportExcel.ExportedData
         ''' Name, anchor range and ID are captured once here; the other properties read the live
         ''' shape on each access.
         ''' </summary>
-        Public Sub New(ByVal shape As Word.Shape)
+        Public Sub New(ByVal shape As MsWord.Shape)
             _Shape = shape
             _Application = shape.Application
             _Name = shape.Name
             _ContainingRange = shape.Anchor
             ' Assumes the shape's parent is a Word document; any other parent fails this
             ' conversion.
-            Dim CurrentWB As Word.Document = shape.Parent
+            Dim CurrentWB As MsWord.Document = shape.Parent
             ' The document's full path is appended so IDs of shapes in different documents stay
             ' apart, e.g. shape 5 in C:\a.docx gives "5_C:\a.docx".
             _ID = shape.ID & "_" & CurrentWB.FullName
@@ -24,7 +24,7 @@ Namespace ImportExcel.ExportedData
 
         Public ReadOnly Property ShapeType As ExportedWordShapeType = ExportedWordShapeType.Free Implements IExportedWordShape.ShapeType
 
-        Public ReadOnly Property Shape As Word.Shape
+        Public ReadOnly Property Shape As MsWord.Shape
         Public Property AlternativeText As String Implements IExportedWordShape.AlternativeText
             Get
                 Return Shape.AlternativeText
@@ -34,7 +34,7 @@ Namespace ImportExcel.ExportedData
             End Set
         End Property
 
-        Public ReadOnly Property Application As Word.Application Implements IExportedWordShape.Application
+        Public ReadOnly Property Application As MsWord.Application Implements IExportedWordShape.Application
         Public Property Height As Single Implements IExportedWordShape.Height
             Get
                 Return Shape.Height
@@ -66,7 +66,7 @@ Namespace ImportExcel.ExportedData
         ''' <summary>
         ''' The anchor as it was at construction, not re-read from the shape.
         ''' </summary>
-        Public ReadOnly Property ContainingRange As Word.Range Implements IExportedWordShape.ContainingRange
+        Public ReadOnly Property ContainingRange As MsWord.Range Implements IExportedWordShape.ContainingRange
 
         Public Sub Delete() Implements IExportedWordShape.Delete
             Shape.Delete()

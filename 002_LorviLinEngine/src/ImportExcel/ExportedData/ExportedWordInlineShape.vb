@@ -8,7 +8,7 @@ Namespace ImportExcel.ExportedData
 Public Class ExportedWordInlineShape
     Implements IExportedWordShape
 
-    Public Sub New(wordInlineShape As Word.InlineShape)
+    Public Sub New(wordInlineShape As MsWord.InlineShape)
         InLineShape = wordInlineShape
         Application = wordInlineShape.Application
         Name = ""
@@ -20,7 +20,7 @@ Public Class ExportedWordInlineShape
         ID = ContainingRange.StoryType & "_" & ContainingRange.Start & "_" & ParentDocument.FullName
     End Sub
     Public ReadOnly Property ShapeType As ExportedWordShapeType = ExportedWordShapeType.Inline Implements IExportedWordShape.ShapeType
-    Public ReadOnly Property InLineShape As Word.InlineShape
+    Public ReadOnly Property InLineShape As MsWord.InlineShape
     Public Property AlternativeText As String Implements IExportedWordShape.AlternativeText
         Get
             Return InLineShape.AlternativeText
@@ -30,7 +30,7 @@ Public Class ExportedWordInlineShape
         End Set
     End Property
 
-    Public ReadOnly Property Application As Word.Application Implements IExportedWordShape.Application
+    Public ReadOnly Property Application As MsWord.Application Implements IExportedWordShape.Application
     Public Property Height As Single Implements IExportedWordShape.Height
         Get
             Return InLineShape.Height
@@ -60,11 +60,11 @@ Public Class ExportedWordInlineShape
         End Set
     End Property
 
-    Public ReadOnly Property ContainingRange As Word.Range Implements IExportedWordShape.ContainingRange
+    Public ReadOnly Property ContainingRange As MsWord.Range Implements IExportedWordShape.ContainingRange
     Public ReadOnly Property ID As String Implements IExportedData.ID
-    Private ReadOnly Property ParentDocument As Word.Document
+    Private ReadOnly Property ParentDocument As MsWord.Document
         Get
-            Dim rng As Word.Range = InLineShape.Range
+            Dim rng As MsWord.Range = InLineShape.Range
             Return rng.Parent
         End Get
     End Property
@@ -102,8 +102,8 @@ Public Class ExportedWordInlineShape
     ''' Shapes in text frames and comments are not supported; every other story is.
     ''' </summary>
     Public Function StoryTypeIsSupported() As Boolean
-        Dim storyType As Word.WdStoryType = ContainingRange.StoryType
-        Return storyType <> Word.WdStoryType.wdTextFrameStory AndAlso storyType <> Word.WdStoryType.wdCommentsStory
+        Dim storyType As MsWord.WdStoryType = ContainingRange.StoryType
+        Return storyType <> MsWord.WdStoryType.wdTextFrameStory AndAlso storyType <> MsWord.WdStoryType.wdCommentsStory
     End Function
 End Class
 End Namespace

@@ -11,7 +11,7 @@ Namespace ImportExcel.ExportedData
 
         Property AlternativeText As String
 
-        ReadOnly Property Application As Word.Application
+        ReadOnly Property Application As MsWord.Application
 
         Property Height As Single
 
@@ -19,7 +19,7 @@ Namespace ImportExcel.ExportedData
 
         Property Width As Single
 
-        ReadOnly Property ContainingRange As Word.Range
+        ReadOnly Property ContainingRange As MsWord.Range
 
         Sub Delete()
 

@@ -60,7 +60,7 @@ Namespace ImportExcel.Exporter
         End Sub
     End Class
     Public MustInherit Class ExporterBase
-        Private ReadOnly _excelApplication As Excel.Application
+        Private ReadOnly _excelApplication As MsExcel.Application
         Private ReadOnly _workbookSaveHelper As ExcelToolbox.Helpers.IWorkbookSaveHelper
 
 #Region "Abstract methods"
@@ -73,7 +73,7 @@ Namespace ImportExcel.Exporter
 
 #Region "Shared members"
 
-        Public Shared Sub ExportCalledFromExcel(destination As ExportDestination, parametersForExport As ParametersForExport, isAdvancedExport As Boolean, application As Excel.Application)
+        Public Shared Sub ExportCalledFromExcel(destination As ExportDestination, parametersForExport As ParametersForExport, isAdvancedExport As Boolean, application As MsExcel.Application)
             Dim exporter = ExporterFactory.GetExporter(application, destination)
             ' The export runs against the active sheet when it starts from the spreadsheet.
             Export(application.ActiveSheet, Sub(pictureAppearance) exporter.ExportCalledFromExcel(pictureAppearance, isAdvancedExport, parametersForExport))
@@ -91,7 +91,7 @@ Namespace ImportExcel.Exporter
             Export(sourceWorksheet, Sub(pictureAppearance) exporter.ExportCalledFromDestinationApp(pictureAppearance, isAdvancedExport, options, destAppSelection, importedSource))
         End Sub
 
-        Private Shared Sub Export(sheet As Object, exportAction As Action(Of Excel.XlPictureAppearance))
+        Private Shared Sub Export(sheet As Object, exportAction As Action(Of MsExcel.XlPictureAppearance))
             ' Link highlighting and the sizing guide are hidden in the sheet before the export
             ' runs.
             Dim wasLinksHighlighted As Boolean = ExcelIndicatorHandler(Of ImportExcel.HighlightLinks.LinksHilighterFactory).TryHideInSheet(sheet)
@@ -126,7 +126,7 @@ Namespace ImportExcel.Exporter
 
 #Region "Export initiated from excel"
 
-        Public Sub New(excelApplication As Excel.Application, workbookSaveHelper As ExcelToolbox.Helpers.IWorkbookSaveHelper)
+        Public Sub New(excelApplication As MsExcel.Application, workbookSaveHelper As ExcelToolbox.Helpers.IWorkbookSaveHelper)
             _excelApplication = excelApplication
             _workbookSaveHelper = workbookSaveHelper
         End Sub
@@ -194,7 +194,7 @@ Namespace ImportExcel.Exporter
         End Function
 
         Friend Shared Function CanUseAdvancedExport(Optional forbidSingleCell As Boolean = True) As Boolean
-            Dim E As Excel.Application = Engine.Excel.Application
+            Dim E As MsExcel.Application = Engine.Excel.Application
             Dim SelType As ExcelSelectionType = GetSelectionType(E)
             ' Non-range selections that pass this check return True without the range checks
             ' below.
@@ -248,7 +248,7 @@ Namespace ImportExcel.Exporter
         End Function
 
         Private Function GetObjectToBeExportedRange(destSelection As IDestAppSelection, settings As ParametersForExport) As IImportSource
-            Dim range As Excel.Range = CType(_excelApplication.Selection, Excel.Range)
+            Dim range As MsExcel.Range = CType(_excelApplication.Selection, MsExcel.Range)
             If Not ExcelHelper.CheckRangeContinuous(range) Then Return Nothing
 
             ' The text-or-image choice is offered only for a single cell, only when no resize
@@ -306,7 +306,7 @@ Namespace ImportExcel.Exporter
 
             ' The chart-sheet test must come first. A chart sheet's chart has no ChartObject
             ' parent, so the CType would fail.
-            If Not IsChartInAChartSheet(actChart) AndAlso IsPartOfShapeGroup(CType(actChart.Parent, Excel.ChartObject)) Then
+            If Not IsChartInAChartSheet(actChart) AndAlso IsPartOfShapeGroup(CType(actChart.Parent, MsExcel.ChartObject)) Then
                 Common.Logging.Log.Info("Export : canceled because source chart is member of a group")
                 UserDialog.ShowMessageBox(Messages.Instance.ExcelWordPptLink.SelectUngroupedChartOrRange,
                                   Messages.Instance.Common.TitleActionImpossible,
@@ -318,10 +318,10 @@ Namespace ImportExcel.Exporter
 
         End Function
 
-        Private Shared Function IsChartInAChartSheet(actChart As Excel.Chart) As Boolean
+        Private Shared Function IsChartInAChartSheet(actChart As MsExcel.Chart) As Boolean
             ' The chart's parent is a ChartObject only for an embedded chart, so any other parent
             ' means a chart sheet.
-            Dim chartObj As Excel.ChartObject = TryCast(actChart.Parent, Excel.ChartObject)
+            Dim chartObj As MsExcel.ChartObject = TryCast(actChart.Parent, MsExcel.ChartObject)
             Return chartObj Is Nothing
         End Function
 

@@ -14,7 +14,7 @@ Namespace ImportExcel.FactSetMigration
         ''' </summary>
         Private Const FactSetTagName As String = "DMSOFTTAG"
 
-        Public Sub New(ByVal sh As PowerPoint.Shape)
+        Public Sub New(ByVal sh As MsPowerPoint.Shape)
             PptShape = sh
 
             Dim tags = sh.Tags
@@ -45,8 +45,8 @@ Namespace ImportExcel.FactSetMigration
             End Using
         End Sub
 
-        Public ReadOnly PptShape As PowerPoint.Shape
-        Public ReadOnly Property Slide As PowerPoint.Slide
+        Public ReadOnly PptShape As MsPowerPoint.Shape
+        Public ReadOnly Property Slide As MsPowerPoint.Slide
             Get
                 Return PptShape.Parent
             End Get
@@ -73,7 +73,7 @@ Namespace ImportExcel.FactSetMigration
         ''' <summary>
         ''' Returns Nothing when the worksheet, range, chart object or chart sheet cannot be found.
         ''' </summary>
-        Public Function GetSourceIfAny(wb As Excel.Workbook) As IImportSource
+        Public Function GetSourceIfAny(wb As MsExcel.Workbook) As IImportSource
             Select Case _exportType
                 Case ExportType.Range
                     Return GetSourceRangeIfAny(wb)
@@ -85,12 +85,12 @@ Namespace ImportExcel.FactSetMigration
             End Select
         End Function
 
-        Private Function GetSourceRangeIfAny(wb As Excel.Workbook) As RangeSource
+        Private Function GetSourceRangeIfAny(wb As MsExcel.Workbook) As RangeSource
             Dim sourceWs = GetSourceWorksheet(wb)
             If sourceWs Is Nothing Then Return Nothing
 
             Try
-                Dim sourceRange As Excel.Range = sourceWs.Range(_Landmark)
+                Dim sourceRange As MsExcel.Range = sourceWs.Range(_Landmark)
                 Dim id = New ExportID(ExportTypes.Range)
                 Return New RangeSource(id, sourceRange, Nothing)
             Catch
@@ -98,7 +98,7 @@ Namespace ImportExcel.FactSetMigration
             End Try
         End Function
 
-        Private Function GetSourceWorksheet(wb As Excel.Workbook) As Excel.Worksheet
+        Private Function GetSourceWorksheet(wb As MsExcel.Workbook) As MsExcel.Worksheet
             Dim names = wb.Names
             Try
                 ' Throws if the name is missing or does not refer to a range; both give Nothing.
@@ -108,12 +108,12 @@ Namespace ImportExcel.FactSetMigration
             End Try
         End Function
 
-        Private Function GetSourceChartObjectIfAny(wb As Excel.Workbook) As ChartObjectSource
+        Private Function GetSourceChartObjectIfAny(wb As MsExcel.Workbook) As ChartObjectSource
             Dim sourceWs = GetSourceWorksheet(wb)
             If sourceWs Is Nothing Then Return Nothing
 
             Try
-                Dim sourceCO As Excel.ChartObject = sourceWs.ChartObjects(_Landmark)
+                Dim sourceCO As MsExcel.ChartObject = sourceWs.ChartObjects(_Landmark)
                 Dim id = New ExportID(ExportTypes.ChartObject)
                 Return New ChartObjectSource(id, sourceCO.Chart)
             Catch
@@ -121,10 +121,10 @@ Namespace ImportExcel.FactSetMigration
             End Try
         End Function
 
-        Private Function GetSourceChartIfAny(wb As Excel.Workbook) As ChartSource
+        Private Function GetSourceChartIfAny(wb As MsExcel.Workbook) As ChartSource
             Try
                 ' A worksheet with this name fails the conversion to Chart and also gives Nothing.
-                Dim sourceChart As Excel.Chart = wb.Sheets(_Landmark)
+                Dim sourceChart As MsExcel.Chart = wb.Sheets(_Landmark)
                 Dim id = New ExportID(ExportTypes.Chart)
                 Return New ChartSource(id, sourceChart)
             Catch
@@ -135,11 +135,11 @@ Namespace ImportExcel.FactSetMigration
         ''' <summary>
         ''' Only top-level shapes on each slide are visited, not the members of groups.
         ''' </summary>
-        Friend Shared Function GetAllFactSetShapes(pres As PowerPoint.Presentation) As List(Of FactSetExportedShape)
+        Friend Shared Function GetAllFactSetShapes(pres As MsPowerPoint.Presentation) As List(Of FactSetExportedShape)
             Dim listProcessed As New List(Of FactSetExportedShape)
 
-            For Each sld As PowerPoint.Slide In pres.Slides
-                For Each sh As PowerPoint.Shape In sld.Shapes
+            For Each sld As MsPowerPoint.Slide In pres.Slides
+                For Each sh As MsPowerPoint.Shape In sld.Shapes
                     If IsFactSetExport(sh) Then
                         ' A malformed tag throws here and aborts the whole scan.
                         listProcessed.Add(New FactSetExportedShape(sh))
@@ -150,7 +150,7 @@ Namespace ImportExcel.FactSetMigration
             Return listProcessed
         End Function
 
-        Private Shared Function IsFactSetExport(sh As PowerPoint.Shape) As Boolean
+        Private Shared Function IsFactSetExport(sh As MsPowerPoint.Shape) As Boolean
             Return ShapesTags.IsFoundOnShape(sh, FactSetTagName)
         End Function
 

@@ -11,14 +11,14 @@ Imports LorviLin.Common
 Namespace ImportExcel.FactSetMigration
     Public Class FactSetMigrator
 
-        Public Sub New(ByVal pres As PowerPoint.Presentation, ByVal pictureAppearance As Excel.XlPictureAppearance)
+        Public Sub New(ByVal pres As MsPowerPoint.Presentation, ByVal pictureAppearance As MsExcel.XlPictureAppearance)
             _presentation = pres
             _pictureAppearance = pictureAppearance
         End Sub
 
 #Region "Private readonly fields"
-        Private ReadOnly _presentation As PowerPoint.Presentation
-        Private ReadOnly _pictureAppearance As Excel.XlPictureAppearance
+        Private ReadOnly _presentation As MsPowerPoint.Presentation
+        Private ReadOnly _pictureAppearance As MsExcel.XlPictureAppearance
 #End Region
 
         ''' <summary>
@@ -59,11 +59,11 @@ Namespace ImportExcel.FactSetMigration
             End Using
         End Function
 
-        Private Function Migrate(shList As List(Of FactSetExportedShape), listExcelInstances As List(Of Excel.Application)) As List(Of MigrationResult)
+        Private Function Migrate(shList As List(Of FactSetExportedShape), listExcelInstances As List(Of MsExcel.Application)) As List(Of MigrationResult)
             Dim listProcessed As New List(Of MigrationResult)
             ' This list is shared by all shapes, so a workbook opened for one shape is reused by
             ' the later ones.
-            Dim openedWbs As List(Of Excel.Workbook) = WorkbookParser.GetListOfOpennedWbs(listExcelInstances)
+            Dim openedWbs As List(Of MsExcel.Workbook) = WorkbookParser.GetListOfOpennedWbs(listExcelInstances)
 
             For Each sh As FactSetExportedShape In shList
                 ' One result per shape, in scan order; a failing shape does not stop the loop.
@@ -72,7 +72,7 @@ Namespace ImportExcel.FactSetMigration
             Return listProcessed
         End Function
 
-        Private Function TryMigrateLink(sh As FactSetExportedShape, listExcelInstances As List(Of Excel.Application), openedWbs As List(Of Excel.Workbook)) As MigrationResult
+        Private Function TryMigrateLink(sh As FactSetExportedShape, listExcelInstances As List(Of MsExcel.Application), openedWbs As List(Of MsExcel.Workbook)) As MigrationResult
             Try
                 If openedWbs.Any(Function(wb) wb.FullName = sh.LastWbPath) Then
                     ' Single throws if several open workbooks share this path; that ends up as an
@@ -81,7 +81,7 @@ Namespace ImportExcel.FactSetMigration
                 ElseIf IO.File.Exists(sh.LastWbPath) Then
                     ' Closed workbooks are opened in the first Excel instance and are not closed
                     ' again here.
-                    Dim app As Excel.Application = listExcelInstances(0)
+                    Dim app As MsExcel.Application = listExcelInstances(0)
                     openedWbs.Add(app.Workbooks.Open(sh.LastWbPath))
                     Return MigrateLink(sh, openedWbs.Single(Function(wb) wb.FullName = sh.LastWbPath))
                 Else
@@ -93,7 +93,7 @@ Namespace ImportExcel.FactSetMigration
             End Try
         End Function
 
-        Private Function MigrateLink(sh As FactSetExportedShape, sourceWb As Excel.Workbook) As MigrationResult
+        Private Function MigrateLink(sh As FactSetExportedShape, sourceWb As MsExcel.Workbook) As MigrationResult
             Dim soImport As IImportSource = sh.GetSourceIfAny(sourceWb)
             If soImport Is Nothing Then
                 Return New MigrationResult(MigrationResult.MigrationResultType.SourceNotFound, sh)

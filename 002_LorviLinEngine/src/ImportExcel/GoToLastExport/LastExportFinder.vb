@@ -27,11 +27,11 @@ Namespace ImportExcel.GoToLastExport
             _exportId = exportId
         End Sub
 
-        Public Shared Sub GoToLastExport(selectedChart As Excel.Chart)
+        Public Shared Sub GoToLastExport(selectedChart As MsExcel.Chart)
             Dim exportId = ExportID.GetChartID(selectedChart)
             GoToLastExport(exportId)
         End Sub
-        Public Shared Sub GoToLastExport(selectedRange As Excel.Range)
+        Public Shared Sub GoToLastExport(selectedRange As MsExcel.Range)
             Dim exportId = ExportID.GetRangeID(selectedRange)
             GoToLastExport(exportId)
         End Sub

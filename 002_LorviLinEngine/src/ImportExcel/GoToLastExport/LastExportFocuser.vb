@@ -14,12 +14,12 @@ Namespace ImportExcel.GoToLastExport
         ''' Errors are logged rather than raised. The Finally block releases the presentation on
         ''' every path, including the early return.
         ''' </summary>
-        Public Shared Sub GoToLastExportInPowerPoint(presentations As PowerPoint.Presentations, fullName As String, pptDestination As LorviLinLink.PowerPointExportLastDestination, uid As String)
-            Dim pptPresentation As PowerPoint.Presentation = Nothing
+        Public Shared Sub GoToLastExportInPowerPoint(presentations As MsPowerPoint.Presentations, fullName As String, pptDestination As LorviLinLink.PowerPointExportLastDestination, uid As String)
+            Dim pptPresentation As MsPowerPoint.Presentation = Nothing
             Try
                 Try
                     pptPresentation = presentations.GetPresentation(fullName)
-                    Dim documentWindow As PowerPoint.DocumentWindow = pptPresentation.Windows(1)
+                    Dim documentWindow As MsPowerPoint.DocumentWindow = pptPresentation.Windows(1)
                     documentWindow.Activate()
                     ' Stops before any search when WarnUnless returns False for a window that is
                     ' not in normal or slide view.
@@ -36,7 +36,7 @@ Namespace ImportExcel.GoToLastExport
             End Try
         End Sub
 
-        Private Shared Sub TryReleasePresentation(presentation As PowerPoint.Presentation)
+        Private Shared Sub TryReleasePresentation(presentation As MsPowerPoint.Presentation)
             Try
                 If presentation IsNot Nothing Then
                     ' FinalReleaseComObject drops every reference held through this RCW, so the
@@ -51,8 +51,8 @@ Namespace ImportExcel.GoToLastExport
         ''' Searches the last known slide first and scans the whole presentation only if the link is
         ''' not there.
         ''' </summary>
-        Private Shared Sub FocusOnSlide(presentation As PowerPoint.Presentation, lastKnownSlideId As Integer, uid As String)
-            Dim slideOrNothing As PowerPoint.Slide = GetSlideFromLastKnownLocation(presentation, lastKnownSlideId)
+        Private Shared Sub FocusOnSlide(presentation As MsPowerPoint.Presentation, lastKnownSlideId As Integer, uid As String)
+            Dim slideOrNothing As MsPowerPoint.Slide = GetSlideFromLastKnownLocation(presentation, lastKnownSlideId)
             Dim links As List(Of LorviLinLink.LorviLinLinkBase) = OfficeObjectsWrappers.PowerPointApplicationWrapper.GetExportedItemsFromSlide(slideOrNothing)
             Dim linkOrNothing As LorviLinLink.LorviLinLinkBase = GetLatestLinkWithMatchingId(links, uid)
             If linkOrNothing Is Nothing Then
@@ -74,7 +74,7 @@ Namespace ImportExcel.GoToLastExport
             Return links.OrderByDescending(Function(l) l.StoredSourceInformation.Id.GetLastExportDate()).FirstOrDefault(Function(l) l.StoredSourceInformation.Id.Uid = uid)
         End Function
 
-        Private Shared Function GetSlideFromLastKnownLocation(presentation As PowerPoint.Presentation, lastKnownSlideId As Integer) As PowerPoint.Slide
+        Private Shared Function GetSlideFromLastKnownLocation(presentation As MsPowerPoint.Presentation, lastKnownSlideId As Integer) As MsPowerPoint.Slide
             Try
                 ' FindBySlideID throws for an unknown id, so a deleted slide falls back to the
                 ' full scan.
@@ -88,7 +88,7 @@ Namespace ImportExcel.GoToLastExport
         ''' <summary>
         ''' Word has no slide ids, so the whole document is always scanned.
         ''' </summary>
-        Private Shared Sub FocusInDocument(document As Word.Document, uid As String)
+        Private Shared Sub FocusInDocument(document As MsWord.Document, uid As String)
             Dim links As List(Of LorviLinLink.LorviLinLinkBase) = OfficeObjectsWrappers.WordApplicationWrapper.GetExportedDataFromDocument(document)
             Dim linkOrNothing As LorviLinLink.LorviLinLinkBase = GetLatestLinkWithMatchingId(links, uid)
             If linkOrNothing Is Nothing Then

@@ -24,7 +24,7 @@ Namespace ImportExcel.Helpers
         ''' </summary>
         Private Shared _resetProcessMainWindowToForeground As Boolean
 
-        Private ReadOnly _excelInstances As List(Of Excel.Application)
+        Private ReadOnly _excelInstances As List(Of MsExcel.Application)
 
         ''' <summary>
         ''' Index-aligned with _excelInstances. Nothing means the value was never captured, so
@@ -33,10 +33,10 @@ Namespace ImportExcel.Helpers
         Private ReadOnly _screenUpdatings As Boolean?()
         Private ReadOnly _interactives As Boolean?()
         Private ReadOnly _enableEvents As Boolean?()
-        Private ReadOnly _calculationModes As Excel.XlCalculation?()
+        Private ReadOnly _calculationModes As MsExcel.XlCalculation?()
         Private ReadOnly _xlInstancesDisabled As Boolean?()
 
-        Public Sub New(excelInstances As List(Of Excel.Application))
+        Public Sub New(excelInstances As List(Of MsExcel.Application))
             _excelInstances = excelInstances
 
             ' An empty list gives maxIndex -1 and zero-length arrays, so both loops then do
@@ -60,7 +60,7 @@ Namespace ImportExcel.Helpers
         Private Sub ReactivateExcelApps()
             Dim maxIndex As Integer = _excelInstances.Count - 1
             For i As Integer = 0 To maxIndex
-                Dim xlsApp As Excel.Application = _excelInstances(i)
+                Dim xlsApp As MsExcel.Application = _excelInstances(i)
                 ' Nothing counts as False. Instances the deactivation loop never reached are not
                 ' restored, but they are still released.
                 If _xlInstancesDisabled(i) Then
@@ -78,7 +78,7 @@ Namespace ImportExcel.Helpers
             _excelInstances.Clear()
         End Sub
 
-        Private Shared Sub ReactivateExcel(excelApp As Excel.Application, screenUpdating As Boolean?, interactive As Boolean?, enableEvents As Boolean?, calculationMode As Excel.XlCalculation?)
+        Private Shared Sub ReactivateExcel(excelApp As MsExcel.Application, screenUpdating As Boolean?, interactive As Boolean?, enableEvents As Boolean?, calculationMode As MsExcel.XlCalculation?)
             If screenUpdating.HasValue Then
                 excelApp.ScreenUpdating = screenUpdating.Value
             End If
@@ -96,11 +96,11 @@ Namespace ImportExcel.Helpers
             End If
         End Sub
 
-        Private Sub DeactivateExcel(excelApp As Excel.Application, i As Integer)
+        Private Sub DeactivateExcel(excelApp As MsExcel.Application, i As Integer)
             ' Flagged before any write, so a partly deactivated instance is still restored on
             ' Dispose.
             _xlInstancesDisabled(i) = True
-            Dim xlApp As Excel.Application = excelApp
+            Dim xlApp As MsExcel.Application = excelApp
             ' the OfficeActions do not need to reset those properties as the document is available
             ' but we will reset the app state before a simulation to fall in the same conditions as in a live execution
             Dim previousScreenUpdating = xlApp.ScreenUpdating
@@ -129,7 +129,7 @@ Namespace ImportExcel.Helpers
 
                 Dim maxIndex As Integer = _excelInstances.Count - 1
                 For i As Integer = 0 To maxIndex
-                    Dim xlsApp As Excel.Application = _excelInstances.Item(i)
+                    Dim xlsApp As MsExcel.Application = _excelInstances.Item(i)
                     ' Checked before and after deactivation. The first check only brings that
                     ' Excel to the foreground, and the second aborts with a message when the
                     ' instance is still locked.
@@ -159,8 +159,8 @@ Namespace ImportExcel.Helpers
         ''' Changing Calculation can mark workbooks as modified. Their Saved flags are captured
         ''' first and written back in Finally, even if the change throws.
         ''' </summary>
-        Private Shared Sub ResetCalculationMode(excelApp As Excel.Application, calculationMode As Excel.XlCalculation)
-            Dim workbooks As List(Of Excel.Workbook) = excelApp.WorkbooksList()
+        Private Shared Sub ResetCalculationMode(excelApp As MsExcel.Application, calculationMode As MsExcel.XlCalculation)
+            Dim workbooks As List(Of MsExcel.Workbook) = excelApp.WorkbooksList()
             Dim workbooksSavedState As List(Of Boolean) = GetWorkbooksSavedState(workbooks)
 
             Try
@@ -171,13 +171,13 @@ Namespace ImportExcel.Helpers
             End Try
         End Sub
 
-        Private Sub SetCalculationModeToManual(excelApp As Excel.Application, index As Integer)
-            Dim workbooks As List(Of Excel.Workbook) = excelApp.WorkbooksList()
+        Private Sub SetCalculationModeToManual(excelApp As MsExcel.Application, index As Integer)
+            Dim workbooks As List(Of MsExcel.Workbook) = excelApp.WorkbooksList()
             Dim workbooksSavedState As List(Of Boolean) = GetWorkbooksSavedState(workbooks)
 
             Try
                 Dim previousCalculationMode = excelApp.Calculation
-                excelApp.Calculation = Excel.XlCalculation.xlCalculationManual
+                excelApp.Calculation = MsExcel.XlCalculation.xlCalculationManual
                 _calculationModes(index) = previousCalculationMode
             Finally
                 ResetWorkbooksSavedState(workbooksSavedState, workbooks)
@@ -187,24 +187,24 @@ Namespace ImportExcel.Helpers
         ''' <summary>
         ''' One entry per workbook in the same order, as ResetWorkbooksSavedState expects.
         ''' </summary>
-        Private Shared Function GetWorkbooksSavedState(workbooks As List(Of Excel.Workbook)) As List(Of Boolean)
+        Private Shared Function GetWorkbooksSavedState(workbooks As List(Of MsExcel.Workbook)) As List(Of Boolean)
             Dim workbooksSavedState As New List(Of Boolean)()
             Dim maxIndex As Integer = workbooks.Count - 1
             For i As Integer = 0 To maxIndex
-                Dim workbook As Excel.Workbook = workbooks(i)
+                Dim workbook As MsExcel.Workbook = workbooks(i)
                 workbooksSavedState.Add(workbook.Saved)
             Next
             Return workbooksSavedState
         End Function
 
-        Private Shared Sub ResetWorkbooksSavedState(workbookSavedState As List(Of Boolean), workbooks As List(Of Excel.Workbook))
+        Private Shared Sub ResetWorkbooksSavedState(workbookSavedState As List(Of Boolean), workbooks As List(Of MsExcel.Workbook))
             If workbookSavedState.Count <> workbooks.Count Then
                 Throw New ArgumentException("ResetWorkbooksSavedState: lists have different lengths")
             End If
 
             Dim maxIndex As Integer = workbooks.Count - 1
             For i As Integer = 0 To maxIndex
-                Dim workbook As Excel.Workbook = workbooks(i)
+                Dim workbook As MsExcel.Workbook = workbooks(i)
                 workbook.Saved = workbookSavedState.Item(i)
             Next
         End Sub
@@ -212,17 +212,17 @@ Namespace ImportExcel.Helpers
         'File Explorer has a ghost toggle preview pane button that blocks Excel's COM interface if Excel is launched through a Shortcut or through a
         'process start.
         'The best way to detect it is to try every excel function that should not fail unless Excel is locked
-        Private Shared Function ExcelIsBuggyBecauseOfPreviewPane(app As Excel.Application) As Boolean
-            Dim activeWindow As Excel.Window = app.ActiveWindow
+        Private Shared Function ExcelIsBuggyBecauseOfPreviewPane(app As MsExcel.Application) As Boolean
+            Dim activeWindow As MsExcel.Window = app.ActiveWindow
             If activeWindow IsNot Nothing Then Return False
 
-            Dim activeWorkbook As Excel.Workbook = app.ActiveWorkbook
+            Dim activeWorkbook As MsExcel.Workbook = app.ActiveWorkbook
             If activeWorkbook IsNot Nothing Then Return False
 
-            Dim workbooks As Excel.Workbooks = app.Workbooks
+            Dim workbooks As MsExcel.Workbooks = app.Workbooks
             If workbooks.Count = 0 Then Return False
 
-            Dim windows As Excel.Windows = app.Windows
+            Dim windows As MsExcel.Windows = app.Windows
             If windows.Count = 0 Then Return False
 
             Return True

@@ -43,16 +43,16 @@ Namespace ImportExcel.HideTextExports
     Class ShapeHyperlinkRecoveryError
         Implements IHyperlinkRecoveryError
 
-        Private ReadOnly _shape As PowerPoint.Shape
+        Private ReadOnly _shape As MsPowerPoint.Shape
         Private ReadOnly _subHyperlinkRecoveryErrors As List(Of SubHyperlinkRecoveryError)
 
-        Public Sub New(shape As PowerPoint.Shape, subHyperlinkRecoveryErrors As List(Of SubHyperlinkRecoveryError))
+        Public Sub New(shape As MsPowerPoint.Shape, subHyperlinkRecoveryErrors As List(Of SubHyperlinkRecoveryError))
             _shape = shape
             _subHyperlinkRecoveryErrors = subHyperlinkRecoveryErrors
         End Sub
 
         Function GetErrorMessage() As String Implements IHyperlinkRecoveryError.GetErrorMessage
-            Dim slide = DirectCast(_shape.Parent, PowerPoint.Slide)
+            Dim slide = DirectCast(_shape.Parent, MsPowerPoint.Slide)
             Dim slideIndex = slide.SlideNumber
             ' Falls back to a localized placeholder when the shape yields no name.
             Dim shapeName = If(_shape.TryGetName(), Messages.Instance.ExcelWordPptLink.PowerPointExportPrint.UnnamedShape)
@@ -70,16 +70,16 @@ Namespace ImportExcel.HideTextExports
         Implements IHyperlinkRecoveryError
 
         Private ReadOnly _serializableTableLink As ExportPrintMode.SerializableTableTuple
-        Private ReadOnly _table As PowerPoint.Table
+        Private ReadOnly _table As MsPowerPoint.Table
 
-        Public Sub New(table As PowerPoint.Table, serializableTableLink As ExportPrintMode.SerializableTableTuple)
+        Public Sub New(table As MsPowerPoint.Table, serializableTableLink As ExportPrintMode.SerializableTableTuple)
             _serializableTableLink = serializableTableLink
             _table = table
         End Sub
 
         Function GetErrorMessage() As String Implements IHyperlinkRecoveryError.GetErrorMessage
-            Dim tableAsShape = DirectCast(_table.Parent, PowerPoint.Shape)
-            Dim tableParentSlide = DirectCast(tableAsShape.Parent, PowerPoint.Slide)
+            Dim tableAsShape = DirectCast(_table.Parent, MsPowerPoint.Shape)
+            Dim tableParentSlide = DirectCast(tableAsShape.Parent, MsPowerPoint.Slide)
             Dim slideIndex = tableParentSlide.SlideNumber
             ' The cell is appended as "(row,column)". With no placeholder here, an unnamed table
             ' shows only the coordinates.

@@ -12,7 +12,7 @@ Namespace ImportExcel.LorviLinLink
         Private ReadOnly _links As List(Of LorviLinLinkBase)
         Private ReadOnly _potentialSources As List(Of List(Of IImportSource))
         Private ReadOnly _onlyUpdateState As Boolean
-        Private ReadOnly _workbooksToReEnable As New List(Of Excel.Workbook)
+        Private ReadOnly _workbooksToReEnable As New List(Of MsExcel.Workbook)
         Private ReadOnly _linksToReEnable As New List(Of LorviLinLinkBase)
 
         Public Sub New(links As List(Of LorviLinLinkBase), potentialSources As List(Of List(Of IImportSource)), onlyUpdateState As Boolean)
@@ -83,7 +83,7 @@ Namespace ImportExcel.LorviLinLink
             Next
         End Sub
 
-        Private Function GetWorkbooks() As IEnumerable(Of Excel.Workbook)
+        Private Function GetWorkbooks() As IEnumerable(Of MsExcel.Workbook)
             ' Distinct keeps a workbook shared by several sources from being handled twice.
             Return _potentialSources.SelectMany(Function(sources) sources.Select(Function(source) source.Wb)).Distinct
         End Function

@@ -20,7 +20,7 @@ Namespace ImportExcel.LorviLinLink
 
 #Region "Fields & Props"
 
-        Protected ReadOnly Property Shape As PowerPoint.Shape
+        Protected ReadOnly Property Shape As MsPowerPoint.Shape
             Get
                 ' Read through ExportedData each time, so after a refresh it returns the
                 ' replacement shape, not the deleted one.
@@ -28,13 +28,13 @@ Namespace ImportExcel.LorviLinLink
             End Get
         End Property
 
-        Private ReadOnly Property ParentSlide As PowerPoint.Slide
+        Private ReadOnly Property ParentSlide As MsPowerPoint.Slide
             Get
-                Return CType(Shape.Parent, PowerPoint.Slide)
+                Return CType(Shape.Parent, MsPowerPoint.Slide)
             End Get
         End Property
 
-        Private ReadOnly Property Presentation As PowerPoint.Presentation
+        Private ReadOnly Property Presentation As MsPowerPoint.Presentation
             Get
                 Return ParentSlide.TryGetParentPresentation
             End Get
@@ -44,7 +44,7 @@ Namespace ImportExcel.LorviLinLink
 
 #Region "Ctor & Factory"
 
-        Friend Sub New(shape As PowerPoint.Shape)
+        Friend Sub New(shape As MsPowerPoint.Shape)
             ExportedData = New ExportedShape(shape)
             DestinationApplication = ExportDestination.Powerpoint
             ' Presentation is reached through Shape, so ExportedData must be set before this line.
@@ -56,7 +56,7 @@ Namespace ImportExcel.LorviLinLink
 #Region "Methods"
 
         Public Overrides Sub UpdateDataFromObject(source As ImportExcel.Source.IImportSource)
-            Dim shapeToUpdate As PowerPoint.Shape = Shape
+            Dim shapeToUpdate As MsPowerPoint.Shape = Shape
             ' The inner update returns the replacement shape, so the animation and group wrappers
             ' can carry their state over to it.
             PowerPointAnimationPreserver.HandleAnimationDuringUpdate(shapeToUpdate, Function()
@@ -64,11 +64,11 @@ Namespace ImportExcel.LorviLinLink
                                                                                     End Function)
         End Sub
 
-        Private Function UpdateShape(source As ImportExcel.Source.IImportSource) As PowerPoint.Shape
+        Private Function UpdateShape(source As ImportExcel.Source.IImportSource) As MsPowerPoint.Shape
             Using tracker As New TimeTracker
                 ' Shape still points at the old shape here. Only after ExportedData is replaced
                 ' below does it point at the new one.
-                Dim updatedShape As PowerPoint.Shape = UpdateShapeFromSource(source, Shape, StoredSourceInformation.Id, StoredSourceInformation.PictureAppearance, Not StoredSourceInformation.NoResizeOnUpdate)
+                Dim updatedShape As MsPowerPoint.Shape = UpdateShapeFromSource(source, Shape, StoredSourceInformation.Id, StoredSourceInformation.PictureAppearance, Not StoredSourceInformation.NoResizeOnUpdate)
                 ' The old shape's COM reference is released before its wrapper is dropped, so
                 ' Office does not keep it alive.
                 Marshal.ReleaseComObject(Me.Shape)
@@ -88,10 +88,10 @@ Namespace ImportExcel.LorviLinLink
         ''' export pastes a new shape, moves it into the old one's place and layer, then deletes the
         ''' old one.
         ''' </summary>
-        Public Shared Function UpdateShapeFromSource(ByRef source As ImportExcel.Source.IImportSource, shape As PowerPoint.Shape,
-                                                     lastSourceId As ExportID, pictureAppearance As Excel.XlPictureAppearance,
-                                                     resizeShapeOnUpdate As Boolean) As PowerPoint.Shape
-            Dim excelApp As Excel.Application = source.Wb.Application
+        Public Shared Function UpdateShapeFromSource(ByRef source As ImportExcel.Source.IImportSource, shape As MsPowerPoint.Shape,
+                                                     lastSourceId As ExportID, pictureAppearance As MsExcel.XlPictureAppearance,
+                                                     resizeShapeOnUpdate As Boolean) As MsPowerPoint.Shape
+            Dim excelApp As MsExcel.Application = source.Wb.Application
             Log.Info("calling GetExcelAddin")
             Dim addinFinder As LorviLinAddinFinder.IAddinFinder = NinjectHelpers.NinjectKernel.Get(Of LorviLinAddinFinder.IAddinFinder)()
             Dim excelAddin As IExcelMethods = addinFinder.GetExcelAddinWrapper(excelApp)
@@ -117,13 +117,13 @@ Namespace ImportExcel.LorviLinLink
                 source.SourceInfo.Uid2 = lastSourceId.Uid2
 
                 Log.Info("calling PasteInPptAndResize")
-                Dim slide As PowerPoint.Slide = CType(shape.Parent, PowerPoint.Slide)
+                Dim slide As MsPowerPoint.Slide = CType(shape.Parent, MsPowerPoint.Slide)
                 Dim ratio As Double = excelAddin.ExposedGetExportResizeRatio(source.Application)
                 ' For example, a ratio of 0.75 and a source width of 400 give a pasted width of
                 ' 300.
                 Dim newWidths As Single = CType(ratio * source.Width, Single)
 
-                Dim pastedShape As PowerPoint.Shape = source.PasteInPptAndResize(
+                Dim pastedShape As MsPowerPoint.Shape = source.PasteInPptAndResize(
                     slide,
                     newWidths,
                     ExcelLinkContextualMenu.SelectionContextBeforePasteBuilder.BuildSnapshotOf(shape),

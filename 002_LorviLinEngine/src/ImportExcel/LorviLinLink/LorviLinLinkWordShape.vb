@@ -32,7 +32,7 @@ Namespace ImportExcel.LorviLinLink
         ''' Return a cast of this shape as LorviLinLink if it is an import
         ''' </summary>
         Public Shared Function TryToCastAsLink(shape As IExportedWordShape) As LorviLinLinkBaseShape
-            Dim oRng As Word.Range = shape.ContainingRange
+            Dim oRng As MsWord.Range = shape.ContainingRange
 
             ' Shapes in deleted tracked revisions are not treated as links.
             If LorviLinLinkBase.IsPartOfRevisionsAndHasBeenDeleted(oRng) Then Return Nothing
@@ -68,7 +68,7 @@ Namespace ImportExcel.LorviLinLink
         Public Overrides Sub UpdateDataFromObject(source As ImportExcel.Source.IImportSource)
             StatsTracker.TrackSingleAction(LorviLinActions.UpdateShapeImport)
 
-            Dim oExcelApp As Excel.Application = source.Wb.Application
+            Dim oExcelApp As MsExcel.Application = source.Wb.Application
             Dim oWord As IExportedWordShape = CType(ExportedData, IExportedWordShape)
             Dim oWordApp = oWord.Application
 
@@ -113,7 +113,7 @@ Namespace ImportExcel.LorviLinLink
                     Try
                         ' A relative position is kept in relative form. If reading it throws, the
                         ' absolute value is used instead.
-                        If .Shape.LeftRelative = Word.WdShapePositionRelative.wdShapePositionRelativeNone Then
+                        If .Shape.LeftRelative = MsWord.WdShapePositionRelative.wdShapePositionRelativeNone Then
                             fLeft = .Shape.Left
                         Else
                             fLeft = .Shape.LeftRelative
@@ -123,7 +123,7 @@ Namespace ImportExcel.LorviLinLink
                         fLeft = .Shape.Left
                     End Try
                     Try
-                        If .Shape.TopRelative = Word.WdShapePositionRelative.wdShapePositionRelativeNone Then
+                        If .Shape.TopRelative = MsWord.WdShapePositionRelative.wdShapePositionRelativeNone Then
                             fTop = .Shape.Top
                         Else
                             fTop = .Shape.TopRelative
@@ -187,9 +187,9 @@ Namespace ImportExcel.LorviLinLink
         Public Overrides ReadOnly Property PageNumber As String
             Get
                 Dim exportedShape As IExportedWordShape = CType(ExportedData, IExportedWordShape)
-                Dim oRng As Word.Range = exportedShape.ContainingRange
+                Dim oRng As MsWord.Range = exportedShape.ContainingRange
                 ' The page is taken from the active end of the range holding the shape.
-                Return CStr(oRng.Information(Word.WdInformation.wdActiveEndAdjustedPageNumber))
+                Return CStr(oRng.Information(MsWord.WdInformation.wdActiveEndAdjustedPageNumber))
             End Get
         End Property
 
@@ -200,10 +200,10 @@ Namespace ImportExcel.LorviLinLink
             End Get
         End Property
 
-        Private Function GetDocument() As Word.Document
+        Private Function GetDocument() As MsWord.Document
             Dim exportedShape As IExportedWordShape = CType(ExportedData, IExportedWordShape)
-            Dim oRng As Word.Range = exportedShape.ContainingRange
-            Return CType(oRng.Parent, Word.Document)
+            Dim oRng As MsWord.Range = exportedShape.ContainingRange
+            Return CType(oRng.Parent, MsWord.Document)
         End Function
 
         Public Overrides Property DestinationHasAutoSaveOn As Boolean

@@ -8,7 +8,7 @@ Namespace ImportExcel.LorviLinLink
         ''' Grouped shapes are first ungrouped, then updated, then regrouped. Shapes outside a group
         ''' are handled by the updater alone.
         ''' </summary>
-        Public Shared Function HandleGroupStructureDuringUpdate(shapeToUpdate As PowerPoint.Shape, updater As Func(Of PowerPoint.Shape)) As PowerPoint.Shape
+        Public Shared Function HandleGroupStructureDuringUpdate(shapeToUpdate As MsPowerPoint.Shape, updater As Func(Of MsPowerPoint.Shape)) As MsPowerPoint.Shape
             If shapeToUpdate.IsPartOfGroup Then
                 Return UpdateChildShape(shapeToUpdate, updater)
             Else
@@ -16,7 +16,7 @@ Namespace ImportExcel.LorviLinLink
             End If
         End Function
 
-        Private Shared Function GetGroupStructure(sh As PowerPoint.Shape, slide As PowerPoint.Slide) As IGroupedShapeNode
+        Private Shared Function GetGroupStructure(sh As MsPowerPoint.Shape, slide As MsPowerPoint.Slide) As IGroupedShapeNode
             If sh.IsGroupShape Then
                 ' Ungrouping happens on the slide itself, and nested groups are taken apart
                 ' recursively. The whole tree is therefore flat before the updater runs.
@@ -27,7 +27,7 @@ Namespace ImportExcel.LorviLinLink
             End If
         End Function
 
-        Private Shared Function UpdateChildShape(shapeToUpdate As PowerPoint.Shape, updater As Func(Of PowerPoint.Shape)) As PowerPoint.Shape
+        Private Shared Function UpdateChildShape(shapeToUpdate As MsPowerPoint.Shape, updater As Func(Of MsPowerPoint.Shape)) As MsPowerPoint.Shape
             Dim groupStruct = GetGroupStructure(shapeToUpdate.ParentGroup, shapeToUpdate.ParentSlide)
             ' Read before the update, because the updater returns a different shape with its own
             ' Id.
@@ -40,25 +40,25 @@ Namespace ImportExcel.LorviLinLink
         End Function
 
         Private Interface IGroupedShapeNode
-            Sub Replace(id As Integer, shape As PowerPoint.Shape)
-            Function Regroup() As PowerPoint.Shape
+            Sub Replace(id As Integer, shape As MsPowerPoint.Shape)
+            Function Regroup() As MsPowerPoint.Shape
         End Interface
 
         Private Class Leaf
             Implements IGroupedShapeNode
-            Private _shape As PowerPoint.Shape
+            Private _shape As MsPowerPoint.Shape
             Private _id As Integer
 
-            Public Sub New(shape As PowerPoint.Shape)
+            Public Sub New(shape As MsPowerPoint.Shape)
                 _shape = shape
                 _id = shape.Id
             End Sub
 
-            Public Function Regroup() As PowerPoint.Shape Implements IGroupedShapeNode.Regroup
+            Public Function Regroup() As MsPowerPoint.Shape Implements IGroupedShapeNode.Regroup
                 Return _shape
             End Function
 
-            Public Sub Replace(id As Integer, shape As PowerPoint.Shape) Implements IGroupedShapeNode.Replace
+            Public Sub Replace(id As Integer, shape As MsPowerPoint.Shape) Implements IGroupedShapeNode.Replace
                 ' Only the leaf holding the old Id swaps its shape. It keeps the new Id so later
                 ' Replace calls can find it.
                 If _id = id Then
@@ -70,15 +70,15 @@ Namespace ImportExcel.LorviLinLink
 
         Private Class Group
             Implements IGroupedShapeNode
-            Private ReadOnly _parentSlide As PowerPoint.Slide
+            Private ReadOnly _parentSlide As MsPowerPoint.Slide
             Private Property Children As List(Of IGroupedShapeNode)
 
-            Public Sub New(childNodes As IEnumerable(Of IGroupedShapeNode), parentSlide As PowerPoint.Slide)
+            Public Sub New(childNodes As IEnumerable(Of IGroupedShapeNode), parentSlide As MsPowerPoint.Slide)
                 _parentSlide = parentSlide
                 Me.Children = childNodes.ToList
             End Sub
 
-            Public Function Regroup() As PowerPoint.Shape Implements IGroupedShapeNode.Regroup
+            Public Function Regroup() As MsPowerPoint.Shape Implements IGroupedShapeNode.Regroup
                 ' Children are regrouped first, so nested groups exist as single shapes before the
                 ' outer group is formed.
                 Dim childrenNewShapes = Children.Select(Function(child) child.Regroup).ToList
@@ -93,7 +93,7 @@ Namespace ImportExcel.LorviLinLink
                 Return _parentSlide.Shapes.Range(merged).Group()
             End Function
 
-            Public Sub Replace(id As Integer, shape As PowerPoint.Shape) Implements IGroupedShapeNode.Replace
+            Public Sub Replace(id As Integer, shape As MsPowerPoint.Shape) Implements IGroupedShapeNode.Replace
                 ' Broadcast to every child. Each leaf decides by Id whether it is the target.
                 Children.ForEach(Sub(child) child.Replace(id, shape))
             End Sub

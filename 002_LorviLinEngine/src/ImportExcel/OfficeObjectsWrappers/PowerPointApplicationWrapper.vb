@@ -11,27 +11,27 @@ Namespace ImportExcel.OfficeObjectsWrappers
     Public Class PowerPointApplicationWrapper
         Implements IOfficeApplicationWrapper
 
-        Private ReadOnly _application As PowerPoint.Application
+        Private ReadOnly _application As MsPowerPoint.Application
 
-        Public Sub New(application As PowerPoint.Application)
+        Public Sub New(application As MsPowerPoint.Application)
             _application = application
         End Sub
 
 #Region "GetAllEXportedDataFromActivePresentation"
 
         Public Function GetAllExportedDataFromActiveDocument() As List(Of LorviLinLink.LorviLinLinkBase) Implements IOfficeApplicationWrapper.GetAllExportedDataFromActiveDocument
-            Dim presentation As PowerPoint.Presentation = _application.ActivePresentation
+            Dim presentation As MsPowerPoint.Presentation = _application.ActivePresentation
             Return GetExportedDataFromPresentation(presentation)
         End Function
 
-        Public Shared Function GetExportedDataFromPresentation(presentation As PowerPoint.Presentation) As List(Of LorviLinLink.LorviLinLinkBase)
+        Public Shared Function GetExportedDataFromPresentation(presentation As MsPowerPoint.Presentation) As List(Of LorviLinLink.LorviLinLinkBase)
             ' Links are returned slide by slide, in the order of SlideList.
             Return presentation.SlideList _
                 .SelectMany(Function(slide) GetExportedItemsFromSlide(slide)) _
                 .ToList()
         End Function
 
-        Public Shared Function GetExportedItemsFromSlide(slide As PowerPoint.Slide) As List(Of LorviLinLink.LorviLinLinkBase)
+        Public Shared Function GetExportedItemsFromSlide(slide As MsPowerPoint.Slide) As List(Of LorviLinLink.LorviLinLinkBase)
             Dim resultList As New List(Of LorviLinLink.LorviLinLinkBase)()
 
             'Shapes
@@ -45,7 +45,7 @@ Namespace ImportExcel.OfficeObjectsWrappers
             'Hyperlinks
             Dim presentation = slide.TryGetParentPresentation()
             Dim presentationWrapper As New HideTextExports.PresentationWrapper(presentation)
-            For Each hyperlink As PowerPoint.Hyperlink In presentationWrapper.GetHyperlinks(slide.SlideIndex)
+            For Each hyperlink As MsPowerPoint.Hyperlink In presentationWrapper.GetHyperlinks(slide.SlideIndex)
                 Dim link As LorviLinLink.LorviLinLinkPowerPointText = GetLorviLinLink(presentationWrapper, hyperlink)
                 If link IsNot Nothing Then
                     resultList.Add(link)
@@ -56,14 +56,14 @@ Namespace ImportExcel.OfficeObjectsWrappers
         End Function
 
 
-        Private Shared Function GetLorviLinLink(presentationWrapper As HideTextExports.PresentationWrapper, hyperlink As PowerPoint.Hyperlink) As LorviLinLink.LorviLinLinkPowerPointText
+        Private Shared Function GetLorviLinLink(presentationWrapper As HideTextExports.PresentationWrapper, hyperlink As MsPowerPoint.Hyperlink) As LorviLinLink.LorviLinLinkPowerPointText
 
             'Verify if the given hyperlink should be concerned by LorviLin (avoid issue with imported images)
             If hyperlink Is Nothing Then Return Nothing
             ' A hyperlink's parent is its ActionSetting. Only actions whose parent is a TextRange
             ' are text links. Actions on whole shapes, such as imported images, are skipped.
-            Dim action = CType(hyperlink.Parent, PowerPoint.ActionSetting)
-            Dim shape As PowerPoint.TextRange = TryCast(action.Parent, PowerPoint.TextRange)
+            Dim action = CType(hyperlink.Parent, MsPowerPoint.ActionSetting)
+            Dim shape As MsPowerPoint.TextRange = TryCast(action.Parent, MsPowerPoint.TextRange)
             ' A text range holding only a carriage return is not treated as a link.
             If shape Is Nothing OrElse shape.Text = vbCr Then Return Nothing
 
@@ -74,7 +74,7 @@ Namespace ImportExcel.OfficeObjectsWrappers
 #End Region
         Public Function GetAllExportedDataFromAllOpenedDocuments() As List(Of LorviLinLink.LorviLinLinkBase) Implements IOfficeApplicationWrapper.GetAllExportedDataFromAllOpenedDocuments
             Dim resultList As New List(Of LorviLinLink.LorviLinLinkBase)()
-            For Each presentation As PowerPoint.Presentation In _application.PresentationsWithWindow(False)
+            For Each presentation As MsPowerPoint.Presentation In _application.PresentationsWithWindow(False)
                 resultList.AddRange(GetExportedDataFromPresentation(presentation))
             Next
             Return resultList

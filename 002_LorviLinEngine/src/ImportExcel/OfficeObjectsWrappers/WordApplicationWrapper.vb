@@ -10,9 +10,9 @@ Namespace ImportExcel.OfficeObjectsWrappers
     Public Class WordApplicationWrapper
         Implements IOfficeApplicationWrapper
 
-        Private ReadOnly _application As Word.Application
+        Private ReadOnly _application As MsWord.Application
 
-        Public Sub New(application As Word.Application)
+        Public Sub New(application As MsWord.Application)
             _application = application
         End Sub
 #Region "GetAllEXportedDataFromActivePresentation"
@@ -20,7 +20,7 @@ Namespace ImportExcel.OfficeObjectsWrappers
         Public Function GetAllExportedDataFromActiveDocument() As List(Of LorviLinLink.LorviLinLinkBase) _
             Implements IOfficeApplicationWrapper.GetAllExportedDataFromActiveDocument
 
-            Dim document As Word.Document = _application.ActiveDocument
+            Dim document As MsWord.Document = _application.ActiveDocument
             Return GetExportedDataFromDocument(document)
         End Function
 
@@ -28,13 +28,13 @@ Namespace ImportExcel.OfficeObjectsWrappers
         ''' Shapes are scanned first, then fields. Items that are not links come back as Nothing and
         ''' are skipped.
         ''' </summary>
-        Public Shared Function GetExportedDataFromDocument(document As Word.Document) As List(Of LorviLinLink.LorviLinLinkBase)
+        Public Shared Function GetExportedDataFromDocument(document As MsWord.Document) As List(Of LorviLinLink.LorviLinLinkBase)
             Dim resultList As New List(Of LorviLinLink.LorviLinLinkBase)()
 
             'Shapes
             ToolsWord.LoopOnShapes(
                 document,
-                Sub(shape As Word.Shape)
+                Sub(shape As MsWord.Shape)
                     ' TryToCastAsLink returns the base type. CType of Nothing stays Nothing, so
                     ' the check below still works.
                     Dim link As LorviLinLink.LorviLinLinkWordShape =
@@ -43,7 +43,7 @@ Namespace ImportExcel.OfficeObjectsWrappers
                         resultList.Add(link)
                     End If
                 End Sub,
-                Sub(shape As Word.InlineShape)
+                Sub(shape As MsWord.InlineShape)
                     Dim link As LorviLinLink.LorviLinLinkWordShape =
                         CType(LorviLinLink.LorviLinLinkWordShape.TryToCastAsLink(New ExportedData.ExportedWordInlineShape(shape)), LorviLinLink.LorviLinLinkWordShape)
                     If link IsNot Nothing Then
@@ -55,10 +55,10 @@ Namespace ImportExcel.OfficeObjectsWrappers
             'Fields
             ToolsWord.LoopOnFields(
                 document,
-                Sub(fd As Word.Field)
+                Sub(fd As MsWord.Field)
                     ' Only DOCVARIABLE fields can be text links. All other field types are
                     ' ignored.
-                    If fd.Type = Word.WdFieldType.wdFieldDocVariable Then
+                    If fd.Type = MsWord.WdFieldType.wdFieldDocVariable Then
                         Dim link As LorviLinLink.LorviLinLinkWordText = LorviLinLink.LorviLinLinkWordText.TryToCastAsLink(fd)
                         If link IsNot Nothing Then
                             resultList.Add(link)
@@ -76,7 +76,7 @@ Namespace ImportExcel.OfficeObjectsWrappers
             Implements IOfficeApplicationWrapper.GetAllExportedDataFromAllOpenedDocuments
 
             Dim resultList As New List(Of LorviLinLink.LorviLinLinkBase)()
-            For Each document As Word.Document In _application.Documents
+            For Each document As MsWord.Document In _application.Documents
                 ' Documents with no window are skipped.
                 If document.Windows.Count > 0 Then
                     resultList.AddRange(GetExportedDataFromDocument(document))

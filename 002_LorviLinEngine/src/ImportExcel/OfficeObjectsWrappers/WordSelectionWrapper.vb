@@ -29,9 +29,9 @@ Namespace ImportExcel.OfficeObjectsWrappers
         Public ReadOnly Property ExportDestination As ExportDestination Implements IDestAppSelection.ExportDestination
         Public ReadOnly Property ApplicationWrapper As IOfficeApplicationWrapper Implements IDestAppSelection.ApplicationWrapper
         Friend ReadOnly Property Shape As ExportedData.IExportedWordShape
-        Friend ReadOnly Property Selection As Word.Selection
+        Friend ReadOnly Property Selection As MsWord.Selection
 
-        Public ReadOnly Property ContainingRange As Word.Range
+        Public ReadOnly Property ContainingRange As MsWord.Range
             Get
                 If Shape IsNot Nothing Then
                     Return Shape.ContainingRange
@@ -54,16 +54,16 @@ Namespace ImportExcel.OfficeObjectsWrappers
             ' floating shapes and an inline-shape selection only inline ones. Other selection
             ' types collect no shapes.
             Select Case Selection.Type
-                Case Word.WdSelectionType.wdSelectionIP,
-                     Word.WdSelectionType.wdSelectionNormal,
-                     Word.WdSelectionType.wdSelectionColumn,
-                     Word.WdSelectionType.wdSelectionRow,
-                     Word.WdSelectionType.wdSelectionBlock
+                Case MsWord.WdSelectionType.wdSelectionIP,
+                     MsWord.WdSelectionType.wdSelectionNormal,
+                     MsWord.WdSelectionType.wdSelectionColumn,
+                     MsWord.WdSelectionType.wdSelectionRow,
+                     MsWord.WdSelectionType.wdSelectionBlock
                     AddFreeShapes(links)
                     AddInlineShapes(links)
-                Case Word.WdSelectionType.wdSelectionShape
+                Case MsWord.WdSelectionType.wdSelectionShape
                     AddFreeShapes(links)
-                Case Word.WdSelectionType.wdSelectionInlineShape
+                Case MsWord.WdSelectionType.wdSelectionInlineShape
                     AddInlineShapes(links)
             End Select
 
@@ -81,7 +81,7 @@ Namespace ImportExcel.OfficeObjectsWrappers
                 Exit Sub
             End If
 
-            For Each shape As Word.Shape In shapes
+            For Each shape As MsWord.Shape In shapes
                 AddShapeImportIfValid(links, New ExportedWordFreeShape(shape))
             Next
         End Sub
@@ -93,7 +93,7 @@ Namespace ImportExcel.OfficeObjectsWrappers
                 Exit Sub
             End If
 
-            For Each inlineShape As Word.InlineShape In inlineShapes
+            For Each inlineShape As MsWord.InlineShape In inlineShapes
                 AddShapeImportIfValid(links, New ExportedWordInlineShape(inlineShape))
             Next
         End Sub
@@ -294,9 +294,9 @@ Namespace ImportExcel.OfficeObjectsWrappers
             Try
                 Dim selectionRange = Selection.Range
 
-                selectionRange.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                selectionRange.Collapse(MsWord.WdCollapseDirection.wdCollapseEnd)
 
-                If CBool(Selection(Word.WdInformation.wdWithInTable)) Then
+                If CBool(Selection(MsWord.WdInformation.wdWithInTable)) Then
                     Return GetAvailableSpaceInTable()
                 ElseIf Shape IsNot Nothing Then
                     Return (Shape.Width, Shape.Height)
@@ -323,7 +323,7 @@ Namespace ImportExcel.OfficeObjectsWrappers
             ' 0.
             If textColumns.Count > 1 Then
                 Dim currentColumnLeftPosition = CInt(pageSetup.LeftMargin)
-                Dim selectionPosX = CInt(ContainingRange(Word.WdInformation.wdHorizontalPositionRelativeToPage))
+                Dim selectionPosX = CInt(ContainingRange(MsWord.WdInformation.wdHorizontalPositionRelativeToPage))
                 Dim currentColumnNumber = GetCurrentColumnNumber(textColumns, selectionPosX - currentColumnLeftPosition)
 
                 availableWidth = textColumns.Item(currentColumnNumber).Width
@@ -356,9 +356,9 @@ Namespace ImportExcel.OfficeObjectsWrappers
                                  selectionRange.Paragraphs(1).LeftIndent - selectionRange.Paragraphs(1).RightIndent
 
             ' if row is in autofit, rowheight will be reset to its smaller possible height by Word. No resizing is needed then.
-            firstCell.HeightRule = Word.WdRowHeightRule.wdRowHeightAtLeast
+            firstCell.HeightRule = MsWord.WdRowHeightRule.wdRowHeightAtLeast
 
-            If firstCell.HeightRule <> Word.WdRowHeightRule.wdRowHeightExactly Then
+            If firstCell.HeightRule <> MsWord.WdRowHeightRule.wdRowHeightExactly Then
                 Dim availableHeight = TryGetAvailableHeight(firstCell)
 
                 Return (availableWidth, availableHeight)
@@ -375,7 +375,7 @@ Namespace ImportExcel.OfficeObjectsWrappers
         ''' is used instead of the next row. Example: tops of 300 and 400 with padding of 5 and 5
         ''' give 90.
         ''' </summary>
-        Private Function TryGetAvailableHeight(firstSelectedCell As Word.Cell) As Single
+        Private Function TryGetAvailableHeight(firstSelectedCell As MsWord.Cell) As Single
             Try
                 Dim table = Selection.Tables.Item(1)
                 ' The row of the first selected cell is used even when the selection spans several
@@ -384,12 +384,12 @@ Namespace ImportExcel.OfficeObjectsWrappers
                 Dim nextCellTopPosition As Single
 
                 If table.Rows.Count <> lastRowIndex Then
-                    nextCellTopPosition = CSng(table.Rows.Item(lastRowIndex + 1).Range(Word.WdInformation.wdVerticalPositionRelativeToPage))
+                    nextCellTopPosition = CSng(table.Rows.Item(lastRowIndex + 1).Range(MsWord.WdInformation.wdVerticalPositionRelativeToPage))
                 Else
-                    nextCellTopPosition = CSng(table.Range.Next()(Word.WdInformation.wdVerticalPositionRelativeToPage))
+                    nextCellTopPosition = CSng(table.Range.Next()(MsWord.WdInformation.wdVerticalPositionRelativeToPage))
                 End If
 
-                Dim firstCellTopPosition = CSng(table.Rows.Item(lastRowIndex).Range(Word.WdInformation.wdVerticalPositionRelativeToPage))
+                Dim firstCellTopPosition = CSng(table.Rows.Item(lastRowIndex).Range(MsWord.WdInformation.wdVerticalPositionRelativeToPage))
                 Dim availableHeight = nextCellTopPosition - firstCellTopPosition - firstSelectedCell.TopPadding - firstSelectedCell.BottomPadding
 
                 ' A negative gap is clamped to 0, and 0 is also returned on any failure.
@@ -400,7 +400,7 @@ Namespace ImportExcel.OfficeObjectsWrappers
             End Try
         End Function
 
-        Private Shared Function GetCurrentColumnNumber(textColumns As Word.TextColumns, leftPosition As Integer) As Integer
+        Private Shared Function GetCurrentColumnNumber(textColumns As MsWord.TextColumns, leftPosition As Integer) As Integer
             Dim currentColumnWidth As Integer
             Dim column As Integer = 1
 

@@ -9,13 +9,13 @@ Namespace ImportExcel.Recolor
   Public Class CellAdapter
     Implements IDisposable
 
-    Public Const TransparentPattern As Excel.XlPattern = Excel.XlPattern.xlPatternNone
+    Public Const TransparentPattern As MsExcel.XlPattern = MsExcel.XlPattern.xlPatternNone
 
 
-    Private ReadOnly Property Cell As Excel.Range
-    Private _cellBordersLazyLoaded As Excel.Borders
+    Private ReadOnly Property Cell As MsExcel.Range
+    Private _cellBordersLazyLoaded As MsExcel.Borders
 
-    Private ReadOnly Property CellBorders As Excel.Borders
+    Private ReadOnly Property CellBorders As MsExcel.Borders
       Get
         ' Borders is fetched once and kept so that Dispose releases the same COM object.
         If _cellBordersLazyLoaded Is Nothing Then
@@ -93,9 +93,9 @@ Namespace ImportExcel.Recolor
     End Property
 
     Private _noPatternLoaded As Boolean
-    Private _pattern As Excel.XlPattern
+    Private _pattern As MsExcel.XlPattern
 
-    Public Property Pattern As Excel.XlPattern
+    Public Property Pattern As MsExcel.XlPattern
       Get
         If Not _noPatternLoaded Then
           _noPatternLoaded = True
@@ -106,7 +106,7 @@ Namespace ImportExcel.Recolor
         Return _pattern
       End Get
 
-      Set(value As Excel.XlPattern)
+      Set(value As MsExcel.XlPattern)
         If Pattern = value Then Return
         ' A pattern change drops the cached fill, so the next FillColor read goes back to the
         ' cell.
@@ -120,14 +120,14 @@ Namespace ImportExcel.Recolor
 
     Public ReadOnly Property NoFill() As Boolean
       Get
-        Return Pattern = Excel.XlPattern.xlPatternNone
+        Return Pattern = MsExcel.XlPattern.xlPatternNone
       End Get
     End Property
 
     Private _bordersLoaded As Boolean
     Private ReadOnly _borders As New List(Of BorderAdapter)
 
-    Default Public ReadOnly Property Borders(ByVal index As Excel.XlBordersIndex) As BorderAdapter
+    Default Public ReadOnly Property Borders(ByVal index As MsExcel.XlBordersIndex) As BorderAdapter
       Get
         ' All borders in BorderAdapter.BorderIndices are loaded on first access.
         If Not _bordersLoaded Then
@@ -143,17 +143,17 @@ Namespace ImportExcel.Recolor
       End Get
     End Property
 
-    Private Shared Function CreateBorderAdapter(ByVal index As Excel.XlBordersIndex,
-                                                ByVal cellBorder As Excel.Border) As BorderAdapter
+    Private Shared Function CreateBorderAdapter(ByVal index As MsExcel.XlBordersIndex,
+                                                ByVal cellBorder As MsExcel.Border) As BorderAdapter
       Dim style As Integer = cellBorder.LineStyle
       ' A border with no line style gets a color marked transparent.
-      Dim transparent = style = Excel.XlLineStyle.xlLineStyleNone
+      Dim transparent = style = MsExcel.XlLineStyle.xlLineStyleNone
       Dim rgb = RGBColor.FromOle(cellBorder.Color, transparent)
       Dim border As New BorderAdapter(index, rgb, style, cellBorder.Weight)
       Return border
     End Function
 
-    Public Sub SetBorderColor(ByVal index As Excel.XlBordersIndex, ByVal value As Integer)
+    Public Sub SetBorderColor(ByVal index As MsExcel.XlBordersIndex, ByVal value As Integer)
       ' Reads the cached list directly, so Borders must have been read before any SetBorder call.
       ' Otherwise Single throws on the empty list.
       Dim existingBorder = Me._borders.Single(Function(border) border.Index = index)
@@ -167,7 +167,7 @@ Namespace ImportExcel.Recolor
       Me._borders.Add(newBorder)
     End Sub
 
-    Public Sub SetBorderWeight(ByVal index As Excel.XlBordersIndex, ByVal value As Integer)
+    Public Sub SetBorderWeight(ByVal index As MsExcel.XlBordersIndex, ByVal value As Integer)
       Dim existingBorder = Me._borders.Single(Function(border) border.Index = index)
       If existingBorder.Weight = value Then Return
       Dim cellBorder = CellBorders(index)
@@ -177,7 +177,7 @@ Namespace ImportExcel.Recolor
       Me._borders.Add(newBorder)
     End Sub
 
-    Public Sub SetBorderStyle(ByVal index As Excel.XlBordersIndex, ByVal value As Excel.XlLineStyle)
+    Public Sub SetBorderStyle(ByVal index As MsExcel.XlBordersIndex, ByVal value As MsExcel.XlLineStyle)
       Dim existingBorder = Me._borders.Single(Function(border) border.Index = index)
       If existingBorder.Style = value Then Return
       Dim cellBorder = CellBorders(index)
@@ -187,7 +187,7 @@ Namespace ImportExcel.Recolor
       Me._borders.Add(newBorder)
     End Sub
 
-    Public Sub New(ByVal cell As Excel.Range)
+    Public Sub New(ByVal cell As MsExcel.Range)
       Me.Cell = cell
     End Sub
 
@@ -217,7 +217,7 @@ Namespace ImportExcel.Recolor
       For Each cellAdapter In cellAdapters
         Dim cellRgb = RGBColor.FromOle(cellAdapter.FillColor, cellAdapter.NoFill)
         ' Only solid fills are recolored. Patterned cells and cells with no fill are skipped.
-        If cellAdapter.Pattern <> Excel.XlPattern.xlPatternSolid Then Continue For
+        If cellAdapter.Pattern <> MsExcel.XlPattern.xlPatternSolid Then Continue For
         Dim appliableActions = fillActions.Where(Function(act) SourceColorMatch(act, cellRgb))
         If Not appliableActions.Any Then Continue For
         ' The first matching action wins, so the order of actions sets priority. A match with no

@@ -31,12 +31,12 @@ Namespace ImportExcel.SizingGuide
 
             Private ReadOnly _sizingGuideShape As SizingGuideShape
 
-            Private _destinationShape As PowerPoint.Shape
+            Private _destinationShape As MsPowerPoint.Shape
 
             Public Sub New(activeSheet As Object)
                 ' activeSheet is expected to be a worksheet. Here the exporter only serves to read
                 ' the PowerPoint selection.
-                Dim worksheet As Excel.Worksheet = TryCast(activeSheet, Excel.Worksheet)
+                Dim worksheet As MsExcel.Worksheet = TryCast(activeSheet, MsExcel.Worksheet)
                 _powerPointExporter = New PowerPointExporter(worksheet.Application, Tools.NinjectHelpers.NinjectKernel.[Get](Of ExcelToolbox.Helpers.WorkbookSaveHelper)(), Tools.NinjectHelpers.NinjectKernel.[Get](Of IModalWindowDisplayer)())
                 _sizingGuideShape = New SizingGuideShape(worksheet)
             End Sub
@@ -51,7 +51,7 @@ Namespace ImportExcel.SizingGuide
             ''' </summary>
             Public Sub AssertCanShow() Implements IExcelIndicator.AssertCanShow
                 Dim selection As PptSelectionWrapper = _powerPointExporter.GetDestinationSelection()
-                Dim destinationShape As PowerPoint.Shape = selection?.Shape
+                Dim destinationShape As MsPowerPoint.Shape = selection?.Shape
                 If destinationShape Is Nothing Then Throw New ImpossibleActionMessageException(Language.Messages.Instance.ExcelWordPptLink.SizingGuide.SelectAnObjectInPowerPoint)
                 _destinationShape = destinationShape
             End Sub

@@ -22,7 +22,7 @@ Namespace ImportExcel.SizingGuide
         ''' Any failure to read the name counts as "not a guide shape", so one unreadable shape does
         ''' not stop a scan.
         ''' </summary>
-        Public Shared Function IsAnIndicatorShape(shape As Excel.Shape) As Boolean
+        Public Shared Function IsAnIndicatorShape(shape As MsExcel.Shape) As Boolean
             Try
                 Return shape.Name = SizingGuideName
             Catch
@@ -30,8 +30,8 @@ Namespace ImportExcel.SizingGuide
             End Try
         End Function
 
-        Private Shared Function CreateInfoShape(pictures As Excel.Pictures, mainShape As Excel.Shape) As Excel.Picture
-            Dim infoPicture As Excel.Picture = pictures.Insert(IconFileName)
+        Private Shared Function CreateInfoShape(pictures As MsExcel.Pictures, mainShape As MsExcel.Shape) As MsExcel.Picture
+            Dim infoPicture As MsExcel.Picture = pictures.Insert(IconFileName)
             With infoPicture
                 ' Halves the icon's inserted height, then puts the icon in the main shape's
                 ' bottom-left corner. Example: main Top 100, Height 50, icon height 10 gives icon
@@ -43,13 +43,13 @@ Namespace ImportExcel.SizingGuide
             Return infoPicture
         End Function
 
-        Private Shared Function CreateExplanationShape(shapes As Excel.Shapes, mainShape As Excel.Shape) As Excel.Shape
+        Private Shared Function CreateExplanationShape(shapes As MsExcel.Shapes, mainShape As MsExcel.Shape) As MsExcel.Shape
             ' Starts at 1x1 on the main shape's top-left. SetText then grows it to fit the text,
             ' and only after that is it moved below the main shape.
-            Dim explanationShape As Excel.Shape = shapes.AddShape(Core.MsoAutoShapeType.msoShapeRectangle, mainShape.Left, mainShape.Top, 1, 1)
+            Dim explanationShape As MsExcel.Shape = shapes.AddShape(Core.MsoAutoShapeType.msoShapeRectangle, mainShape.Left, mainShape.Top, 1, 1)
             ' xlMove makes the shape follow its cells without being resized when rows or columns
             ' change size.
-            explanationShape.Placement = Excel.XlPlacement.xlMove
+            explanationShape.Placement = MsExcel.XlPlacement.xlMove
             explanationShape.Fill.Visible = True.ToMsoTriState()
             explanationShape.Fill.ForeColor.RGB = SizingGuideColor
 
@@ -63,7 +63,7 @@ Namespace ImportExcel.SizingGuide
             Return explanationShape
         End Function
 
-        Private Shared Sub ApplyFontStyle(shape As Excel.Shape)
+        Private Shared Sub ApplyFontStyle(shape As MsExcel.Shape)
             With shape.TextFrame2.TextRange.Font
                 .Fill.ForeColor.RGB = TextColor
                 .Name = FontName
@@ -71,7 +71,7 @@ Namespace ImportExcel.SizingGuide
             End With
         End Sub
 
-        Private Shared Sub SetText(shape As Excel.Shape, text As String)
+        Private Shared Sub SetText(shape As MsExcel.Shape, text As String)
             With shape.TextFrame2
                 ' First size the shape to the text on one line with no wrapping. Then switch modes
                 ' so later edits fit the text to the shape rather than growing the shape.
@@ -82,11 +82,11 @@ Namespace ImportExcel.SizingGuide
             End With
         End Sub
 
-        Private Shared Function CreateMainShape(shapes As Excel.Shapes, left As Single, top As Single, width As Single, height As Single) As Excel.Shape
-            Dim mainShape As Excel.Shape = shapes.AddShape(Core.MsoAutoShapeType.msoShapeRectangle, left, top, width, height)
+        Private Shared Function CreateMainShape(shapes As MsExcel.Shapes, left As Single, top As Single, width As Single, height As Single) As MsExcel.Shape
+            Dim mainShape As MsExcel.Shape = shapes.AddShape(Core.MsoAutoShapeType.msoShapeRectangle, left, top, width, height)
             ' With xlMove, resizing rows or columns does not stretch the guide, so it keeps the
             ' destination's size.
-            mainShape.Placement = Excel.XlPlacement.xlMove
+            mainShape.Placement = MsExcel.XlPlacement.xlMove
 
             ' No fill, so the cells under the guide stay visible.
             mainShape.Fill.Visible = False.ToMsoTriState()
@@ -97,7 +97,7 @@ Namespace ImportExcel.SizingGuide
             Return mainShape
         End Function
 
-        Private Shared Sub ApplyBorder(shape As Excel.Shape)
+        Private Shared Sub ApplyBorder(shape As MsExcel.Shape)
             shape.Line.Visible = True.ToMsoTriState()
             shape.Line.Weight = LineWeight
             shape.Line.DashStyle = Core.MsoLineDashStyle.msoLineSolid
@@ -105,7 +105,7 @@ Namespace ImportExcel.SizingGuide
             shape.Line.Transparency = 0
         End Sub
 
-        Private Shared Sub LockAspectRatioAndApplyExportRatio(shape As Excel.Shape)
+        Private Shared Sub LockAspectRatioAndApplyExportRatio(shape As MsExcel.Shape)
             ' The aspect ratio is locked before the division so that the height scales with the
             ' width. Example: ratio 2 turns 200x100 into 100x50. A zero or negative ratio leaves
             ' the size unchanged.

@@ -27,20 +27,20 @@ Public Class ChartObjectSource
 
     Private ReadOnly Property ChartObjectWidth As Double
         Get
-            Dim oChObj As Excel.ChartObject = Chart.Parent
+            Dim oChObj As MsExcel.ChartObject = Chart.Parent
             Return oChObj.Width
         End Get
     End Property
 
 #Region "Implemented"
 
-    Friend Sub New(id As ExportID, chart As Excel.Chart)
+    Friend Sub New(id As ExportID, chart As MsExcel.Chart)
         MyBase.New(Tools.ToolsExcel.GetWorkbook(chart), chart, GetSheetWrapper(chart), id)
         _SourceType = ExportTypes.ChartObject
     End Sub
 
     Protected Overrides Function GetChartName() As String
-        Dim oChObj As Excel.ChartObject = Chart.Parent
+        Dim oChObj As MsExcel.ChartObject = Chart.Parent
         Return oChObj.Name
     End Function
 
@@ -49,8 +49,8 @@ Public Class ChartObjectSource
     ''' </summary>
     Public Overrides ReadOnly Property IsRangeTotallyHidden As Boolean
         Get
-            Dim oChObj As Excel.ChartObject = Chart.Parent
-            Dim ws As Excel.Worksheet = oChObj.Parent
+            Dim oChObj As MsExcel.ChartObject = Chart.Parent
+            Dim ws As MsExcel.Worksheet = oChObj.Parent
             With ws.Range(oChObj.TopLeftCell, oChObj.BottomRightCell)
                 Return RangeSourceBase.IsCollectionHidden(.Rows) OrElse RangeSourceBase.IsCollectionHidden(.Columns)
             End With
@@ -75,31 +75,31 @@ Public Class ChartObjectSource
     End Sub
 
 
-    Private Shared Function GetSheetWrapper(ch As Excel.Chart) As IChartOrSheetWrapper
-        Dim oChObj As Excel.ChartObject = ch.Parent
+    Private Shared Function GetSheetWrapper(ch As MsExcel.Chart) As IChartOrSheetWrapper
+        Dim oChObj As MsExcel.ChartObject = ch.Parent
         Dim p = oChObj.Parent
         ' The ChartObject is released here, but its parent p is still used below.
         System.Runtime.InteropServices.Marshal.ReleaseComObject(oChObj)
         ' A chart object embedded in a chart sheet is rejected. Only worksheet-embedded charts are
         ' accepted.
-        If TypeOf p Is Excel.Chart Then
+        If TypeOf p Is MsExcel.Chart Then
 
             Throw New ErrorMessageException(Messages.Instance.ExcelWordPptLink.ChartObjOnChartSheet)
         End If
 
-        Dim ws As Excel.Worksheet = p
+        Dim ws As MsExcel.Worksheet = p
         Return New SheetWrapper(ws)
     End Function
 
-    Public Overrides Sub CopyData(pictureAppearance As Excel.XlPictureAppearance)
-        Dim oChObj As Excel.ChartObject = Chart.Parent
+    Public Overrides Sub CopyData(pictureAppearance As MsExcel.XlPictureAppearance)
+        Dim oChObj As MsExcel.ChartObject = Chart.Parent
         Dim vs As RangeVisibilitySwitcher = Nothing
 
         ' Only a move-and-size chart collapsed to zero width or height is unhidden for the copy.
         ' Other charts are copied as displayed.
-        If oChObj.Placement = Excel.XlPlacement.xlMoveAndSize AndAlso (oChObj.Width = 0 OrElse oChObj.Height = 0) Then
-            Dim rng As Excel.Range
-            Dim ws As Excel.Worksheet = oChObj.Parent
+        If oChObj.Placement = MsExcel.XlPlacement.xlMoveAndSize AndAlso (oChObj.Width = 0 OrElse oChObj.Height = 0) Then
+            Dim rng As MsExcel.Range
+            Dim ws As MsExcel.Worksheet = oChObj.Parent
             rng = ws.Range(oChObj.TopLeftCell, oChObj.BottomRightCell)
             vs = RangeVisibilitySwitcher.EnsureVisibility(rng, True)
             If vs.ColumnsVisibilityWasModified Then
@@ -118,7 +118,7 @@ Public Class ChartObjectSource
 
     Friend Overrides Function GetAvailability(ByRef makeSheetsVisible As Boolean?) As SourceAvailability
         Dim base = MyBase.GetAvailability(makeSheetsVisible)
-        Dim chObj As Excel.ChartObject = Chart.Parent
+        Dim chObj As MsExcel.ChartObject = Chart.Parent
         ' Grouping is checked only when the base check passed, so base reasons take precedence
         ' over SourceChartIsGrouped.
         If base.IsOk AndAlso Tools.ToolsExcel.IsPartOfShapeGroup(chObj) Then
@@ -130,9 +130,9 @@ Public Class ChartObjectSource
 
     Public Overrides Sub AskToMakeRangeVisibleIfNeeded()
         If IsRangeTotallyHidden Then
-            Dim rngChart As Excel.Range
-            Dim chObj As Excel.ChartObject = Chart.Parent
-            Dim ws As Excel.Worksheet = chObj.Parent
+            Dim rngChart As MsExcel.Range
+            Dim chObj As MsExcel.ChartObject = Chart.Parent
+            Dim ws As MsExcel.Worksheet = chObj.Parent
             With ws.Range(chObj.TopLeftCell, chObj.BottomRightCell)
                 ' Only the top-left cell under the chart is passed on.
                 rngChart = .Cells(1, 1)
@@ -143,7 +143,7 @@ Public Class ChartObjectSource
     End Sub
 
     Protected Overrides Function SpecificResizeBeforeExport(newWidth As Single, newHeight As Single) As Boolean
-        Dim chObj As Excel.ChartObject = Chart.Parent
+        Dim chObj As MsExcel.ChartObject = Chart.Parent
         ' The undo entry is registered before any size change, so it captures the original size.
         Dim undoEntry = New ExcelToolbox.Undo.UndoEntries.ExportAndResizeChartObjectUndoEntry(chObj)
         Undo.UndoManager.Register(undoEntry)

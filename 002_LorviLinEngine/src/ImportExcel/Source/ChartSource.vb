@@ -11,7 +11,7 @@ Public Class ChartSource
 
 #Region "Implemented"
 
-    Friend Sub New(id As ExportID, chart As Excel.Chart)
+    Friend Sub New(id As ExportID, chart As MsExcel.Chart)
         MyBase.New(Tools.ToolsExcel.GetWorkbook(chart), chart, New ChartWrapper(chart), id)
         _SourceType = ExportTypes.Chart
     End Sub
@@ -21,7 +21,7 @@ Public Class ChartSource
     ''' </summary>
     Public Overrides ReadOnly Property Width As Double
         Get
-            Dim chArea As Excel.ChartArea = Chart.ChartArea
+            Dim chArea As MsExcel.ChartArea = Chart.ChartArea
             Return chArea.Width
         End Get
     End Property
@@ -46,7 +46,7 @@ Public Class ChartSource
         Return False
     End Function
 
-    Public Overrides Sub CopyData(pictureAppearance As Excel.XlPictureAppearance)
+    Public Overrides Sub CopyData(pictureAppearance As MsExcel.XlPictureAppearance)
         Dim picCopier As New Tools.PictureCopier(pictureAppearance)
         CopiedAsBitmap = picCopier.CopyPictureAsDisplayedImproved(Chart, Application)
     End Sub

@@ -6,7 +6,7 @@ Namespace ImportExcel.Source
 Public MustInherit Class ChartSourceBase
     Inherits ImportSource
 
-    Protected Sub New(workBook As Excel.Workbook, chart As Excel.Chart, chartOrSheet As IChartOrSheetWrapper, id As ExportID)
+    Protected Sub New(workBook As MsExcel.Workbook, chart As MsExcel.Chart, chartOrSheet As IChartOrSheetWrapper, id As ExportID)
         MyBase.New(workBook, id)
         Me.Chart = chart
         _chartOrSheetChartWrapper = chartOrSheet
@@ -15,11 +15,11 @@ Public MustInherit Class ChartSourceBase
         Name = GetSourceFullName()
     End Sub
 
-    Public Overrides Property SheetVisibility As Excel.XlSheetVisibility
+    Public Overrides Property SheetVisibility As MsExcel.XlSheetVisibility
         Get
             Return _chartOrSheetChartWrapper.Visible
         End Get
-        Set(ByVal value As Excel.XlSheetVisibility)
+        Set(ByVal value As MsExcel.XlSheetVisibility)
             _chartOrSheetChartWrapper.Visible = value
         End Set
     End Property
@@ -63,8 +63,8 @@ Public MustInherit Class ChartSourceBase
     Public Overrides Sub Activate()
         ' Any activation failure is swallowed, so Activate never throws.
         Try
-            Dim w As Excel.Workbook = _chartOrSheetChartWrapper.Parent
-            Dim xlapp As Excel.Application = w.Parent
+            Dim w As MsExcel.Workbook = _chartOrSheetChartWrapper.Parent
+            Dim xlapp As MsExcel.Application = w.Parent
             If Not w Is xlapp.ActiveWorkbook Then
                 w.Activate()
             End If
@@ -106,8 +106,8 @@ Public MustInherit Class ChartSourceBase
 
     Public Overrides Sub EnableDrawingObjectsDisplayIfNeeded()
         ' The property is written only when it differs from the wanted value.
-        If Wb.DisplayDrawingObjects = Excel.XlDisplayDrawingObjects.xlDisplayShapes Then Return
-        Wb.DisplayDrawingObjects = Excel.XlDisplayDrawingObjects.xlDisplayShapes
+        If Wb.DisplayDrawingObjects = MsExcel.XlDisplayDrawingObjects.xlDisplayShapes Then Return
+        Wb.DisplayDrawingObjects = MsExcel.XlDisplayDrawingObjects.xlDisplayShapes
     End Sub
 
 #End Region
@@ -122,7 +122,7 @@ Public MustInherit Class ChartSourceBase
 #Region "Name"
     Private Function GetChartTitle() As String
         If Chart.HasTitle Then
-            Dim oChTitle As Excel.ChartTitle
+            Dim oChTitle As MsExcel.ChartTitle
             oChTitle = Chart.ChartTitle
             Return oChTitle.Text
         End If
@@ -140,7 +140,7 @@ Public MustInherit Class ChartSourceBase
 
 #End Region
 
-    Public Chart As Excel.Chart
+    Public Chart As MsExcel.Chart
     Private ReadOnly _chartOrSheetChartWrapper As IChartOrSheetWrapper
 
 

@@ -22,13 +22,13 @@ Namespace ImportExcel.Source
         ''' Uses Excel's XlSheetVisibility, so the value can also be xlSheetVeryHidden, not only
         ''' visible or hidden.
         ''' </summary>
-        Property Visible As Excel.XlSheetVisibility
+        Property Visible As MsExcel.XlSheetVisibility
 
         ReadOnly Property Name As String
 
         ReadOnly Property SheetId As String
 
-        Sub Activate(ByVal chart As Excel.Chart)
+        Sub Activate(ByVal chart As MsExcel.Chart)
         Sub Release()
 
     End Interface

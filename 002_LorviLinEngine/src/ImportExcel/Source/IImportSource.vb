@@ -12,7 +12,7 @@ Namespace ImportExcel.Source
         ''' </summary>
         ReadOnly Property SourceType As ExportTypes
 
-        ReadOnly Property Wb As Excel.Workbook
+        ReadOnly Property Wb As MsExcel.Workbook
 
         ''' <summary>
         ''' A Double, while the paste members take Single widths, so passing it on narrows the
@@ -24,7 +24,7 @@ Namespace ImportExcel.Source
 
         ReadOnly Property SheetId As String
 
-        ReadOnly Property Application As Excel.Application
+        ReadOnly Property Application As MsExcel.Application
 
         ReadOnly Property LastExportTime As Date
 
@@ -54,7 +54,7 @@ Namespace ImportExcel.Source
         Property CopiedAsBitmap As Boolean
 
         ''' <summary> Sheet visibility in Excel </summary>
-        Property SheetVisibility As Excel.XlSheetVisibility
+        Property SheetVisibility As MsExcel.XlSheetVisibility
 
         ''' <summary>
         ''' Initial state of the source. For picture (vbaSources) there is a parent range
@@ -64,7 +64,7 @@ Namespace ImportExcel.Source
         ''' <summary>
         ''' XlPictureAppearance is Excel's screen or printer appearance for the copied picture.
         ''' </summary>
-        Sub CopyData(ByVal pictureAppearance As Excel.XlPictureAppearance)
+        Sub CopyData(ByVal pictureAppearance As MsExcel.XlPictureAppearance)
 
         ' Add a line in the export repository (history) and color the bar
         ' Maybe done by commandexecuter and for Web the event is specific
@@ -78,16 +78,16 @@ Namespace ImportExcel.Source
         Sub UnrecordExport()
 
         ' Paste with a resize action after copy for simple picture content
-        Sub PasteInPptAndResizeFromExcel(slide As Microsoft.Office.Interop.PowerPoint.Slide, desiredWidth As Single, destShapeSnapshot As PowerPoint.ContextualMenu.ExcelLinkContextualMenu.IShapeSnapshot, pictureAppearance As Excel.XlPictureAppearance)
+        Sub PasteInPptAndResizeFromExcel(slide As Microsoft.Office.Interop.PowerPoint.Slide, desiredWidth As Single, destShapeSnapshot As PowerPoint.ContextualMenu.ExcelLinkContextualMenu.IShapeSnapshot, pictureAppearance As MsExcel.XlPictureAppearance)
 
         ' Paste with a resize action after copy for simple picture content
-        Sub PasteInPptAndResizeFromExcelNoDestShape(ByRef slide As Microsoft.Office.Interop.PowerPoint.Slide, desiredWidth As Single, pictureAppearance As Excel.XlPictureAppearance)
+        Sub PasteInPptAndResizeFromExcelNoDestShape(ByRef slide As Microsoft.Office.Interop.PowerPoint.Slide, desiredWidth As Single, pictureAppearance As MsExcel.XlPictureAppearance)
 
         ''' <summary> Paste in PowerPoint </summary>
-        Function PasteInPptAndResize(slide As Microsoft.Office.Interop.PowerPoint.Slide, desiredWidth As Single, destShapeSnapshot As PowerPoint.ContextualMenu.ExcelLinkContextualMenu.IShapeSnapshot, pictureAppearance As Excel.XlPictureAppearance) As Microsoft.Office.Interop.PowerPoint.Shape
+        Function PasteInPptAndResize(slide As Microsoft.Office.Interop.PowerPoint.Slide, desiredWidth As Single, destShapeSnapshot As PowerPoint.ContextualMenu.ExcelLinkContextualMenu.IShapeSnapshot, pictureAppearance As MsExcel.XlPictureAppearance) As Microsoft.Office.Interop.PowerPoint.Shape
 
         ''' <summary> Paste text in PowerPoint replacement of destination shape </summary>
-        Function PasteTextInPpt(destShape As Microsoft.Office.Interop.PowerPoint.Shape, text As String, pictureAppearance As Excel.XlPictureAppearance) As Microsoft.Office.Interop.PowerPoint.Shape
+        Function PasteTextInPpt(destShape As Microsoft.Office.Interop.PowerPoint.Shape, text As String, pictureAppearance As MsExcel.XlPictureAppearance) As Microsoft.Office.Interop.PowerPoint.Shape
 
         ''' <summary>
         ''' Used only on a vbas export a Text
@@ -97,34 +97,34 @@ Namespace ImportExcel.Source
         ''' <param name="text">Text content for the link</param>
         ''' <param name="pictureAppearance">Not used</param>
         ''' <returns>The hyperlink created</returns>
-        Function InsertHyperlinkInPpt(destTextRange As Microsoft.Office.Interop.PowerPoint.TextRange, destActiveSlide As Microsoft.Office.Interop.PowerPoint.Slide, text As String, pictureAppearance As Excel.XlPictureAppearance) As Microsoft.Office.Interop.PowerPoint.Hyperlink
+        Function InsertHyperlinkInPpt(destTextRange As Microsoft.Office.Interop.PowerPoint.TextRange, destActiveSlide As Microsoft.Office.Interop.PowerPoint.Slide, text As String, pictureAppearance As MsExcel.XlPictureAppearance) As Microsoft.Office.Interop.PowerPoint.Hyperlink
 
         ''' <summary>
         ''' linkWrapper is an existing PowerPoint hyperlink whose text is replaced in place.
         ''' </summary>
-        Sub ReplaceHyperlinkText(linkWrapper As ExportedData.ExportedPowerPointHyperlink, text As String, pictureAppearance As Excel.XlPictureAppearance)
+        Sub ReplaceHyperlinkText(linkWrapper As ExportedData.ExportedPowerPointHyperlink, text As String, pictureAppearance As MsExcel.XlPictureAppearance)
 
 
         ''' <summary> Paste in Word </summary>
-        Sub PasteInWordAndResizeFromExcelNoDestShape(ByRef wordSelection As Word.Selection, desiredWidth As Single, pictureAppearance As Excel.XlPictureAppearance)
+        Sub PasteInWordAndResizeFromExcelNoDestShape(ByRef wordSelection As MsWord.Selection, desiredWidth As Single, pictureAppearance As MsExcel.XlPictureAppearance)
 
         ''' <summary> Paste in Word </summary>
-        Sub PasteInWordAndResizeFromExcel(ByRef wordSelection As Word.Selection, desiredWidth As Single, ByRef destShape As Object, pictureAppearance As Excel.XlPictureAppearance)
+        Sub PasteInWordAndResizeFromExcel(ByRef wordSelection As MsWord.Selection, desiredWidth As Single, ByRef destShape As Object, pictureAppearance As MsExcel.XlPictureAppearance)
 
         ''' <summary>
         ''' Paste + resize (only one call, optimized interop call, to avoid multi member call and useless excel instanciation
         ''' </summary>
-        Function PasteInWordAndResize(ByRef wordSelection As Word.Selection, desiredWidth As Single, pictureAppearance As Excel.XlPictureAppearance, ByRef destShape As Object) As ExportedData.IExportedWordShape
+        Function PasteInWordAndResize(ByRef wordSelection As MsWord.Selection, desiredWidth As Single, pictureAppearance As MsExcel.XlPictureAppearance, ByRef destShape As Object) As ExportedData.IExportedWordShape
 
         ''' <summary> Paste text in Word replacement of destination shape </summary>
-        Function PasteTextInWord(selection As Word.Selection, text As String, pictureAppearance As Excel.XlPictureAppearance) As Word.Field
+        Function PasteTextInWord(selection As MsWord.Selection, text As String, pictureAppearance As MsExcel.XlPictureAppearance) As MsWord.Field
 
         ''' <summary>
         ''' Resize the vbas PowerPoint shape source to the newSize provided in param
         ''' </summary>
         Function ResizeBeforeExport(newWidth As Single, newHeight As Single) As Boolean
 
-        Function UpdateWordText(fieldWrapper As ExportedData.ExportedWordField, text As String, pictureAppearance As Excel.XlPictureAppearance) As Word.Field
+        Function UpdateWordText(fieldWrapper As ExportedData.ExportedWordField, text As String, pictureAppearance As MsExcel.XlPictureAppearance) As MsWord.Field
 
         Sub SetSourceInfo(exportID As ExportID)
 

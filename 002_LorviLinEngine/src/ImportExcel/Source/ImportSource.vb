@@ -357,13 +357,13 @@ Namespace ImportExcel.Source
 #End Region
 
 #Region "Paste in Word"
-        Public Sub PasteInWordAndResizeFromExcelNoDestShape(ByRef wordSelection As Word.Selection,
+        Public Sub PasteInWordAndResizeFromExcelNoDestShape(ByRef wordSelection As MsWord.Selection,
                                                             desiredWidth As Single, pictureAppearance As XlPictureAppearance) Implements IImportSource.PasteInWordAndResizeFromExcelNoDestShape
             Dim PastedObj As IExportedWordShape = PasteInWordAndResize(wordSelection, desiredWidth, pictureAppearance, Nothing)
             EnsureObjectRelease(PastedObj)
         End Sub
 
-        Public Sub PasteInWordAndResizeFromExcel(ByRef wordSelection As Word.Selection, desiredWidth As Single, ByRef destShape As Object, pictureAppearance As XlPictureAppearance) Implements IImportSource.PasteInWordAndResizeFromExcel
+        Public Sub PasteInWordAndResizeFromExcel(ByRef wordSelection As MsWord.Selection, desiredWidth As Single, ByRef destShape As Object, pictureAppearance As XlPictureAppearance) Implements IImportSource.PasteInWordAndResizeFromExcel
             Dim PastedObj As IExportedWordShape = PasteInWordAndResize(wordSelection, desiredWidth, pictureAppearance, destShape)
             EnsureObjectRelease(PastedObj)
         End Sub
@@ -379,9 +379,9 @@ Namespace ImportExcel.Source
         End Sub
 
 
-        Public Function PasteInWordAndResize(ByRef wordSelection As Word.Selection,
+        Public Function PasteInWordAndResize(ByRef wordSelection As MsWord.Selection,
                                              desiredWidth As Single, pictureAppearance As XlPictureAppearance, ByRef destShape As Object) As IExportedWordShape Implements IImportSource.PasteInWordAndResize
-            Dim wordApp As Word.Application = wordSelection.Application
+            Dim wordApp As MsWord.Application = wordSelection.Application
             Dim pastedObj As IExportedWordShape = Nothing
 
             ToolsWord.TryToStartCustomRecord(wordApp, Messages.Instance.Word.UndoRecord.Export)
@@ -390,11 +390,11 @@ Namespace ImportExcel.Source
             ' throw.
             Dim sourceDestShape As IExportedWordShape = CType(destShape, IExportedWordShape)
 
-            Dim pastedWordRange As Word.Range = wordSelection.Range
-            Dim pasteType As Word.WdPasteDataType = If(Me.CopiedAsBitmap, Word.WdPasteDataType.wdPasteBitmap, Word.WdPasteDataType.wdPasteEnhancedMetafile)
+            Dim pastedWordRange As MsWord.Range = wordSelection.Range
+            Dim pasteType As MsWord.WdPasteDataType = If(Me.CopiedAsBitmap, MsWord.WdPasteDataType.wdPasteBitmap, MsWord.WdPasteDataType.wdPasteEnhancedMetafile)
             Const CARRIAGE_RETURN As String = vbCr
 
-            Dim prevPictureWrapType As Nullable(Of Word.WdWrapTypeMerged)
+            Dim prevPictureWrapType As Nullable(Of MsWord.WdWrapTypeMerged)
 
             Try
                 ' A bitmap paste takes Word's default wrap for inserted pictures; any value other
@@ -402,20 +402,20 @@ Namespace ImportExcel.Source
                 ' bitmap arrives as an inline shape that the lookups below can find.
                 If Me.CopiedAsBitmap AndAlso wordApp.Options.PictureWrapType <> 0 Then
                     prevPictureWrapType = wordApp.Options.PictureWrapType
-                    wordApp.Options.PictureWrapType = Word.WdWrapTypeMerged.wdWrapMergeInline
+                    wordApp.Options.PictureWrapType = MsWord.WdWrapTypeMerged.wdWrapMergeInline
                 End If
 
                 If sourceDestShape Is Nothing Then
                     Log.Info("proceed with no dest shape", , "PasteInWordAndResize")
                     Dim cursorIsInTable = False
-                    If CBool(wordSelection.Information(Word.WdInformation.wdWithInTable)) Then
+                    If CBool(wordSelection.Information(MsWord.WdInformation.wdWithInTable)) Then
                         Log.Info("Table detected", , "PasteInWordAndResize")
                         cursorIsInTable = True
                         ' In a table the paste goes into the first cell of the selection, at its
                         ' start when the cell already has content.
                         pastedWordRange = wordSelection.Cells(1).Range
                         If pastedWordRange.Characters.Count > 0 Then
-                            pastedWordRange.Collapse(Word.WdCollapseDirection.wdCollapseStart)
+                            pastedWordRange.Collapse(MsWord.WdCollapseDirection.wdCollapseStart)
                         End If
                         pastedWordRange.Select()
                         Log.Info("calling PasteSpecial", , "PasteInWordAndResize")
@@ -431,22 +431,22 @@ Namespace ImportExcel.Source
                         ' Outside a table the picture must end up in its own paragraph: the
                         ' character after the selection end is checked, and a paragraph is
                         ' inserted when it is not a paragraph mark.
-                        pastedWordRange.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
-                        pastedWordRange.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                        pastedWordRange.Collapse(MsWord.WdCollapseDirection.wdCollapseEnd)
+                        pastedWordRange.MoveEnd(MsWord.WdUnits.wdCharacter, 1)
                         Dim newLineExists = pastedWordRange.Text <> CARRIAGE_RETURN
-                        pastedWordRange.Collapse(Word.WdCollapseDirection.wdCollapseStart)
+                        pastedWordRange.Collapse(MsWord.WdCollapseDirection.wdCollapseStart)
                         If newLineExists Then
                             pastedWordRange.InsertParagraphAfter()
-                            pastedWordRange.Collapse(Word.WdCollapseDirection.wdCollapseStart)
+                            pastedWordRange.Collapse(MsWord.WdCollapseDirection.wdCollapseStart)
                         End If
                         ' The same check for the character before the insertion point; a paragraph
                         ' is inserted before when it is not a paragraph mark.
-                        pastedWordRange.MoveStart(Word.WdUnits.wdCharacter, -1)
+                        pastedWordRange.MoveStart(MsWord.WdUnits.wdCharacter, -1)
                         Dim newLineExistsBefore As Boolean = Not (pastedWordRange.Characters.Item(1).Text = vbCr)
-                        pastedWordRange.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                        pastedWordRange.Collapse(MsWord.WdCollapseDirection.wdCollapseEnd)
                         If newLineExistsBefore Then
                             pastedWordRange.InsertParagraphBefore()
-                            pastedWordRange.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                            pastedWordRange.Collapse(MsWord.WdCollapseDirection.wdCollapseEnd)
                         End If
 
                         Log.Info("calling PasteSpecial", , "PasteInWordAndResize")
@@ -463,14 +463,14 @@ Namespace ImportExcel.Source
                         ' The range is extended one character back to cover the picture just
                         ' pasted before the insertion point, and the last inline shape in it is
                         ' taken.
-                        pastedWordRange.MoveStart(Word.WdUnits.wdCharacter, -1)
+                        pastedWordRange.MoveStart(MsWord.WdUnits.wdCharacter, -1)
                         If Not cursorIsInTable Then index = pastedWordRange.InlineShapes.Count
                         pastedObj = New ExportedWordInlineShape(pastedWordRange.InlineShapes.Item(index))
                     Catch
                         Log.Info("Failed to retrieve the pasted shape at the start of the range, trying at the end")
                         ' When nothing is found, one character forward is added and the lookup
                         ' retried; a second failure propagates.
-                        pastedWordRange.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                        pastedWordRange.MoveEnd(MsWord.WdUnits.wdCharacter, 1)
                         If Not cursorIsInTable Then index = pastedWordRange.InlineShapes.Count
                         pastedObj = New ExportedWordInlineShape(pastedWordRange.InlineShapes.Item(index))
                     End Try
@@ -479,14 +479,14 @@ Namespace ImportExcel.Source
                     ' The picture's paragraph is centered with no first-line indent, whatever
                     ' formatting the surrounding text had.
                     With pastedObj.ContainingRange.ParagraphFormat
-                        .Alignment = Word.WdParagraphAlignment.wdAlignParagraphCenter
+                        .Alignment = MsWord.WdParagraphAlignment.wdAlignParagraphCenter
                         .FirstLineIndent = 0
                     End With
 
                 ElseIf TypeOf destShape Is ExportedWordInlineShape Then
                     Log.Info("Proceed with inline destination shape", , "PasteInWordAndResize")
                     sourceDestShape.Select()
-                    Dim destRange As Word.Range = sourceDestShape.ContainingRange
+                    Dim destRange As MsWord.Range = sourceDestShape.ContainingRange
 
                     'Raise error if destrange.storytype = wdEndnoteStory
 
@@ -511,10 +511,10 @@ Namespace ImportExcel.Source
                     Log.Info("Try to retrieve pasted shape", , "PasteInWordAndResize")
                     ' The range is extended one character back to cover the pasted shape, and in a
                     ' table one character forward as well.
-                    destRange.MoveStart(Word.WdUnits.wdCharacter, -1)
+                    destRange.MoveStart(MsWord.WdUnits.wdCharacter, -1)
 
                     If destRangeIsInTable Then
-                        destRange.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                        destRange.MoveEnd(MsWord.WdUnits.wdCharacter, 1)
                     End If
 
                     Try
@@ -523,7 +523,7 @@ Namespace ImportExcel.Source
                         ' In a table there is no second attempt.
                         If Not destRangeIsInTable Then
                             Log.Info("Failed to retrieve the pasted shape at the start of the range, trying at the end")
-                            destRange.MoveEnd(Word.WdUnits.wdCharacter, 1)
+                            destRange.MoveEnd(MsWord.WdUnits.wdCharacter, 1)
                             pastedObj = New ExportedWordInlineShape(destRange.InlineShapes.Item(destRange.InlineShapes.Count))
                         End If
 
@@ -532,16 +532,16 @@ Namespace ImportExcel.Source
                     Log.Info("PasteInWordAndResize: proceed without inline dest shape", , "PasteInWordAndResize")
 
                     ' Step 1 - Paste range
-                    Dim destRange As Word.Range = sourceDestShape.ContainingRange
+                    Dim destRange As MsWord.Range = sourceDestShape.ContainingRange
                     Dim cDestFreeShape As ExportedWordFreeShape = CType(destShape, ExportedWordFreeShape)
-                    destRange.Collapse(Word.WdCollapseDirection.wdCollapseEnd) ' Ensures the range is between two paragraphs
+                    destRange.Collapse(MsWord.WdCollapseDirection.wdCollapseEnd) ' Ensures the range is between two paragraphs
 
                     ' The IDs of the floating shapes already in the paragraph are noted before
                     ' pasting, so the pasted shape can be told apart as the one whose ID is not in
                     ' this list.
                     Dim oldSelectionShapesIds As List(Of String) = New List(Of String)
 
-                    For Each oldSelectionShape As Word.Shape In destRange.Paragraphs(1).Range.ShapeRange
+                    For Each oldSelectionShape As MsWord.Shape In destRange.Paragraphs(1).Range.ShapeRange
                         oldSelectionShapesIds.Add(oldSelectionShape.ID)
 
                     Next
@@ -565,13 +565,13 @@ Namespace ImportExcel.Source
                             destRange.PasteSpecial(, , Word.WdOLEPlacement.wdFloatOverText, , pasteType)
                         End Sub)
 
-                    Dim newDestInlineShape As Word.Shape = Nothing
+                    Dim newDestInlineShape As MsWord.Shape = Nothing
                     Log.Info("Try to retrieve pasted shape by comparing shape ids", , "PasteInWordAndResize")
 
-                    Dim newDestNonInlineShape As Word.Shape = Nothing
+                    Dim newDestNonInlineShape As MsWord.Shape = Nothing
 
                     ' If several new shapes are found, the last one in the paragraph wins.
-                    For Each NewInst As Word.Shape In destRange.Paragraphs(1).Range.ShapeRange
+                    For Each NewInst As MsWord.Shape In destRange.Paragraphs(1).Range.ShapeRange
                         If oldFreeShapeId = NewInst.ID Then 'Search for the new shape in all shapes inside a range which contains the whole paragraph
                             newDestInlineShape = NewInst
                             destShape = New ExportedWordFreeShape(NewInst)
@@ -680,28 +680,28 @@ Namespace ImportExcel.Source
         ''' Scans every table in the document; InRange is true only when rng lies entirely inside a
         ''' table's range.
         ''' </summary>
-        Private Shared Function IsRangeInTable(rng As Word.Range) As Boolean
+        Private Shared Function IsRangeInTable(rng As MsWord.Range) As Boolean
             Dim doc = rng.Document
-            For Each tbl As Word.Table In doc.Tables
+            For Each tbl As MsWord.Table In doc.Tables
                 Dim tblRng = tbl.Range
                 If rng.InRange(tblRng) Then Return True
             Next
             Return False
         End Function
 
-        Public Function UpdateWordText(fieldWrapper As ExportedWordField, text As String, pictureAppearance As XlPictureAppearance) As Word.Field Implements IImportSource.UpdateWordText
+        Public Function UpdateWordText(fieldWrapper As ExportedWordField, text As String, pictureAppearance As XlPictureAppearance) As MsWord.Field Implements IImportSource.UpdateWordText
             text = TextFormatter.PrepareTextForWord(text)
             fieldWrapper.WriteText(text, LinkInformationStringConverter.ImportInfoToString(New LinkStoredInformation(Me, pictureAppearance)))
             Return fieldWrapper.ResultField
         End Function
 
-        Public Function PasteTextInWord(selection As Word.Selection, text As String, pictureAppearance As XlPictureAppearance) As Word.Field Implements IImportSource.PasteTextInWord
-            Dim wordApp As Word.Application = selection.Application
+        Public Function PasteTextInWord(selection As MsWord.Selection, text As String, pictureAppearance As XlPictureAppearance) As MsWord.Field Implements IImportSource.PasteTextInWord
+            Dim wordApp As MsWord.Application = selection.Application
 
             ToolsWord.TryToStartCustomRecord(wordApp, Messages.Instance.Word.UndoRecord.Export)
 
             ' get target field
-            Dim existingField As Word.Field = ToolsWord.GetContainingField(selection)
+            Dim existingField As MsWord.Field = ToolsWord.GetContainingField(selection)
             ' An existing field at the selection is deleted so the new field replaces it instead
             ' of being nested in it.
             If existingField IsNot Nothing Then existingField.Delete()

@@ -35,7 +35,7 @@ Public Class UpdateResultDetail
         End Set
     End Property
 
-    Friend Sub New(res As UpdateResult, sourceWb As Excel.Workbook, sheetName As String,
+    Friend Sub New(res As UpdateResult, sourceWb As MsExcel.Workbook, sheetName As String,
                     sourcesInfo As ReadOnlyCollection(Of SourceInfo), linkId As String)
         Result = res
         ' With no workbook, SourceWbName and SourceWbPath stay Nothing.

@@ -21,7 +21,7 @@ Namespace LibraryV2.ContentSources
             _modificationDate = modificationDate
         End Sub
 
-        Public Sub AddTags(shapeTags As PowerPoint.Tags)
+        Public Sub AddTags(shapeTags As MsPowerPoint.Tags)
             shapeTags.Add("LorviLin_Generated_Content_Item_ID", _itemId)
             shapeTags.Add("LorviLin_Generated_Content_Item_Name", Me.ItemName)
             shapeTags.Add("LorviLin_Generated_Content_Source_Name", _contentSourceName)

@@ -28,7 +28,7 @@ Namespace PowerBi.Service
             _shapeTagService = shapeTagService
         End Sub
 
-        Public Function UpdateShape(presentation As PowerPoint.Presentation, slideId As Integer, shapeId As Integer) As Integer Implements IShapeService.UpdateShape
+        Public Function UpdateShape(presentation As MsPowerPoint.Presentation, slideId As Integer, shapeId As Integer) As Integer Implements IShapeService.UpdateShape
             ' Opens a new undo entry so the insert, crop and delete below are grouped as one user
             ' action.
             Engine.PowerPoint.Application.StartNewUndoEntry()
@@ -44,13 +44,13 @@ Namespace PowerBi.Service
             Return copy.Id
         End Function
 
-        Public Function InsertScaledBitmap(slide As PowerPoint.Slide, width As Single, Optional height As Single = -1, Optional top As Single = 0, Optional left As Single = 0) As PowerPoint.Shape Implements IShapeService.InsertScaledBitmap
+        Public Function InsertScaledBitmap(slide As MsPowerPoint.Slide, width As Single, Optional height As Single = -1, Optional top As Single = 0, Optional left As Single = 0) As MsPowerPoint.Shape Implements IShapeService.InsertScaledBitmap
             Dim copy = InsertBitmap(slide, width, height, top, left)
             ScaleBitmap(copy)
             Return copy
         End Function
 
-        Private Function InsertBitmap(slide As PowerPoint.Slide, width As Single, Optional height As Single = -1, Optional top As Single = 0, Optional left As Single = 0) As PowerPoint.Shape
+        Private Function InsertBitmap(slide As MsPowerPoint.Slide, width As Single, Optional height As Single = -1, Optional top As Single = 0, Optional left As Single = 0) As MsPowerPoint.Shape
             Using file As New TemporaryFile(".bmp")
                 _bitmap.Save(file.Path, ImageFormat.Png)
                 ' Empty text placeholders get temporary text while the picture is added, so
@@ -70,7 +70,7 @@ Namespace PowerBi.Service
             End Using
         End Function
 
-        Private Sub ScaleBitmap(pictureShape As PowerPoint.Shape)
+        Private Sub ScaleBitmap(pictureShape As MsPowerPoint.Shape)
             ' Item1 is the width factor and Item2 the height factor. Scaling is relative to the
             ' original size, so 1.5 gives 150% of the native picture whatever its current size.
             Dim screenScale = ScreenHelper.GetScreenScalingFromMainWindow()
@@ -84,7 +84,7 @@ Namespace PowerBi.Service
         ''' Order matters. The crop is applied while the copy is at native size, then screen
         ''' scaling, and last the original's exact size and position win.
         ''' </summary>
-        Private Sub CopyShapeProperties(original As PowerPoint.Shape, copy As PowerPoint.Shape)
+        Private Sub CopyShapeProperties(original As MsPowerPoint.Shape, copy As MsPowerPoint.Shape)
             ResetShapeSize(copy)
             Dim width = original.Width
             Dim height = original.Height
@@ -111,7 +111,7 @@ Namespace PowerBi.Service
         ''' the uncropped native size. Only use on a shape that is about to be deleted. Returns
         ''' (left, right, top, bottom).
         ''' </summary>
-        Private Function GetCropRatio(shape As PowerPoint.Shape) As (Single, Single, Single, Single)
+        Private Function GetCropRatio(shape As MsPowerPoint.Shape) As (Single, Single, Single, Single)
             ResetShapeSize(shape)
             Dim left = shape.PictureFormat.CropLeft
             Dim right = shape.PictureFormat.CropRight
@@ -128,12 +128,12 @@ Namespace PowerBi.Service
             Return (leftRatio, rightRatio, topRatio, bottomRatio)
         End Function
 
-        Private Sub ResetShapeSize(shape As PowerPoint.Shape)
+        Private Sub ResetShapeSize(shape As MsPowerPoint.Shape)
             shape.ScaleHeight(1, True.ToMsoTriState(), MsoScaleFrom.msoScaleFromTopLeft)
             shape.ScaleWidth(1, True.ToMsoTriState(), MsoScaleFrom.msoScaleFromTopLeft)
         End Sub
 
-        Private Sub OverwriteShape(slide As PowerPoint.Slide, original As PowerPoint.Shape, copy As PowerPoint.Shape)
+        Private Sub OverwriteShape(slide As MsPowerPoint.Slide, original As MsPowerPoint.Shape, copy As MsPowerPoint.Shape)
             ' Read before deleting. The copy was added on top, so after the delete it moves down
             ' one and taking this position puts it exactly where the original was.
             Dim position = original.ZOrderPosition
@@ -143,7 +143,7 @@ Namespace PowerBi.Service
             copy.SaferSetName(name, "Unnamed Shape")
         End Sub
 
-        Private Sub DeleteShape(slide As PowerPoint.Slide, shape As PowerPoint.Shape)
+        Private Sub DeleteShape(slide As MsPowerPoint.Slide, shape As MsPowerPoint.Shape)
             If shape.Type = MsoShapeType.msoPlaceholder Then
                 Dim position = shape.ZOrderPosition
                 Dim placeholderIds = GetPlaceholderIds(slide)
@@ -159,18 +159,18 @@ Namespace PowerBi.Service
             End If
         End Sub
 
-        Private Function GetPlaceholderIds(slide As PowerPoint.Slide) As IEnumerable(Of Integer)
+        Private Function GetPlaceholderIds(slide As MsPowerPoint.Slide) As IEnumerable(Of Integer)
             Return slide.PlaceholderList().[Select](Function(p) p.Id).ToList()
         End Function
 
-        Private Function GetNewPlaceholder(slide As PowerPoint.Slide, oldPlaceholderIds As IEnumerable(Of Integer)) As PowerPoint.Shape
+        Private Function GetNewPlaceholder(slide As MsPowerPoint.Slide, oldPlaceholderIds As IEnumerable(Of Integer)) As MsPowerPoint.Shape
             Return slide.PlaceholderList().SingleOrDefault(Function(p) Not oldPlaceholderIds.Contains(p.Id))
         End Function
 
         ''' <summary>
         ''' Moves one step per call, so the cost grows with the distance to the target position.
         ''' </summary>
-        Private Sub SetShapeZOrderPosition(shape As PowerPoint.Shape, position As Integer)
+        Private Sub SetShapeZOrderPosition(shape As MsPowerPoint.Shape, position As Integer)
             With shape
                 While .ZOrderPosition > position
                     .ZOrder(MsoZOrderCmd.msoSendBackward)
@@ -181,8 +181,8 @@ Namespace PowerBi.Service
             End With
         End Sub
 
-        Private Function ProtectEmptyPlaceholders(slide As PowerPoint.Slide) As List(Of PowerPoint.Shape)
-            Dim protectedShapes = New List(Of PowerPoint.Shape)
+        Private Function ProtectEmptyPlaceholders(slide As MsPowerPoint.Slide) As List(Of MsPowerPoint.Shape)
+            Dim protectedShapes = New List(Of MsPowerPoint.Shape)
             Try
                 For Each shape In slide.PlaceholderList().Where(Function(slideShape) slideShape.PlaceholderFormat.ContainedType = MsoShapeType.msoAutoShape).Where(Function(slideShape) slideShape.HasTextFrame = MsoTriState.msoTrue AndAlso slideShape.TextFrame2.HasText = MsoTriState.msoFalse)
                     ' A non-breaking space makes the placeholder count as having text without
@@ -198,7 +198,7 @@ Namespace PowerBi.Service
             Return protectedShapes
         End Function
 
-        Private Sub UnprotectEmptyPlaceholders(protectedShapes As List(Of PowerPoint.Shape))
+        Private Sub UnprotectEmptyPlaceholders(protectedShapes As List(Of MsPowerPoint.Shape))
             For Each protectedShape In protectedShapes
                 protectedShape.TextFrame2.DeleteText()
             Next

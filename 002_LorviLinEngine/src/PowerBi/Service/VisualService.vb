@@ -7,9 +7,9 @@ Namespace PowerBi.Service
 
     Friend Class VisualService
 
-        Private ReadOnly _presentation As PowerPoint.Presentation
+        Private ReadOnly _presentation As MsPowerPoint.Presentation
 
-        Public Sub New(presentation As PowerPoint.Presentation)
+        Public Sub New(presentation As MsPowerPoint.Presentation)
             _presentation = presentation
         End Sub
 
@@ -39,7 +39,7 @@ Namespace PowerBi.Service
             }
         End Function
 
-        Private Function GetSlideVisualList(slide As PowerPoint.Slide) As IEnumerable(Of MaybeVisual(Of InsertedVisualWithThumbnail))
+        Private Function GetSlideVisualList(slide As MsPowerPoint.Slide) As IEnumerable(Of MaybeVisual(Of InsertedVisualWithThumbnail))
             ' Only shapes carrying the LORVILIN_POWERBI_LINK tag are read.
             Return ToolsPpt.GetShapeListFromTag(slide.Shapes.ToList(), "LORVILIN_POWERBI_LINK", Nothing).[Select](GetShapeVisualExtractionMethod(slide))
         End Function
@@ -48,7 +48,7 @@ Namespace PowerBi.Service
             Return _presentation.Slides.ToList().[Select](AddressOf GetSlideVisualList).SelectMany(Function(visual) visual)
         End Function
 
-        Private Function GetShapeVisualExtractionMethod(slide As PowerPoint.Slide) As Func(Of PowerPoint.Shape, MaybeVisual(Of InsertedVisualWithThumbnail))
+        Private Function GetShapeVisualExtractionMethod(slide As MsPowerPoint.Slide) As Func(Of MsPowerPoint.Shape, MaybeVisual(Of InsertedVisualWithThumbnail))
             ' One selector service per slide, shared by every tagged shape on it.
             Dim selectorService = New VisualSelectorService(slide)
             Return AddressOf selectorService.GetVisualFromShape

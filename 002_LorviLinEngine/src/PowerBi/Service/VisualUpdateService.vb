@@ -11,14 +11,14 @@ Imports LorviLin.Stats.Tracking
 Namespace PowerBi.Service
 
   Friend Class VisualUpdateService
-    Private ReadOnly _presentation As PowerPoint.Presentation
+    Private ReadOnly _presentation As MsPowerPoint.Presentation
     Private ReadOnly _factory As IShapeServiceFactory
     Private ReadOnly _screenshotService As IScreenshotService
     Private ReadOnly _listOfVisualsToUpdate As List(Of VisualUpdatePayload)
     Private ReadOnly _token As String
     Private ReadOnly _cancellationToken As CancellationToken
 
-    Public Sub New(presentation As PowerPoint.Presentation, factory As IShapeServiceFactory, 
+    Public Sub New(presentation As MsPowerPoint.Presentation, factory As IShapeServiceFactory, 
                    listOfVisualsToUpdate As List(Of VisualUpdatePayload),
                    screenshotService As IScreenshotService, token As String, cancellationToken As CancellationToken)
       _presentation = presentation

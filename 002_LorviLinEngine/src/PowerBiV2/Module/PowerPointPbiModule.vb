@@ -24,11 +24,11 @@ Public Class PowerPointPbiModule
     Private Sub BindEngineComponents()
         ' Host objects are read from Engine.PowerPoint at resolve time instead of being
         ' constructed by Ninject.
-        Bind(Of PowerPoint.Application)().ToMethod(Function() Engine.PowerPoint.Application())
+        Bind(Of MsPowerPoint.Application)().ToMethod(Function() Engine.PowerPoint.Application())
         Bind(Of CustomTaskPaneCollection)().ToMethod(Function() Engine.PowerPoint.TaskPanes)
         ' ActiveWindow is read when resolved, so the window depends on which one is active at that
         ' moment.
-        Bind(Of PowerPoint.DocumentWindow)().ToMethod(Function() Engine.PowerPoint.Application.ActiveWindow).InActiveWindowScope()
+        Bind(Of MsPowerPoint.DocumentWindow)().ToMethod(Function() Engine.PowerPoint.Application.ActiveWindow).InActiveWindowScope()
     End Sub
 
     Private Sub BindServices()

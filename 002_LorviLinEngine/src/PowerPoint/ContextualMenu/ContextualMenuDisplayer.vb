@@ -15,7 +15,7 @@ Public Class ContextualMenuDisplayer
 	''' check. Open failures are only logged, and focus goes back to the PowerPoint window after
 	''' opening.
 	''' </summary>
-	Private Sub TryShowContextualMenu(selection As PowerPoint.Selection)
+	Private Sub TryShowContextualMenu(selection As MsPowerPoint.Selection)
 		If Not _contextualMenuFactory.CanCreateContextualMenu(selection) Then
 			Return
 		End If

@@ -15,11 +15,11 @@ Public Class CannotCreateIfExcelLinkContextualMenuIsVisible
 		_contextualMenuFactory = contextualMenuFactory
 	End Sub
 
-	Public Function Create(selection As PowerPoint.Selection) As IContextualMenu Implements IContextualMenuFactory.Create
+	Public Function Create(selection As MsPowerPoint.Selection) As IContextualMenu Implements IContextualMenuFactory.Create
 		Return _contextualMenuFactory.Create(selection)
 	End Function
 
-	Public Function CanCreateContextualMenu(selection As PowerPoint.Selection) As Boolean Implements IContextualMenuFactory.CanCreateContextualMenu
+	Public Function CanCreateContextualMenu(selection As MsPowerPoint.Selection) As Boolean Implements IContextualMenuFactory.CanCreateContextualMenu
 		Return Not _excelContextualMenuIsVisible AndAlso _contextualMenuFactory.CanCreateContextualMenu(selection)
 	End Function
 
@@ -54,12 +54,12 @@ Public Class ContextualMenuFactoryWithPriority
 	''' The chosen factory is stored for the next Create, so Create must follow this check with the
 	''' same selection. Create returns Nothing if no factory passed.
 	''' </summary>
-	Public Function CanCreateContextualMenu(selection As PowerPoint.Selection) As Boolean Implements IContextualMenuFactory.CanCreateContextualMenu
+	Public Function CanCreateContextualMenu(selection As MsPowerPoint.Selection) As Boolean Implements IContextualMenuFactory.CanCreateContextualMenu
 		_validFactory = _factories.FirstOrDefault(Function(factory) factory.CanCreateContextualMenu(selection))
 		Return _validFactory IsNot Nothing
 	End Function
 
-	Public Function Create(selection As PowerPoint.Selection) As IContextualMenu Implements IContextualMenuFactory.Create
+	Public Function Create(selection As MsPowerPoint.Selection) As IContextualMenu Implements IContextualMenuFactory.Create
 		Return _validFactory?.Create(selection)
 	End Function
 End Class

@@ -6,8 +6,8 @@ Namespace PowerPoint.Templates
     Public Class PresentationIsFromLorviLinTemplateRequirement
         Implements IRequirement
 
-        Private ReadOnly _presentation As PowerPoint.Presentation
-        Public Sub New(presentation As PowerPoint.Presentation)
+        Private ReadOnly _presentation As MsPowerPoint.Presentation
+        Public Sub New(presentation As MsPowerPoint.Presentation)
             _presentation = presentation
         End Sub
 

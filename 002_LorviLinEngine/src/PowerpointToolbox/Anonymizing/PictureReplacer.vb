@@ -34,7 +34,7 @@ Namespace PowerpointToolbox.Anonymizing
         ''' If picture is an LorviLin object, we keep it. Otherwise we replace it by an LorviLin picture
         ''' </summary>
         ''' <returns>The new picture</returns>
-        Public Function ReplacePowerPointPictureShape(picture As PowerPoint.Shape, shapes As PowerPoint.Shapes) As PowerPoint.Shape
+        Public Function ReplacePowerPointPictureShape(picture As MsPowerPoint.Shape, shapes As MsPowerPoint.Shapes) As MsPowerPoint.Shape
             If ImportExcel.LorviLinLink.LinkStoredInformation.IsLorviLinLink(picture) Then
                 Return picture
             End If
@@ -52,7 +52,7 @@ Namespace PowerpointToolbox.Anonymizing
             picture.Delete()
             ' The picture is embedded, not linked, so the deck does not depend on the file that
             ' Dispose removes.
-            Dim addPicture As PowerPoint.Shape = shapes.AddPicture(_filePath, Core.MsoTriState.msoFalse, Core.MsoTriState.msoTrue, rectangle.Left, rectangle.Top, rectangle.Width, rectangle.Height)
+            Dim addPicture As MsPowerPoint.Shape = shapes.AddPicture(_filePath, Core.MsoTriState.msoFalse, Core.MsoTriState.msoTrue, rectangle.Left, rectangle.Top, rectangle.Width, rectangle.Height)
             Return addPicture
         End Function
 
@@ -60,7 +60,7 @@ Namespace PowerpointToolbox.Anonymizing
         ''' If picture is an LorviLin object, we keep it. Otherwise we replace it by an LorviLin picture
         ''' </summary>
         ''' <returns>The new picture</returns>
-        Public Function ReplaceWordPictureShape(picture As Word.Shape) As Word.Shape
+        Public Function ReplaceWordPictureShape(picture As MsWord.Shape) As MsWord.Shape
             If ImportExcel.LorviLinLink.LorviLinLinkWordShape.IsImportShape(New ExportedWordFreeShape(picture)) Then
                 Return picture
             End If
@@ -90,7 +90,7 @@ Namespace PowerpointToolbox.Anonymizing
         ''' If picture is an LorviLin object, we keep it. Otherwise we replace it by an LorviLin picture
         ''' </summary>
         ''' <returns>The new picture</returns>
-        Public Function ReplaceWordPictureInlineShape(picture As Word.InlineShape) As Word.InlineShape
+        Public Function ReplaceWordPictureInlineShape(picture As MsWord.InlineShape) As MsWord.InlineShape
             If ImportExcel.LorviLinLink.LorviLinLinkWordShape.IsImportShape(New ExportedWordInlineShape(picture)) Then
                 Return picture
             End If

@@ -10,7 +10,7 @@ Namespace PowerpointToolbox.Print
     Friend Class PrintFinalizer
         Private ReadOnly _facingPages As FacingPages
 
-        Public Sub New(ByVal presentation As PowerPoint.Presentation)
+        Public Sub New(ByVal presentation As MsPowerPoint.Presentation)
             _facingPages = New FacingPages(presentation)
         End Sub
 
@@ -25,7 +25,7 @@ Namespace PowerpointToolbox.Print
 
         Private Sub AddFacingPages()
             For Each slide As  _
-                PowerPoint.Slide In _facingPages.PresentationSlides
+                MsPowerPoint.Slide In _facingPages.PresentationSlides
                 _facingPages.Add(slide.SlideIndex, True, False)
             Next
         End Sub
@@ -40,7 +40,7 @@ Namespace PowerpointToolbox.Print
             ' Keeps the deck's starting number: when numbering starts at 1, this is 0.
             Dim slideBeforePageOne As Integer = _facingPages.PresentationSlides(1).SlideNumber - 1
             For Each slide As  _
-                PowerPoint.Slide In _facingPages.PresentationSlides
+                MsPowerPoint.Slide In _facingPages.PresentationSlides
                 ' The temporary slide is not in the map and gets no number.
                 If slide.SlideIndex = 1 Then Continue For
                 Dim pageNumber As Integer
@@ -55,14 +55,14 @@ Namespace PowerpointToolbox.Print
 
                 UpdatePageNumber(shapeTextsBySlide(slide), slide, pageNumber.ToString())
             Next
-            Dim pageOne As PowerPoint.Slide = _facingPages.PresentationSlides(1)
+            Dim pageOne As MsPowerPoint.Slide = _facingPages.PresentationSlides(1)
             pageOne.Delete()
         End Sub
 
         Private Function StoreShapeTextsBySlide() As SlideToShapeTextsMap
             Dim shapesTexts As New SlideToShapeTextsMap
             For Each slide As  _
-                PowerPoint.Slide In _facingPages.PresentationSlides
+                MsPowerPoint.Slide In _facingPages.PresentationSlides
                 shapesTexts.Add(slide, GetCandidateShapesTexts(slide))
             Next
             Return shapesTexts
@@ -72,16 +72,16 @@ Namespace PowerpointToolbox.Print
         ''' Keeps shapes whose text contains the slide number anywhere, so "12" also matches slides
         ''' 1 and 2. Such extra candidates are dropped later because their text does not change.
         ''' </summary>
-        Private Shared Function GetCandidateShapesTexts(ByVal slide As PowerPoint.Slide) _
-            As IDictionary(Of PowerPoint.Shape, String)
+        Private Shared Function GetCandidateShapesTexts(ByVal slide As MsPowerPoint.Slide) _
+            As IDictionary(Of MsPowerPoint.Shape, String)
             Dim candidateShapesTexts As _
                     New Dictionary(Of Microsoft.Office.Interop.PowerPoint.Shape, String)
             Dim slideNumber As Integer = slide.SlideNumber
-            For Each shape As PowerPoint.Shape In slide.Shapes.ToList()
+            For Each shape As MsPowerPoint.Shape In slide.Shapes.ToList()
                 If shape.HasTextFrame = False Then Continue For
-                Dim textFrame As PowerPoint.TextFrame = shape.TextFrame
+                Dim textFrame As MsPowerPoint.TextFrame = shape.TextFrame
                 If textFrame.HasText = False Then Continue For
-                Dim textRange As PowerPoint.TextRange = textFrame.TextRange
+                Dim textRange As MsPowerPoint.TextRange = textFrame.TextRange
                 If textRange.Text.Contains(CStr(slideNumber)) Then _
                     candidateShapesTexts.Add(shape, textRange.Text)
             Next
@@ -90,15 +90,15 @@ Namespace PowerpointToolbox.Print
 
         Private Shared Sub UpdatePageNumber _
             (ByVal shapeTextsBeforeSlideInsertion As _
-                IDictionary(Of PowerPoint.Shape, String), ByVal slide As _
-                PowerPoint.Slide, ByVal pageNumber As String)
+                IDictionary(Of MsPowerPoint.Shape, String), ByVal slide As _
+                MsPowerPoint.Slide, ByVal pageNumber As String)
             ' The slide now sits one position later, so its number before the insertion is one
             ' less.
             Dim slideNumberBeforeInsertion As String = (slide.SlideNumber - 1).ToString()
             Dim slideNumberAfterInsertion As String = slide.SlideNumber.ToString()
 
             For Each shape In shapeTextsBeforeSlideInsertion.Keys
-                Dim textRange As PowerPoint.TextRange = GetShapeTextRange(shape)
+                Dim textRange As MsPowerPoint.TextRange = GetShapeTextRange(shape)
                 Dim newText As String = textRange.Text
                 Dim oldText As String = shapeTextsBeforeSlideInsertion.Item(shape)
                 ' Unchanged text holds no slide number field and is left alone.
@@ -133,13 +133,13 @@ Namespace PowerpointToolbox.Print
                 End Function
         End Function
 
-        Private Shared Function GetShapeTextRange(ByVal shape As PowerPoint.Shape) As PowerPoint.TextRange
-            Dim textFrame As PowerPoint.TextFrame = shape.TextFrame
+        Private Shared Function GetShapeTextRange(ByVal shape As MsPowerPoint.Shape) As MsPowerPoint.TextRange
+            Dim textFrame As MsPowerPoint.TextFrame = shape.TextFrame
             Return textFrame.TextRange
         End Function
 
         Private Class SlideToShapeTextsMap
-            Inherits Dictionary(Of PowerPoint.Slide, IDictionary(Of PowerPoint.Shape, String))
+            Inherits Dictionary(Of MsPowerPoint.Slide, IDictionary(Of MsPowerPoint.Shape, String))
         End Class
     End Class
 End Namespace

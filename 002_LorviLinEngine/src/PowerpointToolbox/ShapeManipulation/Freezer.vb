@@ -41,7 +41,7 @@ Namespace PowerpointToolbox.ShapeManipulation
 
         End Class
 
-        Friend Shared Sub Freeze(ByVal appP As PowerPoint.Application)
+        Friend Shared Sub Freeze(ByVal appP As MsPowerPoint.Application)
             Log.Info("Freeze: start")
             Dim sel = appP.ActiveWindow.Selection
             Select Case sel.Type
@@ -398,7 +398,7 @@ Namespace PowerpointToolbox.ShapeManipulation
             Next
         End Sub
 
-        Friend Shared Sub UnFreeze(ByVal appP As PowerPoint.Application)
+        Friend Shared Sub UnFreeze(ByVal appP As MsPowerPoint.Application)
             Log.Info("UnFreeze: start")
 
             For Each sli As Slide In ToolsPpt.GetActiveSlidesOrNothing(appP)

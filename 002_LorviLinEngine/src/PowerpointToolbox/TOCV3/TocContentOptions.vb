@@ -208,7 +208,7 @@ Namespace PowerpointToolbox.TOCV3
         ''' <param name="pres"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Friend Shared Function AreOptionsAttachedPres(pres As PowerPoint.Presentation) As Boolean
+        Friend Shared Function AreOptionsAttachedPres(pres As MsPowerPoint.Presentation) As Boolean
             ' This tag name must stay identical to the one used in GetFromPres and SaveOnPres.
             Return TagKeys.PresentationTags.IsFoundOnPres(pres, "LorviLinTocOptions")
         End Function
@@ -220,7 +220,7 @@ Namespace PowerpointToolbox.TOCV3
         ''' <param name="pres"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Friend Shared Function GetFromPres(pres As PowerPoint.Presentation) As TocContentOptions
+        Friend Shared Function GetFromPres(pres As MsPowerPoint.Presentation) As TocContentOptions
             Log.Info($"Retrieving Toc Option from presentation {pres.Name}")
             ' A missing tag and unreadable XML both surface as the same TocException. The
             ' underlying exception is only logged.
@@ -261,7 +261,7 @@ Namespace PowerpointToolbox.TOCV3
         ''' </summary>
         ''' <param name="pres"></param>
         ''' <remarks></remarks>
-        Friend Sub SaveOnPres(pres As PowerPoint.Presentation)
+        Friend Sub SaveOnPres(pres As MsPowerPoint.Presentation)
             Log.Info($"Serializing Toc Option to presentation {pres.Name}")
             Dim TocOptionsStr As String
             TocOptionsStr = ToXml()

@@ -115,20 +115,20 @@ Public Class TocTemplateShape
 
 #Region "Public methods : Shape loading and unloading and clear"
 
-    Public Function FoundInCustomLayout(cl As PowerPoint.CustomLayout) As Boolean
+    Public Function FoundInCustomLayout(cl As MsPowerPoint.CustomLayout) As Boolean
         Dim sh = cl.Shapes.ToList.GetShapeListFromTag(TocTemplateShape.IDTagKey, Me._ID)
         Return (sh IsNot Nothing AndAlso sh.Count > 0)
     End Function
 
-    Public Shared Function FoundInCustomLayout(ByRef shList As Dictionary(Of String, TocTemplateShape), layout As PowerPoint.CustomLayout) As Boolean
+    Public Shared Function FoundInCustomLayout(ByRef shList As Dictionary(Of String, TocTemplateShape), layout As MsPowerPoint.CustomLayout) As Boolean
         ' An empty set is treated as found.
         If shList.Count() = 0 Then Return True
 
-        Dim shs(shList.Count() - 1) As PowerPoint.Shape
+        Dim shs(shList.Count() - 1) As MsPowerPoint.Shape
         Dim keysShList = New List(Of String)()
         keysShList.AddRange(shList.Keys)
 
-        For Each sh As PowerPoint.Shape In layout.Shapes
+        For Each sh As MsPowerPoint.Shape In layout.Shapes
             With sh.Tags
                 Dim n = .Count
                 For i = 1 To n
@@ -150,13 +150,13 @@ Public Class TocTemplateShape
         Return True
 
     End Function
-    Public Shared Function FoundInCustomLayout(ByRef shList As Dictionary(Of String, ReminderShape), Cl As PowerPoint.CustomLayout, Optional PreLoad As Boolean = True) As Boolean
+    Public Shared Function FoundInCustomLayout(ByRef shList As Dictionary(Of String, ReminderShape), Cl As MsPowerPoint.CustomLayout, Optional PreLoad As Boolean = True) As Boolean
         If shList.Count() = 0 Then Return True
 
-        Dim shs(shList.Count() - 1) As PowerPoint.Shape
+        Dim shs(shList.Count() - 1) As MsPowerPoint.Shape
         Dim keysShList = New List(Of String)()
         keysShList.AddRange(shList.Keys)
-        For Each sh As PowerPoint.Shape In Cl.Shapes
+        For Each sh As MsPowerPoint.Shape In Cl.Shapes
             With sh.Tags
                 Dim n = .Count
                 For i = 1 To n
@@ -234,7 +234,7 @@ Public Class TocTemplateShape
         End Get
     End Property
 
-    Protected Sub FillDataFromShape(sh As PowerPoint.Shape)
+    Protected Sub FillDataFromShape(sh As MsPowerPoint.Shape)
         With sh
             ' Rebuilt on every load, so tags from an earlier template shape never linger.
             _sourceTags = New Dictionary(Of String, String)()
@@ -297,16 +297,16 @@ Public Class TocTemplateShape
         End Get
     End Property
 
-    Public Function PasteShape(slide As PowerPoint.Slide, Optional copyTags As Boolean = True) As PowerPoint.Shape
-        Dim presentation As PowerPoint.Presentation = TryCast(slide.Parent, PowerPoint.Presentation)
-        Dim Shapes As PowerPoint.Shapes = slide.Shapes
-        Dim rge As PowerPoint.ShapeRange
+    Public Function PasteShape(slide As MsPowerPoint.Slide, Optional copyTags As Boolean = True) As MsPowerPoint.Shape
+        Dim presentation As MsPowerPoint.Presentation = TryCast(slide.Parent, MsPowerPoint.Presentation)
+        Dim Shapes As MsPowerPoint.Shapes = slide.Shapes
+        Dim rge As MsPowerPoint.ShapeRange
         Try
             rge = ClipboardWrapper.CopyPasteFunction(Function()
                                                          ' Reading ShapeData here loads the template from the
                                                          ' layout when nothing is cached yet.
                                                          ClipboardWrapper.SetDataObject(ShapeData)
-                                                         Return Shapes.PasteSpecial(PowerPoint.PpPasteDataType.ppPasteShape)
+                                                         Return Shapes.PasteSpecial(MsPowerPoint.PpPasteDataType.ppPasteShape)
                                                      End Function)
         Catch e As Exception
             ' Any clipboard paste failure falls back to copying the stored layout shape straight
@@ -354,7 +354,7 @@ Public Class TocTemplateShape
         Return res
     End Function
 
-    Private Function PresentationUsesStandardAlgorithm(presentation As PowerPoint.Presentation) As Boolean
+    Private Function PresentationUsesStandardAlgorithm(presentation As MsPowerPoint.Presentation) As Boolean
 
         ' A slide whose parent is not a Presentation counts as non-standard.
         If (presentation Is Nothing) Then Return False
@@ -362,7 +362,7 @@ Public Class TocTemplateShape
         Return algo = "Standard"
     End Function
 
-    Private Function PasteShapeFallBack(shapes As PowerPoint.Shapes) As PowerPoint.ShapeRange
+    Private Function PasteShapeFallBack(shapes As MsPowerPoint.Shapes) As MsPowerPoint.ShapeRange
         Dim cl = Me.GetCustomLayout()
         Dim sh = cl.Shapes.ToList.GetShapeListFromTag(TocTemplateShape.IDTagKey, _ID)
         If sh Is Nothing OrElse sh.Count = 0 Then
@@ -370,13 +370,13 @@ Public Class TocTemplateShape
             Throw New TocException(TocMessages.TocSystemUnexpectedBehavior)
         End If
 
-        Dim res As PowerPoint.ShapeRange
+        Dim res As MsPowerPoint.ShapeRange
         ' Case useful for toctemplateshape as it was a dependency for addins using lorvilin (yolo)
         res = sh(0).CopyPasteFunctionToShapes(shapes)
         Return res
     End Function
 
-    Public Shared Function TestShapeBeforeReplace(sh As PowerPoint.Shape, type As TemplateShapeType) As Boolean
+    Public Shared Function TestShapeBeforeReplace(sh As MsPowerPoint.Shape, type As TemplateShapeType) As Boolean
         Select Case type
             Case TemplateShapeType.Picture
                 Return sh.Type = Office.Core.MsoShapeType.msoPicture
@@ -400,14 +400,14 @@ Public Class TocTemplateShape
         End Select
     End Function
 
-    Friend Sub ReplaceShape(newShape As PowerPoint.Shape)
+    Friend Sub ReplaceShape(newShape As MsPowerPoint.Shape)
 
         Log.Info("Replace template toc shape : start")
         Try
             ' The new shape is copied before the old one is deleted, because the paste below reads
             ' it from the clipboard.
             Call ClipboardWrapper.ObsoleteRetryAction(Sub() newShape.Copy())
-            Dim old_rge As PowerPoint.Shapes = Me.GetCustomLayout().Shapes
+            Dim old_rge As MsPowerPoint.Shapes = Me.GetCustomLayout().Shapes
             Dim sh = old_rge.ToList.GetShapeListFromTag(TocTemplateShape.IDTagKey, _ID)
             If sh Is Nothing OrElse sh.Count = 0 Then
                 ' Only a Reminder template may be missing from the layout; any other type stops
@@ -423,8 +423,8 @@ Public Class TocTemplateShape
 
 
             ' The paste goes onto the storage layout's own shapes, replacing the deleted template.
-            Dim rge As PowerPoint.ShapeRange = ClipboardWrapper.ObsoleteRetryFunction(Function() old_rge.Paste(), True)
-            Dim res As PowerPoint.Shape = rge(1)
+            Dim rge As MsPowerPoint.ShapeRange = ClipboardWrapper.ObsoleteRetryFunction(Function() old_rge.Paste(), True)
+            Dim res As MsPowerPoint.Shape = rge(1)
             ' The identity tags are reapplied so later lookups by ID find the new shape.
             With res.Tags()
                 .Add(TocTemplateShape.IDTagKey, _ID)
@@ -443,7 +443,7 @@ Public Class TocTemplateShape
         End Try
     End Sub
 
-    Public Sub TagShape(shape As PowerPoint.Shape)
+    Public Sub TagShape(shape As MsPowerPoint.Shape)
         With shape.Tags()
             .Add(TocTemplateShape.IDTagKey, Me._ID)
             .Add("TOCTEMPLATESHAPENAME", _Name)
@@ -494,8 +494,8 @@ Public Class TocTemplateShape
         End Get
     End Property
 
-    Public Function GetLayoutShape() As PowerPoint.Shape
-        Dim rge As PowerPoint.Shapes = Me.GetCustomLayout().Shapes
+    Public Function GetLayoutShape() As MsPowerPoint.Shape
+        Dim rge As MsPowerPoint.Shapes = Me.GetCustomLayout().Shapes
         Dim sh = rge.ToList.GetShapeListFromTag(TocTemplateShape.IDTagKey, Me._ID)
         If sh Is Nothing OrElse Not sh.Any Then
             Log.Fatal("Toc shape : toctemplateshape " & _ID & " of type " & _type & " is not found.")
@@ -505,13 +505,13 @@ Public Class TocTemplateShape
         ' When several shapes share the ID, the first one is returned.
         Return sh.First
     End Function
-    Private Function GetCustomLayout() As PowerPoint.CustomLayout
+    Private Function GetCustomLayout() As MsPowerPoint.CustomLayout
         Return Me._parent.TocLayout.GetStorageLayout(Me._type, True)
     End Function
     ''' <summary>
     ''' Removes the identity tags together with SHAPETYPE, which PasteShape may add.
     ''' </summary>
-    Public Shared Sub RemoveTocShapeTags(shape As PowerPoint.Shape)
+    Public Shared Sub RemoveTocShapeTags(shape As MsPowerPoint.Shape)
         With shape.Tags()
             .Delete(TocTemplateShape.IDTagKey)
             .Delete("TOCTEMPLATESHAPENAME")

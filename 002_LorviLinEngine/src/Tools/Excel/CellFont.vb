@@ -18,7 +18,7 @@ Namespace Tools.Excel
         Private ReadOnly _fontColor As Object
         Private ReadOnly _fontBackground As Object
 
-        Public Sub New(cell As Excel.Range)
+        Public Sub New(cell As MsExcel.Range)
             With cell.Font
                 _fontName = .Name
                 _fontSize = .Size
@@ -30,7 +30,7 @@ Namespace Tools.Excel
             End With
         End Sub
 
-        Public Sub Apply(cell As Excel.Range)
+        Public Sub Apply(cell As MsExcel.Range)
             With cell.Font
                 .Name = _fontName
                 .Size = _fontSize

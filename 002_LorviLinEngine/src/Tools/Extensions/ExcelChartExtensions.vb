@@ -16,11 +16,11 @@ Namespace Tools.Extensions
         ''' Ugly, but I haven't found a better way to prevent code breaking when the same broken files are opened.
         ''' </summary>
         <DebuggerNonUserCode>
-        Friend Function IsChartShapesAvailable(chart As Excel.Chart) As Boolean
+        Friend Function IsChartShapesAvailable(chart As MsExcel.Chart) As Boolean
             ' Reading Shapes is the whole probe. Any exception from that read counts as
             ' unavailable, and the value read is discarded.
             Try
-                Dim s As Excel.Shapes = chart.Shapes
+                Dim s As MsExcel.Shapes = chart.Shapes
                 Return True
             Catch
                 Return False
@@ -33,7 +33,7 @@ Namespace Tools.Extensions
         ''' </summary>
         ''' <param name="chart"></param>
         <Extension>
-        Public Sub ThrowIfChartHasNullSize(chart As Excel.Chart)
+        Public Sub ThrowIfChartHasNullSize(chart As MsExcel.Chart)
             ' A zero-sized chart whose top-left cell is hidden does not raise the message. Only
             ' visible zero-sized charts are rejected.
             If ChartHasNullSize(chart) AndAlso Not IsHidden(chart) Then
@@ -48,7 +48,7 @@ Namespace Tools.Extensions
         ''' <returns>
         '''   <c>true</c> if [has null size] [the specified chart]; otherwise, <c>false</c>.
         ''' </returns>
-        Private Function ChartHasNullSize(chart As Excel.Chart) As Boolean
+        Private Function ChartHasNullSize(chart As MsExcel.Chart) As Boolean
             ' A chart area with both dimensions non-zero is enough to pass. A zero chart area
             ' alone is not, so the embedding ChartObject is checked next.
             With chart.ChartArea
@@ -60,7 +60,7 @@ Namespace Tools.Extensions
 
             ' Only embedded charts have a ChartObject as Parent. For a chart on a chart sheet the
             ' TryCast gives Nothing.
-            Dim chartObject = TryCast(chart.Parent, Excel.ChartObject)
+            Dim chartObject = TryCast(chart.Parent, MsExcel.ChartObject)
             If chartObject Is Nothing Then
                 'chart is on a chart sheet and has null area, as safe as charts with null chart areas can be
                 Return True
@@ -79,8 +79,8 @@ Namespace Tools.Extensions
         '''   <c>true</c> if the specified chart is hidden; otherwise, <c>false</c>.
         ''' </returns>
         <Extension>
-        Public Function IsHidden(chart As Excel.Chart) As Boolean
-            Dim chartObject = TryCast(chart.Parent, Excel.ChartObject)
+        Public Function IsHidden(chart As MsExcel.Chart) As Boolean
+            Dim chartObject = TryCast(chart.Parent, MsExcel.ChartObject)
             ' Charts on chart sheets are never reported as hidden.
             If chartObject Is Nothing Then Return False
 
@@ -95,11 +95,11 @@ Namespace Tools.Extensions
         ''' </summary>
         ''' <param name="chart">The Chart</param>
         <Extension>
-        Public Sub SafeSelect(chart As Excel.Chart)
+        Public Sub SafeSelect(chart As MsExcel.Chart)
             Try
                 ' Embedded charts are selected through their container, while chart sheet charts
                 ' are activated.
-                Dim chartObject = TryCast(chart.Parent, Excel.ChartObject)
+                Dim chartObject = TryCast(chart.Parent, MsExcel.ChartObject)
                 If chartObject IsNot Nothing Then
                     chartObject.Select()
                 Else
@@ -119,10 +119,10 @@ Namespace Tools.Extensions
         ''' <param name="chart">The affected Chart</param>
         ''' <returns>True if chart has X values otherwise false</returns>
         <Extension>
-        Public Function ChartHasXValues(chart As Excel.Chart) As Boolean
+        Public Function ChartHasXValues(chart As MsExcel.Chart) As Boolean
             Try
                 ' Any exception while reading the first series' X values gives False.
-                Dim xValues = CType(chart, Excel._Chart).SeriesCollection().Item(1).XValues
+                Dim xValues = CType(chart, MsExcel._Chart).SeriesCollection().Item(1).XValues
             Catch
                 Return False
             End Try
@@ -134,14 +134,14 @@ Namespace Tools.Extensions
         ''' This is the only way to handle some old Excel compatibility charts issue
         ''' </summary>
         <Extension>
-        Public Function TryGetChartGroup(chart As Excel.Chart) As Excel.ChartGroup
+        Public Function TryGetChartGroup(chart As MsExcel.Chart) As MsExcel.ChartGroup
 
             'Charts that cause error
 
             Try
                 ' ChartGroups is read through the _Chart interface and is 1-based, so this is the
                 ' first group only. Any failure gives Nothing, so callers must handle Nothing.
-                Return DirectCast(CType(chart, Excel._Chart).ChartGroups(1), Excel.ChartGroup)
+                Return DirectCast(CType(chart, MsExcel._Chart).ChartGroups(1), MsExcel.ChartGroup)
             Catch
                 Return Nothing
             End Try
@@ -153,13 +153,13 @@ Namespace Tools.Extensions
         ''' Used mainly to manage the case where a Chart object is inside a Ole Object
         ''' </summary>
         <Extension>
-        Public Function TryGetFirstParentShape(chart As Excel.Chart) As Excel.Shape
+        Public Function TryGetFirstParentShape(chart As MsExcel.Chart) As MsExcel.Shape
             ' Charts on chart sheets have no parent shape, so Nothing is returned before any COM
             ' call.
             If SaferIsInChartSheet(chart) Then Return Nothing
 
             Try
-                Dim chartObject = TryCast(chart.Parent, Excel.ChartObject)
+                Dim chartObject = TryCast(chart.Parent, MsExcel.ChartObject)
                 ' Only the first shape of the container's ShapeRange is returned.
                 Return If(chartObject IsNot Nothing, chartObject.ShapeRange.Item(1), Nothing)
             Catch
@@ -173,7 +173,7 @@ Namespace Tools.Extensions
         ''' </summary>
         <DebuggerNonUserCode>
         <Extension()>
-        Public Function TryGetShapesOrNothing(chart As Excel.Chart) As Excel.Shapes
+        Public Function TryGetShapesOrNothing(chart As MsExcel.Chart) As MsExcel.Shapes
             Try
                 ' Callers must handle Nothing, which stands for any failure reading Shapes.
                 Return chart.Shapes
@@ -192,7 +192,7 @@ Namespace Tools.Extensions
         ''' <returns></returns>
         <DebuggerNonUserCode>
         <Extension()>
-        Public Function SaferHasAxis(chart As Excel.Chart, axisType As Excel.XlAxisType) As Boolean
+        Public Function SaferHasAxis(chart As MsExcel.Chart, axisType As MsExcel.XlAxisType) As Boolean
             Try
                 ' Any exception is reported as False, so an axis that exists can still read as
                 ' missing.
@@ -213,7 +213,7 @@ Namespace Tools.Extensions
         ''' <returns></returns>
         <DebuggerNonUserCode>
         <Extension()>
-        Public Function SaferHasAxis(chart As Excel.Chart, axisType As Excel.XlAxisType, axisGroup As Excel.XlAxisGroup) As Boolean
+        Public Function SaferHasAxis(chart As MsExcel.Chart, axisType As MsExcel.XlAxisType, axisGroup As MsExcel.XlAxisGroup) As Boolean
             Try
                 ' Same rule as the overload without a group: any exception gives False.
                 Return chart.HasAxis(axisType, axisGroup)
@@ -233,12 +233,12 @@ Namespace Tools.Extensions
         ''' <returns>The axis if it exists, Nothing otherwise</returns>
         <DebuggerNonUserCode>
         <Extension()>
-        Public Function SaferGetAxis(chart As Excel.Chart, axisType As Excel.XlAxisType, axisGroup As Excel.XlAxisGroup) As Excel.Axis
+        Public Function SaferGetAxis(chart As MsExcel.Chart, axisType As MsExcel.XlAxisType, axisGroup As MsExcel.XlAxisGroup) As MsExcel.Axis
             Try
                 ' HasAxis is checked first so Axes is only called for an axis reported present.
                 ' Every failure path returns Nothing.
                 If Not chart.SaferHasAxis(axisType, axisGroup) Then Return Nothing
-                Dim axis As Excel.Axis = CType(chart, Excel._Chart).Axes(axisType, axisGroup)
+                Dim axis As MsExcel.Axis = CType(chart, MsExcel._Chart).Axes(axisType, axisGroup)
                 Return If(axis.Exists(), axis, Nothing)
             Catch
                 Return Nothing
@@ -254,9 +254,9 @@ Namespace Tools.Extensions
         ''' </returns>
         <DebuggerNonUserCode>
         <Extension()>
-        Public Function SaferIsInChartSheet(chart As Excel.Chart) As Boolean
+        Public Function SaferIsInChartSheet(chart As MsExcel.Chart) As Boolean
             ' True whenever Parent is not a ChartObject, which covers chart sheet charts.
-            Dim chartObject = TryCast(chart.Parent, Excel.ChartObject)
+            Dim chartObject = TryCast(chart.Parent, MsExcel.ChartObject)
             Return chartObject Is Nothing
         End Function
 
@@ -266,16 +266,16 @@ Namespace Tools.Extensions
         ''' <param name="chart">The chart.</param>
         ''' <param name="numberFormatLocal">The number format local.</param>
         <Extension()>
-        Public Sub ForceNumberFormatOnValueAxis(chart As Excel.Chart, numberFormatLocal As String)
+        Public Sub ForceNumberFormatOnValueAxis(chart As MsExcel.Chart, numberFormatLocal As String)
             ' Presence is tested without an axis group, but only the primary value axis is changed
             ' below.
-            If Not chart.SaferHasAxis(Excel.XlAxisType.xlValue) Then Return 
+            If Not chart.SaferHasAxis(MsExcel.XlAxisType.xlValue) Then Return 
             ' Nothing leaves the existing format untouched.
             If numberFormatLocal Is Nothing Then Return 
             Try
-                CType(chart, Excel._Chart).Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary).TickLabels.NumberFormatLocal = numberFormatLocal
+                CType(chart, MsExcel._Chart).Axes(MsExcel.XlAxisType.xlValue, MsExcel.XlAxisGroup.xlPrimary).TickLabels.NumberFormatLocal = numberFormatLocal
                 ' Unlinking keeps the tick labels from following the source cells' number format.
-                CType(chart, Excel._Chart).Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary).TickLabels.NumberFormatLinked = False
+                CType(chart, MsExcel._Chart).Axes(MsExcel.XlAxisType.xlValue, MsExcel.XlAxisGroup.xlPrimary).TickLabels.NumberFormatLinked = False
 
             Catch ex As Exception
                 ' Failure is logged and swallowed, so the caller goes on with the previous format.

@@ -16,7 +16,7 @@ Namespace Tools.Extensions
         ''' <param name="layout">The Layout</param>
         ''' <returns>The full name</returns>
         <Extension>
-        Public Function FullName(layout As PowerPoint.CustomLayout) As String
+        Public Function FullName(layout As MsPowerPoint.CustomLayout) As String
             With layout.Design
                 ' For example, design "Corporate" and layout "Title Only" give "Corporate || Title
                 ' Only".
@@ -30,8 +30,8 @@ Namespace Tools.Extensions
         ''' <param name="layout">The Layout</param>
         ''' <returns>The list of Shapes</returns>
         <Extension>
-        Public Function ShapesList(layout As PowerPoint.CustomLayout) As List(Of PowerPoint.Shape)
-            With CType(layout, PowerPoint.CustomLayout)
+        Public Function ShapesList(layout As MsPowerPoint.CustomLayout) As List(Of MsPowerPoint.Shape)
+            With CType(layout, MsPowerPoint.CustomLayout)
                 ' Shapes come back in the order of the layout's Shapes collection.
                 Return .Shapes.ToList()
             End With
@@ -43,8 +43,8 @@ Namespace Tools.Extensions
         ''' <param name="layout">The Layout</param>
         ''' <returns>The list of placeholders</returns>
         <Extension>
-        Public Function PlaceholdersList(layout As PowerPoint.CustomLayout) As List(Of PowerPoint.Shape)
-            With CType(layout, PowerPoint.CustomLayout)
+        Public Function PlaceholdersList(layout As MsPowerPoint.CustomLayout) As List(Of MsPowerPoint.Shape)
+            With CType(layout, MsPowerPoint.CustomLayout)
                 With .Shapes
                     With .Placeholders
                         ' Only placeholder shapes are listed, in the order of the Placeholders
@@ -62,7 +62,7 @@ Namespace Tools.Extensions
         ''' <param name="layout">The Layout</param>
         ''' <returns></returns>
         <Extension>
-        Public Function GetNonPlaceholderShapes(layout As PowerPoint.CustomLayout) As List(Of PowerPoint.Shape)
+        Public Function GetNonPlaceholderShapes(layout As MsPowerPoint.CustomLayout) As List(Of MsPowerPoint.Shape)
             ' Placeholder status is judged against this layout, which is passed along to
             ' IsPlaceholder.
             Return layout.ShapesList().Where(Function(s) Not s.IsPlaceholder(layout)).ToList()
@@ -75,10 +75,10 @@ Namespace Tools.Extensions
         ''' <param name="layout">The layout.</param>
         ''' <returns></returns>
         <Extension>
-        Public Function GetSlideNumberPlaceholderOrNothing(layout As PowerPoint.CustomLayout) As PowerPoint.Shape
+        Public Function GetSlideNumberPlaceholderOrNothing(layout As MsPowerPoint.CustomLayout) As MsPowerPoint.Shape
             ' This is the first slide-number placeholder in shape order, or Nothing when the
             ' layout has none.
-            Return layout.ShapesList.FirstOrDefault(Function(shape) shape.IsPlaceholderOfType({PowerPoint.PpPlaceholderType.ppPlaceholderSlideNumber}))
+            Return layout.ShapesList.FirstOrDefault(Function(shape) shape.IsPlaceholderOfType({MsPowerPoint.PpPlaceholderType.ppPlaceholderSlideNumber}))
         End Function
 
     End Module

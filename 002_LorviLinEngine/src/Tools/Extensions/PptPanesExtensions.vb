@@ -16,11 +16,11 @@ Namespace Tools.Extensions
         ''' <param name="panes">The panes.</param>
         ''' <param name="viewType">Type of the view.</param>
         <Extension>
-        Public Sub Activate(panes As PowerPoint.Panes, viewType As PowerPoint.PpViewType)
+        Public Sub Activate(panes As MsPowerPoint.Panes, viewType As MsPowerPoint.PpViewType)
             ' Panes are 1-based. Every pane with the matching view type is activated, and with no
             ' match the active pane stays unchanged.
             For i As Integer = 1 To panes.Count
-                Dim pane As PowerPoint.Pane = panes(i)
+                Dim pane As MsPowerPoint.Pane = panes(i)
                 If pane.ViewType = viewType Then pane.Activate()
             Next
         End Sub

@@ -18,8 +18,8 @@ Namespace Tools.Extensions
         ''' <param name="slides">The SlideRange</param>
         ''' <returns>The list of slides</returns>
         <Extension()>
-        Public Function ToList(slides As PowerPoint.SlideRange) As List(Of PowerPoint.Slide)
-            Dim list = New List(Of PowerPoint.Slide)()
+        Public Function ToList(slides As MsPowerPoint.SlideRange) As List(Of MsPowerPoint.Slide)
+            Dim list = New List(Of MsPowerPoint.Slide)()
 
             ' SlideRange indexing is 1-based and the list keeps range order. An empty range gives
             ' an empty list.
@@ -36,7 +36,7 @@ Namespace Tools.Extensions
         ''' <param name="slideRange">The slide range</param>
         ''' <returns>True if valid</returns>
         <Extension()>
-        Public Function IsValid(slideRange As PowerPoint.SlideRange) As Boolean
+        Public Function IsValid(slideRange As MsPowerPoint.SlideRange) As Boolean
 
             If slideRange Is Nothing Then Return False
 
@@ -58,7 +58,7 @@ Namespace Tools.Extensions
         ''' <param name="destinationSlides">The destination slides.</param>
         ''' <param name="destinationIndex">Index of the destination.</param>
         <Extension>
-        Public Sub CopyPasteActionToSlides(slideRange As PowerPoint.SlideRange, destinationSlides As PowerPoint.Slides, destinationIndex As Integer)
+        Public Sub CopyPasteActionToSlides(slideRange As MsPowerPoint.SlideRange, destinationSlides As MsPowerPoint.Slides, destinationIndex As Integer)
             ' Copy and Paste run in the same callback, so the paste takes what this copy just put
             ' on the clipboard. The pasted range is discarded here.
             ClipboardAPI.ClipboardWrapper.CopyPasteFunction(Function()
@@ -70,7 +70,7 @@ Namespace Tools.Extensions
 
         <DebuggerStepThrough>
         <Extension()>
-        Public Async Function CopyPasteFunctionToSlidesAsync(slideRange As PowerPoint.SlideRange, destinationSlides As PowerPoint.Slides, destinationIndex As Integer) As Task(Of PowerPoint.SlideRange)
+        Public Async Function CopyPasteFunctionToSlidesAsync(slideRange As MsPowerPoint.SlideRange, destinationSlides As MsPowerPoint.Slides, destinationIndex As Integer) As Task(Of MsPowerPoint.SlideRange)
 
             ' Same sequence as the synchronous version, but the range pasted at destinationIndex
             ' is returned.

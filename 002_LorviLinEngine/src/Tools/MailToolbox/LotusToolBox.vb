@@ -77,14 +77,14 @@ Public Class LotusToolBox
 		NaR(objStream)
 	End Sub
 
-	Public Shared Sub PopMailAndPaste(ByVal rngOrChart As Object, ByVal pictureAppearance As Excel.XlPictureAppearance)
+	Public Shared Sub PopMailAndPaste(ByVal rngOrChart As Object, ByVal pictureAppearance As MsExcel.XlPictureAppearance)
 
 		Dim objNotesSession As Object
 		Dim objNotesDatabase As Object
 		Dim objMailDoc As Object
 		Dim objWorkspace As Object
 		Dim objMailRtf As Object
-		Dim xlXp As Excel.Application
+		Dim xlXp As MsExcel.Application
 
 		'ouvre l'instance Notesestion
 		'adapté selon version suivant version :
@@ -119,7 +119,7 @@ Public Class LotusToolBox
 
 		' For any other object type no copy happens here, so Paste inserts whatever the clipboard
 		' already holds.
-		If TypeOf rngOrChart Is Excel.Range OrElse TypeOf rngOrChart Is Excel.ChartObject OrElse TypeOf rngOrChart Is Excel.Chart Then
+		If TypeOf rngOrChart Is MsExcel.Range OrElse TypeOf rngOrChart Is MsExcel.ChartObject OrElse TypeOf rngOrChart Is MsExcel.Chart Then
 			Dim referencedPictureCopier As PictureCopier = New PictureCopier(pictureAppearance)
 			referencedPictureCopier.CopyPictureAsDisplayedImproved(rngOrChart, xlXp)
 		End If

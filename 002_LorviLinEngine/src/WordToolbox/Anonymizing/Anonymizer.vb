@@ -10,11 +10,11 @@ Namespace WordToolbox.Anonymizing
             MyBase.New(reporter)
         End Sub
 
-        Public Sub Anonymize(ByVal doc As Word.Document)
+        Public Sub Anonymize(ByVal doc As MsWord.Document)
             ' Returns Nothing when the user cancels saving or no copy name can be built, and then
             ' nothing is changed. For an HTTPS document this is the open document itself, renamed
             ' with the anonymized suffix.
-            Dim docToAnonymize As Word.Document = CopyCreatorWord.SaveAndOpenCopy(doc)
+            Dim docToAnonymize As MsWord.Document = CopyCreatorWord.SaveAndOpenCopy(doc)
             If docToAnonymize Is Nothing Then Return
             Dim reportSuccess As Boolean = AnonymizeDocument(docToAnonymize)
             ' Saves even when anonymization failed, so a partial result is kept, and false is
@@ -23,7 +23,7 @@ Namespace WordToolbox.Anonymizing
             _reporter.ReportToUser(reportSuccess)
         End Sub
 
-        Private Function AnonymizeDocument(ByVal doc As Word.Document) As Boolean
+        Private Function AnonymizeDocument(ByVal doc As MsWord.Document) As Boolean
             Try
                 ' Picture errors are swallowed per shape, so one failing picture neither stops the
                 ' others nor prevents the text pass.
@@ -37,16 +37,16 @@ Namespace WordToolbox.Anonymizing
             End Try
         End Function
 
-        Private Sub TryAnonymizeShape(ByVal sh As Word.Shape)
+        Private Sub TryAnonymizeShape(ByVal sh As MsWord.Shape)
             Try
                 If sh.Type = Office.MsoShapeType.msoPicture Then _pictureReplacer.ReplaceWordPictureShape(sh)
             Catch
             End Try
         End Sub
 
-        Public Sub TryAnonymizeShape(ByVal inlineSh As Word.InlineShape)
+        Public Sub TryAnonymizeShape(ByVal inlineSh As MsWord.InlineShape)
             Try
-                If inlineSh.Type = Word.WdInlineShapeType.wdInlineShapePicture Then _pictureReplacer.ReplaceWordPictureInlineShape(inlineSh)
+                If inlineSh.Type = MsWord.WdInlineShapeType.wdInlineShapePicture Then _pictureReplacer.ReplaceWordPictureInlineShape(inlineSh)
             Catch
             End Try
         End Sub
@@ -54,10 +54,10 @@ Namespace WordToolbox.Anonymizing
         ''' <summary>
         ''' Words in header, footer, footnote, etc?
         ''' </summary>
-        Private Shared Sub AnonymizeTextInAllDocumentStories(ByVal doc As Word.Document)
+        Private Shared Sub AnonymizeTextInAllDocumentStories(ByVal doc As MsWord.Document)
             ' StoryRanges yields only the first range of each story type. NextStoryRange reaches
             ' the linked ones, such as further headers or text boxes.
-            For Each r As Word.Range In doc.StoryRanges
+            For Each r As MsWord.Range In doc.StoryRanges
                 While r IsNot Nothing
                     ReplaceCharacters(r)
                     ReplaceDigits(r)
@@ -66,17 +66,17 @@ Namespace WordToolbox.Anonymizing
             Next
         End Sub
 
-        Private Shared Sub ReplaceCharacters(ByVal r As Word.Range)
+        Private Shared Sub ReplaceCharacters(ByVal r As MsWord.Range)
             ' Word's "^$" matches any letter, so "Q3 Sales" becomes "z9 zzzzz" after both passes.
             UseWordReplaceEngine(r, "^$", "z")
         End Sub
 
 
-        Private Shared Sub ReplaceDigits(ByVal r As Word.Range)
+        Private Shared Sub ReplaceDigits(ByVal r As MsWord.Range)
             UseWordReplaceEngine(r, "^#", "9")
         End Sub
 
-        Private Shared Sub UseWordReplaceEngine(ByVal r As Word.Range, ByVal textToReplace As String, ByVal replacement As String)
+        Private Shared Sub UseWordReplaceEngine(ByVal r As MsWord.Range, ByVal textToReplace As String, ByVal replacement As String)
             With r.Find
                 .ClearFormatting()
                 .Text = textToReplace
@@ -84,7 +84,7 @@ Namespace WordToolbox.Anonymizing
                 .Forward = True
                 ' With replace-all, wdFindContinue covers the whole range wherever the search
                 ' starts.
-                .Wrap = Word.WdFindWrap.wdFindContinue
+                .Wrap = MsWord.WdFindWrap.wdFindContinue
                 .MatchSoundsLike = False
                 .MatchFuzzy = False
                 ' Wildcards must stay off, or the "^$" and "^#" codes are not read as letter and
@@ -92,7 +92,7 @@ Namespace WordToolbox.Anonymizing
                 .MatchWildcards = False
 
                 .Replacement.Text = replacement
-                .Execute(Replace:=Word.WdReplace.wdReplaceAll)
+                .Execute(Replace:=MsWord.WdReplace.wdReplaceAll)
             End With
         End Sub
     End Class

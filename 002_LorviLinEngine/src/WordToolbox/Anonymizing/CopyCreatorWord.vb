@@ -11,7 +11,7 @@ Namespace WordToolbox.Anonymizing
         ''' Returns Nothing when the user declines to save a never-saved document or no copy name is
         ''' available. Callers treat that as a silent cancel.
         ''' </summary>
-        Public Shared Function SaveAndOpenCopy(ByVal doc As Word.Document) As Word.Document
+        Public Shared Function SaveAndOpenCopy(ByVal doc As MsWord.Document) As MsWord.Document
             If ToolsWord.PromptSaveAsIfNeverSaved(doc) = False Then Return Nothing
             Dim fullname As String = doc.FullName
 
@@ -27,7 +27,7 @@ Namespace WordToolbox.Anonymizing
             Return CreateAndOpenCopy(doc, tempFileName)
         End Function
 
-        Private Shared Sub SavePresentationAs(ByVal doc As Word.Document, ByVal presentationPath As String)
+        Private Shared Sub SavePresentationAs(ByVal doc As MsWord.Document, ByVal presentationPath As String)
             Dim presentationName As String = System.IO.Path.GetFileNameWithoutExtension(presentationPath)
             Dim presentationExt As String = System.IO.Path.GetExtension(presentationPath)
             ' Only a file name is passed, so "Report.docx" becomes "Report" plus the suffix plus
@@ -37,13 +37,13 @@ Namespace WordToolbox.Anonymizing
         End Sub
 
 
-        Private Shared Function CreateAndOpenCopy(ByVal doc As Word.Document, ByVal tempFileName As Object) As Word.Document
+        Private Shared Function CreateAndOpenCopy(ByVal doc As MsWord.Document, ByVal tempFileName As Object) As MsWord.Document
             Try
                 ' The parameter is Object because the Interop call takes Object. Any failure
                 ' becomes an ErrorMessageException with the original as inner exception.
-                DirectCast(doc, Word._Document).SaveAs2(tempFileName)
-                Dim app As Word.Application = doc.Application
-                Dim docs As Word.Documents = app.Documents
+                DirectCast(doc, MsWord._Document).SaveAs2(tempFileName)
+                Dim app As MsWord.Application = doc.Application
+                Dim docs As MsWord.Documents = app.Documents
 
                 Return docs.Open(tempFileName)
             Catch e As Exception

@@ -21,14 +21,14 @@ Namespace WordToolbox.Integrator
             Dim successCount As Integer
             Dim errorCount As Integer
             For Each fi As System.IO.FileInfo In ListAllOfficeDocuments(folderPath, OfficeAppType.Word)
-                Dim doc As Word.Document = Nothing
+                Dim doc As MsWord.Document = Nothing
                 Try
                     doc = Engine.Word.Application.Documents.Open(fi.FullName,
                                                                 ReadOnly:=False,
                                                                 Visible:=False)
                     ReplaceColorInDocument(doc)
                     ' AddToRecentFiles:=False keeps batch-edited files out of Word's recent list.
-                    DirectCast(doc, Word._Document).SaveAs(AddToRecentFiles:=False)
+                    DirectCast(doc, MsWord._Document).SaveAs(AddToRecentFiles:=False)
                     successCount += 1
                 Catch
                     errorCount += 1
@@ -36,7 +36,7 @@ Namespace WordToolbox.Integrator
                     ' doc is still Nothing when Open failed, so Close is guarded and its error
                     ' ignored.
                     Try
-                        DirectCast(doc, Word._Document).Close()
+                        DirectCast(doc, MsWord._Document).Close()
                     Catch
                     End Try
                 End Try
@@ -47,7 +47,7 @@ Namespace WordToolbox.Integrator
             UserDialog.ShowMsgBox("Successfully edited " & successCount & " files. " & errorCount & " failed.", MsgBoxStyle.Information Or MsgBoxStyle.MsgBoxSetForeground, Messages.Instance.Common.TitleSuccess)
         End Sub
 
-        Private Sub ReplaceColorInDocument(ByVal doc As Word.Document)
+        Private Sub ReplaceColorInDocument(ByVal doc As MsWord.Document)
             Dim waitForm As WaitForm = WaitForm.GetInstance(True, True)
             waitForm.SetTitle("Replacing colors in: " & doc.Name)
             waitForm.ShowM(500)
@@ -62,7 +62,7 @@ Namespace WordToolbox.Integrator
 
                 ' Styles are handled before direct formatting. ReplaceInText follows each story's
                 ' linked ranges itself.
-                For Each rng As Word.Range In doc.StoryRanges
+                For Each rng As MsWord.Range In doc.StoryRanges
                     ReplaceInShapesAndTables(rng)
                     ReplaceInText(rng)
                 Next
@@ -91,51 +91,51 @@ Namespace WordToolbox.Integrator
 
             ' Underline color is not covered by ApplyInColorProperty, so it is checked separately.
             If Replacer.ColorMustBeReplaced(f.UnderlineColor) Then
-                f.UnderlineColor = CType(NewColor, Word.WdColor)
+                f.UnderlineColor = CType(NewColor, MsWord.WdColor)
             End If
         End Sub
 
-        Private Sub ReplaceInText(ByVal mainRng As Word.Range)
-            Dim f As Word.Find = mainRng.Find
+        Private Sub ReplaceInText(ByVal mainRng As MsWord.Range)
+            Dim f As MsWord.Find = mainRng.Find
             Dim fnt As Word.Font = f.Font
             Dim replacementFnt As Word.Font = f.Replacement.Font
             ' Clears the previous pass's criterion so the color and underline searches do not
             ' narrow each other.
             f.ClearFormatting()
-            fnt.Color = CType(ColorToReplace, Word.WdColor)
-            replacementFnt.Color = CType(NewColor, Word.WdColor)
+            fnt.Color = CType(ColorToReplace, MsWord.WdColor)
+            replacementFnt.Color = CType(NewColor, MsWord.WdColor)
             ExecuteFind(f)
             f.ClearFormatting()
-            fnt.UnderlineColor = CType(ColorToReplace, Word.WdColor)
-            replacementFnt.UnderlineColor = CType(NewColor, Word.WdColor)
+            fnt.UnderlineColor = CType(ColorToReplace, MsWord.WdColor)
+            replacementFnt.UnderlineColor = CType(NewColor, MsWord.WdColor)
             ExecuteFind(f)
 
             ' Each border type is tried on its own. A type that cannot be set on a font throws and
             ' is skipped.
-            For Each brdType As Word.WdBorderType In [Enum].GetValues(GetType(Word.WdBorderType))
+            For Each brdType As MsWord.WdBorderType In [Enum].GetValues(GetType(MsWord.WdBorderType))
                 Try
                     f.ClearFormatting()
-                    fnt.Borders.Item(brdType).Color = CType(ColorToReplace, Word.WdColor)
-                    replacementFnt.Borders.Item(brdType).Color = CType(NewColor, Word.WdColor)
+                    fnt.Borders.Item(brdType).Color = CType(ColorToReplace, MsWord.WdColor)
+                    replacementFnt.Borders.Item(brdType).Color = CType(NewColor, MsWord.WdColor)
                     ExecuteFind(f)
                 Catch
                 End Try
             Next
 
             ' Recursion depth equals the number of linked ranges in this story.
-            Dim nextRange As Word.Range = mainRng.NextStoryRange
+            Dim nextRange As MsWord.Range = mainRng.NextStoryRange
             If nextRange IsNot Nothing Then
                 ReplaceInText(nextRange)
             End If
         End Sub
 
-        Private Shared Sub ExecuteFind(ByVal f As Word.Find)
+        Private Shared Sub ExecuteFind(ByVal f As MsWord.Find)
             With f
                 ' Empty find text with Format=True matches by formatting alone. The empty
                 ' replacement keeps the text and changes only its formatting.
                 .Text = ""
                 .Forward = True
-                .Wrap = Word.WdFindWrap.wdFindContinue
+                .Wrap = MsWord.WdFindWrap.wdFindContinue
                 .Format = True
                 .MatchCase = False
                 .MatchWholeWord = False
@@ -143,21 +143,21 @@ Namespace WordToolbox.Integrator
                 .MatchSoundsLike = False
                 .MatchAllWordForms = False
 
-                .Execute(Replace:=Word.WdReplace.wdReplaceAll)
+                .Execute(Replace:=MsWord.WdReplace.wdReplaceAll)
             End With
         End Sub
 
-        Private Sub ReplaceInShapesAndTables(ByVal rng As Word.Range)
-            Dim rngShapeRange As Word.ShapeRange = rng.ShapeRange
-            For Each sh As Word.Shape In rngShapeRange
+        Private Sub ReplaceInShapesAndTables(ByVal rng As MsWord.Range)
+            Dim rngShapeRange As MsWord.ShapeRange = rng.ShapeRange
+            For Each sh As MsWord.Shape In rngShapeRange
                 ReplaceInShape(sh)
             Next
-            Dim rngInlineShapes As Word.InlineShapes = rng.InlineShapes
-            For Each inlineSh As Word.InlineShape In rngInlineShapes
+            Dim rngInlineShapes As MsWord.InlineShapes = rng.InlineShapes
+            For Each inlineSh As MsWord.InlineShape In rngInlineShapes
                 ReplaceInShape(inlineSh)
             Next
             Dim rngTables As Word.Tables = rng.Tables
-            For Each tab As Word.Table In rngTables
+            For Each tab As MsWord.Table In rngTables
                 ReplaceInTable(tab)
             Next
         End Sub
@@ -171,9 +171,9 @@ Namespace WordToolbox.Integrator
             Replacer.ApplyInForeColorAndBackColorProperties(sh.Fill)
         End Sub
 
-        Private Sub ReplaceInTable(ByVal table As Word.Table)
+        Private Sub ReplaceInTable(ByVal table As MsWord.Table)
             For Each row As Word.Row In table.Rows
-                For Each c As Word.Cell In row.Cells
+                For Each c As MsWord.Cell In row.Cells
                     ReplaceInBorders(c.Borders)
                 Next
             Next

@@ -5,9 +5,9 @@ Namespace WordToolbox.SmartCheck
     Partial Friend Class WordContentProvider
         Implements IContentProvider
 
-        Private ReadOnly _doc As Word.Document
+        Private ReadOnly _doc As MsWord.Document
 
-        Public ReadOnly Property Document As Word.Document
+        Public ReadOnly Property Document As MsWord.Document
             Get
                 Return _doc
             End Get
@@ -20,13 +20,13 @@ Namespace WordToolbox.SmartCheck
         ''' </summary>
         Friend Function GetAllRanges() As List(Of WordRangeWrapper)
             Dim wordWrappers As New List(Of WordRangeWrapper)
-            Dim storyTypes As New List(Of Word.WdStoryType) From {
-                Word.WdStoryType.wdMainTextStory,
-                Word.WdStoryType.wdFootnotesStory,
-                Word.WdStoryType.wdEndnotesStory,
-                Word.WdStoryType.wdTextFrameStory
+            Dim storyTypes As New List(Of MsWord.WdStoryType) From {
+                MsWord.WdStoryType.wdMainTextStory,
+                MsWord.WdStoryType.wdFootnotesStory,
+                MsWord.WdStoryType.wdEndnotesStory,
+                MsWord.WdStoryType.wdTextFrameStory
             }
-            For Each rng As Word.Range In _doc.StoryRanges
+            For Each rng As MsWord.Range In _doc.StoryRanges
                 If storyTypes.Contains(rng.StoryType) Then
                     wordWrappers.Add(New WordRangeWrapper(rng.Duplicate))
                 End If
@@ -57,7 +57,7 @@ Namespace WordToolbox.SmartCheck
             RestoreDocAfterComputations()
         End Sub
 
-        Friend Sub New(doc As Word.Document)
+        Friend Sub New(doc As MsWord.Document)
             _doc = doc
         End Sub
 

@@ -18,7 +18,7 @@ Namespace WordToolbox.SmartCheck
         ''' </summary>
         Private Const ExecuteWithoutLoopStartValue As Integer = -100 ' Random value
 
-        Private ReadOnly _rng As Word.Range
+        Private ReadOnly _rng As MsWord.Range
 
         Private Shared ReadOnly DefaultComparer As New WordWrapperComparer()
 
@@ -28,11 +28,11 @@ Namespace WordToolbox.SmartCheck
         ''' range, it reads "b cdef", cuts at index 1 and returns " cdef".
         ''' </summary>
         Private Function GetWordsAround(maxChars As Integer, getWordsBefore As Boolean) As String
-            Dim newRng As Word.Range = _rng.Duplicate
+            Dim newRng As MsWord.Range = _rng.Duplicate
             If getWordsBefore Then
-                newRng.Collapse(Word.WdCollapseDirection.wdCollapseStart)
+                newRng.Collapse(MsWord.WdCollapseDirection.wdCollapseStart)
                 ' The extra character shows whether the limit falls exactly on a word boundary.
-                newRng.MoveStart(Word.WdUnits.wdCharacter, -maxChars - 1)
+                newRng.MoveStart(MsWord.WdUnits.wdCharacter, -maxChars - 1)
                 Dim txt As String = newRng.Text
                 If txt Is Nothing Then
                     Return ""
@@ -48,8 +48,8 @@ Namespace WordToolbox.SmartCheck
                     End If
                 End If
             Else
-                newRng.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
-                newRng.MoveEnd(Word.WdUnits.wdCharacter, maxChars + 1)
+                newRng.Collapse(MsWord.WdCollapseDirection.wdCollapseEnd)
+                newRng.MoveEnd(MsWord.WdUnits.wdCharacter, maxChars + 1)
                 Dim txt As String = newRng.Text
                 If txt Is Nothing Then
                     Return ""
@@ -146,7 +146,7 @@ Namespace WordToolbox.SmartCheck
             End Get
         End Property
 
-        Private Function IsInFirstWord(rng As Word.Range) As Boolean
+        Private Function IsInFirstWord(rng As MsWord.Range) As Boolean
             Return rng.Paragraphs(1).Range.Words(1).End > rng.Start
         End Function
 
@@ -154,7 +154,7 @@ Namespace WordToolbox.SmartCheck
         ''' Stores the given range object itself. Methods here move _rng, so callers in this file
         ''' pass a Duplicate to keep their own range unaffected.
         ''' </summary>
-        Friend Sub New(ByRef rng As Word.Range)
+        Friend Sub New(ByRef rng As MsWord.Range)
             _rng = rng
         End Sub
 
@@ -184,12 +184,12 @@ Namespace WordToolbox.SmartCheck
 
                 ' Also checks the first paragraph's fields whose result lies inside this range but
                 ' which _rng.Fields does not report.
-                Dim paragraph As Word.Paragraph = _rng.Paragraphs(1)
-                Dim paraFields As Word.Fields = paragraph.Range.Fields
+                Dim paragraph As MsWord.Paragraph = _rng.Paragraphs(1)
+                Dim paraFields As MsWord.Fields = paragraph.Range.Fields
 
                 If paraFields.Count > 0 Then
-                    For Each fld As Word.Field In paraFields
-                        Dim rangeField As Word.Range = fld.Result
+                    For Each fld As MsWord.Field In paraFields
+                        Dim rangeField As MsWord.Range = fld.Result
                         If _rng.InRange(rangeField) Then
                             Return True
                         End If
@@ -225,9 +225,9 @@ Namespace WordToolbox.SmartCheck
         ''' at the start of the story, which gives False.
         ''' </summary>
         Public Function CharBeforeEquals(c As Char) As Boolean
-            If _rng.MoveStart(Word.WdUnits.wdCharacter, -1) Then
+            If _rng.MoveStart(MsWord.WdUnits.wdCharacter, -1) Then
                 Dim b As Boolean = (c = _rng.Characters(1).Text)
-                _rng.MoveStart(Word.WdUnits.wdCharacter, 1)
+                _rng.MoveStart(MsWord.WdUnits.wdCharacter, 1)
                 Return b
             Else
                 Return False
@@ -239,9 +239,9 @@ Namespace WordToolbox.SmartCheck
         ''' widened range.
         ''' </summary>
         Public Function CharAfterEquals(c As Char) As Boolean
-            If _rng.MoveEnd(Word.WdUnits.wdCharacter, 1) Then
+            If _rng.MoveEnd(MsWord.WdUnits.wdCharacter, 1) Then
                 Dim b As Boolean = (c = _rng.Characters(_rng.Characters.Count).Text)
-                _rng.MoveEnd(Word.WdUnits.wdCharacter, -1)
+                _rng.MoveEnd(MsWord.WdUnits.wdCharacter, -1)
                 Return b
             Else
                 Return False
@@ -249,8 +249,8 @@ Namespace WordToolbox.SmartCheck
         End Function
 
         Friend Sub Enlarge(leftExpand As Integer, rightExpand As Integer)
-            _rng.MoveStart(Word.WdUnits.wdCharacter, leftExpand * -1)
-            _rng.MoveEnd(Word.WdUnits.wdCharacter, rightExpand)
+            _rng.MoveStart(MsWord.WdUnits.wdCharacter, leftExpand * -1)
+            _rng.MoveEnd(MsWord.WdUnits.wdCharacter, rightExpand)
         End Sub
 
         ''' <summary>
@@ -259,10 +259,10 @@ Namespace WordToolbox.SmartCheck
         ''' </summary>
         Friend Function FindAll(match As String, Optional matchWildcards As Boolean = False) As List(Of WordRangeWrapper)
             Dim result As New List(Of WordRangeWrapper)
-            Dim testRange As Word.Range = _rng.Duplicate
+            Dim testRange As MsWord.Range = _rng.Duplicate
             Dim rangeStart As Integer = ExecuteWithoutLoopStartValue
             While ExecuteFind(testRange, match, matchWildcards, rangeStart)
-                Dim dupRng As Word.Range = testRange.Duplicate
+                Dim dupRng As MsWord.Range = testRange.Duplicate
                 result.Add(New WordRangeWrapper(dupRng))
             End While
             Return result
@@ -327,7 +327,7 @@ Namespace WordToolbox.SmartCheck
                     If startSortedSet.Count = 1 OrElse startSortedSet(1).Start > endWr.Start Then
                         ' The paired range covers the start marker through the end of the end
                         ' marker.
-                        Dim m As Word.Range = _rng.Document.Range(startWr.Start, endWr.End)
+                        Dim m As MsWord.Range = _rng.Document.Range(startWr.Start, endWr.End)
 
                         result.Add(New WordRangeWrapper(m))
                         endSortedSet.Remove(endWr)
@@ -383,15 +383,15 @@ Namespace WordToolbox.SmartCheck
             ' Search in the reverse order, otherwise the first pattern will also find numbers with both patterns
             For i As Integer = 2 To 0 Step -1
                 Dim pattern As String = patterns(i)
-                Dim testRange As Word.Range = _rng.Duplicate
-                Dim wordFind As Word.Find = testRange.Find
+                Dim testRange As MsWord.Range = _rng.Duplicate
+                Dim wordFind As MsWord.Find = testRange.Find
                 With wordFind
                     .ClearFormatting()
                     .ClearAllFuzzyOptions()
                     .ClearHitHighlight()
 
                     .Forward = True
-                    .Wrap = Word.WdFindWrap.wdFindStop
+                    .Wrap = MsWord.WdFindWrap.wdFindStop
 
                     .Text = pattern
                     .MatchWildcards = True
@@ -411,9 +411,9 @@ Namespace WordToolbox.SmartCheck
                         ' a separator and digit, is part of a longer number than the patterns
                         ' cover, so it is skipped.
                         If i = 0 Then
-                            Dim testMoveEndAndStart As Word.Range = testRange.Duplicate
+                            Dim testMoveEndAndStart As MsWord.Range = testRange.Duplicate
 
-                            Dim moved As Integer = testMoveEndAndStart.MoveStart(Word.WdUnits.wdCharacter, -2)
+                            Dim moved As Integer = testMoveEndAndStart.MoveStart(MsWord.WdUnits.wdCharacter, -2)
                             If moved <> 0 Then
                                 Dim betweenIsNumber As Boolean = Char.IsDigit(testMoveEndAndStart.Characters(1).Text) AndAlso acceptedCharsInBetween.Contains(testMoveEndAndStart.Characters(2).Text)
                                 If betweenIsNumber Then
@@ -421,7 +421,7 @@ Namespace WordToolbox.SmartCheck
                                 End If
                             End If
 
-                            moved = testMoveEndAndStart.MoveEnd(Word.WdUnits.wdCharacter, 2)
+                            moved = testMoveEndAndStart.MoveEnd(MsWord.WdUnits.wdCharacter, 2)
                             If moved <> 0 Then
                                 Dim charNumber As Integer = testMoveEndAndStart.Characters.Count
                                 Dim betweenIsNumber As Boolean = Char.IsDigit(testMoveEndAndStart.Characters(charNumber).Text) AndAlso acceptedCharsInBetween.Contains(testMoveEndAndStart.Characters(charNumber - 1).Text)
@@ -442,8 +442,8 @@ EndLoop:
 
         Friend Function FindHighlightedText() As List(Of WordRangeWrapper)
             Dim result As New List(Of WordRangeWrapper)
-            Dim testRange As Word.Range = _rng.Duplicate
-            Dim wordFind As Word.Find = testRange.Find
+            Dim testRange As MsWord.Range = _rng.Duplicate
+            Dim wordFind As MsWord.Find = testRange.Find
             With wordFind
                 .ClearAllFuzzyOptions()
                 .ClearHitHighlight()
@@ -451,12 +451,12 @@ EndLoop:
 
                 ' -1 is the COM value for True, so this matches text with any highlight color.
                 .Highlight = -1 'New version of Word (2011) doesn't recognize Word.WdColor.wdColorAutomatic as a value for highlited color, in previous version (2003) true was returned in this case.
-                .Wrap = Word.WdFindWrap.wdFindStop
+                .Wrap = MsWord.WdFindWrap.wdFindStop
                 .Forward = True
 
                 Dim rangeStart As Integer = ExecuteWithoutLoopStartValue
                 While ExecuteWithoutLoop(wordFind, testRange, rangeStart)
-                    Dim dupRng As Word.Range = testRange.Duplicate()
+                    Dim dupRng As MsWord.Range = testRange.Duplicate()
                     result.Add(New WordRangeWrapper(dupRng))
                 End While
                 .ClearFormatting()
@@ -503,14 +503,14 @@ EndLoop:
         ''' Any exception from setting up or running Find, such as a bad wildcard pattern, counts as
         ''' no further match and ends the caller's loop.
         ''' </summary>
-        Private Shared Function ExecuteFind(range As Word.Range, match As String, matchWildcards As Boolean, ByRef rangeStart As Integer) As Boolean
+        Private Shared Function ExecuteFind(range As MsWord.Range, match As String, matchWildcards As Boolean, ByRef rangeStart As Integer) As Boolean
             Try
-                Dim wordFind As Word.Find = range.Find
+                Dim wordFind As MsWord.Find = range.Find
                 With wordFind
                     .ClearFormatting()
                     .Text = match
                     .Forward = True
-                    .Wrap = Word.WdFindWrap.wdFindStop
+                    .Wrap = MsWord.WdFindWrap.wdFindStop
                     .MatchWildcards = matchWildcards
                     Return ExecuteWithoutLoop(wordFind, range, rangeStart)
                 End With
@@ -524,18 +524,18 @@ EndLoop:
         ''' hit's start, and a repeat there counts as a loop. Inside a content control the search
         ''' steps past the control and retries; otherwise it stops.
         ''' </summary>
-        Private Shared Function ExecuteWithoutLoop(find As Word.Find, range As Word.Range, ByRef rangeStart As Integer) As Boolean
+        Private Shared Function ExecuteWithoutLoop(find As MsWord.Find, range As MsWord.Range, ByRef rangeStart As Integer) As Boolean
             With find
                 Dim b As Boolean = .Execute()
                 If b AndAlso rangeStart = range.Start Then
                     If HasParentContentControl(range) Then
                         Log.[Error]("infinite loop detected: trying to continue check")
-                        range.Collapse(Word.WdCollapseDirection.wdCollapseEnd)
+                        range.Collapse(MsWord.WdCollapseDirection.wdCollapseEnd)
                         While HasParentContentControl(range)
                             ' t refers to the same object as range, so this moves range forward
                             ' one character at a time.
-                            Dim t As Word.Range = range
-                            t.MoveStart(Word.WdUnits.wdCharacter, 1)
+                            Dim t As MsWord.Range = range
+                            t.MoveStart(MsWord.WdUnits.wdCharacter, 1)
                         End While
                         Return ExecuteWithoutLoop(find, range, rangeStart)
                     Else
@@ -552,7 +552,7 @@ EndLoop:
         End Function
 
         <DebuggerNonUserCode>
-        Private Shared Function HasParentContentControl(range As Word.Range) As Boolean
+        Private Shared Function HasParentContentControl(range As MsWord.Range) As Boolean
             ' Reading the property can throw for some ranges; that counts as not being inside a
             ' content control.
             Try

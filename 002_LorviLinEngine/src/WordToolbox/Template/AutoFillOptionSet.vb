@@ -19,14 +19,14 @@ Namespace WordToolbox.Template
         ''' fail to compile.
         ''' </summary>
         <Obsolete("serialization only", True)> Public GeneratePdfOnly As Boolean ' deprecated, do not reuse
-        <XmlIgnore> Public AssociatedDocument As Word.Document
+        <XmlIgnore> Public AssociatedDocument As MsWord.Document
         <XmlIgnore> Public IsReopened As Boolean
 
         Public Sub New()
             AutoFillOptions = New List(Of AutoFillOption)
         End Sub
 
-        Public Sub LoadDocument(document As Word.Document)
+        Public Sub LoadDocument(document As MsWord.Document)
             Me.templateBookmarkManager = New BookmarkManager(document)
             AssociatedDocument = document
         End Sub
@@ -98,7 +98,7 @@ Namespace WordToolbox.Template
 
 #End Region
 
-        Public Function AddOption(optionName As String, range As Word.Range, type As AutoFillOptionType, Optional group As String = "", Optional comment As String = Nothing) As AutoFillOption
+        Public Function AddOption(optionName As String, range As MsWord.Range, type As AutoFillOptionType, Optional group As String = "", Optional comment As String = Nothing) As AutoFillOption
 
             ' check that the optionSet do not have a nested issue
             If Not templateBookmarkManager.NewOccurrenceRangeIsValidWithinTheBookmarks(range) Then
@@ -136,7 +136,7 @@ Namespace WordToolbox.Template
             Return newOption
         End Function
 
-        Public Function AddOccurrence(optionId As String, range As Word.Range) As String
+        Public Function AddOccurrence(optionId As String, range As MsWord.Range) As String
 
             ' check that the optionSet do not have a nested issue
             If Not templateBookmarkManager.NewOccurrenceRangeIsValidWithinTheBookmarks(range) Then
@@ -167,9 +167,9 @@ Namespace WordToolbox.Template
             AutoFillOption.Name = newOptionName
         End Sub
 
-        Public Sub CreateOptionChoiceRange(choiceName As String, document As Word.Document, AutoFillOption As AutoFillOption, choiceRange As Word.Range)
-            Dim optionContentRange As Word.Range = Me.templateBookmarkManager.GetBookmarkContent(BookmarkManager.GetBookmarkIdFrom(AutoFillOption.Id))
-            Dim choiceRangeToBeSplitted As Word.Range = OptionInterpreter.FindNextChoiceRangeOfOption(AutoFillOption.Id, optionContentRange)
+        Public Sub CreateOptionChoiceRange(choiceName As String, document As MsWord.Document, AutoFillOption As AutoFillOption, choiceRange As MsWord.Range)
+            Dim optionContentRange As MsWord.Range = Me.templateBookmarkManager.GetBookmarkContent(BookmarkManager.GetBookmarkIdFrom(AutoFillOption.Id))
+            Dim choiceRangeToBeSplitted As MsWord.Range = OptionInterpreter.FindNextChoiceRangeOfOption(AutoFillOption.Id, optionContentRange)
 
             ' if there is still a default or a choice...
             If Not choiceRangeToBeSplitted Is Nothing Then
@@ -217,31 +217,31 @@ Namespace WordToolbox.Template
 
         Public Sub SelectOption(optionId As String)
             Dim AutoFillOption As AutoFillOption = Me.AutoFillOptions.First(Function(o) o.Id = optionId)
-            Dim range As Word.Range = Me.templateBookmarkManager.GetBookmarkContent(BookmarkManager.GetBookmarkIdFrom(AutoFillOption.Id))
+            Dim range As MsWord.Range = Me.templateBookmarkManager.GetBookmarkContent(BookmarkManager.GetBookmarkIdFrom(AutoFillOption.Id))
             ' Document.Range takes Object arguments, hence the Object type for start.
             Dim start As Object = range.Start
             Dim [end] As Integer = range.End
             For Each choice In AutoFillOption.Choices
-                Dim choiceRangeMax As Word.Range = Me.templateBookmarkManager.GetBookmarkContent(BookmarkManager.GetBookmarkIdFrom(choice.Id))
+                Dim choiceRangeMax As MsWord.Range = Me.templateBookmarkManager.GetBookmarkContent(BookmarkManager.GetBookmarkIdFrom(choice.Id))
                 ' The selection runs from the option start to the furthest choice end, because
                 ' choice bookmarks can extend past the option bookmark.
                 If [end] < choiceRangeMax.End Then
                     [end] = choiceRangeMax.End
                 End If
             Next
-            Dim selectionRange As Word.Range = Me.AssociatedDocument.Range(start, [end])
+            Dim selectionRange As MsWord.Range = Me.AssociatedDocument.Range(start, [end])
             selectionRange.Select()
         End Sub
 
         Public Sub DeselectOptions()
-            Dim app As Word.Application = Engine.Word.Application
+            Dim app As MsWord.Application = Engine.Word.Application
             ' This collapses the current selection, so nothing is left highlighted.
             app.Selection.Move()
             app.Selection.MoveLeft()
         End Sub
 
         Public Sub SelectOccurrence(occurrenceId As String)
-            Dim range As Word.Range = Me.templateBookmarkManager.GetBookmarkContent(BookmarkManager.GetBookmarkIdFrom(occurrenceId))
+            Dim range As MsWord.Range = Me.templateBookmarkManager.GetBookmarkContent(BookmarkManager.GetBookmarkIdFrom(occurrenceId))
             If Not range Is Nothing Then
                 range.Select()
             End If
@@ -249,7 +249,7 @@ Namespace WordToolbox.Template
 
         Public Function GetOptionDocumentOutline(occurrenceId As String) As String
             'little function that gets the page and line number of an occurence comment
-            Dim range As Word.Range = templateBookmarkManager.GetBookmarkContent(BookmarkManager.GetBookmarkIdFrom(occurrenceId))
+            Dim range As MsWord.Range = templateBookmarkManager.GetBookmarkContent(BookmarkManager.GetBookmarkIdFrom(occurrenceId))
             ' Null means the bookmark is no longer in the document, for example after a manual
             ' deletion.
             If range Is Nothing Then
@@ -258,10 +258,10 @@ Namespace WordToolbox.Template
 
             ' After collapsing, the page and line numbers refer to the occurrence's first
             ' character.
-            range.Collapse(Word.WdCollapseDirection.wdCollapseStart)
+            range.Collapse(MsWord.WdCollapseDirection.wdCollapseStart)
             Return String.Format(Language.Messages.Instance.Word.Template.AutoDoc.PageLine,
-                                 range(Word.WdInformation.wdActiveEndPageNumber),
-                                 range(Word.WdInformation.wdFirstCharacterLineNumber))
+                                 range(MsWord.WdInformation.wdActiveEndPageNumber),
+                                 range(MsWord.WdInformation.wdFirstCharacterLineNumber))
         End Function
 
         Public Sub RemoveOption(optionId As String)
@@ -307,7 +307,7 @@ Namespace WordToolbox.Template
             Return Nothing
         End Function
 
-        Public Shared Function TryLoad(template As Word.Document, ByRef optionSet As AutoFillOptionSet) As Boolean
+        Public Shared Function TryLoad(template As MsWord.Document, ByRef optionSet As AutoFillOptionSet) As Boolean
             Dim xmlPart As Microsoft.Office.Core.CustomXMLPart = TryGetXmlPart(template)
             If xmlPart Is Nothing Then
                 Return False
@@ -328,7 +328,7 @@ Namespace WordToolbox.Template
         Public Shared Function TryLoad(templatePath As String, ByRef optionSet As AutoFillOptionSet) As Boolean
             ' The document is opened hidden and left out of the recent-files list. Finally closes
             ' it even if loading throws.
-            Dim documentInstance As Word.Document = Engine.Word.Application.Documents.Open(templatePath, AddToRecentFiles:=False, Visible:=False)
+            Dim documentInstance As MsWord.Document = Engine.Word.Application.Documents.Open(templatePath, AddToRecentFiles:=False, Visible:=False)
             Try
                 Return TryLoad(documentInstance, optionSet)
             Finally
@@ -336,7 +336,7 @@ Namespace WordToolbox.Template
             End Try
         End Function
 
-        Public Sub SaveTo(document As Word.Document)
+        Public Sub SaveTo(document As MsWord.Document)
 
             ' serialize
             Dim xmlInString As String
@@ -367,7 +367,7 @@ Namespace WordToolbox.Template
             Me.SaveTo(AssociatedDocument)
         End Sub
 
-        Private Shared Function TryGetXmlPart(document As Word.Document) As Microsoft.Office.Core.CustomXMLPart
+        Private Shared Function TryGetXmlPart(document As MsWord.Document) As Microsoft.Office.Core.CustomXMLPart
             For Each xmlPart As Microsoft.Office.Core.CustomXMLPart In document.CustomXMLParts
                 ' The match is a plain substring search over the whole XML, and the first part
                 ' that contains the tag is returned.

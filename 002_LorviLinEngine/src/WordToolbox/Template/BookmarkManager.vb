@@ -9,10 +9,10 @@ Partial Public Class BookmarkManager
     ''' </summary>
     Private Const SYMBOL_BOOKMARK_STARTSWITH As String = "BM"
     Private Const SYMBOL_BOOKMARK_ENDSWITH As String = "BM"
-    Private ReadOnly document As Word.Document
-    Private ReadOnly bookmarks As Word.Bookmarks
+    Private ReadOnly document As MsWord.Document
+    Private ReadOnly bookmarks As MsWord.Bookmarks
 
-    Public Sub New(document As Word.Document)
+    Public Sub New(document As MsWord.Document)
         Me.document = document
         bookmarks = document.Bookmarks
     End Sub
@@ -34,17 +34,17 @@ Partial Public Class BookmarkManager
         Return bookmarkId.Substring(SYMBOL_BOOKMARK_STARTSWITH.Length, bkmkLength - SYMBOL_BOOKMARK_STARTSWITH.Length - SYMBOL_BOOKMARK_ENDSWITH.Length)
     End Function
 
-    Public Shared Function FilterBookmarks(bookmarks As Word.Bookmarks) As List(Of Word.Bookmark)
-        Dim bookmarksList = New List(Of Word.Bookmark)
+    Public Shared Function FilterBookmarks(bookmarks As MsWord.Bookmarks) As List(Of MsWord.Bookmark)
+        Dim bookmarksList = New List(Of MsWord.Bookmark)
 
-        For Each bookmark As Word.Bookmark In bookmarks
+        For Each bookmark As MsWord.Bookmark In bookmarks
             If bookmark.Name.StartsWith(SYMBOL_BOOKMARK_STARTSWITH) AndAlso bookmark.Name.EndsWith(SYMBOL_BOOKMARK_ENDSWITH) Then bookmarksList.Add(bookmark)
         Next
 
         Return bookmarksList
     End Function
 
-    Public Sub CreateBookmark(bookmarkId As String, range As Word.Range)
+    Public Sub CreateBookmark(bookmarkId As String, range As MsWord.Range)
         ' Bookmarks.Add with an existing name would move that bookmark, so a duplicate id is
         ' rejected instead.
         If bookmarks.Exists(bookmarkId) Then
@@ -65,7 +65,7 @@ Partial Public Class BookmarkManager
         End If
     End Function
 
-    Private Sub PasteWithoutTrailingOrLeadingSpaces(destinationRange As Word.Range, originalText As String)
+    Private Sub PasteWithoutTrailingOrLeadingSpaces(destinationRange As MsWord.Range, originalText As String)
         ' Paste may add a space on each side. Example: "abc" pasted as " abc " at 10..15. Removing
         ' 10 shifts the text left, so the trailing space is then at 13, which is Start + 3.
         destinationRange.Paste()
@@ -94,10 +94,10 @@ Partial Public Class BookmarkManager
     ''' Range.Bookmarks can include bookmarks only overlapping the range, so bounds are checked. The
     ''' bookmark covering exactly the range is excluded.
     ''' </summary>
-    Public Function GetEmbeddedBookmarksInRange(range As Word.Range) As List(Of String)
+    Public Function GetEmbeddedBookmarksInRange(range As MsWord.Range) As List(Of String)
 
         Dim embeddedBookmarks = New List(Of String)
-        For Each bkmk As Word.Bookmark In range.Bookmarks
+        For Each bkmk As MsWord.Bookmark In range.Bookmarks
             Dim bookmarkStartVerified = bkmk.Start >= range.Start
             Dim bookmarkEndVerified = bkmk.End <= range.End
             Dim bookmarkStartAndEndVerified = bkmk.Start = range.Start AndAlso bkmk.End = range.End
@@ -112,8 +112,8 @@ Partial Public Class BookmarkManager
     ''' Valid only if every autodoc bookmark touching the range is a choice that can hold it after
     ''' its "|".
     ''' </summary>
-    Public Function NewOccurrenceRangeIsValidWithinTheBookmarks(range As Word.Range) As Boolean
-        For Each autoDocBkmk As Word.Bookmark In range.Bookmarks
+    Public Function NewOccurrenceRangeIsValidWithinTheBookmarks(range As MsWord.Range) As Boolean
+        For Each autoDocBkmk As MsWord.Bookmark In range.Bookmarks
 
             If Not IsAutodocBookmark(autoDocBkmk.Name) Then Continue For
             If Not OptionInterpreter.CheckIfRangeIsChoice(autoDocBkmk.Range) Then Return False

@@ -9,13 +9,13 @@ Namespace WordToolbox.Template
 ''' </summary>
 Public Class DocumentPreviewer
 
-    Private ReadOnly _previewDocument As Word.Document
+    Private ReadOnly _previewDocument As MsWord.Document
     Private ReadOnly _previewBookmarkManager As BookmarkManager
     Private ReadOnly _AutoFillOptionSet As AutoFillOptionSet
     Private ReadOnly _AutoFillOptions As List(Of AutoFillOption)
 
 
-    Public Sub New(previewDocument As Word.Document, AutoFillOptionSet As AutoFillOptionSet)
+    Public Sub New(previewDocument As MsWord.Document, AutoFillOptionSet As AutoFillOptionSet)
         _previewDocument = previewDocument
         _AutoFillOptions = AutoFillOptionSet.AutoFillOptions
         _AutoFillOptionSet = AutoFillOptionSet
@@ -139,7 +139,7 @@ Public Class DocumentPreviewer
         Return content
     End Function
 
-    Private Function UpdateOccurrenceContent(contentToFill As Object, occurrenceBookmarkId As String, autoFillOption As AutoFillOption) As Word.Range
+    Private Function UpdateOccurrenceContent(contentToFill As Object, occurrenceBookmarkId As String, autoFillOption As AutoFillOption) As MsWord.Range
 
         ' Occurrences inside hidden parent content are left as they are and get no nested refresh.
         If Not _previewBookmarkManager.CheckParentVisible(occurrenceBookmarkId) Then
@@ -180,7 +180,7 @@ Public Class DocumentPreviewer
 
             Return Nothing
         Else
-            Dim selectedChoiceRange As Word.Range = CType(contentToFill, Word.Range)
+            Dim selectedChoiceRange As MsWord.Range = CType(contentToFill, MsWord.Range)
 
             ' On the main occurrence only the selected choice stays visible. If ParseChoiceRange
             ' narrowed it to the text after the separator, the wrapper is hidden again and only
@@ -221,7 +221,7 @@ Public Class DocumentPreviewer
     ''' Refreshes options whose bookmarks lie strictly inside updatedRange, one level deep. The
     ''' range returned by UpdateOccurrenceContent here is not walked again.
     ''' </summary>
-    Private Sub UpdateEmbeddedOptions(updatedRange As Word.Range)
+    Private Sub UpdateEmbeddedOptions(updatedRange As MsWord.Range)
         Dim embeddedBookmarks = _previewBookmarkManager.GetEmbeddedBookmarksInRange(updatedRange)
 
         For Each bookmarkName In embeddedBookmarks

@@ -14,11 +14,11 @@ Public Class OptionInterpreter
     ''' Keyed by bookmark start over the whole document. SortedList.Add throws if two bookmarks
     ''' start at the same position.
     ''' </summary>
-    Public Shared Function GetSortedBookmarks(range As Word.Range) As SortedList(Of Integer, Word.Bookmark)
+    Public Shared Function GetSortedBookmarks(range As MsWord.Range) As SortedList(Of Integer, MsWord.Bookmark)
         Dim bookmarks = range.Document.Bookmarks
-        Dim sortedBookmarks As SortedList(Of Integer, Word.Bookmark) = New SortedList(Of Integer, Word.Bookmark)
-        For Each bookmark As Word.Bookmark In bookmarks
-            Dim bookmarkRange As Word.Range = bookmark.Range
+        Dim sortedBookmarks As SortedList(Of Integer, MsWord.Bookmark) = New SortedList(Of Integer, MsWord.Bookmark)
+        For Each bookmark As MsWord.Bookmark In bookmarks
+            Dim bookmarkRange As MsWord.Range = bookmark.Range
             sortedBookmarks.Add(bookmarkRange.Start, bookmark)
         Next
         Return sortedBookmarks
@@ -28,8 +28,8 @@ Public Class OptionInterpreter
     ''' Returns the first bookmark of optionId that starts after bookmarkRange.Start, in document
     ''' order, or Nothing.
     ''' </summary>
-    Public Shared Function GetNextBookmarkRangeOfOption(optionId As String, bookmarkRange As Word.Range, sortedBookmarks As SortedList(Of Integer, Word.Bookmark)) As Word.Range
-        Dim nextChoice As Word.Range = sortedBookmarks.FirstOrDefault(Function(kvp) NextBookmark(kvp, optionId, bookmarkRange)).Value?.Range
+    Public Shared Function GetNextBookmarkRangeOfOption(optionId As String, bookmarkRange As MsWord.Range, sortedBookmarks As SortedList(Of Integer, MsWord.Bookmark)) As MsWord.Range
+        Dim nextChoice As MsWord.Range = sortedBookmarks.FirstOrDefault(Function(kvp) NextBookmark(kvp, optionId, bookmarkRange)).Value?.Range
 
         If nextChoice Is Nothing Then
             Return Nothing
@@ -38,7 +38,7 @@ Public Class OptionInterpreter
         Return nextChoice
     End Function
 
-    Private Shared Function NextBookmark(kvp As KeyValuePair(Of Integer, Word.Bookmark), optionId As String, bookmarkRange As Word.Range) As Boolean
+    Private Shared Function NextBookmark(kvp As KeyValuePair(Of Integer, MsWord.Bookmark), optionId As String, bookmarkRange As MsWord.Range) As Boolean
         Dim bookmarkId As String = BookmarkManager.GetRawIdFrom(kvp.Value.Name)
         Return kvp.Key > bookmarkRange.Start AndAlso AutoFillOptionSet.VerifyChoiceBelongsToOption(optionId, bookmarkId)
     End Function
@@ -48,12 +48,12 @@ Public Class OptionInterpreter
     ''' so the result is 15..18, "Oui". "&lt;Yes&gt;" gives "Yes". Without both markers, the same
     ''' Range object is returned, which callers compare by reference.
     ''' </summary>
-    Public Shared Function ParseChoiceRange(contentRange As Word.Range) As Word.Range
-        Dim range As Word.Range
+    Public Shared Function ParseChoiceRange(contentRange As MsWord.Range) As MsWord.Range
+        Dim range As MsWord.Range
 
         If (contentRange.Text IsNot Nothing AndAlso contentRange.Text.Contains(SYMBOL_BEGIN_CHOICE) AndAlso contentRange.Text.Contains(SYMBOL_END_CHOICE)) Then
 
-            Dim doc As Word.Document = contentRange.Document
+            Dim doc As MsWord.Document = contentRange.Document
             ' Assumes the markers are the first and last characters; only their presence is
             ' checked.
             range = doc.Range(contentRange.Start + 1, contentRange.End - 1)
@@ -82,12 +82,12 @@ Public Class OptionInterpreter
     ''' <summary>
     ''' Follows consecutive choices of the option and returns a collapsed range after the last one.
     ''' </summary>
-    Public Shared Function FindNextChoiceRangeOfOption(optionId As String, optionRange As Word.Range) As Word.Range
-        Dim parentChoiceRange As Word.Range = optionRange
+    Public Shared Function FindNextChoiceRangeOfOption(optionId As String, optionRange As MsWord.Range) As MsWord.Range
+        Dim parentChoiceRange As MsWord.Range = optionRange
 
         Dim sortedBookmarks = GetSortedBookmarks(optionRange)
 
-        Dim nextBookmarkRange As Word.Range = GetNextBookmarkRangeOfOption(optionId, parentChoiceRange, sortedBookmarks)
+        Dim nextBookmarkRange As MsWord.Range = GetNextBookmarkRangeOfOption(optionId, parentChoiceRange, sortedBookmarks)
 
         While nextBookmarkRange IsNot Nothing AndAlso CheckIfRangeIsChoice(nextBookmarkRange)
             parentChoiceRange = nextBookmarkRange
@@ -99,11 +99,11 @@ Public Class OptionInterpreter
 
     End Function
 
-    Public Shared Function CheckIfRangeIsChoice(range As Word.Range) As Boolean
+    Public Shared Function CheckIfRangeIsChoice(range As MsWord.Range) As Boolean
         Return range.Text.StartsWith(SYMBOL_BEGIN_CHOICE) AndAlso range.Text.EndsWith(SYMBOL_END_CHOICE)
     End Function
 
-    Public Shared Function ChoiceRangeCanReceiveRange(choiceRange As Word.Range, range As Word.Range) As Boolean
+    Public Shared Function ChoiceRangeCanReceiveRange(choiceRange As MsWord.Range, range As MsWord.Range) As Boolean
 
         ' Find.Execute moves the range it runs on to the match, so a duplicate is searched to keep
         ' choiceRange intact.

@@ -8,9 +8,9 @@ Namespace ExcelExport.ExcelLinkManager.Filters
         ''' <summary>
         ''' Not ReadOnly, because a failed comparison clears it.
         ''' </summary>
-        Private _slide As PowerPoint.Slide
+        Private _slide As MsPowerPoint.Slide
 
-        Public Sub New(slide As PowerPoint.Slide)
+        Public Sub New(slide As MsPowerPoint.Slide)
             _slide = slide
         End Sub
 

@@ -6,7 +6,7 @@ Namespace ExcelExport.ExcelLinkManager.LinkSelection
     ''' no single link, no ID and no slide.
     ''' </summary>
     Public Structure LinkSelectionInformation
-        Public Sub New(onlyOneLinkIsSelected As Boolean, linkId As String, selectedLinkSlide As PowerPoint.Slide)
+        Public Sub New(onlyOneLinkIsSelected As Boolean, linkId As String, selectedLinkSlide As MsPowerPoint.Slide)
             Me.OnlyOneLinkIsSelected = onlyOneLinkIsSelected
             Me.FirstSelectedLinkId = linkId
             Me.SelectedLinkSlide = selectedLinkSlide
@@ -16,6 +16,6 @@ Namespace ExcelExport.ExcelLinkManager.LinkSelection
 
         Public ReadOnly Property FirstSelectedLinkId As String
 
-        Public ReadOnly Property SelectedLinkSlide As PowerPoint.Slide
+        Public ReadOnly Property SelectedLinkSlide As MsPowerPoint.Slide
     End Structure
 End Namespace

@@ -11,8 +11,8 @@ Namespace ExcelExport.ExcelLinkManager.LinkSelection
     Partial Public Class LorvilinLinkSelection
         Implements ILorvilinLinkSelection
 
-        Private ReadOnly _presentation As PowerPoint.Presentation
-        Private ReadOnly _application As PowerPoint.Application
+        Private ReadOnly _presentation As MsPowerPoint.Presentation
+        Private ReadOnly _application As MsPowerPoint.Application
 
         ''' <summary>
         ''' Starts as the default value, so the first selection raises Changed only if it holds
@@ -20,12 +20,12 @@ Namespace ExcelExport.ExcelLinkManager.LinkSelection
         ''' </summary>
         Private _oldLinkSelectionInformation As LinkSelectionInformation
 
-        Public Sub New(presentation As PowerPoint.Presentation, application As PowerPoint.Application)
+        Public Sub New(presentation As MsPowerPoint.Presentation, application As MsPowerPoint.Application)
             _presentation = presentation
             _application = application
         End Sub
 
-        Private Sub UpdateSelection(selection As PowerPoint.Selection)
+        Private Sub UpdateSelection(selection As MsPowerPoint.Selection)
             ' Ignores selection events raised while another presentation is active.
             If _application.ActivePresentation IsNot _presentation Then Return
 
@@ -41,7 +41,7 @@ Namespace ExcelExport.ExcelLinkManager.LinkSelection
             _oldLinkSelectionInformation = linkSelectionInformation
         End Sub
 
-        Private Function GetLinkSelectionInformation(selection As PowerPoint.Selection) As LinkSelectionInformation
+        Private Function GetLinkSelectionInformation(selection As MsPowerPoint.Selection) As LinkSelectionInformation
             If Not selection.HasShapeRange() Then Return New LinkSelectionInformation(False, Nothing, Nothing)
 
             Dim LorviLinShapeLinks As List(Of LorviLinLinkBase) = selection _
@@ -68,9 +68,9 @@ Namespace ExcelExport.ExcelLinkManager.LinkSelection
             Return New LinkSelectionInformation(onlyOneLinkIsSelected, linkId, _application.GetActiveSlide())
         End Function
 
-        Private Function ExtractTextLinkFromSelection(selection As PowerPoint.Selection) As IEnumerable(Of LorviLinLinkBase)
+        Private Function ExtractTextLinkFromSelection(selection As MsPowerPoint.Selection) As IEnumerable(Of LorviLinLinkBase)
             Select Case selection.Type
-                Case PowerPoint.PpSelectionType.ppSelectionText
+                Case MsPowerPoint.PpSelectionType.ppSelectionText
 
                     Dim presentationWrapper As New PresentationWrapper(_presentation)
 
@@ -87,11 +87,11 @@ Namespace ExcelExport.ExcelLinkManager.LinkSelection
         End Function
 
         Private Shared Function GetLorviLinLink(presentationWrapper As PresentationWrapper,
-                                               hyperlink As PowerPoint.Hyperlink
+                                               hyperlink As MsPowerPoint.Hyperlink
                                                ) As LorviLinLinkPowerPointText
             If hyperlink Is Nothing Then Return Nothing
-            Dim actionSetting As PowerPoint.ActionSetting = hyperlink.Parent()
-            Dim textRange As PowerPoint.TextRange = TryCast(actionSetting.Parent, PowerPoint.TextRange)
+            Dim actionSetting As MsPowerPoint.ActionSetting = hyperlink.Parent()
+            Dim textRange As MsPowerPoint.TextRange = TryCast(actionSetting.Parent, MsPowerPoint.TextRange)
             ' A run holding only a paragraph mark is skipped, so the hyperlink is counted from a
             ' run with visible text.
             If textRange Is Nothing OrElse textRange.Text = vbCr Then Return Nothing

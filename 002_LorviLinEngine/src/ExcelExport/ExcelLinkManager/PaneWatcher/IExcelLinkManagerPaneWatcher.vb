@@ -8,7 +8,7 @@ Public Interface IExcelLinkManagerPaneWatcher
     ''' Each pane is tied to one presentation, and visibility is reported for the active
     ''' presentation.
     ''' </summary>
-    Sub AddPaneToWatch(pane As CustomTaskPane, presentation As PowerPoint.Presentation)
+    Sub AddPaneToWatch(pane As CustomTaskPane, presentation As MsPowerPoint.Presentation)
 
     Event PanesVisibilityOnActivePresentationUpdated(val As PaneVisibility)
 End Interface

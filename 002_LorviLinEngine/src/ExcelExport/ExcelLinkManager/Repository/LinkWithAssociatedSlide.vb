@@ -29,7 +29,7 @@ Namespace ExcelExport.ExcelLinkManager.Repository
         ''' <summary>
         ''' Get the associated slide.
         ''' </summary>
-        Public ReadOnly Property NativeSlide As PowerPoint.Slide
+        Public ReadOnly Property NativeSlide As MsPowerPoint.Slide
 
         ''' <summary>
         ''' Get or set current status of the item (updating and updated state).
@@ -76,7 +76,7 @@ Namespace ExcelExport.ExcelLinkManager.Repository
         End Enum
 
         Public Sub New(ByVal lorvilinLink As ILorviLinLink,
-                       ByVal nativeSlide As PowerPoint.Slide,
+                       ByVal nativeSlide As MsPowerPoint.Slide,
                        Optional ByVal potentialSourcesInfo As ReadOnlyCollection(Of SourceInfo) = Nothing)
             _LorviLinLink = lorvilinLink
             _NativeSlide = nativeSlide

@@ -12,10 +12,10 @@ Namespace ExcelExport.LorviLinLink.LinksBreaker
     Public Class LinksBreakerService
         Implements ILinksBreakerService
 
-        Private ReadOnly _application As PowerPoint.Application
+        Private ReadOnly _application As MsPowerPoint.Application
         Private ReadOnly _toasterDisplayer As IToasterDisplayer
 
-        Public Sub New(application As PowerPoint.Application, toasterDisplayer As IToasterDisplayer)
+        Public Sub New(application As MsPowerPoint.Application, toasterDisplayer As IToasterDisplayer)
             _application = application
             _toasterDisplayer = toasterDisplayer
         End Sub

@@ -25,7 +25,7 @@ Namespace ExcelToolbox.Charts.Waterfall
         ''' attribute lets the debugger treat those throws as non-user code.
         ''' </summary>
         <DebuggerNonUserCode>
-        Public Shared Function GetOrCreateWaterfallSheet(wb As Excel.Workbook) As Excel.Worksheet
+        Public Shared Function GetOrCreateWaterfallSheet(wb As MsExcel.Workbook) As MsExcel.Worksheet
             Try
                 Return wb.Worksheets(WaterfallStorageSheetName)
             Catch
@@ -37,8 +37,8 @@ Namespace ExcelToolbox.Charts.Waterfall
             End Try
         End Function
 
-        Private Shared Function InsertWaterfallSheet(wb As Excel.Workbook) As Excel.Worksheet
-            Dim wss As Excel.Sheets = wb.Worksheets
+        Private Shared Function InsertWaterfallSheet(wb As MsExcel.Workbook) As MsExcel.Worksheet
+            Dim wss As MsExcel.Sheets = wb.Worksheets
             InsertWaterfallSheet = wss.Add(Type:=1)
             InsertWaterfallSheet.Name = WaterfallStorageSheetName
             ' Keeps the storage sheet after every other worksheet.
@@ -105,12 +105,12 @@ Namespace ExcelToolbox.Charts.Waterfall
             InsertWaterfallSheet.Cells(2, 14).value = 1
 
             'hide sheet
-            InsertWaterfallSheet.Visible = Excel.XlSheetVisibility.xlSheetHidden
+            InsertWaterfallSheet.Visible = MsExcel.XlSheetVisibility.xlSheetHidden
 
         End Function
 
         <DebuggerNonUserCode>
-        Public Shared Function GetOrCreateStackedWaterfallSheet(wb As Excel.Workbook) As Excel.Worksheet
+        Public Shared Function GetOrCreateStackedWaterfallSheet(wb As MsExcel.Workbook) As MsExcel.Worksheet
             Try
                 Return wb.Worksheets(StackedWaterfallStorageSheetName)
             Catch
@@ -122,7 +122,7 @@ Namespace ExcelToolbox.Charts.Waterfall
             End Try
         End Function
 
-        Private Shared Function InsertStackedWaterfallSheet(wb As Excel.Workbook) As Excel.Worksheet
+        Private Shared Function InsertStackedWaterfallSheet(wb As MsExcel.Workbook) As MsExcel.Worksheet
             ' Adding a sheet makes it active, so the current sheet is kept here and reactivated at
             ' the end.
             Dim wAt = wb.TryGetActiveWorksheet()
@@ -144,16 +144,16 @@ Namespace ExcelToolbox.Charts.Waterfall
             InsertStackedWaterfallSheet.Cells(1, 5).value = 0
 
             'hide sheet
-            InsertStackedWaterfallSheet.Visible = Excel.XlSheetVisibility.xlSheetHidden
+            InsertStackedWaterfallSheet.Visible = MsExcel.XlSheetVisibility.xlSheetHidden
 
             Dim q = wAt?.TryActivate()
 
         End Function
 
-        Public Shared Sub CleanStackedWaterfallSheet(Ws As Excel.Worksheet)
+        Public Shared Sub CleanStackedWaterfallSheet(Ws As MsExcel.Worksheet)
             Log.Info("Cleaning stacked waterfall intermediary sheet")
             Dim listIds = GetIdsOfGeneratedCharts(Ws)
-            Dim wb = CType(Ws.Parent, Excel.Workbook)
+            Dim wb = CType(Ws.Parent, MsExcel.Workbook)
             Dim oldChartIds = GetListOfLorviLinChartsInWb(wb, Charting.ChartType.OldStackedWaterfall)
             Dim chartIds = GetListOfLorviLinChartsInWb(wb, Charting.ChartType.StackedWaterfall)
             Dim existingChartIds = oldChartIds.Union(chartIds).ToList()
@@ -166,10 +166,10 @@ Namespace ExcelToolbox.Charts.Waterfall
             Ws.Cells(1, 2).value = Ws.UsedRange.Rows.Count + 2
         End Sub
 
-        Public Shared Sub CleanWaterfallSheet(Ws As Excel.Worksheet)
+        Public Shared Sub CleanWaterfallSheet(Ws As MsExcel.Worksheet)
             Log.Info("Cleaning waterfall intermediary sheet")
             Dim listIds = GetIdsOfGeneratedCharts(Ws)
-            Dim wb = CType(Ws.Parent, Excel.Workbook)
+            Dim wb = CType(Ws.Parent, MsExcel.Workbook)
             Dim existingChartIds = GetListOfLorviLinChartsInWb(wb, Charting.ChartType.Bridge)
             listIds.RemoveAll(Function(p) existingChartIds.Contains(p))
             ' Data under id 1 is never deleted, even when no chart carries that id.
@@ -186,33 +186,33 @@ Namespace ExcelToolbox.Charts.Waterfall
         ''' filled cell skips to the top of its run. Returns an empty list when column A has only
         ''' the header.
         ''' </summary>
-        Private Shared Function GetIdsOfGeneratedCharts(Ws As Excel.Worksheet) As List(Of Integer)
+        Private Shared Function GetIdsOfGeneratedCharts(Ws As MsExcel.Worksheet) As List(Of Integer)
             Dim listIds As New List(Of Integer)
-            Dim bridgeFirstCell As Excel.Range = Ws.UsedRange.Cells(Ws.UsedRange.Columns(1).rows.count, 1).end(Excel.XlDirection.xlUp)
+            Dim bridgeFirstCell As MsExcel.Range = Ws.UsedRange.Cells(Ws.UsedRange.Columns(1).rows.count, 1).end(MsExcel.XlDirection.xlUp)
             While bridgeFirstCell.Row > 1
                 listIds.Add(bridgeFirstCell.Value)
-                bridgeFirstCell = bridgeFirstCell.Offset(-1, 0).End(Excel.XlDirection.xlUp)
+                bridgeFirstCell = bridgeFirstCell.Offset(-1, 0).End(MsExcel.XlDirection.xlUp)
             End While
 
             Return listIds
         End Function
 
-        Private Shared Function GetListOfLorviLinChartsInWb(wb As Excel.Workbook, chartType As Charting.ChartType) As List(Of Integer)
+        Private Shared Function GetListOfLorviLinChartsInWb(wb As MsExcel.Workbook, chartType As Charting.ChartType) As List(Of Integer)
             Dim listOfBridgeInWb As New List(Of Integer)
 
             ' Both embedded charts on worksheets and chart sheets are scanned; the marker content
             ' is the chart id.
             For Each curWs In wb.Sheets()
-                If TypeOf curWs Is Excel.Worksheet Then
-                    Dim curChartObjectsInWs As Excel.ChartObjects = CType(curWs, Excel.Worksheet).ChartObjects()
-                    For Each chartObject As Excel.ChartObject In curChartObjectsInWs
+                If TypeOf curWs Is MsExcel.Worksheet Then
+                    Dim curChartObjectsInWs As MsExcel.ChartObjects = CType(curWs, MsExcel.Worksheet).ChartObjects()
+                    For Each chartObject As MsExcel.ChartObject In curChartObjectsInWs
                         If ChartTypeMarker.HasMarker(chartObject.Chart, chartType) Then
                             listOfBridgeInWb.Add(ChartTypeMarker.GetMarkerContent(chartObject.Chart, chartType))
                         End If
                     Next
-                ElseIf TypeOf curWs Is Excel.Chart Then
-                    If ChartTypeMarker.HasMarker(CType(curWs, Excel.Chart), chartType) Then
-                        listOfBridgeInWb.Add(ChartTypeMarker.GetMarkerContent(CType(curWs, Excel.Chart), chartType))
+                ElseIf TypeOf curWs Is MsExcel.Chart Then
+                    If ChartTypeMarker.HasMarker(CType(curWs, MsExcel.Chart), chartType) Then
+                        listOfBridgeInWb.Add(ChartTypeMarker.GetMarkerContent(CType(curWs, MsExcel.Chart), chartType))
                     End If
                 End If
             Next
@@ -220,21 +220,21 @@ Namespace ExcelToolbox.Charts.Waterfall
             Return listOfBridgeInWb
         End Function
 
-        Private Shared Sub DeleteChartDataForSpecificIDs(sheet As Excel.Worksheet, chartIdsToDelete As List(Of Integer))
-            Dim bridgeFirstCell As Excel.Range = sheet.UsedRange.Cells(sheet.UsedRange.Columns(1).rows.count, 1).end(Excel.XlDirection.xlUp)
+        Private Shared Sub DeleteChartDataForSpecificIDs(sheet As MsExcel.Worksheet, chartIdsToDelete As List(Of Integer))
+            Dim bridgeFirstCell As MsExcel.Range = sheet.UsedRange.Cells(sheet.UsedRange.Columns(1).rows.count, 1).end(MsExcel.XlDirection.xlUp)
             ' Going bottom to top means deleted rows never shift the blocks still to visit above.
             While bridgeFirstCell.Row > 1
                 If chartIdsToDelete.Contains(bridgeFirstCell.Value) Then
                     Log.Info("Delete data for bridge : " & bridgeFirstCell.Value)
                     ' Example: id in row 5 and next id in row 12 deletes rows 4 to 10. For the
                     ' lowest id, End(xlDown) reaches the last sheet row.
-                    Dim bridgeDataRng As Excel.Range = sheet(bridgeFirstCell.Offset(-1, 0), bridgeFirstCell.End(Excel.XlDirection.xlDown).Offset(-2, 0)).EntireRow
+                    Dim bridgeDataRng As MsExcel.Range = sheet(bridgeFirstCell.Offset(-1, 0), bridgeFirstCell.End(MsExcel.XlDirection.xlDown).Offset(-2, 0)).EntireRow
                     ' The next cell must be found before the delete, since the current cell's row
                     ' is removed.
-                    bridgeFirstCell = bridgeFirstCell.Offset(-1, 0).End(Excel.XlDirection.xlUp)
+                    bridgeFirstCell = bridgeFirstCell.Offset(-1, 0).End(MsExcel.XlDirection.xlUp)
                     bridgeDataRng.Delete()
                 Else
-                    bridgeFirstCell = bridgeFirstCell.Offset(-1, 0).End(Excel.XlDirection.xlUp)
+                    bridgeFirstCell = bridgeFirstCell.Offset(-1, 0).End(MsExcel.XlDirection.xlUp)
                 End If
             End While
         End Sub

@@ -14,14 +14,14 @@ Namespace ExcelToolbox.Charts.Waterfall
         ''' </summary>
         Private Const MaxSeriesNumberForStackedWaterfall As Integer = 10
 
-        Public Shared Function IsRangeValidForWaterfallCreation(sourceRange As Excel.Range) _
+        Public Shared Function IsRangeValidForWaterfallCreation(sourceRange As MsExcel.Range) _
             As (Boolean, String)
             If sourceRange.Areas.Count > 1 Then
                 Return (False, Messages.Instance.CustomCharts.WrongWaterfallMultiSelection)
             End If
 
-            Dim fullColumns As Excel.Range = sourceRange.Columns
-            Dim fullRows As Excel.Range = sourceRange.Rows
+            Dim fullColumns As MsExcel.Range = sourceRange.Columns
+            Dim fullRows As MsExcel.Range = sourceRange.Rows
 
             ' Accepts a vertical shape (1 or 2 columns, at least 3 rows) or a horizontal one (1 to
             ' 3 rows, more than 2 columns). For example, 5x2 and 3x8 pass, and 4x4 is rejected as
@@ -38,14 +38,14 @@ Namespace ExcelToolbox.Charts.Waterfall
             End If
         End Function
 
-        Public Shared Function IsRangeValidForOldStackedWaterfallCreation(sourceRange As Excel.Range) _
+        Public Shared Function IsRangeValidForOldStackedWaterfallCreation(sourceRange As MsExcel.Range) _
             As (Boolean, String)
             If sourceRange.Areas.Count > 1 Then
                 Return (False, Messages.Instance.CustomCharts.WrongStackedWaterfallMultiSelection)
             End If
 
-            Dim fullColumns As Excel.Range = sourceRange.Columns
-            Dim fullRows As Excel.Range = sourceRange.Rows
+            Dim fullColumns As MsExcel.Range = sourceRange.Columns
+            Dim fullRows As MsExcel.Range = sourceRange.Rows
 
             ' Needs at least 3 rows and 2 columns, since the first column and first row are taken
             ' by labels and series names.
@@ -60,14 +60,14 @@ Namespace ExcelToolbox.Charts.Waterfall
             End If
         End Function
 
-        Public Shared Function IsRangeValidForSomeKindOfWaterfall(sourceRange As Excel.Range) _
+        Public Shared Function IsRangeValidForSomeKindOfWaterfall(sourceRange As MsExcel.Range) _
             As (Boolean, String)
             If sourceRange.Cells.Count <= 2 Then
                 Return (False, Messages.Instance.CustomCharts.WrongWaterfallSelectionInsufficientCells)
             End If
 
-            Dim fullRows As Excel.Range = sourceRange.Rows
-            Dim fullColumns As Excel.Range = sourceRange.Columns
+            Dim fullRows As MsExcel.Range = sourceRange.Rows
+            Dim fullColumns As MsExcel.Range = sourceRange.Columns
 
             If sourceRange.Areas.Count >= 2 Then
                 Return (False, Messages.Instance.CustomCharts.WrongStackedWaterfallMultiSelection)
@@ -94,13 +94,13 @@ Namespace ExcelToolbox.Charts.Waterfall
         ''' Returns (labels, values, title). Labels stay Nothing when the remaining data has neither
         ''' exactly 2 rows nor exactly 2 columns.
         ''' </summary>
-        Public Shared Function GetWaterfallLabelDataAndTitle(sourceRange As Excel.Range) _
-            As (Excel.Range, Excel.Range, Excel.Range)
-            Dim labelRange As Excel.Range = Nothing
+        Public Shared Function GetWaterfallLabelDataAndTitle(sourceRange As MsExcel.Range) _
+            As (MsExcel.Range, MsExcel.Range, MsExcel.Range)
+            Dim labelRange As MsExcel.Range = Nothing
 
-            Dim titleRange As Excel.Range = Charting.FindChartTitleRange(sourceRange,
+            Dim titleRange As MsExcel.Range = Charting.FindChartTitleRange(sourceRange,
                                                                          sourceRange.Rows.Count = 2)
-            Dim labelDataRange As Excel.Range = sourceRange
+            Dim labelDataRange As MsExcel.Range = sourceRange
 
             ' The title row is removed only when there are more than 3 rows. With 3 rows or fewer,
             ' the title range is still returned but the first row also stays in the data. Example:
@@ -109,7 +109,7 @@ Namespace ExcelToolbox.Charts.Waterfall
                 labelDataRange = sourceRange.Resize(sourceRange.Rows.Count - 1).Offset(1)
             End If
 
-            Dim valueRange As Excel.Range
+            Dim valueRange As MsExcel.Range
 
             ' Rows are tested before columns, so a 2x2 block is read as a label row above a value
             ' row.
@@ -130,11 +130,11 @@ Namespace ExcelToolbox.Charts.Waterfall
         ''' Returns (labels, series names, values, title). With a title, A1:D6 gives labels A3:A6,
         ''' series names B2:D2 and values B3:D6; the top-left data cell is skipped.
         ''' </summary>
-        Public Shared Function GetStackedWaterfallLabelDataAndTitle(sourceRange As Excel.Range) _
-            As (Excel.Range, Excel.Range, Excel.Range, Excel.Range)
-            Dim titleRange As Excel.Range = Charting.FindChartTitleRange(sourceRange, True)
+        Public Shared Function GetStackedWaterfallLabelDataAndTitle(sourceRange As MsExcel.Range) _
+            As (MsExcel.Range, MsExcel.Range, MsExcel.Range, MsExcel.Range)
+            Dim titleRange As MsExcel.Range = Charting.FindChartTitleRange(sourceRange, True)
 
-            Dim labelDataRange As Excel.Range = sourceRange
+            Dim labelDataRange As MsExcel.Range = sourceRange
 
             ' Unlike the simple layout, the title row is removed whatever the row count.
             If titleRange IsNot Nothing Then
@@ -146,10 +146,10 @@ Namespace ExcelToolbox.Charts.Waterfall
             Dim rowsCount As Integer = labelDataRange.Rows.Count - 1
             Dim colsCount As Integer = labelDataRange.Columns.Count - 1
 
-            Dim labelRange As Excel.Range = labelDataRange.Columns(1).Resize(rowsCount).Offset(1)
-            Dim seriesNameRange As Excel.Range = labelDataRange.Rows(1).Resize(, colsCount).Offset(0, 1)
+            Dim labelRange As MsExcel.Range = labelDataRange.Columns(1).Resize(rowsCount).Offset(1)
+            Dim seriesNameRange As MsExcel.Range = labelDataRange.Rows(1).Resize(, colsCount).Offset(0, 1)
 
-            Dim valueRange As Excel.Range = labelDataRange.Resize(rowsCount, colsCount).Offset(1, 1)
+            Dim valueRange As MsExcel.Range = labelDataRange.Resize(rowsCount, colsCount).Offset(1, 1)
 
             Return (labelRange, seriesNameRange, valueRange, titleRange)
         End Function
@@ -158,22 +158,22 @@ Namespace ExcelToolbox.Charts.Waterfall
         ''' Series names are Nothing for a simple waterfall, so both layouts share one four-item
         ''' tuple.
         ''' </summary>
-        Public Shared Function GetLabelDataSeriesAndTitle(sourceRange As Excel.Range) _
-            As (Excel.Range, Excel.Range, Excel.Range, Excel.Range)
+        Public Shared Function GetLabelDataSeriesAndTitle(sourceRange As MsExcel.Range) _
+            As (MsExcel.Range, MsExcel.Range, MsExcel.Range, MsExcel.Range)
             If IsStackedWaterfall(sourceRange) Then
                 Return GetStackedWaterfallLabelDataAndTitle(sourceRange)
             Else
-                Dim data As (Excel.Range, Excel.Range, Excel.Range) =
+                Dim data As (MsExcel.Range, MsExcel.Range, MsExcel.Range) =
                         GetWaterfallLabelDataAndTitle(sourceRange)
                 Return (data.Item1, Nothing, data.Item2, data.Item3)
             End If
         End Function
 
-        Public Shared Function IsStackedWaterfall(sourceRange As Excel.Range) As Boolean
+        Public Shared Function IsStackedWaterfall(sourceRange As MsExcel.Range) As Boolean
             Return sourceRange.Rows.Count >= 3 AndAlso sourceRange.Columns.Count >= 3
         End Function
 
-        Public Shared Function IsContentValidForWaterfallCreation(sourceRange As Excel.Range, dataSubRange As Excel.Range) _
+        Public Shared Function IsContentValidForWaterfallCreation(sourceRange As MsExcel.Range, dataSubRange As MsExcel.Range) _
             As (Boolean, String)
             ' More than 100 data cells is refused before any cell is read.
             If dataSubRange.Cells.Count > 100 Then
@@ -188,7 +188,7 @@ Namespace ExcelToolbox.Charts.Waterfall
 
             Dim allNumericContent As Boolean = True
             ' Uses the worksheet ISNUMBER test and stops at the first non-numeric cell.
-            For Each cell As Excel.Range In dataSubRange.Cells
+            For Each cell As MsExcel.Range In dataSubRange.Cells
                 If Not dataSubRange.Application.WorksheetFunction.IsNumber(cell.Value) Then
                     allNumericContent = False
                     Exit For
@@ -205,8 +205,8 @@ Namespace ExcelToolbox.Charts.Waterfall
         ''' <summary>
         ''' Adds a per-row sign rule on top of the simple content checks.
         ''' </summary>
-        Public Shared Function IsContentValidForOldStackedWaterfallCreation(sourceRange As Excel.Range,
-                                                                            dataSubRange As Excel.Range) _
+        Public Shared Function IsContentValidForOldStackedWaterfallCreation(sourceRange As MsExcel.Range,
+                                                                            dataSubRange As MsExcel.Range) _
             As (Boolean, String)
             Dim validBase As (Boolean, String) = IsContentValidForWaterfallCreation(sourceRange, dataSubRange)
             If Not validBase.Item1 Then
@@ -222,7 +222,7 @@ Namespace ExcelToolbox.Charts.Waterfall
                 Dim positive As Integer = 0
                 Dim negative As Integer = 0
 
-                For Each cell As Excel.Range In dataSubRange.Rows(rowI).Cells
+                For Each cell As MsExcel.Range In dataSubRange.Rows(rowI).Cells
                     positive += If(cell.Value IsNot Nothing AndAlso CDec(cell.Value) > 0, 1, 0)
                     ' This counter counts zero or empty cells, not values below zero.
                     negative += If(cell.Value IsNot Nothing AndAlso CDec(cell.Value) <> 0, 0, 1)

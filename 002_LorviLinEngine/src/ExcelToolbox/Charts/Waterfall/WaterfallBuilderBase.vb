@@ -15,16 +15,16 @@ Namespace ExcelToolbox.Charts.Waterfall
 
         Public MustOverride ReadOnly Property LorviLinAction As Stats.Tracking.LorviLinActions Implements IChartBuilder.LorviLinAction
 
-        Protected MustOverride Function UpdateWaterfallFromRange(sourceRange As Excel.Range,
-                                                                 waterfallToUpdate As Excel.Chart) As Boolean
-        Protected MustOverride Function CreateWaterfallFromRange(sourceRange As Excel.Range) As Boolean
+        Protected MustOverride Function UpdateWaterfallFromRange(sourceRange As MsExcel.Range,
+                                                                 waterfallToUpdate As MsExcel.Chart) As Boolean
+        Protected MustOverride Function CreateWaterfallFromRange(sourceRange As MsExcel.Range) As Boolean
 
         Public Function TryCreateChartFromSelection() As Boolean Implements IChartBuilder.TryCreateChartFromSelection
             Try
-                Dim app As Excel.Application = Engine.Excel.Application
+                Dim app As MsExcel.Application = Engine.Excel.Application
                 ' The selection can be a shape or chart rather than a range; TryCast then yields
                 ' Nothing and the user gets a message.
-                Dim sourceRange As Excel.Range = TryCast(app.Selection, Excel.Range)
+                Dim sourceRange As MsExcel.Range = TryCast(app.Selection, MsExcel.Range)
                 If sourceRange IsNot Nothing Then
                     Return CreateWaterfallFromRange(sourceRange)
                 Else
@@ -44,7 +44,7 @@ Namespace ExcelToolbox.Charts.Waterfall
         ''' UpdateWaterfallSourceData calls this on a new builder instance, which Private access
         ''' allows within the same class.
         ''' </summary>
-        Private Function TryUpdateWaterfall(waterfall As Excel.Chart, newSourceRange As Excel.Range) As Boolean
+        Private Function TryUpdateWaterfall(waterfall As MsExcel.Chart, newSourceRange As MsExcel.Range) As Boolean
             Try
                 Return UpdateWaterfallFromRange(newSourceRange, waterfall)
             Catch ex As Exception
@@ -54,7 +54,7 @@ Namespace ExcelToolbox.Charts.Waterfall
             End Try
         End Function
 
-        Friend Shared Sub UpdateWaterfallSourceData(chart As Excel.Chart, notifier As StackedWaterfallCreatedNotifier)
+        Friend Shared Sub UpdateWaterfallSourceData(chart As MsExcel.Chart, notifier As StackedWaterfallCreatedNotifier)
             Log.Info("ChartsUpdater, UpdateWaterfallSourceData: start")
 
             ' A chart counts as simple only if it has both the marker and every expected helper
@@ -68,7 +68,7 @@ Namespace ExcelToolbox.Charts.Waterfall
             End If
 
             ' Nothing ends the update silently, with no message.
-            Dim sourceRange As Excel.Range = Tools.ToolsExcel.GetSourceRangeFromUser
+            Dim sourceRange As MsExcel.Range = Tools.ToolsExcel.GetSourceRangeFromUser
             If sourceRange Is Nothing Then
                 Return
             End If
@@ -101,7 +101,7 @@ Namespace ExcelToolbox.Charts.Waterfall
             Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.CustomChartsWaterfallUpdateSourceData)
         End Sub
 
-        Protected Shared Function ContentIsValid(sourceRange As Excel.Range, dataSubRange As Excel.Range) As Boolean
+        Protected Shared Function ContentIsValid(sourceRange As MsExcel.Range, dataSubRange As MsExcel.Range) As Boolean
             Dim valid As (Boolean, String) = SourceDataValidation.IsContentValidForWaterfallCreation(sourceRange,
                                                                                                      dataSubRange)
             If Not valid.Item1 Then
@@ -117,8 +117,8 @@ Namespace ExcelToolbox.Charts.Waterfall
         ''' Looks up each helper series by exact name; Item throws COMException for a missing name,
         ''' which is mapped to False.
         ''' </summary>
-        Private Shared Function HasExpectedWaterfallSeries(chart As Excel.Chart) As Boolean
-            Dim seriesCollection As Excel.SeriesCollection = chart.SeriesCollection()
+        Private Shared Function HasExpectedWaterfallSeries(chart As MsExcel.Chart) As Boolean
+            Dim seriesCollection As MsExcel.SeriesCollection = chart.SeriesCollection()
             Try
                 seriesCollection.Item("Intermediary Results")
                 seriesCollection.Item("Supporting Values")

@@ -43,12 +43,12 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
             ' change remains after Create returns.
             StyleLibrary.GetInstance(True).ActiveStyle = style
 
-            Dim workbook As Excel.Workbook
+            Dim workbook As MsExcel.Workbook
             workbook = Excel.Application.Workbooks.Open(path)
             ' Activated so the Select calls and the selection-based waterfall builder act on this
             ' workbook.
             workbook.Activate()
-            Dim sheetsList As List(Of Excel.Worksheet) = workbook.WorksheetsList()
+            Dim sheetsList As List(Of MsExcel.Worksheet) = workbook.WorksheetsList()
 
             SmartFormatCharts(sheetsList)
             GenerateWaterfall(workbook)
@@ -64,9 +64,9 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
             Cleanup(workbook)
         End Sub
 
-        Private Shared Sub GenerateWaterfall(workbook As Excel.Workbook)
+        Private Shared Sub GenerateWaterfall(workbook As MsExcel.Workbook)
             ' Sheets is 1-based, so index 2 + 1 reaches the third sheet.
-            Dim smartFormatRefSheet As Excel.Worksheet =
+            Dim smartFormatRefSheet As MsExcel.Worksheet =
                     workbook.Sheets(SheetIndexes.BridgeRefSheetIndex + 1)
 
             smartFormatRefSheet.Select()
@@ -78,7 +78,7 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
             ' Without a chart nothing is positioned, but the rest of the document is still
             ' produced.
             If success = False Then Return
-            Dim waterfallChartObject As Excel.ChartObject
+            Dim waterfallChartObject As MsExcel.ChartObject
             ' Assumes the new chart is the first chart object on this sheet. The sizes below are
             ' in points.
             waterfallChartObject = smartFormatRefSheet.ChartObjects(1)
@@ -88,16 +88,16 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
             waterfallChartObject.Height = 280
         End Sub
 
-        Private Shared Sub SmartFormatCharts(sheets As List(Of Excel.Worksheet))
-            Dim smartFormatRefSheet As Excel.Worksheet = sheets(SheetIndexes.SmartFormatRefSheetIndex)
+        Private Shared Sub SmartFormatCharts(sheets As List(Of MsExcel.Worksheet))
+            Dim smartFormatRefSheet As MsExcel.Worksheet = sheets(SheetIndexes.SmartFormatRefSheetIndex)
 
-            For Each oChart As Excel.ChartObject In smartFormatRefSheet.ChartObjects()
+            For Each oChart As MsExcel.ChartObject In smartFormatRefSheet.ChartObjects()
                 ChartFormatter.AutoSmartFormatChart(oChart.Chart)
             Next
         End Sub
 
-        Private Shared Sub SmartFormatTables(sheets As List(Of Excel.Worksheet))
-            Dim smartFormatRefSheet As Excel.Worksheet =
+        Private Shared Sub SmartFormatTables(sheets As List(Of MsExcel.Worksheet))
+            Dim smartFormatRefSheet As MsExcel.Worksheet =
                     sheets(SheetIndexes.BackgroundAndBordersStyleSheetIndex)
 
             smartFormatRefSheet.Select()
@@ -110,8 +110,8 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
         ''' holds the name and 100 in G:H. Row 3 is a 5pt spacer. Style 1 uses rows 8-10 and style 2
         ''' rows 11-13.
         ''' </summary>
-        Private Shared Sub CustomLineStyle(sheets As List(Of Excel.Worksheet))
-            Dim smartFormatRefSheet As Excel.Worksheet =
+        Private Shared Sub CustomLineStyle(sheets As List(Of MsExcel.Worksheet))
+            Dim smartFormatRefSheet As MsExcel.Worksheet =
                     sheets(SheetIndexes.CustomStylesIndex)
             Dim lineStartIndex As Integer = FirstContentLine
             Dim activeStyle As TableStyle = StyleLibrary.GetInstance(True).ActiveStyle
@@ -134,15 +134,15 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
         ''' <summary>
         ''' numberOfLines counts rows added below startLine; 0 gives a single row.
         ''' </summary>
-        Private Shared Sub ApplyStyleToRange(style As RngFormatItem, sheet As Excel.Worksheet,
+        Private Shared Sub ApplyStyleToRange(style As RngFormatItem, sheet As MsExcel.Worksheet,
                                              startColumn As String, endColumn As String,
                                              startLine As Integer, Optional numberOfLines As Integer = 0)
             style.ApplyFormat(sheet.Range($"{startColumn}{startLine}",
                                           $"{endColumn}{startLine + numberOfLines}"))
         End Sub
 
-        Private Shared Sub NumberFormats(sheets As List(Of Excel.Worksheet))
-            Dim smartFormatRefSheet As Excel.Worksheet =
+        Private Shared Sub NumberFormats(sheets As List(Of MsExcel.Worksheet))
+            Dim smartFormatRefSheet As MsExcel.Worksheet =
                     sheets(SheetIndexes.NumStyleSheetIndex)
             ' Each format takes two rows: samples in F:J at 20pt, then a 5pt spacer. Format n
             ' starts at row 8 + 2(n-1).
@@ -163,8 +163,8 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
         ''' <summary>
         ''' Each colour takes two rows: the label in F, the colour on G alone, then a spacer.
         ''' </summary>
-        Private Shared Sub CopyBackgroundColor(sheets As List(Of Excel.Worksheet))
-            Dim smartFormatRefSheet As Excel.Worksheet =
+        Private Shared Sub CopyBackgroundColor(sheets As List(Of MsExcel.Worksheet))
+            Dim smartFormatRefSheet As MsExcel.Worksheet =
                     sheets(SheetIndexes.BackgroundColorSheetIndex)
             Dim lineStartIndex As Integer = FirstContentLine
             Dim activeStyle As TableStyle = StyleLibrary.GetInstance(True).ActiveStyle
@@ -180,8 +180,8 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
             Next
         End Sub
 
-        Private Shared Sub CustomFont(sheets As List(Of Excel.Worksheet))
-            Dim smartFormatRefSheet As Excel.Worksheet =
+        Private Shared Sub CustomFont(sheets As List(Of MsExcel.Worksheet))
+            Dim smartFormatRefSheet As MsExcel.Worksheet =
                     sheets(SheetIndexes.FontSheetIndex)
             Dim lineStartIndex As Integer = FirstContentLine
             Dim activeStyle As TableStyle = StyleLibrary.GetInstance(True).ActiveStyle
@@ -206,9 +206,9 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
             Next
         End Sub
 
-        Private Shared Sub CopyBorders(sheets As List(Of Excel.Worksheet))
+        Private Shared Sub CopyBorders(sheets As List(Of MsExcel.Worksheet))
 
-            Dim smartFormatRefSheet As Excel.Worksheet =
+            Dim smartFormatRefSheet As MsExcel.Worksheet =
                     sheets(SheetIndexes.BorderSheetIndex)
             Dim lineStartIndex As Integer = FirstContentLine
             Dim activeStyle As TableStyle = StyleLibrary.GetInstance(True).ActiveStyle
@@ -229,8 +229,8 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
         ''' Each width takes two columns: a label column 5 wide and the sample column to its right,
         ''' rows 8-15. Width 1 uses F and G, width 2 uses H and I.
         ''' </summary>
-        Private Shared Sub ColumnsFormat(sheets As List(Of Excel.Worksheet))
-            Dim smartFormatRefSheet As Excel.Worksheet =
+        Private Shared Sub ColumnsFormat(sheets As List(Of MsExcel.Worksheet))
+            Dim smartFormatRefSheet As MsExcel.Worksheet =
                     sheets(SheetIndexes.RowsAndColumnSheetIndex)
             Dim columnStartIndex As Integer = FColumnIndex
             Dim activeStyle As TableStyle = StyleLibrary.GetInstance(True).ActiveStyle
@@ -241,7 +241,7 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
                                        $"{lineNumber})")
                 smartFormatRefSheet.Columns(columnStartIndex).ColumnWidth = 5
 
-                Dim cellRange As Excel.Range =
+                Dim cellRange As MsExcel.Range =
                         smartFormatRefSheet.Range(smartFormatRefSheet.Cells(8, columnStartIndex + 1),
                                                   smartFormatRefSheet.Cells(15, columnStartIndex + 1))
                 columnWidthFormat.ApplyFormat(cellRange)
@@ -255,8 +255,8 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
             Next
         End Sub
 
-        Private Shared Sub RowsFormat(sheets As List(Of Excel.Worksheet))
-            Dim smartFormatRefSheet As Excel.Worksheet =
+        Private Shared Sub RowsFormat(sheets As List(Of MsExcel.Worksheet))
+            Dim smartFormatRefSheet As MsExcel.Worksheet =
                     sheets(SheetIndexes.RowsAndColumnSheetIndex)
             ' Starts at row 19, below the column samples that end at row 15. Each height takes
             ' three rows: the label, the F:K sample carrying the height format, and a 5pt spacer.
@@ -276,14 +276,14 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
             Next
         End Sub
 
-        Private Shared Sub Cleanup(workbook As Excel.Workbook)
+        Private Shared Sub Cleanup(workbook As MsExcel.Workbook)
 
-            Dim sheets As Excel.Sheets = workbook.Sheets
+            Dim sheets As MsExcel.Sheets = workbook.Sheets
 
             For index As Integer = 1 To sheets.Count
-                Dim activeSheet As Excel.Worksheet = sheets(index)
+                Dim activeSheet As MsExcel.Worksheet = sheets(index)
                 ' Excel cannot activate a hidden sheet, so only visible sheets are reset to A1.
-                If activeSheet.Visible = Excel.XlSheetVisibility.xlSheetVisible Then
+                If activeSheet.Visible = MsExcel.XlSheetVisibility.xlSheetVisible Then
                     activeSheet.Activate()
                     activeSheet.Range("A1").Select()
                 End If
@@ -297,7 +297,7 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
         ''' Writes the values left to right along one row. Cells takes row then column, so column 6
         ''' is F.
         ''' </summary>
-        Private Shared Sub SetCellValuesInColumns(sheet As Excel.Worksheet, lineNumber As Integer, startingColumnIndex As Integer, ParamArray values() As String)
+        Private Shared Sub SetCellValuesInColumns(sheet As MsExcel.Worksheet, lineNumber As Integer, startingColumnIndex As Integer, ParamArray values() As String)
             Dim columnIndex As Integer = startingColumnIndex
             For Each value As String In values
                 sheet.Cells(lineNumber, columnIndex).Value = value
@@ -308,7 +308,7 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
         ''' <summary>
         ''' Heights go to consecutive rows starting at startingLineNumber.
         ''' </summary>
-        Private Shared Sub SetRowsHeights(sheet As Excel.Worksheet, startingLineNumber As Integer, ParamArray heights() As Integer)
+        Private Shared Sub SetRowsHeights(sheet As MsExcel.Worksheet, startingLineNumber As Integer, ParamArray heights() As Integer)
             Dim lineIndex As Integer = startingLineNumber
             For Each height As Integer In heights
                 sheet.Rows(lineIndex).RowHeight = height

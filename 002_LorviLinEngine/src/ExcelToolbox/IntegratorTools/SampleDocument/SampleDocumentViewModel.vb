@@ -18,7 +18,7 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
         Inherits Common.Wpf.NotifyPropertyChangedBase
 
         Private ReadOnly _inputsValidation As InputsValidation
-        Private ReadOnly _workbook As Excel.Workbook
+        Private ReadOnly _workbook As MsExcel.Workbook
         Private ReadOnly _singleFolderBrowser As ISingleFolderBrowser
 
         Public Shared ReadOnly Property Languages As IEnumerable(Of SupportedLanguages) =

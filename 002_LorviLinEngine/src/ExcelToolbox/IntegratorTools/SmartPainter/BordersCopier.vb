@@ -7,7 +7,7 @@ Namespace ExcelToolbox.IntegratorTools.SmartPainter
     Friend Class BordersCopier
         Implements IPropertyCopier
 
-        Friend Sub CopyPropertyFromSourceToDestination(source As Excel.Range, destination As Excel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
+        Friend Sub CopyPropertyFromSourceToDestination(source As MsExcel.Range, destination As MsExcel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
             CopyBorderFormat(source.Borders, destination.Borders)
         End Sub
 
@@ -15,26 +15,26 @@ Namespace ExcelToolbox.IntegratorTools.SmartPainter
             Return PaintedProperty.Borders
         End Function
 
-        Private Shared Sub CopyBorderFormat(sourceBorders As Excel.Borders, destinationBorders As Excel.Borders)
+        Private Shared Sub CopyBorderFormat(sourceBorders As MsExcel.Borders, destinationBorders As MsExcel.Borders)
             ' Only the outer edges are copied. Inside and diagonal borders of the destination stay
             ' as they are.
-            Dim borders As New List(Of Excel.XlBordersIndex) From {
-                Excel.XlBordersIndex.xlEdgeBottom,
-                Excel.XlBordersIndex.xlEdgeLeft,
-                Excel.XlBordersIndex.xlEdgeRight,
-                Excel.XlBordersIndex.xlEdgeTop}
+            Dim borders As New List(Of MsExcel.XlBordersIndex) From {
+                MsExcel.XlBordersIndex.xlEdgeBottom,
+                MsExcel.XlBordersIndex.xlEdgeLeft,
+                MsExcel.XlBordersIndex.xlEdgeRight,
+                MsExcel.XlBordersIndex.xlEdgeTop}
             borders.ForEach(
                 Sub(b)
                     CopyBorderFormat(sourceBorders(b), destinationBorders(b))
                 End Sub)
         End Sub
 
-        Private Shared Sub CopyBorderFormat(sourceBorder As Excel.Border, destinationBorder As Excel.Border)
+        Private Shared Sub CopyBorderFormat(sourceBorder As MsExcel.Border, destinationBorder As MsExcel.Border)
             ' Line style is copied first, so a source edge with no line also clears the
             ' destination edge.
             destinationBorder.LineStyle = sourceBorder.LineStyle
             ' When the source edge has no line, its colour and weight are not copied.
-            If CInt(sourceBorder.LineStyle) = Excel.Constants.xlNone Then Return
+            If CInt(sourceBorder.LineStyle) = MsExcel.Constants.xlNone Then Return
             destinationBorder.Color = sourceBorder.Color
             destinationBorder.Weight = sourceBorder.Weight
         End Sub

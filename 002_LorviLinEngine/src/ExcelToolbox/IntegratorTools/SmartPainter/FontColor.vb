@@ -7,15 +7,15 @@ Namespace ExcelToolbox.IntegratorTools.SmartPainter
     Friend Class FontColor
         Implements IPropertyCopier
 
-        Friend Sub CopyPropertyFromSourceToDestination(source As Excel.Range, destination As Excel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
+        Friend Sub CopyPropertyFromSourceToDestination(source As MsExcel.Range, destination As MsExcel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
             CopyFontColorFormat(source.Font, destination.Font)
         End Sub
 
 
-        Private Shared Sub CopyFontColorFormat(sourceFont As Excel.Font, destinationFont As Excel.Font)
+        Private Shared Sub CopyFontColorFormat(sourceFont As MsExcel.Font, destinationFont As MsExcel.Font)
             ' Automatic and none are index states, not RGB values, so they are copied as an index.
             ' Any other colour is copied as RGB.
-            If sourceFont.ColorIndex = Excel.XlColorIndex.xlColorIndexAutomatic OrElse sourceFont.ColorIndex = Excel.XlColorIndex.xlColorIndexNone Then
+            If sourceFont.ColorIndex = MsExcel.XlColorIndex.xlColorIndexAutomatic OrElse sourceFont.ColorIndex = MsExcel.XlColorIndex.xlColorIndexNone Then
                 destinationFont.ColorIndex = sourceFont.ColorIndex
             Else
                 destinationFont.Color = sourceFont.Color

@@ -7,7 +7,7 @@ Namespace ExcelToolbox.IntegratorTools.SmartPainter
     Friend Class FontCopier
         Implements IPropertyCopier
 
-        Friend Sub CopyPropertyFromSourceToDestination(source As Excel.Range, destination As Excel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
+        Friend Sub CopyPropertyFromSourceToDestination(source As MsExcel.Range, destination As MsExcel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
             ' Only the font name is copied. Size and colour are copied separately.
             destination.Font.Name = source.Font.Name
         End Sub

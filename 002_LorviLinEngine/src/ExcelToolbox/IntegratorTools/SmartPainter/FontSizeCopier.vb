@@ -7,7 +7,7 @@ Namespace ExcelToolbox.IntegratorTools.SmartPainter
     Friend Class FontSizeCopier
         Implements IPropertyCopier
 
-        Friend Sub CopyPropertyFromSourceToDestination(source As Excel.Range, destination As Excel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
+        Friend Sub CopyPropertyFromSourceToDestination(source As MsExcel.Range, destination As MsExcel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
             ' Only the point size is copied. Font name and colour are handled separately.
             destination.Font.Size = source.Font.Size
         End Sub

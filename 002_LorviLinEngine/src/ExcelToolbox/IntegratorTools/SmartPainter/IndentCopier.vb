@@ -7,7 +7,7 @@ Namespace ExcelToolbox.IntegratorTools.SmartPainter
     Friend Class IndentCopier
         Implements IPropertyCopier
 
-        Friend Sub CopyPropertyFromSourceToDestination(source As Excel.Range, destination As Excel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
+        Friend Sub CopyPropertyFromSourceToDestination(source As MsExcel.Range, destination As MsExcel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
             ' Only the indent level is copied. Alignment of the destination is left unchanged.
             destination.IndentLevel = source.IndentLevel
         End Sub

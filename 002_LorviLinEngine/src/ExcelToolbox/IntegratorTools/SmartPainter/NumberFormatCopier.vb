@@ -8,7 +8,7 @@ Namespace ExcelToolbox.IntegratorTools.SmartPainter
     Friend Class NumberFormatCopier
         Implements IPropertyCopier
 
-        Friend Sub CopyPropertyFromSourceToDestination(source As Excel.Range, destination As Excel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
+        Friend Sub CopyPropertyFromSourceToDestination(source As MsExcel.Range, destination As MsExcel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
             ' Goes through the SetNumberFormat extension rather than assigning NumberFormat
             ' directly. The source format is passed as Excel returns it.
             destination.SetNumberFormat(source.NumberFormat)

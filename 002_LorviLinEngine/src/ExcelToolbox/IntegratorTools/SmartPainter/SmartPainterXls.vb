@@ -8,10 +8,10 @@ Namespace ExcelToolbox.IntegratorTools.SmartPainter
         ''' </summary>
         Friend ReadOnly AppliedProperties As New Dictionary(Of PaintedProperty, Boolean)
 
-        Private ReadOnly _sourceCell As Excel.Range
+        Private ReadOnly _sourceCell As MsExcel.Range
         Private ReadOnly _propertyCopiers As New List(Of IPropertyCopier)
 
-        Public Sub New(source As Excel.Range)
+        Public Sub New(source As MsExcel.Range)
             _sourceCell = source
             For Each t As PaintedProperty In [Enum].GetValues(GetType(PaintedProperty))
                 AppliedProperties.Add(t, False)
@@ -29,7 +29,7 @@ Namespace ExcelToolbox.IntegratorTools.SmartPainter
             _propertyCopiers.Add(New NumberFormatCopier())
         End Sub
 
-        Friend Sub ApplyTo(range As Excel.Range)
+        Friend Sub ApplyTo(range As MsExcel.Range)
             For Each copier As IPropertyCopier In _propertyCopiers
                 ' A property with no copier in the list is never painted, even when its flag is
                 ' True.

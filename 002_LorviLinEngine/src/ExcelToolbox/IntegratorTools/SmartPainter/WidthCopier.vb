@@ -7,7 +7,7 @@ Namespace ExcelToolbox.IntegratorTools.SmartPainter
     Class WidthCopier
         Implements IPropertyCopier
 
-        Public Sub CopyPropertyFromSourceToDestination(source As Excel.Range, destination As Excel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
+        Public Sub CopyPropertyFromSourceToDestination(source As MsExcel.Range, destination As MsExcel.Range) Implements IPropertyCopier.CopyPropertyFromSourceToDestination
             ' The width is applied to every column the destination range spans.
             destination.ColumnWidth = source.ColumnWidth
         End Sub

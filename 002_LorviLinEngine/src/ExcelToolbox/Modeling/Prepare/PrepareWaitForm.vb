@@ -613,7 +613,7 @@ Public Class PrepareWaitForm
         Show(New ManagedWindow(IntPtr.Zero))
 
         ' An active workbook must exist, or Activate fails on Nothing.
-        Dim wb As Excel.Workbook = Engine.Excel.Application.ActiveWorkbook
+        Dim wb As MsExcel.Workbook = Engine.Excel.Application.ActiveWorkbook
         ' Screen updating is switched on just long enough for Excel to repaint behind the window,
         ' then off again while the work runs.
         Engine.Excel.Application.ScreenUpdating = True

@@ -13,15 +13,15 @@ Namespace ExcelToolbox.Modeling.Prepare
         Const FilenameSuffix = "_Prepared"
         Const MaxNumberOfCells = 100000
 
-        Private ReadOnly _activeWorkbook As Excel.Workbook
-        Private _originalWorkbookFileFormat As Excel.XlFileFormat
+        Private ReadOnly _activeWorkbook As MsExcel.Workbook
+        Private _originalWorkbookFileFormat As MsExcel.XlFileFormat
         Private _originalWorkbookPath As String
         Private _prepareWorkbookPath As String
         Private _isOriginalWorkbookSaved As Boolean
 
         Public Property PrepareWorkbookTempFullName As String
 
-        Public Sub New(activeWorkbook As Excel.Workbook,
+        Public Sub New(activeWorkbook As MsExcel.Workbook,
                        saved As Boolean)
 
             _activeWorkbook = activeWorkbook
@@ -185,7 +185,7 @@ Namespace ExcelToolbox.Modeling.Prepare
 
         Private Sub Open(
             workbookName As String,
-            Optional corruptLoad As Excel.XlCorruptLoad = Excel.XlCorruptLoad.xlNormalLoad,
+            Optional corruptLoad As MsExcel.XlCorruptLoad = MsExcel.XlCorruptLoad.xlNormalLoad,
             Optional prepareFailed As Boolean = False)
 
             ' UpdateLinks 0 reopens without updating links after a failure, 3 updates external and
@@ -193,7 +193,7 @@ Namespace ExcelToolbox.Modeling.Prepare
             ' rather than a new workbook based on it.
             Engine.Excel.Application.Workbooks.Open(filename:=workbookName,
                                                      updateLinks:=If(prepareFailed, 0, 3),
-                                                     editable:=_originalWorkbookFileFormat = Excel.XlFileFormat.xlOpenXMLTemplate OrElse _originalWorkbookFileFormat = Excel.XlFileFormat.xlOpenXMLTemplateMacroEnabled,
+                                                     editable:=_originalWorkbookFileFormat = MsExcel.XlFileFormat.xlOpenXMLTemplate OrElse _originalWorkbookFileFormat = MsExcel.XlFileFormat.xlOpenXMLTemplateMacroEnabled,
                                                      corruptLoad:=corruptLoad)
         End Sub
 

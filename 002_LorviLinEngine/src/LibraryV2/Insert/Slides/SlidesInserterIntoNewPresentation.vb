@@ -14,12 +14,12 @@ Namespace LibraryV2.Insert.Slides
         Implements IItemsInserter
 
         Private ReadOnly _cachedSlideDeck As ICache(Of IStoredSlideDeck)
-        Private ReadOnly _newPresentation As PowerPoint.Presentation
+        Private ReadOnly _newPresentation As MsPowerPoint.Presentation
         Private ReadOnly _subsectionMarkersRemover As ISubsectionMarkersRemover
         Private ReadOnly _userInsertItemExtraStat As Tracking.LorviLinActions
 
         Public Sub New(ByVal cachedSlideDeck As ICache(Of IStoredSlideDeck),
-                       ByVal newPresentation As PowerPoint.Presentation,
+                       ByVal newPresentation As MsPowerPoint.Presentation,
                        ByVal subsectionMarkersRemover As ISubsectionMarkersRemover,
                        Optional ByVal userInsertItemExtraStat As Tracking.LorviLinActions = 0)
             _cachedSlideDeck = cachedSlideDeck
@@ -48,7 +48,7 @@ Namespace LibraryV2.Insert.Slides
             ' Walk backwards because deleting a slide shifts the indexes of the slides after it.
             ' An empty deck item list deletes every slide.
             For i = _newPresentation.Slides.Count To 1 Step -1
-                Dim currentSlide As PowerPoint.Slide = _newPresentation.Slides(i)
+                Dim currentSlide As MsPowerPoint.Slide = _newPresentation.Slides(i)
                 If Not allSlideIds.Contains(currentSlide.SlideID) Then
                     currentSlide.Delete()
                 End If
@@ -70,27 +70,27 @@ Namespace LibraryV2.Insert.Slides
         End Sub
 
         Private Sub CleanMasters()
-            Dim usedMasters As New HashSet(Of PowerPoint.Master)
+            Dim usedMasters As New HashSet(Of MsPowerPoint.Master)
 
             ' Remove unused masters
-            For Each slide As PowerPoint.Slide In _newPresentation.SlideList
+            For Each slide As MsPowerPoint.Slide In _newPresentation.SlideList
                 usedMasters.Add(slide.Master)
             Next
             ' The TOC master is kept even when no remaining slide uses it.
-            Dim tocMaster As PowerPoint.Master = GetTocMaster()
+            Dim tocMaster As MsPowerPoint.Master = GetTocMaster()
             If tocMaster IsNot Nothing Then
                 usedMasters.Add(tocMaster)
             End If
 
-            For Each currentDesign As PowerPoint.Design In _newPresentation.DesignsList
+            For Each currentDesign As MsPowerPoint.Design In _newPresentation.DesignsList
                 If Not usedMasters.Contains(currentDesign.SlideMaster) Then
                     currentDesign.Delete()
                 End If
             Next
         End Sub
 
-        Private Function GetTocMaster() As PowerPoint.Master
-            Dim result As PowerPoint.Master = _newPresentation.TocMaster
+        Private Function GetTocMaster() As MsPowerPoint.Master
+            Dim result As MsPowerPoint.Master = _newPresentation.TocMaster
             If result Is Nothing Then
                 ' We did not find the TOC master. Maybe the TOC layout is missing because the TOC is too old
                 ' Enforce the latest version of the TOC by repairing the presentation first
@@ -113,7 +113,7 @@ Namespace LibraryV2.Insert.Slides
         End Sub
 
         Private Sub TagInsertedSlides()
-            Dim insertedSlides As PowerPoint.SlideRange = _newPresentation.Slides.Range()
+            Dim insertedSlides As MsPowerPoint.SlideRange = _newPresentation.Slides.Range()
             Dim slideTagger As New SlideTagger
             slideTagger.ManageTagsInInsertedSlides(insertedSlides, _cachedSlideDeck.StoredItem, _cachedSlideDeck.CachedStorageUnit.DistantPath.PathAsString)
         End Sub
@@ -137,7 +137,7 @@ Namespace LibraryV2.Insert.Slides
             _subsectionMarkersRemover.RemoveFromSlidesIfNeeded(_newPresentation.Slides.Range())
 
             ' Snapshot of the slides before linked slides are updated.
-            Dim allSourceSlides As List(Of PowerPoint.Slide) = _newPresentation.Slides.ToList
+            Dim allSourceSlides As List(Of MsPowerPoint.Slide) = _newPresentation.Slides.ToList
             Dim linkedSlidesUpdater As New LinkedSlideInserter(_newPresentation,
                                                                allSourceSlides,
                                                                _cachedSlideDeck.StoredItem.SubItems,
@@ -151,7 +151,7 @@ Namespace LibraryV2.Insert.Slides
             NinjectHelpers.NinjectKernel.Get(Of IInsertionsCounter).IncrementCounter(_cachedSlideDeck.StoredItem)
 
             ' Stats generation:
-            Dim allInsertedSlides As List(Of PowerPoint.Slide) = _newPresentation.Slides.ToList
+            Dim allInsertedSlides As List(Of MsPowerPoint.Slide) = _newPresentation.Slides.ToList
             ' Counts every slide present after the linked slide update, not only the original deck
             ' slides.
             Helpers.SlidesDynamicLibraryItemsHelper.SendStatsCountingDynamicLibraryItems(allInsertedSlides, Tracking.LorviLinActions.slidesAccess)

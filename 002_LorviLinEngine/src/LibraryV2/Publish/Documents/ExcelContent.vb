@@ -8,7 +8,7 @@ Namespace LibraryV2.Publish.Documents
     Friend Class ExcelContent
         Inherits PublishableContent
 
-        Public Shared Function AsTemplate(workbook As Excel.Workbook, file As System.IO.FileInfo) As ExcelContent
+        Public Shared Function AsTemplate(workbook As MsExcel.Workbook, file As System.IO.FileInfo) As ExcelContent
             Return New ExcelContent(workbook, file)
         End Function
 
@@ -19,7 +19,7 @@ Namespace LibraryV2.Publish.Documents
             Return New ExcelContent(".xlsx", file)
         End Function
 
-        Private Sub New(workbook As Excel.Workbook, file As System.IO.FileInfo)
+        Private Sub New(workbook As MsExcel.Workbook, file As System.IO.FileInfo)
             MyBase.New(System.IO.File.ReadAllBytes(file.FullName), GetTemplateExtension(workbook))
         End Sub
 
@@ -27,10 +27,10 @@ Namespace LibraryV2.Publish.Documents
             MyBase.New(System.IO.File.ReadAllBytes(file.FullName), extension)
         End Sub
 
-        Private Shared Function GetTemplateExtension(sourceWorkbook As Excel.Workbook) As String
+        Private Shared Function GetTemplateExtension(sourceWorkbook As MsExcel.Workbook) As String
             ' A macro-enabled workbook becomes .xltm so its macros survive as a template. Every
             ' other format becomes .xltx.
-            If sourceWorkbook.FileFormat = Excel.XlFileFormat.xlOpenXMLWorkbookMacroEnabled Then Return ".xltm"
+            If sourceWorkbook.FileFormat = MsExcel.XlFileFormat.xlOpenXMLWorkbookMacroEnabled Then Return ".xltm"
             Return ".xltx"
         End Function
 

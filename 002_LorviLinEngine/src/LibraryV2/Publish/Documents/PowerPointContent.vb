@@ -14,16 +14,16 @@ Namespace LibraryV2.Publish.Documents
             MyBase.New(System.IO.File.ReadAllBytes(existingStorageUnit.GetContentFile.FullName), ".pptx")
         End Sub
 
-        Public Sub New(presentation As PowerPoint.Presentation)
+        Public Sub New(presentation As MsPowerPoint.Presentation)
             MyBase.New(GetDocumentBytes(presentation), ".pptx")
         End Sub
 
-        Private Shared Function GetDocumentBytes(presentation As PowerPoint.Presentation) As Byte()
+        Private Shared Function GetDocumentBytes(presentation As MsPowerPoint.Presentation) As Byte()
             Using temporaryFile = New TemporaryFile("")
                 ' SaveCopyAs writes a copy and leaves the open presentation's path and saved state
                 ' unchanged.
                 presentation.SaveCopyAs(temporaryFile.Path,
-                                        PowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation,
+                                        MsPowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation,
                                         Microsoft.Office.Core.MsoTriState.msoTriStateMixed)
                 ' Read inside the Using block, while the temporary file still exists.
                 Return System.IO.File.ReadAllBytes(temporaryFile.Path)

@@ -15,7 +15,7 @@ Public Class SelectionManager
     ''' copies the sheets. Blocking throws ImpossibleActionMessageException; cancelling the warning
     ''' throws CancelActionException.
     ''' </summary>
-    Public Shared Function GetSheetsToPublishOrNothing() As Excel.Sheets
+    Public Shared Function GetSheetsToPublishOrNothing() As MsExcel.Sheets
         Dim sheets = GetSelectedSheets()
         ThrowIfFileNameContainsForbiddenCharacters(sheets)
         ThrowIfSomeSheetsAreProtected(sheets)
@@ -24,7 +24,7 @@ Public Class SelectionManager
         Return sheets
     End Function
 
-    Private Shared Sub ThrowIfFileNameContainsForbiddenCharacters(selectedSheets As Excel.Sheets)
+    Private Shared Sub ThrowIfFileNameContainsForbiddenCharacters(selectedSheets As MsExcel.Sheets)
         ' Only the active workbook's file name with extension is validated, not sheet names.
         Dim fileName = selectedSheets.Application.ActiveWorkbook.FullName.ToStructuredPath.FileOrFolderName 'Workbook name with extension
         Dim result = New FileSystemNameValidator().ValidateForExcelInvalidCharacters(fileName)
@@ -33,7 +33,7 @@ Public Class SelectionManager
         Throw New Exceptions.ImpossibleActionMessageException(result.BuildErrorMessage)
     End Sub
 
-    Private Shared Sub WarnIfExternalLinksWouldExist(selectedSheets As Excel.Sheets)
+    Private Shared Sub WarnIfExternalLinksWouldExist(selectedSheets As MsExcel.Sheets)
         Dim externalLinksFinder As New Linking.ExternalLinksFinder(selectedSheets)
 
         'Broken name can prevent to have an error (but should not, see bug #129387
@@ -48,21 +48,21 @@ Public Class SelectionManager
         If dialog = MsgBoxResult.Cancel Then Throw New Exceptions.CancelActionException
     End Sub
 
-    Private Shared Function GetSelectedSheets() As Excel.Sheets
-        Dim application As Excel.Application = Engine.Excel.Application
-        Dim window As Excel.Window = application.ActiveWindow
+    Private Shared Function GetSelectedSheets() As MsExcel.Sheets
+        Dim application As MsExcel.Application = Engine.Excel.Application
+        Dim window As MsExcel.Window = application.ActiveWindow
         GetSelectedSheets = window.SelectedSheets
     End Function
 
-    Private Shared Sub DeleteBrokenNames(sheets As Excel.Sheets)
-        Dim workbook As Excel.Workbook = sheets.ParentWorkbook
-        For Each objName As Excel.Name In workbook.SaferNamesForIteration
+    Private Shared Sub DeleteBrokenNames(sheets As MsExcel.Sheets)
+        Dim workbook As MsExcel.Workbook = sheets.ParentWorkbook
+        For Each objName As MsExcel.Name In workbook.SaferNamesForIteration
             If ToolsExcel.IsValidAfterSheetMoved(objName) Then Continue For
             objName.TryDelete()
         Next
     End Sub
 
-    Private Shared Sub ThrowIfSomeSheetsAreProtected(sheets As Excel.Sheets)
+    Private Shared Sub ThrowIfSomeSheetsAreProtected(sheets As MsExcel.Sheets)
         ' Protection is checked on both worksheets and chart sheets in the selection.
         Dim worksheets = sheets.WorksheetsAndCharts()
         If worksheets.Any(Function(sheet) sheet.IsProtected) Then
@@ -70,7 +70,7 @@ Public Class SelectionManager
         End If
     End Sub
 
-    Public Shared Sub ThrowIfTooManySheetsToPublish(sheets As Excel.Sheets)
+    Public Shared Sub ThrowIfTooManySheetsToPublish(sheets As MsExcel.Sheets)
         ' Limit is 200, so selecting 201 sheets blocks publishing; the message shows the limit.
         If sheets.Count > MaxSheetsToPublish Then
             'Some impacts (not sure), but may be a security issue: no risk of a crash, but may be a risk to lock Excel.

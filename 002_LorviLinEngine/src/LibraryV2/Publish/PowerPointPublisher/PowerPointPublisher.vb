@@ -5,7 +5,7 @@ Imports LorviLin.Engine.LibraryV2.Publish.Publisher
 
 Namespace LibraryV2.Publish.PowerPointPublisher
     Friend Class PowerPointPublisher : Inherits ApplicationSpecificPublisher
-        Public Const PresentationFormat As PowerPoint.PpSaveAsFileType = PowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation
+        Public Const PresentationFormat As MsPowerPoint.PpSaveAsFileType = MsPowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation
         Public Const ArchiveExtension As String = ".pptlib"
 
         Public Sub New(fileNameWithoutExtension As String, publishFolderPath As StructuredPath)
@@ -21,7 +21,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher
         ''' slideIndices are 1-based positions in the original deck. An empty list deletes every
         ''' slide, and repeated or out-of-range positions change nothing.
         ''' </summary>
-        Protected Shared Sub RemoveAllSlidesExcept(slideIndices As List(Of Integer), sourceCopy As PowerPoint.Presentation)
+        Protected Shared Sub RemoveAllSlidesExcept(slideIndices As List(Of Integer), sourceCopy As MsPowerPoint.Presentation)
             ' Each deletion shifts later slides down, so i walks original positions while idx
             ' points at that slide in the shrinking collection. With 5 slides keeping {2,4}, this
             ' deletes Slides(1), then Slides(2), then Slides(3).

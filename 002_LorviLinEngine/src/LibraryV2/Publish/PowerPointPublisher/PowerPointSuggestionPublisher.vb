@@ -36,8 +36,8 @@ Namespace LibraryV2.Publish.PowerPointPublisher
         Private Const DateFormatInFileName = "yyyy-M-dd--HH-mm-ss-fff"
         Private ReadOnly _toasterDisplayer As IToasterDisplayer
 
-        Private Sub New(fileNameWithoutExtension As String, presentation As PowerPoint.Presentation,
-                        range As PowerPoint.SlideRange, publishDirectoryPath As StructuredPath, storedItemId As String,
+        Private Sub New(fileNameWithoutExtension As String, presentation As MsPowerPoint.Presentation,
+                        range As MsPowerPoint.SlideRange, publishDirectoryPath As StructuredPath, storedItemId As String,
                         slideTagger As ISlideTagger, subsectionMarkersRemover As ISubsectionMarkersRemover,
                         message As String, toasterDisplayer As IToasterDisplayer)
             MyBase.New(fileNameWithoutExtension, presentation, range, publishDirectoryPath, slideTagger,
@@ -61,8 +61,8 @@ Namespace LibraryV2.Publish.PowerPointPublisher
                                                      slideTagger, subsectionMarkersRemover, message, toasterDisplayer)
         End Function
 
-        Protected Overrides Function GetExtractedSlideDecks(presentation As PowerPoint.Presentation,
-                                                            slideRange As PowerPoint.SlideRange) _
+        Protected Overrides Function GetExtractedSlideDecks(presentation As MsPowerPoint.Presentation,
+                                                            slideRange As MsPowerPoint.SlideRange) _
             As List(Of ExtractedSlideDeck)
             Dim extractedSlideDecks = MyBase.GetExtractedSlideDecks(presentation, slideRange)
             ' Only the first extracted deck is kept. The copy is grouped into one section
@@ -89,8 +89,8 @@ Namespace LibraryV2.Publish.PowerPointPublisher
             Return generatedStorageUnit
         End Function
 
-        Protected Overrides Async Function AddSectionsAndPublishAsync(slideRange As PowerPoint.SlideRange,
-                                                                      sourceCopy As PowerPoint.Presentation) As Task(Of IDistantStorageUnit)
+        Protected Overrides Async Function AddSectionsAndPublishAsync(slideRange As MsPowerPoint.SlideRange,
+                                                                      sourceCopy As MsPowerPoint.Presentation) As Task(Of IDistantStorageUnit)
             ' Grouping is done on the copy, so the user's presentation keeps its own sections.
             SectionsController.GroupAllSlidesInOneSection(sourceCopy)
             Return Await PublishSlideRangeAsync(sourceCopy, slideRange)

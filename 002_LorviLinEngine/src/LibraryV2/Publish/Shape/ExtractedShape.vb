@@ -8,11 +8,11 @@ Namespace LibraryV2.Publish.Shape
     ''' </summary>
     Friend Class ExtractedShape
         Implements Publish.Extraction.IExtractedItem(Of IPowerpointStoredShape)
-        Private ReadOnly _shape As PowerPoint.Shape
+        Private ReadOnly _shape As MsPowerPoint.Shape
 
         Public ReadOnly Property StoredItem As IPowerpointStoredShape
 
-        Public Sub New(shape As PowerPoint.Shape, storedShape As IPowerpointStoredShape)
+        Public Sub New(shape As MsPowerPoint.Shape, storedShape As IPowerpointStoredShape)
             _shape = shape
             StoredItem = storedShape
         End Sub

@@ -7,12 +7,12 @@ Namespace LibraryV2.Publish.Shape
     ''' Pairs a slide range with its stored deck and the tagger used on those slides.
     ''' </summary>
     Friend Class ExtractedSlideDeck
-        Private ReadOnly _slideRange As PowerPoint.SlideRange
+        Private ReadOnly _slideRange As MsPowerPoint.SlideRange
         Private ReadOnly _slideTagger As ISlideTagger
 
         Public ReadOnly Property StoredItem As IStoredSlideDeck
 
-        Public Sub New(slideRange As PowerPoint.SlideRange,
+        Public Sub New(slideRange As MsPowerPoint.SlideRange,
                        storedSlideDeck As IStoredSlideDeck,
                        slideTagger As ISlideTagger)
             _slideRange = slideRange

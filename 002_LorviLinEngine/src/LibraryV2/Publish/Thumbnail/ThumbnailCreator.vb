@@ -15,27 +15,27 @@ Namespace LibraryV2.Publish.Thumbnail
         ''' </summary>
         Private Const MAX_THUMBNAIL_WIDTH As Integer = 558
 
-        Public Function CreateThumbnail(shape As PowerPoint.Shape) As Byte() Implements IThumbnailCreator.CreateThumbnail
+        Public Function CreateThumbnail(shape As MsPowerPoint.Shape) As Byte() Implements IThumbnailCreator.CreateThumbnail
             Return ThumbnailAndScreenShotCreator.CreateThumbnail(shape, SizingMode.Bounded, MAX_THUMBNAIL_WIDTH)
         End Function
 
-        Public Function CreateThumbnails(slides As List(Of PowerPoint.Slide)) As List(Of Byte()) Implements IThumbnailCreator.CreateThumbnails
+        Public Function CreateThumbnails(slides As List(Of MsPowerPoint.Slide)) As List(Of Byte()) Implements IThumbnailCreator.CreateThumbnails
             Return ThumbnailAndScreenShotCreator.CreateThumbnailsAndFitToMaxWidth(slides, MAX_THUMBNAIL_WIDTH)
         End Function
 
-        Public Function CreateThumbnail(worksheet As Excel.Worksheet) As Byte() Implements IThumbnailCreator.CreateThumbnail
+        Public Function CreateThumbnail(worksheet As MsExcel.Worksheet) As Byte() Implements IThumbnailCreator.CreateThumbnail
             Return ThumbnailAndScreenShotCreator.CreateThumbnail(worksheet, MAX_THUMBNAIL_WIDTH)
         End Function
 
-        Public Function CreateThumbnail(chart As Excel.Chart) As Byte() Implements IThumbnailCreator.CreateThumbnail
+        Public Function CreateThumbnail(chart As MsExcel.Chart) As Byte() Implements IThumbnailCreator.CreateThumbnail
             Return ThumbnailAndScreenShotCreator.CreateThumbnail(chart, MAX_THUMBNAIL_WIDTH)
         End Function
 
-        Public Function CreateThumbnail(document As Word.Document) As Byte() Implements IThumbnailCreator.CreateThumbnail
+        Public Function CreateThumbnail(document As MsWord.Document) As Byte() Implements IThumbnailCreator.CreateThumbnail
             Return ThumbnailAndScreenShotCreator.CreateThumbnail(document, MAX_THUMBNAIL_WIDTH)
         End Function
 
-        Public Function CreateThumbnail(selection As Word.Selection) As Byte() Implements IThumbnailCreator.CreateThumbnail
+        Public Function CreateThumbnail(selection As MsWord.Selection) As Byte() Implements IThumbnailCreator.CreateThumbnail
             ' Only this overload passes a value besides the width cap.
             Return ThumbnailAndScreenShotCreator.CreateThumbnail(selection, MAX_THUMBNAIL_WIDTH, 33)
         End Function

@@ -8,7 +8,7 @@ Namespace Onboarding.Infra.EventSources
     Partial Public Class ExcelStartedEventSource
         Implements IEventSource
 
-        Private ReadOnly _application As Excel.Application
+        Private ReadOnly _application As MsExcel.Application
         Private ReadOnly _eventDispatcher As IEventDispatcher
         Private ReadOnly _threadDispatcher As IThreadDispatcher
         ''' <summary>
@@ -17,7 +17,7 @@ Namespace Onboarding.Infra.EventSources
         ''' </summary>
         Private ReadOnly _millisecondsDelay As TimeSpan
 
-        Public Sub New(application As Excel.Application, eventDispatcher As IEventDispatcher, threadDispatcher As IThreadDispatcher, millisecondsDelay As TimeSpan)
+        Public Sub New(application As MsExcel.Application, eventDispatcher As IEventDispatcher, threadDispatcher As IThreadDispatcher, millisecondsDelay As TimeSpan)
             _application = application
             _eventDispatcher = eventDispatcher
             _threadDispatcher = threadDispatcher
@@ -27,14 +27,14 @@ Namespace Onboarding.Infra.EventSources
         ''' <summary>
         ''' This does not detach handlers, so each new workbook starts its own delayed dispatch.
         ''' </summary>
-        Private Sub OnNewWorkbookOpenDispatchEvent(wb As Excel.Workbook)
+        Private Sub OnNewWorkbookOpenDispatchEvent(wb As MsExcel.Workbook)
             Me.DispatchDelayedEventAsync().FireAndForget()
         End Sub
 
         ''' <summary>
         ''' A workbook is already present, so this dispatches at once and detaches.
         ''' </summary>
-        Private Sub OnWorkbookPresentDispatchEvent(workbook As Excel.Workbook)
+        Private Sub OnWorkbookPresentDispatchEvent(workbook As MsExcel.Workbook)
             Me.DispatchEvent()
             Me.RemoveHandlers()
         End Sub

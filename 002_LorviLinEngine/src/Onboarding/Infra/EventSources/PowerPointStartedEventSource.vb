@@ -7,10 +7,10 @@ Namespace Onboarding.Infra.EventSources
     Partial Public Class PowerPointStartedEventSource
         Implements IEventSource
 
-        Private ReadOnly _application As PowerPoint.Application
+        Private ReadOnly _application As MsPowerPoint.Application
         Private ReadOnly _eventDispatcher As IEventDispatcher
 
-        Public Sub New(application As PowerPoint.Application, eventDispatcher As IEventDispatcher)
+        Public Sub New(application As MsPowerPoint.Application, eventDispatcher As IEventDispatcher)
             ' Null is rejected here, so it fails at construction rather than later through the
             ' interop object.
             If (application Is Nothing) Then Throw New ArgumentNullException(NameOf(application))
@@ -23,7 +23,7 @@ Namespace Onboarding.Infra.EventSources
         ''' Dispatches and then detaches, so later presentations do not raise PowerPointStarted
         ''' again. The presentation argument is unused.
         ''' </summary>
-        Private Sub DispatchEvent(presentation As PowerPoint.Presentation)
+        Private Sub DispatchEvent(presentation As MsPowerPoint.Presentation)
             _eventDispatcher.Dispatch(New PowerPointStarted())
             Me.RemoveHandlers()
         End Sub

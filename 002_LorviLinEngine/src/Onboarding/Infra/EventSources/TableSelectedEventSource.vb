@@ -14,10 +14,10 @@ Namespace Onboarding.Infra.EventSources
     Public Class TableSelectedEventSource
         Implements IEventSource
 
-        Private ReadOnly _application As PowerPoint.Application
+        Private ReadOnly _application As MsPowerPoint.Application
         Private ReadOnly _eventDispatcher As IEventDispatcher
 
-        Public Sub New(application As PowerPoint.Application, eventDispatcher As IEventDispatcher)
+        Public Sub New(application As MsPowerPoint.Application, eventDispatcher As IEventDispatcher)
             If (application Is Nothing) Then Throw New ArgumentNullException(NameOf(application))
 
             _application = application

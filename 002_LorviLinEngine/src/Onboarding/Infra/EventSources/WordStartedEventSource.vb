@@ -8,10 +8,10 @@ Namespace Onboarding.Infra.EventSources
     Partial Public Class WordStartedEventSource
         Implements IEventSource
 
-        Private ReadOnly _application As Word.Application
+        Private ReadOnly _application As MsWord.Application
         Private ReadOnly _eventDispatcher As IEventDispatcher
 
-        Public Sub New(application As Word.Application, eventDispatcher As IEventDispatcher)
+        Public Sub New(application As MsWord.Application, eventDispatcher As IEventDispatcher)
             If (application Is Nothing) Then Throw New ArgumentNullException(NameOf(application))
             _application = application
             _eventDispatcher = eventDispatcher

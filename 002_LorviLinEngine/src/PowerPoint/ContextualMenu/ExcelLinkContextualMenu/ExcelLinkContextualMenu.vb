@@ -18,13 +18,13 @@ Namespace PowerPoint.ContextualMenu.ExcelLinkContextualMenu
 Public Class ExcelLinkContextualMenu
     Implements IContextualMenu
 
-    Private ReadOnly _application As PowerPoint.Application
-    Private ReadOnly _selection As PowerPoint.Selection
+    Private ReadOnly _application As MsPowerPoint.Application
+    Private ReadOnly _selection As MsPowerPoint.Selection
     Private ReadOnly _excelLinkContextualMenuWindow As ExcelLinkContextualMenuWindow
     Private ReadOnly _eventDispatcher As IEventDispatcher
 
-    Public Sub New(application As PowerPoint.Application,
-                   selection As PowerPoint.Selection,
+    Public Sub New(application As MsPowerPoint.Application,
+                   selection As MsPowerPoint.Selection,
                    excelLinkContextualMenuWindow As ExcelLinkContextualMenuWindow,
                    eventDispatcher As IEventDispatcher)
         _application = application
@@ -48,7 +48,7 @@ Public Class ExcelLinkContextualMenu
     End Sub
 
     Private Sub SetWindowPosition(menuWindow As ExcelLinkContextualMenuWindow,
-                                  shape As PowerPoint.Shape)
+                                  shape As MsPowerPoint.Shape)
         Dim coordinates As Point = GetCoordinatesToSetPosition(menuWindow, shape)
 
         menuWindow.Left = coordinates.X
@@ -56,10 +56,10 @@ Public Class ExcelLinkContextualMenu
     End Sub
 
     Private Function GetCoordinatesToSetPosition(menuWindow As ExcelLinkContextualMenuWindow,
-                                                 shape As PowerPoint.Shape) As Point
+                                                 shape As MsPowerPoint.Shape) As Point
         Dim validator = New SelectionValidator(_selection)
         Dim element As FrameworkElement = CType(menuWindow.Content, FrameworkElement)
-        Dim activeWindow As PowerPoint.DocumentWindow = _application.TryGetActiveWindow()
+        Dim activeWindow As MsPowerPoint.DocumentWindow = _application.TryGetActiveWindow()
         Dim isCursorInTextBox As Boolean = validator.IsCursorInTextBox()
 
         ' The table test must come first, because a cursor inside a table cell also counts as a
@@ -77,8 +77,8 @@ Public Class ExcelLinkContextualMenu
     End Function
 
     Private Shared Function GetPointWhenWhenEditingTableCell(element As FrameworkElement,
-                                                             shape As PowerPoint.Shape,
-                                                             activeWindow As PowerPoint.DocumentWindow) _
+                                                             shape As MsPowerPoint.Shape,
+                                                             activeWindow As MsPowerPoint.DocumentWindow) _
         As Point
         ' The selected cell's own shape replaces the table shape, so the bounds below are those of
         ' the edited cell.
@@ -91,14 +91,14 @@ Public Class ExcelLinkContextualMenu
     End Function
 
     Private Shared Function GetPointWhenEditingTextRange(element As FrameworkElement,
-                                                         shape As PowerPoint.Shape,
+                                                         shape As MsPowerPoint.Shape,
                                                          indexTextRange As Integer,
-                                                         activeWindow As PowerPoint.DocumentWindow) As Point
-        Dim textRange As PowerPoint.TextRange = shape.TextFrame.TextRange
+                                                         activeWindow As MsPowerPoint.DocumentWindow) As Point
+        Dim textRange As MsPowerPoint.TextRange = shape.TextFrame.TextRange
         ' PowerPoint character indexes are 1-based, so this takes the single character just before
         ' the selection end, which is the last pasted character. An end index of 1 or less gives
         ' no real character to anchor to.
-        Dim textRangeCharacter As PowerPoint.TextRange = textRange.Characters(indexTextRange - 1, 1)
+        Dim textRangeCharacter As MsPowerPoint.TextRange = textRange.Characters(indexTextRange - 1, 1)
 
         Dim pointOriginPowerpoint = New Point(textRangeCharacter.BoundLeft + textRangeCharacter.BoundWidth,
                                               textRangeCharacter.BoundTop - element.ActualHeight)
@@ -107,8 +107,8 @@ Public Class ExcelLinkContextualMenu
     End Function
 
     Private Shared Function GetPointWhenPastingShape(element As FrameworkElement,
-                                                     shape As PowerPoint.Shape,
-                                                     activeWindow As PowerPoint.DocumentWindow) As Point
+                                                     shape As MsPowerPoint.Shape,
+                                                     activeWindow As MsPowerPoint.DocumentWindow) As Point
         ' Anchors to the shape's top-right corner. The offsets are applied after conversion, so
         ' they are in WPF pixels: the pop-up's bottom-right ends up 7 pixels above that corner.
         Dim pointOriginPowerpoint = New Point(shape.Right(), shape.Top)

@@ -27,7 +27,7 @@ Namespace PowerPoint.ContextualMenu.ExcelLinkContextualMenu
 Public Class ExcelLinkContextualMenuFactory
     Implements IContextualMenuFactory
 
-    Private ReadOnly _application As PowerPoint.Application
+    Private ReadOnly _application As MsPowerPoint.Application
     Private WithEvents _userPasteEventBearer As IUserPasteEventBearer
     Private ReadOnly _excelClipboardReader As IExcelClipboardReader
     Private ReadOnly _notifyClipboardChanged As INotifyClipboardChanged
@@ -35,7 +35,7 @@ Public Class ExcelLinkContextualMenuFactory
     Private ReadOnly _userPromptService As IUserPromptService
     Private ReadOnly _selectionContextBeforePasteStorer As SelectionContextBeforePasteStorer
 
-    Public Sub New(application As PowerPoint.Application,
+    Public Sub New(application As MsPowerPoint.Application,
                    excelClipboardReader As IExcelClipboardReader,
                    selectionContextBeforePasteStorer As SelectionContextBeforePasteStorer,
                    userPasteEventBearer As IUserPasteEventBearer,
@@ -55,11 +55,11 @@ Public Class ExcelLinkContextualMenuFactory
     ''' Stores the context before PowerPoint applies the paste. Create and the link command need it,
     ''' and no menu can be made without it.
     ''' </summary>
-    Private Sub OnBeforePaste(selection As PowerPoint.Selection) Handles _userPasteEventBearer.BeforePasteEvent
+    Private Sub OnBeforePaste(selection As MsPowerPoint.Selection) Handles _userPasteEventBearer.BeforePasteEvent
         _selectionContextBeforePasteStorer.Store(selection)
     End Sub
 
-    Public Function CanCreateContextualMenu(selection As PowerPoint.Selection) As Boolean _
+    Public Function CanCreateContextualMenu(selection As MsPowerPoint.Selection) As Boolean _
         Implements IContextualMenuFactory.CanCreateContextualMenu
         Dim isSlideView As Boolean = selection.Application.ActiveWindow.ActualViewType().IsNormalOrSlideViewType()
         ' Requires a stored pre-paste context and exactly one selected shape. Both Single() calls
@@ -69,7 +69,7 @@ Public Class ExcelLinkContextualMenuFactory
                selection.SaferShapes().Count = 1
     End Function
 
-    Public Function Create(selection As PowerPoint.Selection) As IContextualMenu _
+    Public Function Create(selection As MsPowerPoint.Selection) As IContextualMenu _
         Implements IContextualMenuFactory.Create
         Dim excelContextualMenuViewModel As ExcelLinkContextualMenuViewModel = GetExcelContextualMenuViewModel(selection)
         Dim menuWindow = New ExcelLinkContextualMenuWindow(excelContextualMenuViewModel)
@@ -77,9 +77,9 @@ Public Class ExcelLinkContextualMenuFactory
         Return New ExcelLinkContextualMenu(_application, selection, menuWindow, _eventDispatcher)
     End Function
 
-    Private Function GetExcelContextualMenuViewModel(selection As PowerPoint.Selection) _
+    Private Function GetExcelContextualMenuViewModel(selection As MsPowerPoint.Selection) _
         As ExcelLinkContextualMenuViewModel
-        Dim targetShape As PowerPoint.Shape = selection.SaferShapes().Single()
+        Dim targetShape As MsPowerPoint.Shape = selection.SaferShapes().Single()
         ' Text cursor index after the paste. It forms the after-paste context used to undo the
         ' paste.
         Dim indexTextRange As Integer = selection.TryGetIndex()
@@ -101,11 +101,11 @@ Public Class ExcelLinkContextualMenuFactory
     End Function
 
     Private Sub LinkShapeToClipboardContent(contextAfterPaste As SelectionContextAfterPaste,
-                                            selection As PowerPoint.Selection)
+                                            selection As MsPowerPoint.Selection)
         Try
             ' The clipboard is read at the time the command runs, not when the menu was created.
             Dim excelImportableElement As IImportableExcelElement = _excelClipboardReader.GetExcelImportableElement()
-            Dim destinationShape As PowerPoint.Shape = _selectionContextBeforePasteStorer.SelectionContextBeforePaste.DestinationShape
+            Dim destinationShape As MsPowerPoint.Shape = _selectionContextBeforePasteStorer.SelectionContextBeforePaste.DestinationShape
             Dim selectionWrapper = New PptSelectionWrapper(_application.GetActiveSlide(),
                                                            destinationShape,
                                                            _selectionContextBeforePasteStorer.SelectionContextBeforePaste.DestinationShapeSnapshot,

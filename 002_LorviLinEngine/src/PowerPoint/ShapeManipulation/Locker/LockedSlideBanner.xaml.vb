@@ -80,7 +80,7 @@ Namespace PowerPoint.ShapeManipulation.Locker
             If pres.IsWindowless() Then Return
 
             Dim viewModel As LockedSlideBannerViewModel = New LockedSlideBannerViewModel()
-            Dim slideChangedEventSource As SlideChangedEventSource = New SlideChangedEventSource(pres, PowerPoint.Application)
+            Dim slideChangedEventSource As SlideChangedEventSource = New SlideChangedEventSource(pres, MsPowerPoint.Application)
             Dim presentationViewTypeWatcher As IPresentationViewTypeWatcher = NinjectKernel.[Get](Of IPresentationViewTypeWatcher)()
             Dim x As LockedSlideBanner = New LockedSlideBanner(viewModel, slideChangedEventSource, pres, presentationViewTypeWatcher)
         End Sub

@@ -22,7 +22,7 @@ Public Class ColorFreezer
     Public ReadOnly Property OperationName As String = Language.Messages.PowerPoint.SlideConverter.SlideConverterWaitWindow.ConvertingColorsFonts Implements IMigrationOperation.OperationName
 
 
-    Public Function ExecuteAsync(slideRange As POWERPOINT.SlideRange) As Task(Of POWERPOINT.SlideRange) Implements IMigrationOperation.ExecuteAsync
+    Public Function ExecuteAsync(slideRange As MsPOWERPOINT.SlideRange) As Task(Of MsPOWERPOINT.SlideRange) Implements IMigrationOperation.ExecuteAsync
         _slidesColorReplacer.Replace(slideRange.ToList(), New FreezeColor())
         Return Task.FromResult(slideRange)
     End Function
@@ -30,19 +30,19 @@ Public Class ColorFreezer
     Public Class FreezeColor
         Implements IColorReplacementAction
 
-        Public Sub ReplaceInFill(fillFormat As POWERPOINT.FillFormat) Implements IColorReplacementAction.ReplaceInFill
+        Public Sub ReplaceInFill(fillFormat As MsPOWERPOINT.FillFormat) Implements IColorReplacementAction.ReplaceInFill
             ' Both colours are frozen, because a pattern or gradient fill can use the back colour
             ' as well.
             ReplaceColor(fillFormat.BackColor)
             ReplaceColor(fillFormat.ForeColor)
         End Sub
 
-        Public Sub ReplaceInOutline(line As POWERPOINT.LineFormat) Implements IColorReplacementAction.ReplaceInOutline
+        Public Sub ReplaceInOutline(line As MsPOWERPOINT.LineFormat) Implements IColorReplacementAction.ReplaceInOutline
             ReplaceColor(line.BackColor)
             ReplaceColor(line.ForeColor)
         End Sub
 
-        Public Sub ReplaceInFont(font As POWERPOINT.Font) Implements IColorReplacementAction.ReplaceInFont
+        Public Sub ReplaceInFont(font As MsPOWERPOINT.Font) Implements IColorReplacementAction.ReplaceInFont
             ReplaceColor(font.Color)
         End Sub
 
@@ -55,7 +55,7 @@ Public Class ColorFreezer
             format.RGB = currentColor
         End Sub
 
-        Private Sub ReplaceColor(format As POWERPOINT.ColorFormat)
+        Private Sub ReplaceColor(format As MsPOWERPOINT.ColorFormat)
             ' Only scheme colours are changed. RGB and other colour types are left as they are.
             If format.Type <> Core.MsoColorType.msoColorTypeScheme Then Return
             format.RGB = format.RGB

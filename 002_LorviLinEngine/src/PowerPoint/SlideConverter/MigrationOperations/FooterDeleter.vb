@@ -14,9 +14,9 @@ Public Class FooterDeleter
 
     Public ReadOnly Property OperationName As String = Language.Messages.PowerPoint.SlideConverter.SlideConverterWaitWindow.AdjustingSlidesNewLayouts Implements IMigrationOperation.OperationName
 
-    Public Function ExecuteAsync(slideRange As POWERPOINT.SlideRange) As Task(Of POWERPOINT.SlideRange) Implements IMigrationOperation.ExecuteAsync
+    Public Function ExecuteAsync(slideRange As MsPOWERPOINT.SlideRange) As Task(Of MsPOWERPOINT.SlideRange) Implements IMigrationOperation.ExecuteAsync
         Log.Info("Slide Migration Operations : Executing FooterDeleter")
-        For Each slide As POWERPOINT.Slide In slideRange.ToList()
+        For Each slide As MsPOWERPOINT.Slide In slideRange.ToList()
             With slide.HeadersFooters
                 ' Applies only to the slide's own settings, not to the layout or master.
                 .Clear()

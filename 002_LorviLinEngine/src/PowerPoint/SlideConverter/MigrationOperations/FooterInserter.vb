@@ -16,9 +16,9 @@ Public Class FooterInserter
 
     Public ReadOnly Property OperationName As String = Language.Messages.PowerPoint.SlideConverter.SlideConverterWaitWindow.AdjustingSlidesNewLayouts Implements IMigrationOperation.OperationName
 
-    Public Function ExecuteAsync(slideRange As POWERPOINT.SlideRange) As Task(Of POWERPOINT.SlideRange) Implements IMigrationOperation.ExecuteAsync
+    Public Function ExecuteAsync(slideRange As MsPOWERPOINT.SlideRange) As Task(Of MsPOWERPOINT.SlideRange) Implements IMigrationOperation.ExecuteAsync
         Log.Info("Slide Migration Operations : Executing FooterInserter")
-        For Each slide As POWERPOINT.Slide In slideRange.ToList()
+        For Each slide As MsPOWERPOINT.Slide In slideRange.ToList()
             With slide.HeadersFooters
                 With .Footer
                     .Visible = Core.MsoTriState.msoTrue
@@ -34,7 +34,7 @@ Public Class FooterInserter
 
         ' Assumes the range's Parent is a Presentation. DirectCast throws InvalidCastException if
         ' it is not.
-        Dim presentation = DirectCast(slideRange.Parent, POWERPOINT.Presentation)
+        Dim presentation = DirectCast(slideRange.Parent, MsPOWERPOINT.Presentation)
         Dim hasTocDesign = SlideCopier.HasTocDesign(presentation)
 
         ' Update footer

@@ -20,7 +20,7 @@ Public Class ParagraphStylesConversion
     ''' bulletLevel is the zero-based rank of the paragraph's indent among the distinct indents of
     ''' its own shape, not the raw IndentLevel.
     ''' </summary>
-    Public Delegate Function GetAppropriateStyleForBulletLevel(bulletLevel As Integer, layout As POWERPOINT.CustomLayout, master As POWERPOINT.Master) As ParagraphStyles.ParagraphStyle
+    Public Delegate Function GetAppropriateStyleForBulletLevel(bulletLevel As Integer, layout As MsPOWERPOINT.CustomLayout, master As MsPOWERPOINT.Master) As ParagraphStyles.ParagraphStyle
 
     Private ReadOnly _paragraphStyleApplier As IParagraphStyleApplier
     Private ReadOnly _getAppropriateStyleForBulletLevel As GetAppropriateStyleForBulletLevel
@@ -41,7 +41,7 @@ Public Class ParagraphStylesConversion
         _titlePlaceholderStyleApplier = titlePlaceholderStyleApplier
     End Sub
 
-    Public Function ExecuteAsync(slideRange As POWERPOINT.SlideRange) As Task(Of POWERPOINT.SlideRange) Implements IMigrationOperation.ExecuteAsync
+    Public Function ExecuteAsync(slideRange As MsPOWERPOINT.SlideRange) As Task(Of MsPOWERPOINT.SlideRange) Implements IMigrationOperation.ExecuteAsync
         ' The first slide's master is used for every slide. COM indexes start at 1, so an empty
         ' range fails here.
         Dim master = slideRange(1).Master
@@ -66,11 +66,11 @@ Public Class ParagraphStylesConversion
         Return Task.FromResult(slideRange)
     End Function
 
-    Private Sub ComputeMatchingsFromSlides(slideRange As POWERPOINT.SlideRange, master As POWERPOINT.Master)
+    Private Sub ComputeMatchingsFromSlides(slideRange As MsPOWERPOINT.SlideRange, master As MsPOWERPOINT.Master)
         slideRange.ToList().ForEach(Sub(slide) ComputeMatchings(slide, master))
     End Sub
 
-    Private Sub ComputeMatchings(slide As POWERPOINT.Slide, master As POWERPOINT.Master)
+    Private Sub ComputeMatchings(slide As MsPOWERPOINT.Slide, master As MsPOWERPOINT.Master)
         Dim newLayout = slide.CustomLayout
         ' TOC shapes keep their own formatting and are never matched.
         slide.ShapeList() _
@@ -78,8 +78,8 @@ Public Class ParagraphStylesConversion
              .ForEach(Sub(shape) ComputeMatchingsFromAmbiguousShape(shape, newLayout, master))
     End Sub
 
-    Private Sub ComputeMatchingsFromAmbiguousShape(shape As POWERPOINT.Shape, layout As POWERPOINT.CustomLayout,
-                                                   master As POWERPOINT.Master)
+    Private Sub ComputeMatchingsFromAmbiguousShape(shape As MsPOWERPOINT.Shape, layout As MsPOWERPOINT.CustomLayout,
+                                                   master As MsPOWERPOINT.Master)
         ' Groups recurse through ComputeMatchingsFromAmbiguousShape, so nested groups are covered.
         ' Table cells go straight to shape handling.
         If shape.IsGroupShape() Then
@@ -91,18 +91,18 @@ Public Class ParagraphStylesConversion
         End If
     End Sub
 
-    Private Sub ComputeMatchingsFromGroup(groupShapes As POWERPOINT.GroupShapes, layout As POWERPOINT.CustomLayout,
-                                          master As POWERPOINT.Master)
+    Private Sub ComputeMatchingsFromGroup(groupShapes As MsPOWERPOINT.GroupShapes, layout As MsPOWERPOINT.CustomLayout,
+                                          master As MsPOWERPOINT.Master)
         groupShapes.ToList().ForEach(Sub(subshape) ComputeMatchingsFromAmbiguousShape(subshape, layout, master))
     End Sub
 
-    Private Sub ComputeMatchingsFromTable(table As POWERPOINT.Table, layout As POWERPOINT.CustomLayout,
-                                          master As POWERPOINT.Master)
+    Private Sub ComputeMatchingsFromTable(table As MsPOWERPOINT.Table, layout As MsPOWERPOINT.CustomLayout,
+                                          master As MsPOWERPOINT.Master)
         table.GetCells().ForEach(Sub(cell) ComputeMatchingsFromShape(cell.Shape, layout, master))
     End Sub
 
-    Private Sub ComputeMatchingsFromShape(shape As POWERPOINT.Shape, layout As POWERPOINT.CustomLayout,
-                                          master As POWERPOINT.Master)
+    Private Sub ComputeMatchingsFromShape(shape As MsPOWERPOINT.Shape, layout As MsPOWERPOINT.CustomLayout,
+                                          master As MsPOWERPOINT.Master)
         ' Titles are kept apart from the bullet-level matching. A title with no text is skipped.
         If shape.IsTitlePlaceholder Then
             Dim textRange = shape.GetNonEmptyTextRangeOrNothing()
@@ -114,7 +114,7 @@ Public Class ParagraphStylesConversion
         Dim textRange2 = shape.GetNonEmptyTextRangeOrNothing()
         If textRange2 Is Nothing Then Return
 
-        Dim listOfParagraphs As List(Of POWERPOINT.TextRange) = textRange2.ParagraphList()
+        Dim listOfParagraphs As List(Of MsPOWERPOINT.TextRange) = textRange2.ParagraphList()
         ' Example: indents 1, 3, 3, 5 give [1, 3, 5], so a paragraph at indent 3 gets bulletLevel
         ' 1. Non-bulleted paragraphs count toward this list too.
         Dim listOfSlideIndentLevel = listOfParagraphs.Select(Function(p) p.IndentLevel) _
@@ -137,10 +137,10 @@ Public Class ParagraphStylesConversion
 
     Private Class Matching
 
-        Public ReadOnly Paragraph As POWERPOINT.TextRange
+        Public ReadOnly Paragraph As MsPOWERPOINT.TextRange
         Public ReadOnly Style As ParagraphStyles.ParagraphStyle
 
-        Public Sub New(paragraph As POWERPOINT.TextRange, style As ParagraphStyles.ParagraphStyle)
+        Public Sub New(paragraph As MsPOWERPOINT.TextRange, style As ParagraphStyles.ParagraphStyle)
             Me.Paragraph = paragraph
             Me.Style = style
         End Sub
@@ -148,7 +148,7 @@ Public Class ParagraphStylesConversion
     End Class
 
     Private Class Matchings
-        Public Property TitlePlaceholders As New List(Of POWERPOINT.TextRange)
+        Public Property TitlePlaceholders As New List(Of MsPOWERPOINT.TextRange)
         Public Property Paragraphs As New List(Of Matching)
     End Class
 End Class

@@ -11,11 +11,11 @@ Namespace PowerPoint.SlideConverter.Tools
 Public Class PresentationFontsWrapper
 
     Private ReadOnly _originalFonts As New List(Of String)
-    Private ReadOnly _presentation As PowerPoint.Presentation
+    Private ReadOnly _presentation As MsPowerPoint.Presentation
 
 #Region "CTOR"
 
-    Sub New(pres As PowerPoint.Presentation)
+    Sub New(pres As MsPowerPoint.Presentation)
         _presentation = pres
         _originalFonts = GetFontsNames()
     End Sub
@@ -33,7 +33,7 @@ Public Class PresentationFontsWrapper
     Private Function GetFontsNames() As List(Of String)
         Dim fontsNames As New List(Of String)
 
-        Dim fonts As PowerPoint.Fonts = GetFontsSafely()
+        Dim fonts As MsPowerPoint.Fonts = GetFontsSafely()
 
         Dim rpcOriginalFonts As RpcRetryWrapper = New RpcRetryWrapper()
 
@@ -43,7 +43,7 @@ Public Class PresentationFontsWrapper
         For counter As Integer = 1 To fontCountInPres
             ' The lambda captures this per-iteration copy, so each retry reads the same index.
             Dim safeFontCount As Integer = counter 'solves a weird bug in the loop
-            Dim font As PowerPoint.Font = rpcOriginalFonts.RetryFunction(Of PowerPoint.Font)(Function() fonts(safeFontCount), True)
+            Dim font As MsPowerPoint.Font = rpcOriginalFonts.RetryFunction(Of MsPowerPoint.Font)(Function() fonts(safeFontCount), True)
             Dim foundFontName As String = font.Name
             fontsNames.Add(foundFontName)
         Next
@@ -54,14 +54,14 @@ Public Class PresentationFontsWrapper
     ''' With zero slides, a temporary slide is added at position 1 on the first layout and deleted
     ''' once Fonts is obtained. Throws when the presentation has no layouts.
     ''' </summary>
-    Private Function GetFontsSafely() As PowerPoint.Fonts
-        Dim slides As PowerPoint.Slides = _presentation.Slides
-        Dim tempSlide As PowerPoint.Slide = Nothing
+    Private Function GetFontsSafely() As MsPowerPoint.Fonts
+        Dim slides As MsPowerPoint.Slides = _presentation.Slides
+        Dim tempSlide As MsPowerPoint.Slide = Nothing
         If slides.Count = 0 Then
             tempSlide = slides.AddSlide(1, _presentation.LayoutsList(False)(0))
         End If
 
-        Dim fonts As PowerPoint.Fonts = _presentation.Fonts
+        Dim fonts As MsPowerPoint.Fonts = _presentation.Fonts
 
         If tempSlide IsNot Nothing Then tempSlide.Delete()
         Return fonts
@@ -84,7 +84,7 @@ Public Class PresentationFontsWrapper
             Return
         End If
 
-        Dim fontsCollection As PowerPoint.Fonts = _presentation.Fonts
+        Dim fontsCollection As MsPowerPoint.Fonts = _presentation.Fonts
 
         For Each fontName As String In addedFonts
             ' Each replacement is isolated, so one failure does not stop the rest.

@@ -10,7 +10,7 @@ Public Class ReferenceFontNameFinder
 
 #Region "Public Methods"
 
-    Public Shared Function TryGetThemeDefaultFontNameFrom(design As PowerPoint.Design) As String
+    Public Shared Function TryGetThemeDefaultFontNameFrom(design As MsPowerPoint.Design) As String
 
         Return design.GetMajorAndMinorFontNames().Item2
 
@@ -80,14 +80,14 @@ Public Class ReferenceFontNameFinder
     ''' </summary>
     ''' <param name="design"></param>
     ''' <returns>The first char font name of the first shape of the slide</returns>
-    Private Shared Function TryGetFirstPlaceholderFontNameFrom(design As PowerPoint.Design) As String
+    Private Shared Function TryGetFirstPlaceholderFontNameFrom(design As MsPowerPoint.Design) As String
         Return TryGetFirstPlaceholderFontNameFrom(design.SlideMaster.Shapes)
     End Function
 
-    Private Shared Function TryGetFirstPlaceholderFontNameFrom(shapes As PowerPoint.Shapes) As String
+    Private Shared Function TryGetFirstPlaceholderFontNameFrom(shapes As MsPowerPoint.Shapes) As String
         Try
             ' With more than one placeholder, the element at index 1 is used instead of the first.
-            Dim firstShape As PowerPoint.Shape = shapes.PlaceholderList().FirstOrDefault()
+            Dim firstShape As MsPowerPoint.Shape = shapes.PlaceholderList().FirstOrDefault()
             If shapes.PlaceholderList().Count > 1 Then
                 firstShape = shapes.PlaceholderList()(1)
             End If

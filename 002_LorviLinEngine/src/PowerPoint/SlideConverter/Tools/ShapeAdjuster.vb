@@ -14,8 +14,8 @@ Namespace PowerPoint.SlideConverter.Tools
 
         Public Const SquareAndCircleTolerance As Double = 0.02
         Private Const FontSizeTolerance As Double = 0.5
-        Private _destSlide As PowerPoint.Slide
-        Private _sourceSlide As PowerPoint.Slide
+        Private _destSlide As MsPowerPoint.Slide
+        Private _sourceSlide As MsPowerPoint.Slide
         Private _mapper As IShapesMapper
         Private _sourceMasterWidth As Single
         Private _sourceMasterHeight As Single
@@ -26,7 +26,7 @@ Namespace PowerPoint.SlideConverter.Tools
         Private _heightRatio As Single
         Private _pageSetupChangesBetweenPresentations As Boolean
 
-        Friend Sub AdjustShapes(sourceSlide As PowerPoint.Slide, destSlide As PowerPoint.Slide)
+        Friend Sub AdjustShapes(sourceSlide As MsPowerPoint.Slide, destSlide As MsPowerPoint.Slide)
             _sourceSlide = sourceSlide
             _destSlide = destSlide
             _mapper = New ShapesMapper(destSlide.Shapes.ToList)
@@ -63,8 +63,8 @@ Namespace PowerPoint.SlideConverter.Tools
             AdjustShapeInList(sorter.GetSourceShapesOfType(ShapeType.FakePlaceholder), True)
         End Sub
 
-        Private Sub AdjustShapeInList(sourceShapeList As IList(Of PowerPoint.Shape), adjustSizeAndPostion As Boolean)
-            For Each sourceShape As PowerPoint.Shape In sourceShapeList
+        Private Sub AdjustShapeInList(sourceShapeList As IList(Of MsPowerPoint.Shape), adjustSizeAndPostion As Boolean)
+            For Each sourceShape As MsPowerPoint.Shape In sourceShapeList
                 Dim mappedDest = _mapper.GetCorrespondingShape(sourceShape)
                 If mappedDest Is Nothing Then
                     ' A source shape with no pasted counterpart is logged and skipped, and the
@@ -81,7 +81,7 @@ Namespace PowerPoint.SlideConverter.Tools
             Next
         End Sub
 
-        Private Sub AdjustFontSizeAndAlignment(shapeBeforePaste As PowerPoint.Shape, shapeAfterPaste As PowerPoint.Shape)
+        Private Sub AdjustFontSizeAndAlignment(shapeBeforePaste As MsPowerPoint.Shape, shapeAfterPaste As MsPowerPoint.Shape)
             ' Group handling applies only when both shapes are groups. Otherwise the text checks
             ' below decide.
             Dim isGroupShape As Boolean = shapeBeforePaste.IsGroupShape AndAlso shapeAfterPaste.IsGroupShape
@@ -105,7 +105,7 @@ Namespace PowerPoint.SlideConverter.Tools
             End If
         End Sub
 
-        Private Sub AdjustFontSizeAtTextRangeLevel(sourceRuns As List(Of PowerPoint.TextRange), destinationRuns As List(Of PowerPoint.TextRange))
+        Private Sub AdjustFontSizeAtTextRangeLevel(sourceRuns As List(Of MsPowerPoint.TextRange), destinationRuns As List(Of MsPowerPoint.TextRange))
             ' Runs are paired by index up to the shorter list, and any extra runs keep their
             ' pasted size.
             Dim maxCount = Math.Min(sourceRuns.Count(), destinationRuns.Count())
@@ -117,13 +117,13 @@ Namespace PowerPoint.SlideConverter.Tools
             Next
         End Sub
 
-        Public Shared Sub AdjustFontSize(destinationRun As PowerPoint.TextRange, sourceRun As PowerPoint.TextRange, slideSizeRatio As Single, tolerance As Single)
+        Public Shared Sub AdjustFontSize(destinationRun As MsPowerPoint.TextRange, sourceRun As MsPowerPoint.TextRange, slideSizeRatio As Single, tolerance As Single)
             Dim destFont = destinationRun.Font
             Dim srcFont = sourceRun.Font
             PowerPointDefaultBehaviorWhenCopyingSlides(destFont, srcFont, slideSizeRatio, tolerance)
         End Sub
 
-        Private Shared Sub PowerPointDefaultBehaviorWhenCopyingSlides(destinationFont As PowerPoint.Font, sourceFont As PowerPoint.Font,
+        Private Shared Sub PowerPointDefaultBehaviorWhenCopyingSlides(destinationFont As MsPowerPoint.Font, sourceFont As MsPowerPoint.Font,
                                                                       slideSizeRatio As Single, tolerance As Single)
             ' The ratio is capped at 1, so text only ever shrinks. Example: 24pt at ratio 0.75
             ' becomes 18pt, while at ratio 1.333 it stays 24pt. The size is written only when it
@@ -134,8 +134,8 @@ Namespace PowerPoint.SlideConverter.Tools
             End If
         End Sub
 
-        Private Shared Sub AdjustAlignment(sourceParagraphs As List(Of PowerPoint.TextRange),
-                          destinationParagraphs As List(Of PowerPoint.TextRange))
+        Private Shared Sub AdjustAlignment(sourceParagraphs As List(Of MsPowerPoint.TextRange),
+                          destinationParagraphs As List(Of MsPowerPoint.TextRange))
             ' Alignment is copied paragraph by paragraph up to the shorter list.
             Dim maxCount = Math.Min(sourceParagraphs.Count(), destinationParagraphs.Count())
             For i As Integer = 0 To maxCount - 1
@@ -145,7 +145,7 @@ Namespace PowerPoint.SlideConverter.Tools
             Next
         End Sub
 
-        Private Sub AdjustSizeAndPositionToPageSizeChange(shapeBeforePaste As PowerPoint.Shape, shapeAfterPaste As PowerPoint.Shape)
+        Private Sub AdjustSizeAndPositionToPageSizeChange(shapeBeforePaste As MsPowerPoint.Shape, shapeAfterPaste As MsPowerPoint.Shape)
             ' Connectors are left at their pasted size and position.
             If shapeBeforePaste.Connector Then
                 Exit Sub
@@ -155,7 +155,7 @@ Namespace PowerPoint.SlideConverter.Tools
             AdjustShapeCenterPosition(shapeAfterPaste, shapeBeforePaste)
         End Sub
 
-        Private Sub AdjustShapeSize(shapeBeforePaste As PowerPoint.Shape, shapeAfterPaste As PowerPoint.Shape)
+        Private Sub AdjustShapeSize(shapeBeforePaste As MsPowerPoint.Shape, shapeAfterPaste As MsPowerPoint.Shape)
             ' This value is read from the source but restored onto the pasted shape in Finally.
             ' The pasted shape therefore ends with the source's lock setting, even if resizing
             ' throws.
@@ -181,7 +181,7 @@ Namespace PowerPoint.SlideConverter.Tools
             End Try
         End Sub
 
-        Private Shared Function ShouldRatioBePreserved(shapeBeforePaste As PowerPoint.Shape, shapeAfterPaste As PowerPoint.Shape) As Boolean
+        Private Shared Function ShouldRatioBePreserved(shapeBeforePaste As MsPowerPoint.Shape, shapeAfterPaste As MsPowerPoint.Shape) As Boolean
             Dim shapeType = shapeAfterPaste.Type
             ' The ratio is kept unless the source lock is off and the shape type may be distorted.
             ' Near-square rectangles and near-circular ovals always keep it.
@@ -189,11 +189,11 @@ Namespace PowerPoint.SlideConverter.Tools
                     IsSquareOrCircle(shapeBeforePaste)
         End Function
 
-        Private Shared Function IsSquareOrCircle(shapeBeforePaste As PowerPoint.Shape) As Boolean
+        Private Shared Function IsSquareOrCircle(shapeBeforePaste As MsPowerPoint.Shape) As Boolean
             Return IsOvalOrRectangle(shapeBeforePaste) AndAlso ShapeHasSameHeightAndWidth(shapeBeforePaste, SquareAndCircleTolerance)
         End Function
 
-        Private Shared Function IsOvalOrRectangle(shapeAfterPaste As PowerPoint.Shape) As Boolean
+        Private Shared Function IsOvalOrRectangle(shapeAfterPaste As MsPowerPoint.Shape) As Boolean
             Dim type = shapeAfterPaste.AutoShapeType
             Dim isRectangle = type = Microsoft.Office.Core.MsoAutoShapeType.msoShapeRectangle
             Dim isOval = type = Microsoft.Office.Core.MsoAutoShapeType.msoShapeOval
@@ -201,7 +201,7 @@ Namespace PowerPoint.SlideConverter.Tools
             Return isRectangle OrElse isOval
         End Function
 
-        Friend Shared Function ShapeHasSameHeightAndWidth(shape As PowerPoint.Shape, tolerance As Double) As Boolean
+        Friend Shared Function ShapeHasSameHeightAndWidth(shape As MsPowerPoint.Shape, tolerance As Double) As Boolean
             Dim width = shape.Width
             Dim height = shape.Height
 
@@ -211,7 +211,7 @@ Namespace PowerPoint.SlideConverter.Tools
             Return Math.Abs(width - height) <= delta
         End Function
 
-        Private Sub ApplyDistortion(shapeBeforePaste As PowerPoint.Shape, shapeAfterPaste As PowerPoint.Shape, type As DimensionType)
+        Private Sub ApplyDistortion(shapeBeforePaste As MsPowerPoint.Shape, shapeAfterPaste As MsPowerPoint.Shape, type As DimensionType)
             ' The critical dimension is height when the destination got relatively wider,
             ' otherwise width. NotCritical picks the other one.
             Dim resultIsAsExpected = DidWidthToHeightRatioIncrease()
@@ -232,15 +232,15 @@ Namespace PowerPoint.SlideConverter.Tools
             Return _destMasterWidth / _destMasterHeight > _sourceMasterWidth / _sourceMasterHeight
         End Function
 
-        Private Sub ApplyDistortionToHeight(shapeBeforePaste As PowerPoint.Shape, shapeAfterPaste As PowerPoint.Shape)
+        Private Sub ApplyDistortionToHeight(shapeBeforePaste As MsPowerPoint.Shape, shapeAfterPaste As MsPowerPoint.Shape)
             shapeAfterPaste.Height = shapeBeforePaste.Height * _heightRatio
         End Sub
 
-        Private Sub ApplyDistortionToWidth(shapeBeforePaste As PowerPoint.Shape, shapeAfterPaste As PowerPoint.Shape)
+        Private Sub ApplyDistortionToWidth(shapeBeforePaste As MsPowerPoint.Shape, shapeAfterPaste As MsPowerPoint.Shape)
             shapeAfterPaste.Width = shapeBeforePaste.Width * _widthRatio
         End Sub
 
-        Private Shared Sub RestoreSourceRatio(shapeBeforePaste As PowerPoint.Shape, shapeAfterPaste As PowerPoint.Shape)
+        Private Shared Sub RestoreSourceRatio(shapeBeforePaste As MsPowerPoint.Shape, shapeAfterPaste As MsPowerPoint.Shape)
             shapeAfterPaste.LockAspectRatio = Microsoft.Office.Core.MsoTriState.msoFalse
             Dim oldWidth = shapeBeforePaste.Width
             ' A zero-width source leaves the height as pasted and avoids a division by zero. The
@@ -253,7 +253,7 @@ Namespace PowerPoint.SlideConverter.Tools
             shapeAfterPaste.Height = shapeBeforePaste.Height * widthRatioPostPaste
         End Sub
 
-        Private Sub AdjustShapeCenterPosition(shapeAfterPaste As PowerPoint.Shape, shapeBeforePaste As PowerPoint.Shape)
+        Private Sub AdjustShapeCenterPosition(shapeAfterPaste As MsPowerPoint.Shape, shapeBeforePaste As MsPowerPoint.Shape)
             ' The center is scaled, then Left and Top are derived from the pasted shape's current
             ' size, so this must run after resizing. Example: center 100 at ratio 1.333 gives
             ' 133.3, and width 40 gives Left 113.3.

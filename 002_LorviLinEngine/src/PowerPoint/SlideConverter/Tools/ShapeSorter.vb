@@ -12,13 +12,13 @@ Namespace PowerPoint.SlideConverter.Tools
     Public Class ShapeSorter
         Implements IShapeSorter
 
-        Private _SimpleShapes As List(Of PowerPoint.Shape)
-        Private _Placeholders As List(Of PowerPoint.Shape)
-        Private _FakePlaceholders As List(Of PowerPoint.Shape)
-        Private _ExcessPlaceHoldersWithContent As List(Of PowerPoint.Shape)
-        Private _ExcessPlaceHoldersWithoutContent As List(Of PowerPoint.Shape)
+        Private _SimpleShapes As List(Of MsPowerPoint.Shape)
+        Private _Placeholders As List(Of MsPowerPoint.Shape)
+        Private _FakePlaceholders As List(Of MsPowerPoint.Shape)
+        Private _ExcessPlaceHoldersWithContent As List(Of MsPowerPoint.Shape)
+        Private _ExcessPlaceHoldersWithoutContent As List(Of MsPowerPoint.Shape)
 
-        Public Function GetSourceShapesOfType(type As ShapeType) As IList(Of PowerPoint.Shape) Implements IShapeSorter.GetSourceShapesOfType
+        Public Function GetSourceShapesOfType(type As ShapeType) As IList(Of MsPowerPoint.Shape) Implements IShapeSorter.GetSourceShapesOfType
             Select Case type
                 Case ShapeType.FakePlaceholder
                     Return _FakePlaceholders
@@ -41,10 +41,10 @@ Namespace PowerPoint.SlideConverter.Tools
         ''' The order matters. Fake placeholders are derived from the full placeholder list, and
         ''' _Placeholders is narrowed to the matched ones only after the excess ones are known.
         ''' </summary>
-        Public Sub ComputeTypesInStrictOrder(sourceSlide As PowerPoint.Slide, destSlide As PowerPoint.Slide)
+        Public Sub ComputeTypesInStrictOrder(sourceSlide As MsPowerPoint.Slide, destSlide As MsPowerPoint.Slide)
             Dim sourceNoneGroupedShapes = sourceSlide.ShapeList()
             _Placeholders = sourceSlide.PlaceholderList()
-            _SimpleShapes = sourceNoneGroupedShapes.Where(Function(shape As PowerPoint.Shape) shape.Type <> Microsoft.Office.Core.MsoShapeType.msoPlaceholder).ToList()
+            _SimpleShapes = sourceNoneGroupedShapes.Where(Function(shape As MsPowerPoint.Shape) shape.Type <> Microsoft.Office.Core.MsoShapeType.msoPlaceholder).ToList()
             ' These are placeholder-type shapes from ShapeList that PlaceholderList did not
             ' return.
             _FakePlaceholders = sourceNoneGroupedShapes.Except(_Placeholders).Except(_SimpleShapes).ToList()
@@ -53,7 +53,7 @@ Namespace PowerPoint.SlideConverter.Tools
             _Placeholders = _Placeholders.Except(_ExcessPlaceHoldersWithContent).Except(_ExcessPlaceHoldersWithoutContent).ToList()
         End Sub
 
-        Private Sub ComputeExcessPlaceHolders(sourcePlaceholders As List(Of PowerPoint.Shape), destPlaceHolders As List(Of PowerPoint.Shape))
+        Private Sub ComputeExcessPlaceHolders(sourcePlaceholders As List(Of MsPowerPoint.Shape), destPlaceHolders As List(Of MsPowerPoint.Shape))
             Dim destinationMapper = New ShapesMapper(destPlaceHolders)
             'Get only excess sources(Not mapped to any destination)
             Dim excessPlaceHolders = sourcePlaceholders.Where(Function(shape) destinationMapper.GetCorrespondingShape(shape) Is Nothing).ToArray()

@@ -7,13 +7,13 @@ Namespace PowerPoint.SlideConverter.Tools
 Public Class ShapesMapper
     Implements IShapesMapper
 
-    Private ReadOnly _destShapes As IList(Of PowerPoint.Shape)
+    Private ReadOnly _destShapes As IList(Of MsPowerPoint.Shape)
 
-    Public Sub New(destShapes As IList(Of PowerPoint.Shape))
+    Public Sub New(destShapes As IList(Of MsPowerPoint.Shape))
         _destShapes = destShapes
     End Sub
 
-    Public Function GetCorrespondingShape(sourceShape As PowerPoint.Shape) As PowerPoint.Shape Implements IShapesMapper.GetCorrespondingShape
+    Public Function GetCorrespondingShape(sourceShape As MsPowerPoint.Shape) As MsPowerPoint.Shape Implements IShapesMapper.GetCorrespondingShape
         Return MapTo(sourceShape, _destShapes)
     End Function
 
@@ -23,10 +23,10 @@ Public Class ShapesMapper
     ''' <param name="shape">current shape of the slide</param>
     ''' <param name="shapes">shapes of the layout</param>
     ''' <returns></returns>
-    Private Shared Function MapTo(shape As PowerPoint.Shape, shapes As IEnumerable(Of PowerPoint.Shape)) As PowerPoint.Shape
+    Private Shared Function MapTo(shape As MsPowerPoint.Shape, shapes As IEnumerable(Of MsPowerPoint.Shape)) As MsPowerPoint.Shape
         ' Nothing when no destination shape has the Id. SingleOrDefault throws if two of them
         ' share it.
-        Dim correspondingShape As PowerPoint.Shape = shapes.SingleOrDefault(Function(s) s.Id = shape.Id)
+        Dim correspondingShape As MsPowerPoint.Shape = shapes.SingleOrDefault(Function(s) s.Id = shape.Id)
         Return correspondingShape
     End Function
 

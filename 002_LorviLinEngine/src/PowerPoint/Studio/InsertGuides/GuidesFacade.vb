@@ -28,9 +28,9 @@ Public Class GuidesFacade
 
 		Dim viewType = activeWindow.ActivePane.ViewType
 		Select Case viewType
-			Case PowerPoint.PpViewType.ppViewMasterThumbnails, PowerPoint.PpViewType.ppViewSlideMaster
+			Case MsPowerPoint.PpViewType.ppViewMasterThumbnails, MsPowerPoint.PpViewType.ppViewSlideMaster
 				InsertInMasterView(activePresentation, activeWindow.View)
-			Case PowerPoint.PpViewType.ppViewNotesPage, PowerPoint.PpViewType.ppViewOutline, PowerPoint.PpViewType.ppViewSlide, PowerPoint.PpViewType.ppViewSlideSorter, PowerPoint.PpViewType.ppViewThumbnails
+			Case MsPowerPoint.PpViewType.ppViewNotesPage, MsPowerPoint.PpViewType.ppViewOutline, MsPowerPoint.PpViewType.ppViewSlide, MsPowerPoint.PpViewType.ppViewSlideSorter, MsPowerPoint.PpViewType.ppViewThumbnails
 				InsertInSlideView()
 			Case Else
 				Throw New InvalidEnumArgumentException
@@ -63,7 +63,7 @@ Public Class GuidesFacade
 		Return activeLayout
 	End Function
 
-	Private Sub InsertInMasterView(presentation As PowerPoint.Presentation, view As PowerPoint.View)
+	Private Sub InsertInMasterView(presentation As MsPowerPoint.Presentation, view As MsPowerPoint.View)
 		Dim uniqueLayouts As List(Of Office.Interop.PowerPoint.CustomLayout) = presentation.LayoutsList(False)
 		Dim slide = New LayoutLikeObject(view.Slide)
 		Dim master = slide.SlideMaster

@@ -111,7 +111,7 @@ Partial Public Class ConvertToDynamicLibraryWindow
 
             Log.Info($"{tombstonesResult.Results.Count} tombstones found in SQLite")
 
-            Dim tombstoneConverter As New Converter(tombstonesResult.Results, _fields, DestinationFolder, SelectedField, TopOffset, BottomOffset, _sqliteProvider, PowerPoint.Application.ActivePresentation)
+            Dim tombstoneConverter As New Converter(tombstonesResult.Results, _fields, DestinationFolder, SelectedField, TopOffset, BottomOffset, _sqliteProvider, MsPowerPoint.Application.ActivePresentation)
             ' True when a template base was prepared. It only changes the message below.
             Dim hasTemplateBase As Boolean = Await tombstoneConverter.RunAsync
 

@@ -82,12 +82,12 @@ Public Class ImportWindow
     End Function
 
     Private Shared Sub InsertShapeFromLocalImage(path As String, shapeName As String)
-        Dim pptApp As PowerPoint.Application = Engine.PowerPoint.Application
-        Dim slide As PowerPoint.Slide = pptApp.ActiveWindow.View.Slide
-        Dim shapes As PowerPoint.Shapes = slide.Shapes
+        Dim pptApp As MsPowerPoint.Application = Engine.PowerPoint.Application
+        Dim slide As MsPowerPoint.Slide = pptApp.ActiveWindow.View.Slide
+        Dim shapes As MsPowerPoint.Shapes = slide.Shapes
         ' Width and Height of -1 keep the image's own size. The picture is placed at the slide's
         ' top-left corner and embedded rather than linked.
-        Dim shape As PowerPoint.Shape = shapes.AddPicture(FileName:=path,
+        Dim shape As MsPowerPoint.Shape = shapes.AddPicture(FileName:=path,
                                                                           LinkToFile:=Microsoft.Office.Core.MsoTriState.msoFalse,
                                                                           SaveWithDocument:=Microsoft.Office.Core.MsoTriState.msoTrue,
                                                                           Left:=0.0,

@@ -52,7 +52,7 @@ Namespace PowerpointToolbox.ShapeManipulation.Formatting
         ''' Captures geometry only: name, thumbnail and team flag stay unset, and IsPreviewAllowed
         ''' stays False.
         ''' </summary>
-        Public Sub New(ByVal shapeData As Byte(), shape As PowerPoint.Shape)
+        Public Sub New(ByVal shapeData As Byte(), shape As MsPowerPoint.Shape)
             _ShapeData = shapeData
             _Width = shape.Width
             _Height = shape.Height
@@ -60,11 +60,11 @@ Namespace PowerpointToolbox.ShapeManipulation.Formatting
             _Left = shape.Left
         End Sub
 
-        Public Sub ApplyTo(ByVal shape As PowerPoint.Shape) Implements IShapeStyle.ApplyTo
+        Public Sub ApplyTo(ByVal shape As MsPowerPoint.Shape) Implements IShapeStyle.ApplyTo
             ApplyPositionAndDimension(shape)
         End Sub
 
-        Public Sub ApplyPositionAndDimension(ByVal shape As PowerPoint.Shape)
+        Public Sub ApplyPositionAndDimension(ByVal shape As MsPowerPoint.Shape)
             ' A value is written only when it differs from the stored one by more than 0.1, so a
             ' stored Top of 100 leaves a shape at 100.05 untouched.
             If Math.Abs(shape.Height - Height) > 0.1 Then shape.Height = Height
@@ -76,7 +76,7 @@ Namespace PowerpointToolbox.ShapeManipulation.Formatting
         ''' <summary>
         ''' The stored Top and Left are not applied to the pasted shape here.
         ''' </summary>
-        Public Function InsertStyleExample(ByVal slide As PowerPoint.Slide) As PowerPoint.Shape Implements IShapeStyle.InsertStyleExample
+        Public Function InsertStyleExample(ByVal slide As MsPowerPoint.Slide) As MsPowerPoint.Shape Implements IShapeStyle.InsertStyleExample
             Return PptShapeSerializer.DeserializeAndPaste(slide, ShapeData)
         End Function
 

@@ -9,7 +9,7 @@ Namespace PowerpointToolbox.TOCV3.CustomAlgo
             MyBase.New(presentationAsTocItem)
         End Sub
 
-        Protected Overrides Sub CustomizeCurrentItemSectionDivider(currentItem As TocItem, numberShape As PowerPoint.Shape, titleShape As PowerPoint.Shape, slideIndexShape As PowerPoint.Shape, options As TocContentOptions, onlyPerformSizeOperations As Boolean)
+        Protected Overrides Sub CustomizeCurrentItemSectionDivider(currentItem As TocItem, numberShape As MsPowerPoint.Shape, titleShape As MsPowerPoint.Shape, slideIndexShape As MsPowerPoint.Shape, options As TocContentOptions, onlyPerformSizeOperations As Boolean)
             ' currentItem must be a Section here, because the cast fails for any other type. Only
             ' unnumbered sections are moved to the level-1 number position.
             If Not CType(currentItem, Section).IsNumbered Then

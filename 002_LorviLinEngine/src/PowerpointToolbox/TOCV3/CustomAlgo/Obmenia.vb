@@ -19,7 +19,7 @@ Namespace PowerpointToolbox.TOCV3.CustomAlgo
         End Sub
 
 
-        Protected Overrides Sub FillSlideWithTocItems(ByVal slide As PowerPoint.Slide, ByRef itemsToInsert As List(Of TocItem), ByVal algoShapes As AlgoShapesWrapper, ByVal options As TocContentOptions, ByVal currentItem As TocItem, ByVal drawCurrentOnTwoColumns As Boolean, ForceTwoColumnDraw As Boolean)
+        Protected Overrides Sub FillSlideWithTocItems(ByVal slide As MsPowerPoint.Slide, ByRef itemsToInsert As List(Of TocItem), ByVal algoShapes As AlgoShapesWrapper, ByVal options As TocContentOptions, ByVal currentItem As TocItem, ByVal drawCurrentOnTwoColumns As Boolean, ForceTwoColumnDraw As Boolean)
             MyBase.FillSlideWithTocItems(slide, itemsToInsert, algoShapes, options, currentItem, drawCurrentOnTwoColumns, ForceTwoColumnDraw)
 
             ' Skipping slides that already have a title keeps repeated runs from stacking title
@@ -30,7 +30,7 @@ Namespace PowerpointToolbox.TOCV3.CustomAlgo
                     .Left = titleLeft
                     ' Auto-size is switched off before the height is set so the fixed 22.75 height
                     ' holds; with no word wrap the title stays on one line.
-                    .TextFrame.AutoSize = PowerPoint.PpAutoSize.ppAutoSizeNone
+                    .TextFrame.AutoSize = MsPowerPoint.PpAutoSize.ppAutoSizeNone
                     .TextFrame.WordWrap = MsoTriState.msoFalse
                     .Height = titleHeigth
                     .TextFrame.MarginTop = 0
@@ -58,8 +58,8 @@ Namespace PowerpointToolbox.TOCV3.CustomAlgo
             End If
         End Function
 
-        Private Function TitleShapeAlreadyExists(ByVal sli As PowerPoint.Slide) As Boolean
-            For Each sh As PowerPoint.Shape In sli.Shapes
+        Private Function TitleShapeAlreadyExists(ByVal sli As MsPowerPoint.Slide) As Boolean
+            For Each sh As MsPowerPoint.Shape In sli.Shapes
                 ' Exact equality on both Top and Left is the only test, so any shape sitting
                 ' exactly at the title position counts as a title, and moving the title at all
                 ' makes a rerun add a second one.

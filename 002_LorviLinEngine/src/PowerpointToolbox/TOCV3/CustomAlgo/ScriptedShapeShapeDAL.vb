@@ -305,11 +305,11 @@ Namespace PowerpointToolbox.TOCV3.CustomAlgo
         ''' <param name="tocOptions"></param>
         ''' <param name="slide">The target slide.</param>
         ''' <returns>All the shape identified as a title</returns>
-        Public Overrides Function GetTitleShapes(tocOptions As TocContentOptions, slide As PowerPoint.Slide) As List(Of PowerPoint.Shape)
+        Public Overrides Function GetTitleShapes(tocOptions As TocContentOptions, slide As MsPowerPoint.Slide) As List(Of MsPowerPoint.Shape)
             Dim scriptedSpecificAlgoOptions = TryCast(tocOptions.CustomAlgoOptions, TocAlgoScriptedShapes.ScriptedSpecificAlgoOptions)
 
             ' TryCast lets other algorithm options give an empty list instead of an exception.
-            If scriptedSpecificAlgoOptions Is Nothing Then Return New List(Of PowerPoint.Shape)
+            If scriptedSpecificAlgoOptions Is Nothing Then Return New List(Of MsPowerPoint.Shape)
 
             ' This is Nothing when the slide is neither kind of divider, or when no used shape's
             ' script is exactly the name placeholder.
@@ -318,7 +318,7 @@ Namespace PowerpointToolbox.TOCV3.CustomAlgo
             Return slide.GetShapesByIdInTags(shapeName).ToList
         End Function
 
-        Private Shared Function GetSectionNameShapeId(options As TocAlgoScriptedShapes.ScriptedSpecificAlgoOptions, slide As PowerPoint.Slide) As String
+        Private Shared Function GetSectionNameShapeId(options As TocAlgoScriptedShapes.ScriptedSpecificAlgoOptions, slide As MsPowerPoint.Slide) As String
             Dim shapeName As String
             ' The section test comes first, so a slide that passes both tests is treated as a
             ' section divider.

@@ -44,7 +44,7 @@ Namespace PowerpointToolbox.Tombstone.ImportExport
             Next
         End Sub
 
-        Private Shared Sub SetExportPathOrThrow(application As Excel.Application)
+        Private Shared Sub SetExportPathOrThrow(application As MsExcel.Application)
             _exportPath = GetDestinationpathFromUser(application)
             If String.IsNullOrWhiteSpace(_exportPath) Then
                 ' Close the new workbook before throwing so a cancelled export leaves no empty
@@ -65,7 +65,7 @@ Namespace PowerpointToolbox.Tombstone.ImportExport
                                AllowSorting:=True, AllowFiltering:=True, AllowUsingPivotTables:=True)
         End Sub
 
-        Private Shared Sub CreateWorkBookAndWorkSheet(application As Excel.Application)
+        Private Shared Sub CreateWorkBookAndWorkSheet(application As MsExcel.Application)
             Dim workbooks = application.Workbooks
             ' This template creates a workbook with a single worksheet, which the next lines take.
             _createdWb = workbooks.Add(XlWBATemplate.xlWBATWorksheet)
@@ -91,7 +91,7 @@ Namespace PowerpointToolbox.Tombstone.ImportExport
 
         <DebuggerNonUserCode>
         Private Shared Function WorkbookWithTheSameNameIsOpened(excelApplication As ApplicationLifetimeWrapper) As Boolean
-            Dim app As Excel.Application = excelApplication.Application
+            Dim app As MsExcel.Application = excelApplication.Application
             Dim openedWorkbooks = app.Workbooks
             ' Workbooks are looked up by file name only, so an open workbook with the same name in
             ' another folder also counts. Indexing throws when no match exists.
@@ -219,7 +219,7 @@ Namespace PowerpointToolbox.Tombstone.ImportExport
             LockColumns(FirstRowOrColumnIndexExcel, rangeLastColumnIndex, rangeLastColumnIndex - 1)
         End Sub
 
-        Private Shared Function GetDestinationpathFromUser(application As Excel.Application) As String
+        Private Shared Function GetDestinationpathFromUser(application As MsExcel.Application) As String
             Dim fileDiag As Microsoft.Office.Core.FileDialog
             fileDiag = application.FileDialog(Microsoft.Office.Core.MsoFileDialogType.msoFileDialogSaveAs)
             Dim d = fileDiag

@@ -38,7 +38,7 @@ Public Class PowerPointExport
     ''' <summary>
     ''' Notes hold three lines: the id, the database, then the metadata as single-line JSON.
     ''' </summary>
-    Private Shared Sub StoreIdAndMetaDataInNotes(tombstone As TombstoneViewModel, slide As PowerPoint.Slide)
+    Private Shared Sub StoreIdAndMetaDataInNotes(tombstone As TombstoneViewModel, slide As MsPowerPoint.Slide)
         Dim textRangeNotes = GetNoteTextRange(slide)
         Dim metaData As Dictionary(Of String, Object) = tombstone.MetaData
         ' The database already has its own line, so it is not repeated in the JSON.
@@ -46,7 +46,7 @@ Public Class PowerPointExport
         textRangeNotes.Text = $"{tombstone.Id.Id}{Environment.NewLine}{tombstone.Id.Database}{Environment.NewLine}{Newtonsoft.Json.JsonConvert.SerializeObject(metaData, Newtonsoft.Json.Formatting.None)}"
     End Sub
 
-    Friend Shared Function GetNoteTextRange(slide As PowerPoint.Slide) As PowerPoint.TextRange
+    Friend Shared Function GetNoteTextRange(slide As MsPowerPoint.Slide) As MsPowerPoint.TextRange
         ' Assumes the second shape on the notes page holds the notes text.
         Return slide.NotesPage.Shapes(2).TextFrame.TextRange
     End Function
@@ -56,7 +56,7 @@ Public Class PowerPointExport
     ''' fails before any tombstone is placed. Cancel throws an ImportExportException with an empty
     ''' message.
     ''' </summary>
-    Private Shared Function CreateBlankPresAndSaveItToUserSelectedPath(application As PowerPoint.Application) As PowerPoint.Presentation
+    Private Shared Function CreateBlankPresAndSaveItToUserSelectedPath(application As MsPowerPoint.Application) As MsPowerPoint.Presentation
         Dim destinationPath As String = GetDestinationpathFromUser(application)
         If String.IsNullOrWhiteSpace(destinationPath) Then
             Log.Info("Export Tombstones Canceled")
@@ -82,7 +82,7 @@ Public Class PowerPointExport
         Return createdPres
     End Function
 
-    Private Shared Function GetDestinationpathFromUser(application As PowerPoint.Application) As String
+    Private Shared Function GetDestinationpathFromUser(application As MsPowerPoint.Application) As String
         With application.FileDialog(Office.MsoFileDialogType.msoFileDialogSaveAs)
             .AllowMultiSelect = False
             .InitialFileName = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "TombstoneExport.pptx")
@@ -97,7 +97,7 @@ Public Class PowerPointExport
         End With
     End Function
 
-    Private Shared Function GetLastLayout(createdPres As PowerPoint.Presentation) As PowerPoint.CustomLayout
+    Private Shared Function GetLastLayout(createdPres As MsPowerPoint.Presentation) As MsPowerPoint.CustomLayout
         Return createdPres.Designs(1).SlideMaster.CustomLayouts(createdPres.Designs(1).SlideMaster.CustomLayouts.Count)
     End Function
 

@@ -24,8 +24,8 @@ Namespace Tools.Excel.OptionSwitcher
         ''' <summary>
         ''' Any appearance other than xlScreen gets the print-options switcher.
         ''' </summary>
-        Public Shared Function Build(range As Excel.Range, appXls As Excel.Application, pictureAppearance As Excel.XlPictureAppearance) As ExcelOptionSwitcherBase
-            If (pictureAppearance = Excel.XlPictureAppearance.xlScreen) Then
+        Public Shared Function Build(range As MsExcel.Range, appXls As MsExcel.Application, pictureAppearance As MsExcel.XlPictureAppearance) As ExcelOptionSwitcherBase
+            If (pictureAppearance = MsExcel.XlPictureAppearance.xlScreen) Then
                 Return New ExcelOptionSwitcherForCopyAsDisplayed(appXls, range.Worksheet, range.ParentWorkbook.FirstWindow())
 
             Else
@@ -35,7 +35,7 @@ Namespace Tools.Excel.OptionSwitcher
         End Function
 
 
-        Sub New(appXls As Excel.Application, worksheet As Excel.Worksheet)
+        Sub New(appXls As MsExcel.Application, worksheet As MsExcel.Worksheet)
             Me.AppXls = appXls
             Me.Worksheet = worksheet
 
@@ -44,8 +44,8 @@ Namespace Tools.Excel.OptionSwitcher
             Me._commentVisibilitySwitcher = New CommentsVisibilitySwitcher(Config.AccountSettings.EffectiveSettings.EffectiveSettings.Instance.ExportRestoreCommentsVisibility)
         End Sub
 
-        Protected ReadOnly Property AppXls As Excel.Application
-        Protected ReadOnly Property Worksheet As Excel.Worksheet
+        Protected ReadOnly Property AppXls As MsExcel.Application
+        Protected ReadOnly Property Worksheet As MsExcel.Worksheet
 
         Protected Sub SaveDisplayPageBreaks()
             Me._savedDisplayPagBreaks = Me.Worksheet.DisplayPageBreaks

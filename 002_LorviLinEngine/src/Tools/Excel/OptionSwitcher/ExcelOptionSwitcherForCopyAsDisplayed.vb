@@ -4,15 +4,15 @@ Namespace Tools.Excel.OptionSwitcher
     Public Class ExcelOptionSwitcherForCopyAsDisplayed
         Inherits ExcelOptionSwitcherBase
 
-        Private ReadOnly _window As Excel.Window
+        Private ReadOnly _window As MsExcel.Window
 
         Private _savedDisplayGridLines As Boolean
-        Private _savedErrOptions As Excel.ErrorCheckingOptions
+        Private _savedErrOptions As MsExcel.ErrorCheckingOptions
         Private _savedBackgroundErrorChecking As Boolean
-        Private _savedView As Excel.XlWindowView
+        Private _savedView As MsExcel.XlWindowView
 
 
-        Public Sub New(appXls As Excel.Application, worksheet As Excel.Worksheet, window As Excel.Window)
+        Public Sub New(appXls As MsExcel.Application, worksheet As MsExcel.Worksheet, window As MsExcel.Window)
             MyBase.New(appXls, worksheet)
             Me._window = window
         End Sub
@@ -41,7 +41,7 @@ Namespace Tools.Excel.OptionSwitcher
             Me.HideComments()
 
             ' Compares against the view saved just before instead of reading the window again.
-            If (Me._savedView <> Excel.XlWindowView.xlNormalView) Then Me._window.View = Excel.XlWindowView.xlNormalView
+            If (Me._savedView <> MsExcel.XlWindowView.xlNormalView) Then Me._window.View = MsExcel.XlWindowView.xlNormalView
 
         End Sub
 

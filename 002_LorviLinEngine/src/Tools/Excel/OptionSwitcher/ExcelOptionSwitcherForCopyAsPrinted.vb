@@ -12,11 +12,11 @@ Namespace Tools.Excel.OptionSwitcher
         Private _savedPrintBlackAndWhite As Boolean
         Private _savedPrintTitleColumns As String
         Private _savedPrintTitleRows As String
-        Private _savedPrintErrors As Excel.XlPrintErrors
+        Private _savedPrintErrors As MsExcel.XlPrintErrors
         Private _savedPrintHeadings As Boolean
 
 
-        Public Sub New(appXls As Excel.Application, worksheet As Excel.Worksheet)
+        Public Sub New(appXls As MsExcel.Application, worksheet As MsExcel.Worksheet)
             MyBase.New(appXls, worksheet)
         End Sub
 
@@ -44,7 +44,7 @@ Namespace Tools.Excel.OptionSwitcher
             ' printed look.
             If (Me.Worksheet.PageSetup.PrintTitleColumns <> String.Empty) Then Me.Worksheet.PageSetup.PrintTitleColumns = String.Empty
             If (Me.Worksheet.PageSetup.PrintTitleRows <> String.Empty) Then Me.Worksheet.PageSetup.PrintTitleRows = String.Empty
-            If (Me.Worksheet.PageSetup.PrintErrors) Then Me.Worksheet.PageSetup.PrintErrors = Excel.XlPrintErrors.xlPrintErrorsDisplayed
+            If (Me.Worksheet.PageSetup.PrintErrors) Then Me.Worksheet.PageSetup.PrintErrors = MsExcel.XlPrintErrors.xlPrintErrorsDisplayed
             If (Me.Worksheet.PageSetup.PrintHeadings) Then Me.Worksheet.PageSetup.PrintHeadings = False
 
             ' Page breaks and comments are hidden in both variants, and the base class keeps their

@@ -15,12 +15,12 @@ Namespace Tools.LorviLinTheme.Windows
     Public Class NonModalTopMostWpfWindowWithOwner
         Inherits WpfWindow
 
-        Private WithEvents _application As PowerPoint.Application
+        Private WithEvents _application As MsPowerPoint.Application
         Private ReadOnly _ownerHandle As IntPtr
 
-        Private ReadOnly _owner As PowerPoint.DocumentWindow
+        Private ReadOnly _owner As MsPowerPoint.DocumentWindow
 
-        Protected Sub New(application As PowerPoint.Application, owner As PowerPoint.DocumentWindow)
+        Protected Sub New(application As MsPowerPoint.Application, owner As MsPowerPoint.DocumentWindow)
             _application = application
             _owner = owner
             ' The owner is checked before owner.HWND is read, so a missing view raises a
@@ -35,7 +35,7 @@ Namespace Tools.LorviLinTheme.Windows
             Me.HideMinimizeAndMaximizeButtons()
         End Sub
 
-        Private Sub OnOwnerActivated(presentation As PowerPoint.Presentation, documentWindow As PowerPoint.DocumentWindow) Handles _application.WindowActivate
+        Private Sub OnOwnerActivated(presentation As MsPowerPoint.Presentation, documentWindow As MsPowerPoint.DocumentWindow) Handles _application.WindowActivate
             If documentWindow Is _owner Then
                 restore()
             ElseIf Not IsForegroundWindow(Me.GetWindowHandle()) Then
@@ -43,7 +43,7 @@ Namespace Tools.LorviLinTheme.Windows
             End If
         End Sub
 
-        Private Sub OnOwnerDeactivated(presentation As PowerPoint.Presentation, documentWindow As PowerPoint.DocumentWindow) Handles _application.WindowDeactivate
+        Private Sub OnOwnerDeactivated(presentation As MsPowerPoint.Presentation, documentWindow As MsPowerPoint.DocumentWindow) Handles _application.WindowDeactivate
             If Not documentWindow Is _owner Then
                 Return
             End If
@@ -57,8 +57,8 @@ Namespace Tools.LorviLinTheme.Windows
             minimize()
         End Sub
 
-        Private Sub OnWindowSelectionChanged(sel As PowerPoint.Selection) Handles _application.WindowSelectionChange
-            Dim activeWindow As PowerPoint.DocumentWindow = _application.TryGetActiveWindow()
+        Private Sub OnWindowSelectionChanged(sel As MsPowerPoint.Selection) Handles _application.WindowSelectionChange
+            Dim activeWindow As MsPowerPoint.DocumentWindow = _application.TryGetActiveWindow()
             ' _owner is never Nothing, so a Nothing active window also leads to minimize.
             If activeWindow Is _owner Then
 
@@ -68,8 +68,8 @@ Namespace Tools.LorviLinTheme.Windows
             End If
         End Sub
 
-        Private Sub OnSlideSelectionChanged(slideRange As PowerPoint.SlideRange) Handles _application.SlideSelectionChanged
-            Dim activeWindow As PowerPoint.DocumentWindow = _application.TryGetActiveWindow()
+        Private Sub OnSlideSelectionChanged(slideRange As MsPowerPoint.SlideRange) Handles _application.SlideSelectionChanged
+            Dim activeWindow As MsPowerPoint.DocumentWindow = _application.TryGetActiveWindow()
             If activeWindow Is _owner Then
                 restore()
             Else

@@ -16,7 +16,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
         ''' slideIndex is stored as GroupIndex as given; the format wrapper is built over the same
         ''' shape object.
         ''' </summary>
-        Public Sub New(shape As PowerPoint.Shape, slideIndex As Integer)
+        Public Sub New(shape As MsPowerPoint.Shape, slideIndex As Integer)
             UnderlyingShape = shape
             _GroupIndex = slideIndex
             _ShapeFormat = New PowerPointShapeFormat(shape)
@@ -65,7 +65,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
         ''' </summary>
         Public Overrides Function CreateThumbnail() As String
             Dim temporaryFile = New Common.FileIO.TemporaryFile()
-            UnderlyingShape.Export(temporaryFile.Path, PowerPoint.PpShapeFormat.ppShapeFormatPNG, 0, 0, PowerPoint.PpExportMode.ppScaleXY)
+            UnderlyingShape.Export(temporaryFile.Path, MsPowerPoint.PpShapeFormat.ppShapeFormatPNG, 0, 0, MsPowerPoint.PpExportMode.ppScaleXY)
             Dim bytes() As Byte = IO.File.ReadAllBytes(temporaryFile.Path)
             Return $"data:{MimeTypesHelper.GetMimeType(CommonExtensions.Png)};base64,{Convert.ToBase64String(bytes)}"
         End Function
@@ -100,7 +100,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
             ' A duplicate is rescaled to 1 relative to its original size to read the full picture
             ' size. This leaves the real shape's scale untouched. The duplicate is deleted right
             ' after.
-            Dim duplicatedShape As PowerPoint.ShapeRange = UnderlyingShape.Duplicate()
+            Dim duplicatedShape As MsPowerPoint.ShapeRange = UnderlyingShape.Duplicate()
             duplicatedShape.ScaleWidth(1, Office.MsoTriState.msoTrue, Office.MsoScaleFrom.msoScaleFromTopLeft)
             duplicatedShape.ScaleHeight(1, Office.MsoTriState.msoTrue, Office.MsoScaleFrom.msoScaleFromTopLeft)
             pictureWidth = duplicatedShape.PictureFormat.Crop.PictureWidth

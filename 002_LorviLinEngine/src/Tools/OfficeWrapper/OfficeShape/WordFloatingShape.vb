@@ -13,9 +13,9 @@ Namespace Tools.OfficeWrapper.OfficeShape
         ''' <summary>
         ''' This is the Word shape wrapped by this instance, set once in the constructor.
         ''' </summary>
-        Private ReadOnly Property UnderlyingShape As Word.Shape
+        Private ReadOnly Property UnderlyingShape As MsWord.Shape
 
-        Public Sub New(shape As Word.Shape)
+        Public Sub New(shape As MsWord.Shape)
             _UnderlyingShape = shape
             _ShapeFormat = New WordFloatingShapeFormat(shape)
         End Sub
@@ -32,7 +32,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
             End Get
         End Property
 
-        Public Overrides Sub ScrollIntoView(window As Word.Window)
+        Public Overrides Sub ScrollIntoView(window As MsWord.Window)
             window.ScrollIntoView(UnderlyingShape)
         End Sub
 
@@ -40,7 +40,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
             Get
                 ' Read on every access, this is the page number of the anchor, so it changes when
                 ' the document reflows.
-                Return UnderlyingShape.Anchor.Information(Word.WdInformation.wdActiveEndAdjustedPageNumber)
+                Return UnderlyingShape.Anchor.Information(MsWord.WdInformation.wdActiveEndAdjustedPageNumber)
             End Get
         End Property
 
@@ -87,7 +87,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
 
             ' A duplicate is rescaled to 1 relative to its original size to read the full picture
             ' size. The real shape is never rescaled. The duplicate is deleted right after.
-            Dim duplicatedShape As Word.Shape = UnderlyingShape.Duplicate()
+            Dim duplicatedShape As MsWord.Shape = UnderlyingShape.Duplicate()
             duplicatedShape.ScaleWidth(1, Office.MsoTriState.msoTrue, Office.MsoScaleFrom.msoScaleFromTopLeft)
             duplicatedShape.ScaleHeight(1, Office.MsoTriState.msoTrue, Office.MsoScaleFrom.msoScaleFromTopLeft)
             pictureWidth = duplicatedShape.PictureFormat.Crop.PictureWidth
@@ -122,7 +122,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
             targetWordShape.UnderlyingShape.Apply()
             ' The wrap settings are assigned after Apply, so these values are the ones left on the
             ' target. The assignments write straight to the target's WrapFormat.
-            Dim targetWrapFormat As Word.WrapFormat = targetWordShape.UnderlyingShape.WrapFormat
+            Dim targetWrapFormat As MsWord.WrapFormat = targetWordShape.UnderlyingShape.WrapFormat
             targetWrapFormat.Side = UnderlyingShape.WrapFormat.Side
             targetWrapFormat.Type = UnderlyingShape.WrapFormat.Type
             targetWrapFormat.DistanceTop = UnderlyingShape.WrapFormat.DistanceTop
@@ -132,10 +132,10 @@ Namespace Tools.OfficeWrapper.OfficeShape
             targetWrapFormat.AllowOverlap = UnderlyingShape.WrapFormat.AllowOverlap
         End Sub
 
-        Public Overrides Function ReplaceWith(imagePath As String, document As Word.Document) As WordShape
+        Public Overrides Function ReplaceWith(imagePath As String, document As MsWord.Document) As WordShape
             ' The new picture is embedded, not linked. It takes the old shape's position, size and
             ' anchor.
-            Dim newShape As Word.Shape = document.Shapes.AddPicture(
+            Dim newShape As MsWord.Shape = document.Shapes.AddPicture(
                 imagePath, Type.Missing, True, UnderlyingShape.Left, UnderlyingShape.Top, UnderlyingShape.Width, UnderlyingShape.Height, UnderlyingShape.Anchor
             )
             Dim newWordShape As WordFloatingShape = New WordFloatingShape(newShape)

@@ -10,9 +10,9 @@ Namespace Tools.OfficeWrapper.OfficeShape
     Public Class WordInlineShape
         Inherits WordShape
 
-        Private ReadOnly Property UnderlyingShape As Word.InlineShape
+        Private ReadOnly Property UnderlyingShape As MsWord.InlineShape
 
-        Public Sub New(shape As Word.InlineShape)
+        Public Sub New(shape As MsWord.InlineShape)
             _UnderlyingShape = shape
             _ShapeFormat = New WordInlineShapeFormat(shape)
         End Sub
@@ -33,7 +33,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
         Public Overrides ReadOnly Property GroupIndex As Integer
             Get
                 ' Read on every access, this is the page number of the shape's range.
-                Return UnderlyingShape.Range.Information(Word.WdInformation.wdActiveEndAdjustedPageNumber)
+                Return UnderlyingShape.Range.Information(MsWord.WdInformation.wdActiveEndAdjustedPageNumber)
             End Get
         End Property
 
@@ -61,7 +61,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
         Protected Overrides Sub CopyStyleTo(target As IShape)
         End Sub
 
-        Public Overrides Sub ScrollIntoView(window As Word.Window)
+        Public Overrides Sub ScrollIntoView(window As MsWord.Window)
             window.ScrollIntoView(UnderlyingShape)
         End Sub
 
@@ -74,9 +74,9 @@ Namespace Tools.OfficeWrapper.OfficeShape
             End Set
         End Property
 
-        Public Overrides Function ReplaceWith(imagePath As String, document As Word.Document) As WordShape
+        Public Overrides Function ReplaceWith(imagePath As String, document As MsWord.Document) As WordShape
             ' The new picture is embedded, not linked, and inserted at the old shape's range.
-            Dim newShape As Word.InlineShape = document.InlineShapes.AddPicture(
+            Dim newShape As MsWord.InlineShape = document.InlineShapes.AddPicture(
                 imagePath, Type.Missing, True, UnderlyingShape.Range
             )
             Dim newWordShape As WordInlineShape = New WordInlineShape(newShape)

@@ -18,15 +18,15 @@ Public Class RectangleNoDropOverlay
 
     End Sub
 
-    Friend Overloads Sub Show(ByVal presentation As PowerPoint.Presentation)
+    Friend Overloads Sub Show(ByVal presentation As MsPowerPoint.Presentation)
         Me.Show(presentation.GetWindowRectangle, presentation.GetSlidePaneRectangle(True).ToRect())
     End Sub
 
-    Friend Overloads Sub Show(ByVal workbook As Excel.Workbook)
+    Friend Overloads Sub Show(ByVal workbook As MsExcel.Workbook)
         Me.Show(workbook.GetWindowRectangle, workbook.GetSpreadsheetRectangle)
     End Sub
 
-    Friend Overloads Sub Show(ByVal document As Word.Document)
+    Friend Overloads Sub Show(ByVal document As MsWord.Document)
         Me.Show(document.GetWindowRectangle, document.GetRectangle)
     End Sub
 

@@ -12,9 +12,9 @@ Namespace ExcelExport.ExcelLinkManager.Filters.FilterViewModelSource
         Implements IFilterViewModelSource
 
         Private ReadOnly _tocController As TocController
-        Private ReadOnly _presentation As PowerPoint.Presentation
+        Private ReadOnly _presentation As MsPowerPoint.Presentation
 
-        Public Sub New(tocController As TocController, presentation As PowerPoint.Presentation)
+        Public Sub New(tocController As TocController, presentation As MsPowerPoint.Presentation)
             _tocController = tocController
             _presentation = presentation
         End Sub
@@ -24,7 +24,7 @@ Namespace ExcelExport.ExcelLinkManager.Filters.FilterViewModelSource
         End Function
 
         Private Class SectionInformation
-            Public Sub New(name As String, id As Integer, firstSlide As PowerPoint.Slide, nextSectionSlide As PowerPoint.Slide)
+            Public Sub New(name As String, id As Integer, firstSlide As MsPowerPoint.Slide, nextSectionSlide As MsPowerPoint.Slide)
                 Me.Name = name
                 UID = id
                 Me.FirstSlide = firstSlide
@@ -32,8 +32,8 @@ Namespace ExcelExport.ExcelLinkManager.Filters.FilterViewModelSource
             End Sub
             Public ReadOnly Property Name As String
             Public ReadOnly Property UID As Integer
-            Public ReadOnly Property FirstSlide As PowerPoint.Slide
-            Public ReadOnly Property NextSectionSlide As PowerPoint.Slide
+            Public ReadOnly Property FirstSlide As MsPowerPoint.Slide
+            Public ReadOnly Property NextSectionSlide As MsPowerPoint.Slide
         End Class
 
         ''' <summary>

@@ -10,14 +10,14 @@ Namespace ExcelExport.ExcelLinkManager.Filters.FilterViewModels
         Inherits BaseFilterViewModel
 
         Private ReadOnly _uid As Integer
-        Private ReadOnly _firstSlide As PowerPoint.Slide
+        Private ReadOnly _firstSlide As MsPowerPoint.Slide
         ''' <summary>
         ''' Nothing when this is the last section.
         ''' </summary>
-        Private ReadOnly _nextSectionSlide As PowerPoint.Slide
+        Private ReadOnly _nextSectionSlide As MsPowerPoint.Slide
         Public Overrides ReadOnly Property Name As String
 
-        Public Sub New(name As String, uid As Integer, firstSlide As PowerPoint.Slide, nextSectionSlide As PowerPoint.Slide)
+        Public Sub New(name As String, uid As Integer, firstSlide As MsPowerPoint.Slide, nextSectionSlide As MsPowerPoint.Slide)
             _uid = uid
             _firstSlide = firstSlide
             _nextSectionSlide = nextSectionSlide

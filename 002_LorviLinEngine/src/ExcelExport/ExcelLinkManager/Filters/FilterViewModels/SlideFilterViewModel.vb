@@ -8,14 +8,14 @@ Namespace ExcelExport.ExcelLinkManager.Filters.FilterViewModels
     Public Class SlideFilterViewModel
         Inherits BaseFilterViewModel
 
-        Private ReadOnly _slide As PowerPoint.Slide
+        Private ReadOnly _slide As MsPowerPoint.Slide
         ''' <summary>
         ''' Localized slide label plus the slide number, for example "Slide 4".
         ''' </summary>
         Public ReadOnly Property SlideWithIndex As String
         Public Overrides ReadOnly Property Name As String
 
-        Public Sub New(slide As PowerPoint.Slide)
+        Public Sub New(slide As MsPowerPoint.Slide)
             _slide = slide
             ' The title is read once, so later title edits are not shown.
             Name = slide.TitleToDisplay

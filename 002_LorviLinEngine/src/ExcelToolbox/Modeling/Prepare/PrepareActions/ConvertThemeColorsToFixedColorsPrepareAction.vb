@@ -6,7 +6,7 @@ Imports Excel = Microsoft.Office.Interop.Excel
 
 Namespace ExcelToolbox.Modeling.Prepare.PrepareActions
 Friend Class ConvertThemeColorsToFixedColorsPrepareAction
-    Inherits PrepareAction(Of Excel.Range)
+    Inherits PrepareAction(Of MsExcel.Range)
 
     Private Const ActionType As PrepareActionType = PrepareActionType.ConvertThemeColorsToFixedColors
     Private ReadOnly _report As SimplePrepareReport
@@ -35,7 +35,7 @@ Friend Class ConvertThemeColorsToFixedColorsPrepareAction
         _prepareWaitFormUpdater = New RangePrepareWaitFormUpdater(_report, PrepareActionType.ConvertThemeColorsToFixedColors)
     End Sub
 
-    Protected Overrides Sub Prepare(cell As Excel.Range)
+    Protected Overrides Sub Prepare(cell As MsExcel.Range)
         _prepareWaitFormUpdater.InitializeIfNeeded(cell)
         Dim c As Long
 
@@ -69,24 +69,24 @@ Friend Class ConvertThemeColorsToFixedColorsPrepareAction
         _prepareWaitFormUpdater.SetProgress()
     End Sub
 
-    Private Shared Sub FixColor(b As Excel.Border)
+    Private Shared Sub FixColor(b As MsExcel.Border)
         ' Only borders with a line style are rewritten, so borders that are not drawn stay
         ' untouched.
-        If b.LineStyle <> Excel.XlLineStyle.xlLineStyleNone Then
+        If b.LineStyle <> MsExcel.XlLineStyle.xlLineStyleNone Then
             Dim c As Long = b.Color
             b.ColorIndex = DefaultColorIndex
             b.Color = c
         End If
     End Sub
 
-    Private Shared Sub FixBordersColor(cell As Excel.Range)
+    Private Shared Sub FixBordersColor(cell As MsExcel.Range)
         ' Each cell is handled on its own, so only its four edges and two diagonals are listed.
-        Dim borderIndexes As New List(Of Excel.XlBordersIndex) From {Excel.XlBordersIndex.xlDiagonalDown,
-                                                                     Excel.XlBordersIndex.xlDiagonalUp,
-                                                                     Excel.XlBordersIndex.xlEdgeBottom,
-                                                                     Excel.XlBordersIndex.xlEdgeLeft,
-                                                                     Excel.XlBordersIndex.xlEdgeRight,
-                                                                     Excel.XlBordersIndex.xlEdgeTop}
+        Dim borderIndexes As New List(Of MsExcel.XlBordersIndex) From {MsExcel.XlBordersIndex.xlDiagonalDown,
+                                                                     MsExcel.XlBordersIndex.xlDiagonalUp,
+                                                                     MsExcel.XlBordersIndex.xlEdgeBottom,
+                                                                     MsExcel.XlBordersIndex.xlEdgeLeft,
+                                                                     MsExcel.XlBordersIndex.xlEdgeRight,
+                                                                     MsExcel.XlBordersIndex.xlEdgeTop}
 
         borderIndexes.ForEach(Sub(b) FixColor(cell.Borders(b)))
     End Sub

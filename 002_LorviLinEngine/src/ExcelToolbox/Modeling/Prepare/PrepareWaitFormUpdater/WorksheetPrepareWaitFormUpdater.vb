@@ -14,14 +14,14 @@ Namespace ExcelToolbox.Modeling.Prepare.PrepareWaitFormUpdater
         End Sub
 
         Public Sub InitializeIfNeeded(
-            worksheet As Excel.Worksheet)
+            worksheet As MsExcel.Worksheet)
 
             ' A zero sheet count means the updater is not yet initialized, so Initialize and the
             ' sheet count run only on the first worksheet passed in.
             If _numberOfSheets = 0 Then
                 Initialize()
 
-                Dim workbook = CType(worksheet.Parent, Excel.Workbook)
+                Dim workbook = CType(worksheet.Parent, MsExcel.Workbook)
 
                 Dim sheets = workbook.Sheets
 

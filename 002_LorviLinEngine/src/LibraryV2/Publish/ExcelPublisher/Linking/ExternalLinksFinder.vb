@@ -11,20 +11,20 @@ Namespace LibraryV2.Publish.ExcelPublisher.Linking
 ''' workbook is never saved or changed.
 ''' </summary>
 Public Class ExternalLinksFinder
-    Private ReadOnly Property Sheets As Excel.Sheets
+    Private ReadOnly Property Sheets As MsExcel.Sheets
 
-    Private ReadOnly Property Application As Excel.Application
+    Private ReadOnly Property Application As MsExcel.Application
         Get
             Return Sheets.Application
         End Get
     End Property
 
-    Public Sub New(sheets As Excel.Sheets)
+    Public Sub New(sheets As MsExcel.Sheets)
         _Sheets = sheets
     End Sub
 
     Public Function CopyWouldContainExternalLinks() As Boolean
-        Dim tempWorkbook As Excel.Workbook = Nothing
+        Dim tempWorkbook As MsExcel.Workbook = Nothing
         Try
             tempWorkbook = ToolsExcel.AddXlsxWorkbook(Application)
             ' Copied after the last sheet of a new workbook, so link sources found there come from
@@ -38,7 +38,7 @@ Public Class ExternalLinksFinder
         End Try
     End Function
 
-    Private Function WorkbookContainsExternalLinksEvenAfterReopen(workbook As Excel.Workbook) As Boolean
+    Private Function WorkbookContainsExternalLinksEvenAfterReopen(workbook As MsExcel.Workbook) As Boolean
         Dim externalLinksFinded = WorkbookContainsExternalLinks(workbook)
         If Not externalLinksFinded Then Return False
 
@@ -50,7 +50,7 @@ Public Class ExternalLinksFinder
         Return HasExternalLinksAfterReopen(workbook)
     End Function
 
-    Private Function HasExternalLinksAfterReopen(workbook As Excel.Workbook) As Boolean
+    Private Function HasExternalLinksAfterReopen(workbook As MsExcel.Workbook) As Boolean
         Dim tempWorkbookFilename As FileInfo = FileSystem.CreateTempFileInfo(".xlsx", True)
         Try
             workbook.SaveAs(tempWorkbookFilename.FullName, Enums.XlFileFormat2007.xlOpenXMLWorkbook)
@@ -59,7 +59,7 @@ Public Class ExternalLinksFinder
             ' deleting its file. UpdateLinks 3 updates external and remote references on open.
             workbook = Application.Workbooks.Open(tempWorkbookFilename.FullName,
                                                   3,
-                                                  CorruptLoad:=Excel.XlCorruptLoad.xlNormalLoad)
+                                                  CorruptLoad:=MsExcel.XlCorruptLoad.xlNormalLoad)
             Return WorkbookContainsExternalLinks(workbook)
         Finally
             TryClose(workbook)
@@ -67,12 +67,12 @@ Public Class ExternalLinksFinder
         End Try
     End Function
 
-    Private Shared Function HasCharts(workbook As Excel.Workbook) As Boolean
+    Private Shared Function HasCharts(workbook As MsExcel.Workbook) As Boolean
         Dim charts = workbook.Charts
         If charts.Count > 0 Then Return True
 
         Dim worksheets = workbook.Worksheets
-        For Each worksheet As Excel.Worksheet In worksheets 'Useless test (but does not hurt), js again with worksheet in the copied workbooj
+        For Each worksheet As MsExcel.Worksheet In worksheets 'Useless test (but does not hurt), js again with worksheet in the copied workbooj
             'This code has a link to a clipboard issue (the Count is not refreshed), see SheetExtensions.HasClipBoardIssueForCopy
             'In the scenario of this class, the workbook is already closed when the class is called: the workaround cannot be used
             Dim sheetCharts = worksheet.ChartObjects
@@ -81,7 +81,7 @@ Public Class ExternalLinksFinder
         Return False
     End Function
 
-    Private Shared Function WorkbookContainsExternalLinks(workbook As Excel.Workbook) As Boolean
+    Private Shared Function WorkbookContainsExternalLinks(workbook As MsExcel.Workbook) As Boolean
         ' LinkSources gives no array when there are no links; TryCast then yields Nothing, which
         ' counts as no links.
         Dim links As Array = TryCast(workbook.LinkSources(), Array)
@@ -89,7 +89,7 @@ Public Class ExternalLinksFinder
     End Function
 
     <DebuggerNonUserCode>
-    Private Shared Sub TryClose(workbook As Excel.Workbook)
+    Private Shared Sub TryClose(workbook As MsExcel.Workbook)
         Try
             If workbook Is Nothing Then Return
             workbook.Close(False)

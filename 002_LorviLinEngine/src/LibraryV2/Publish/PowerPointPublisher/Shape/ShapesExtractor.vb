@@ -16,7 +16,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.Shape
             _storedShapeFactory = storedShapeFactory
         End Sub
 
-        Public Function Extract(slide As PowerPoint.Slide, shape As PowerPoint.Shape) As IExtractedItem(Of IPowerpointStoredShape)
+        Public Function Extract(slide As MsPowerPoint.Slide, shape As MsPowerPoint.Shape) As IExtractedItem(Of IPowerpointStoredShape)
             ' Runs before Build, so the stored shape is built from the shape after its edition
             ' information is cleared. The passed shape itself is changed.
             ShapeEditionInfo.ClearEditionInformation(shape)
@@ -29,7 +29,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.Shape
         ''' This is stricter than full-text search. Title placeholders stay searchable but are not
         ''' published, and neither are shapes holding OLE links.
         ''' </summary>
-        Public Shared Function IncludeInFullPresentationPublish(shape As PowerPoint.Shape) As Boolean
+        Public Shared Function IncludeInFullPresentationPublish(shape As MsPowerPoint.Shape) As Boolean
             Return IncludeInFullTextSearch(shape) AndAlso
                      Not ToolsPpt.IsTitlePlaceholder(shape) AndAlso
                      Not ToolsPpt.ShapeContainsOleLink(shape)
@@ -39,7 +39,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.Shape
         ''' Compared against msoFalse rather than msoTrue, so a mixed visibility state still counts
         ''' as visible.
         ''' </summary>
-        Public Shared Function IncludeInFullTextSearch(shape As PowerPoint.Shape) As Boolean
+        Public Shared Function IncludeInFullTextSearch(shape As MsPowerPoint.Shape) As Boolean
             Return Not shape.IsFooterOrHeader AndAlso
                    Not ToolsPpt.IsUnpublishablePlaceholder(shape) AndAlso
                    Not ShapeDAL.IsTocShape(shape) AndAlso

@@ -29,7 +29,7 @@ Friend Class SlideDeckPresentationEditor
         _subsectionMarkersRemover = subsectionMarkersRemover
     End Sub
 
-    Protected Overrides Sub DeleteFromPresentation(storedItem As IStoredItem, presentation As PowerPoint.Presentation)
+    Protected Overrides Sub DeleteFromPresentation(storedItem As IStoredItem, presentation As MsPowerPoint.Presentation)
         Dim storedSlideDeck = CType(storedItem, IStoredSlideDeck)
 
         Dim sectionIndex = storedSlideDeck.GetSectionIndex(presentation)
@@ -39,7 +39,7 @@ Friend Class SlideDeckPresentationEditor
         End With
     End Sub
 
-    Protected Overrides Sub RenameInPresentation(storedItem As IStoredSlideDeck, presentation As PowerPoint.Presentation, newName As String)
+    Protected Overrides Sub RenameInPresentation(storedItem As IStoredSlideDeck, presentation As MsPowerPoint.Presentation, newName As String)
         Dim sectionIndex As Integer = storedItem.GetSectionIndex(presentation)
         presentation.SectionProperties.Rename(sectionIndex, newName)
     End Sub
@@ -48,17 +48,17 @@ Friend Class SlideDeckPresentationEditor
     ''' Strategy for storing the prepared slides, either as one deck or as one item per slide. It
     ''' returns the stored item and a count used for stats.
     ''' </summary>
-    Private Delegate Function AddSelectedItemsAsync(activePresentation As PowerPoint.Presentation, sourcePresentationCopy As PowerPoint.Presentation, indexesOfSlidesToAdd As Integer(),
-            copyOfSlideRangeToAdd As PowerPoint.SlideRange, cachedStorageUnit As ICachedStorageUnit, tagger As LibraryV2.Insert.Slides.ISlideTagger) _
+    Private Delegate Function AddSelectedItemsAsync(activePresentation As MsPowerPoint.Presentation, sourcePresentationCopy As MsPowerPoint.Presentation, indexesOfSlidesToAdd As Integer(),
+            copyOfSlideRangeToAdd As MsPowerPoint.SlideRange, cachedStorageUnit As ICachedStorageUnit, tagger As LibraryV2.Insert.Slides.ISlideTagger) _
         As Task(Of (IStoredItem, Integer))
 
-    Private Shared Function GetCopyOfSlideRangeToAdd(indexesOfSlidesToAdd As IEnumerable(Of Integer), sourcePresentationCopy As Tools.TemporaryDocument.TemporaryPresentation) As PowerPoint.SlideRange
+    Private Shared Function GetCopyOfSlideRangeToAdd(indexesOfSlidesToAdd As IEnumerable(Of Integer), sourcePresentationCopy As Tools.TemporaryDocument.TemporaryPresentation) As MsPowerPoint.SlideRange
         With sourcePresentationCopy.Presentation.Slides
             Return .Range(indexesOfSlidesToAdd)
         End With
     End Function
 
-    Private Shared Function AddSectionAndReturnIndex(destinationPresentation As PowerPoint.Presentation, slidesToBeAdded As PowerPoint.SlideRange, slidesToBeAddedCopy As PowerPoint.SlideRange) As Integer
+    Private Shared Function AddSectionAndReturnIndex(destinationPresentation As MsPowerPoint.Presentation, slidesToBeAdded As MsPowerPoint.SlideRange, slidesToBeAddedCopy As MsPowerPoint.SlideRange) As Integer
         ' Count + 1 appends after the last slide. Example: with 12 slides the paste goes to index
         ' 13, so the new section runs from there to the end.
         Dim slideIndexToPasteSlides As Integer = destinationPresentation.Slides.Count + 1
@@ -106,11 +106,11 @@ Friend Class SlideDeckPresentationEditor
         Return LorviLin.Common.Extensions.TaskExtensions2.CompletedTask
     End Function
 
-    Protected Overridable Function GetSlidesToBeAdded(application As PowerPoint.Application) As PowerPoint.SlideRange
+    Protected Overridable Function GetSlidesToBeAdded(application As MsPowerPoint.Application) As MsPowerPoint.SlideRange
         Return ToolsPpt.GetActiveSlidesOrNothing(application)
     End Function
 
-    Protected Overridable Function GetSourcePresentation(application As PowerPoint.Application) As PowerPoint.Presentation
+    Protected Overridable Function GetSourcePresentation(application As MsPowerPoint.Application) As MsPowerPoint.Presentation
         Return application.ActivePresentation
     End Function
 
@@ -119,10 +119,10 @@ Friend Class SlideDeckPresentationEditor
     ''' when that presentation has the same slide order, such as a saved copy of the source.
     ''' Example: slides 2 and 5 map to Range(2, 5).
     ''' </summary>
-    Private Shared Function GetSlideRange(slides As PowerPoint.SlideRange, presentation As PowerPoint.Presentation) As PowerPoint.SlideRange
+    Private Shared Function GetSlideRange(slides As MsPowerPoint.SlideRange, presentation As MsPowerPoint.Presentation) As MsPowerPoint.SlideRange
 
         Dim newSlideIndexes As New List(Of Integer)
-        For Each slide As PowerPoint.Slide In slides
+        For Each slide As MsPowerPoint.Slide In slides
             newSlideIndexes.Add(slide.SlideIndex)
         Next
 
@@ -133,7 +133,7 @@ Friend Class SlideDeckPresentationEditor
     ''' Replaces a stored deck's slides in the given presentation while keeping its name and
     ''' position among the sections. Returns the index of the replacement section.
     ''' </summary>
-    Private Shared Function EditSectionAndReturnSectionIndex(presentation As PowerPoint.Presentation, slidesToBeAdded As PowerPoint.SlideRange, slidesToBeAddedCopy As PowerPoint.SlideRange, cachedItem As ICache(Of IStoredSlideDeck)) As Integer
+    Private Shared Function EditSectionAndReturnSectionIndex(presentation As MsPowerPoint.Presentation, slidesToBeAdded As MsPowerPoint.SlideRange, slidesToBeAddedCopy As MsPowerPoint.SlideRange, cachedItem As ICache(Of IStoredSlideDeck)) As Integer
         Dim sectionIndex = cachedItem.StoredItem.GetSectionIndex(presentation)
 
         With presentation.SectionProperties
@@ -161,7 +161,7 @@ Friend Class SlideDeckPresentationEditor
 
     End Function
 
-    Private Sub PerformAddChecks(cachedStorageUnit As ICachedStorageUnit, slidesToBeAdded As PowerPoint.SlideRange)
+    Private Sub PerformAddChecks(cachedStorageUnit As ICachedStorageUnit, slidesToBeAdded As MsPowerPoint.SlideRange)
         Dim destinationFileInfo As IO.FileInfo = cachedStorageUnit.GetContentFile()
 
         PerformEditChecks(slidesToBeAdded, destinationFileInfo)
@@ -173,7 +173,7 @@ Friend Class SlideDeckPresentationEditor
         End If
     End Sub
 
-    Private Sub PerformEditChecks(slidesToBeAdded As PowerPoint.SlideRange, destinationFileInfo As IO.FileInfo)
+    Private Sub PerformEditChecks(slidesToBeAdded As MsPowerPoint.SlideRange, destinationFileInfo As IO.FileInfo)
         CheckIfSourcePresentationNotLorviLinTemplate()
 
         ' Nothing means no slides were selected.
@@ -197,7 +197,7 @@ Friend Class SlideDeckPresentationEditor
     Private Shared Sub ThrowIfPresentationIsOpened(fileInfo As IO.FileInfo)
         ' Presentations(name) raises when the file is not open. The catch leaves the variable as
         ' Nothing, meaning not open.
-        Dim alreadyOpenedWorkbook As PowerPoint.Presentation = Nothing
+        Dim alreadyOpenedWorkbook As MsPowerPoint.Presentation = Nothing
         Try
             alreadyOpenedWorkbook = Engine.PowerPoint.Application.Presentations(fileInfo.FullName)
         Catch
@@ -208,7 +208,7 @@ Friend Class SlideDeckPresentationEditor
         End If
     End Sub
 
-    Private Shared Function SlidesContainOleLinkedObjects(slides As PowerPoint.SlideRange) As Boolean
+    Private Shared Function SlidesContainOleLinkedObjects(slides As MsPowerPoint.SlideRange) As Boolean
 
         For Each slide In slides.ToList()
 
@@ -224,7 +224,7 @@ Friend Class SlideDeckPresentationEditor
     ''' Returns False only when the user cancels. On Office 2010, links are broken without asking.
     ''' Yes breaks the links and No keeps them, and both continue.
     ''' </summary>
-    Private Shared Function BreakOleLinksAndContinue(slides As PowerPoint.SlideRange) As Boolean
+    Private Shared Function BreakOleLinksAndContinue(slides As MsPowerPoint.SlideRange) As Boolean
 
         If Not SlidesContainOleLinkedObjects(slides) Then
             Return True
@@ -249,7 +249,7 @@ Friend Class SlideDeckPresentationEditor
         Return True
     End Function
 
-    Private Shared Sub BreakOleLinks(slides As PowerPoint.SlideRange)
+    Private Shared Sub BreakOleLinks(slides As MsPowerPoint.SlideRange)
         For Each slide In slides.ToList()
             ToolsPpt.BreakOleLinks(slide.Shapes.ToList())
         Next
@@ -263,7 +263,7 @@ Friend Class SlideDeckPresentationEditor
         Return Await AddWithPresentationAsync(cachedStorageUnit, activePresentation, slidesToBeAdded)
     End Function
 
-    Public Async Function AddWithPresentationAsync(cachedStorageUnit As ICachedStorageUnit, presentation As PowerPoint.Presentation, slideRange As PowerPoint.SlideRange) As Task(Of IStoredItem)
+    Public Async Function AddWithPresentationAsync(cachedStorageUnit As ICachedStorageUnit, presentation As MsPowerPoint.Presentation, slideRange As MsPowerPoint.SlideRange) As Task(Of IStoredItem)
 
         Dim addResult = Await AddSlidesAsync(cachedStorageUnit, AddressOf AddAsDeckAsync, New LibraryV2.Insert.Slides.SlideTagger(), presentation, slideRange)
 
@@ -272,7 +272,7 @@ Friend Class SlideDeckPresentationEditor
         Return addResult.Item1
     End Function
 
-    Public Async Function AddSlidesIndividuallyAsync(cachedStorageUnit As ICachedStorageUnit, presentation As PowerPoint.Presentation, slideRange As PowerPoint.SlideRange) As Task(Of IStoredItem)
+    Public Async Function AddSlidesIndividuallyAsync(cachedStorageUnit As ICachedStorageUnit, presentation As MsPowerPoint.Presentation, slideRange As MsPowerPoint.SlideRange) As Task(Of IStoredItem)
 
         Dim addResult = Await AddSlidesAsync(cachedStorageUnit, AddressOf AddIndividuallyAsync, New LibraryV2.Insert.Slides.SlideTagger(), presentation, slideRange)
 
@@ -281,7 +281,7 @@ Friend Class SlideDeckPresentationEditor
         Return addResult.Item1
     End Function
 
-    Public Async Function AddLinkedSlidesIndividuallyAsync(cachedStorageUnit As ICachedStorageUnit, presentation As PowerPoint.Presentation, slideRange As PowerPoint.SlideRange) As Task(Of IStoredItem)
+    Public Async Function AddLinkedSlidesIndividuallyAsync(cachedStorageUnit As ICachedStorageUnit, presentation As MsPowerPoint.Presentation, slideRange As MsPowerPoint.SlideRange) As Task(Of IStoredItem)
 
         Dim addResult = Await AddSlidesAsync(cachedStorageUnit, AddressOf AddIndividuallyAsync, New LibraryV2.Insert.Slides.LinkedSlideTagger(), presentation, slideRange)
 
@@ -290,7 +290,7 @@ Friend Class SlideDeckPresentationEditor
         Return addResult.Item1
     End Function
 
-    Public Async Function AddAsLinkedDeckAsync(cachedStorageUnit As ICachedStorageUnit, presentation As PowerPoint.Presentation, slideRange As PowerPoint.SlideRange) As Task(Of IStoredItem)
+    Public Async Function AddAsLinkedDeckAsync(cachedStorageUnit As ICachedStorageUnit, presentation As MsPowerPoint.Presentation, slideRange As MsPowerPoint.SlideRange) As Task(Of IStoredItem)
         Dim addResult = Await AddSlidesAsync(cachedStorageUnit, AddressOf AddAsDeckAsync, New Insert.Slides.LinkedSlideTagger, presentation, slideRange)
 
         Stats.Tracking.StatsTracker.TrackSingleAction(LorviLinActions.AddLinkedSlideIndividually)
@@ -299,7 +299,7 @@ Friend Class SlideDeckPresentationEditor
     End Function
 
     Private Async Function AddSlidesAsync(cachedStorageUnit As ICachedStorageUnit, addSelectedItems As AddSelectedItemsAsync, slideTagger As LibraryV2.Insert.Slides.ISlideTagger,
-            presentation As PowerPoint.Presentation, slidesToAddFromSource As PowerPoint.SlideRange) As Task(Of (IStoredItem, Integer))
+            presentation As MsPowerPoint.Presentation, slidesToAddFromSource As MsPowerPoint.SlideRange) As Task(Of (IStoredItem, Integer))
 
         Log.Info("Started")
 
@@ -321,10 +321,10 @@ Friend Class SlideDeckPresentationEditor
 
     End Function
 
-    Private Async Function AddSlidesAsync(addSelectedItems As AddSelectedItemsAsync, activePresentation As PowerPoint.Presentation, indexesOfSlidesToAdd As Integer(), cachedStorageUnit As ICachedStorageUnit, slideTagger As LibraryV2.Insert.Slides.ISlideTagger) As Task(Of (IStoredItem, Integer))
+    Private Async Function AddSlidesAsync(addSelectedItems As AddSelectedItemsAsync, activePresentation As MsPowerPoint.Presentation, indexesOfSlidesToAdd As Integer(), cachedStorageUnit As ICachedStorageUnit, slideTagger As LibraryV2.Insert.Slides.ISlideTagger) As Task(Of (IStoredItem, Integer))
         ' All cleanup below runs on a saved copy, so the user's open presentation is not changed
         ' by removing reminders, markers or cross references.
-        Using sourcePresentationCopy = Tools.TemporaryDocument.TemporaryPresentation.FromCopyOf(activePresentation, PowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation)
+        Using sourcePresentationCopy = Tools.TemporaryDocument.TemporaryPresentation.FromCopyOf(activePresentation, MsPowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation)
             Dim targetPresentation = sourcePresentationCopy.Presentation
 
             targetPresentation.DeleteAllAgendaReminders()
@@ -352,7 +352,7 @@ Friend Class SlideDeckPresentationEditor
     ''' Stores each slide as its own section and item, publishing once for all of them. Returns the
     ''' last added item and the number of slides added.
     ''' </summary>
-    Private Async Function AddIndividuallyAsync(activePresentation As PowerPoint.Presentation, sourcePresentationCopy As PowerPoint.Presentation, indexesOfSlidesToAdd As Integer(), copyOfSlideRangeToAdd As PowerPoint.SlideRange,
+    Private Async Function AddIndividuallyAsync(activePresentation As MsPowerPoint.Presentation, sourcePresentationCopy As MsPowerPoint.Presentation, indexesOfSlidesToAdd As Integer(), copyOfSlideRangeToAdd As MsPowerPoint.SlideRange,
             cachedStorageUnit As ICachedStorageUnit, tagger As LibraryV2.Insert.Slides.ISlideTagger) As Task(Of (IStoredItem, Integer))
 
         Dim localContentFile As IO.FileInfo = cachedStorageUnit.GetContentFile
@@ -361,7 +361,7 @@ Friend Class SlideDeckPresentationEditor
             Dim storedItems As List(Of IStoredItem) = cachedStorageUnit.GetStoredItems()
 
             With sourcePresentationCopy.Slides
-                For Each slide As PowerPoint.Slide In copyOfSlideRangeToAdd
+                For Each slide As MsPowerPoint.Slide In copyOfSlideRangeToAdd
                     ' Each slide is handled alone, so every slide gets its own new section in the
                     ' temporary library file.
                     Dim slideSelection = .Range(slide.SlideIndex)
@@ -382,7 +382,7 @@ Friend Class SlideDeckPresentationEditor
         End Using
     End Function
 
-    Private Async Function AddAsDeckAsync(activePresentation As PowerPoint.Presentation, sourcePresentationCopy As PowerPoint.Presentation, indexesOfSlidesToAdd As Integer(), copyOfSlideRangeToAdd As PowerPoint.SlideRange,
+    Private Async Function AddAsDeckAsync(activePresentation As MsPowerPoint.Presentation, sourcePresentationCopy As MsPowerPoint.Presentation, indexesOfSlidesToAdd As Integer(), copyOfSlideRangeToAdd As MsPowerPoint.SlideRange,
             cachedStorageUnit As ICachedStorageUnit, tagger As LibraryV2.Insert.Slides.ISlideTagger) As Task(Of (IStoredItem, Integer))
 
         Dim section = Await AddItemAsDeckAsync(sourcePresentationCopy, copyOfSlideRangeToAdd, cachedStorageUnit, tagger)
@@ -391,7 +391,7 @@ Friend Class SlideDeckPresentationEditor
         Return New ValueTuple(Of IStoredItem, Integer)(section, section.SubItems.Count)
     End Function
 
-    Private Async Function AddItemAsDeckAsync(copyOfSourcePresentation As PowerPoint.Presentation, copyOfSlideRangeToAdd As PowerPoint.SlideRange, cachedStorageUnit As ICachedStorageUnit,
+    Private Async Function AddItemAsDeckAsync(copyOfSourcePresentation As MsPowerPoint.Presentation, copyOfSlideRangeToAdd As MsPowerPoint.SlideRange, cachedStorageUnit As ICachedStorageUnit,
                                                  slideTagger As LibraryV2.Insert.Slides.ISlideTagger) As Task(Of IStoredSlideDeck)
 
         Dim newSectionStoredItem As IStoredSlideDeck
@@ -437,7 +437,7 @@ Friend Class SlideDeckPresentationEditor
         Log.Info("Success")
     End Function
 
-    Private Async Function InnerEditAsync(sourcePresentation As PowerPoint.Presentation, slidesToBeAdded As PowerPoint.SlideRange,
+    Private Async Function InnerEditAsync(sourcePresentation As MsPowerPoint.Presentation, slidesToBeAdded As MsPowerPoint.SlideRange,
                                  cachedItem As ICache(Of IStoredSlideDeck), slideTagger As LibraryV2.Insert.Slides.ISlideTagger, notifyWhenOutdated As Boolean) As Task(Of LibraryV2.Storage.DistantUnits.IDistantStorageUnit)
         Dim destinationFileInfo = cachedItem.CachedStorageUnit.GetContentFile
         PerformEditChecks(slidesToBeAdded, destinationFileInfo)
@@ -453,12 +453,12 @@ Friend Class SlideDeckPresentationEditor
         Return Await EditItemAsync(sourcePresentation, slidesToBeAdded, cachedItem, destinationFileInfo, extractor)
     End Function
 
-    Private Async Function EditItemAsync(presentation As PowerPoint.Presentation, slidesToBeAdded As PowerPoint.SlideRange,
+    Private Async Function EditItemAsync(presentation As MsPowerPoint.Presentation, slidesToBeAdded As MsPowerPoint.SlideRange,
                                    cachedItem As ICache(Of IStoredSlideDeck), destinationFileInfo As IO.FileInfo, extractor As SlideDecksExtractor) As Task(Of LibraryV2.Storage.DistantUnits.IDistantStorageUnit)
         ' Two separate copies of the source are made. One supplies the cleaned slides to paste,
         ' and the other supplies the second range the keep-formatting copier needs.
-        Using sourcePresentationCopy = Tools.TemporaryDocument.TemporaryPresentation.FromCopyOf(presentation, PowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation)
-            Using slideRangeOfSlideToReplacePresentation = Tools.TemporaryDocument.TemporaryPresentation.FromCopyOf(presentation, PowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation)
+        Using sourcePresentationCopy = Tools.TemporaryDocument.TemporaryPresentation.FromCopyOf(presentation, MsPowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation)
+            Using slideRangeOfSlideToReplacePresentation = Tools.TemporaryDocument.TemporaryPresentation.FromCopyOf(presentation, MsPowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation)
                 ' The library file is edited as a temporary copy and then published, not edited in
                 ' place.
                 Using destinationPresentation = Tools.TemporaryDocument.TemporaryPresentation.FromCopyOf(destinationFileInfo)

@@ -24,7 +24,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck
             _notifyWhenOutdated = notifyWhenOutdated
         End Sub
 
-        Public Function Extract(presentation As PowerPoint.Presentation, slideRange As PowerPoint.SlideRange) As List(Of ExtractedSlideDeck)
+        Public Function Extract(presentation As MsPowerPoint.Presentation, slideRange As MsPowerPoint.SlideRange) As List(Of ExtractedSlideDeck)
             Dim slides = presentation.Slides.ToList()
             ' Thumbnails for the whole deck are rendered in one call and then sliced per section.
             Dim allThumbnails = _storedSlideDeckFactory.GetThumbnails(slides)
@@ -37,7 +37,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck
             .ToList
         End Function
 
-        Private Function ExtractSection(presentation As PowerPoint.Presentation, sectionIndex As Integer,
+        Private Function ExtractSection(presentation As MsPowerPoint.Presentation, sectionIndex As Integer,
                                          allThumbnails As List(Of Byte())) As IStoredSlideDeck
             Dim properties = presentation.SectionProperties
             Dim slidesCount = properties.SlidesCount(sectionIndex)
@@ -54,7 +54,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck
         ''' <summary>
         ''' This public overload renders thumbnails only for this section's slides.
         ''' </summary>
-        Public Function ExtractSection(presentation As PowerPoint.Presentation, sectionIndex As Integer) As IStoredSlideDeck
+        Public Function ExtractSection(presentation As MsPowerPoint.Presentation, sectionIndex As Integer) As IStoredSlideDeck
             Dim properties = presentation.SectionProperties
             Dim slidesCount = properties.SlidesCount(sectionIndex)
             If slidesCount = 0 Then Return Nothing
@@ -63,8 +63,8 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck
             Return BuildSlides(presentation, sectionIndex, sectionSlides, thumbnailsInSection)
         End Function
 
-        Private Function BuildSlides(presentation As PowerPoint.Presentation, sectionIndex As Integer,
-                                     slides As List(Of PowerPoint.Slide), thumbnails As List(Of Byte())) _
+        Private Function BuildSlides(presentation As MsPowerPoint.Presentation, sectionIndex As Integer,
+                                     slides As List(Of MsPowerPoint.Slide), thumbnails As List(Of Byte())) _
             As IStoredSlideDeck
             Dim properties = presentation.SectionProperties
             Dim sectionId = properties.SectionID(sectionIndex)
@@ -73,8 +73,8 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck
                                                 _notifyWhenOutdated)
         End Function
 
-        Private Shared Function GetStoredSlides(presentation As PowerPoint.Presentation, sectionIndex As Integer,
-                                                slidesCount As Integer) As List(Of PowerPoint.Slide)
+        Private Shared Function GetStoredSlides(presentation As MsPowerPoint.Presentation, sectionIndex As Integer,
+                                                slidesCount As Integer) As List(Of MsPowerPoint.Slide)
             Dim properties = presentation.SectionProperties
             Dim firstSlideIndex = properties.FirstSlide(sectionIndex)
             ' The Slides collection is 1-based. A first slide of 4 with a count of 3 selects

@@ -50,12 +50,12 @@ Namespace LibraryV2.Publish.WordPublisher.Range
         End Function
 
         Public Overrides Async Function AddAsync(cachedStorageUnit As ICachedStorageUnit) As Task(Of IStoredItem)
-            Dim wordWindow As Word.Window = Global.Engine.Word.Application.ActiveWindow
-            Dim selection As Word.Selection = wordWindow.Selection
+            Dim wordWindow As MsWord.Window = Global.Engine.Word.Application.ActiveWindow
+            Dim selection As MsWord.Selection = wordWindow.Selection
             ' Text and range are captured before the copy opens, since opening it can move the
             ' selection.
             Dim initialText As String = selection.Text
-            Dim initialRange As Word.Range = selection.Range
+            Dim initialRange As MsWord.Range = selection.Range
 
             Using temporaryWordCopy As New TemporaryDocumentCopy(cachedStorageUnit.GetContentFile)
 
@@ -78,10 +78,10 @@ Namespace LibraryV2.Publish.WordPublisher.Range
         End Function
 
         Public Overrides Async Function ReplaceAsync(cachedItem As ICache(Of IStoredItem)) As Task
-            Dim wordWindow As Word.Window = Global.Engine.Word.Application.ActiveWindow
-            Dim selection As Word.Selection = wordWindow.Selection
+            Dim wordWindow As MsWord.Window = Global.Engine.Word.Application.ActiveWindow
+            Dim selection As MsWord.Selection = wordWindow.Selection
             Dim initialText As String = selection.Text
-            Dim initialRange As Word.Range = selection.Range
+            Dim initialRange As MsWord.Range = selection.Range
 
             Using temporaryWordCopy As New TemporaryDocumentCopy(cachedItem.CachedStorageUnit.GetContentFile)
 

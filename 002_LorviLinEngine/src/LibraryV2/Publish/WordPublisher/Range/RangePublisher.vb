@@ -24,11 +24,11 @@ Namespace LibraryV2.Publish.WordPublisher.Range
         End Function
 
         Public Async Function PublishAsync() As Task(Of IDistantStorageUnit) Implements IPublisher.PublishAsync
-            Dim application As Word.Application = Global.Engine.Word.Application
-            Dim wordWindow As Word.Window = application.ActiveWindow
+            Dim application As MsWord.Application = Global.Engine.Word.Application
+            Dim wordWindow As MsWord.Window = application.ActiveWindow
             ' The selection is read when publishing starts, so whatever is selected in the active
             ' window at that moment is published.
-            Dim selection As Word.Selection = wordWindow.Selection
+            Dim selection As MsWord.Selection = wordWindow.Selection
 
             Dim rangeStorageUnit As IDistantStorageUnit = Await PublishSelectedRangeAsync(selection)
 

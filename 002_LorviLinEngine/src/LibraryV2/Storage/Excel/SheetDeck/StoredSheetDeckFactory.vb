@@ -24,14 +24,14 @@ Namespace LibraryV2.Storage.Excel.SheetDeck
             Me.ThumbnailCreator = thumbnailCreator
         End Sub
 
-        Public Function Build(sheets As Excel.Sheets, name As String, Optional firstSheetIndex As Integer = 1) As IStoredSheetDeck
+        Public Function Build(sheets As MsExcel.Sheets, name As String, Optional firstSheetIndex As Integer = 1) As IStoredSheetDeck
             Dim storedSheets As New List(Of IStoredSheet)
 
             ' The index counts visible sheets only, starting at firstSheetIndex. For example, with
             ' sheets A (visible), B (hidden) and C (visible) and a start of 1, A gets 1 and C gets
             ' 2.
             Dim index = firstSheetIndex
-            For Each sheet In sheets.WorksheetsAndCharts.Where(Function(sh) sh.Visible = Excel.XlSheetVisibility.xlSheetVisible)
+            For Each sheet In sheets.WorksheetsAndCharts.Where(Function(sh) sh.Visible = MsExcel.XlSheetVisibility.xlSheetVisible)
                 storedSheets.Add(Build(sheet, index, firstSheetIndex))
                 index += 1
             Next
@@ -39,11 +39,11 @@ Namespace LibraryV2.Storage.Excel.SheetDeck
             Return New StoredSheetDeck(storedSheets, Guid.NewGuid.ToString(), name, New Tags())
         End Function
 
-        Public Function BuildIndividually(sheets As Excel.Sheets, Optional firstSheetIndex As Integer = 1) As List(Of IStoredSheetDeck)
+        Public Function BuildIndividually(sheets As MsExcel.Sheets, Optional firstSheetIndex As Integer = 1) As List(Of IStoredSheetDeck)
             Dim sheetDecks As New List(Of IStoredSheetDeck)
 
             Dim index = firstSheetIndex
-            For Each sheet In sheets.WorksheetsAndCharts.Where(Function(sh) sh.Visible = Excel.XlSheetVisibility.xlSheetVisible)
+            For Each sheet In sheets.WorksheetsAndCharts.Where(Function(sh) sh.Visible = MsExcel.XlSheetVisibility.xlSheetVisible)
                 ' Each sheet becomes its own one-sheet deck named after the sheet. The index still
                 ' runs across all sheets, so the thumbnail limit applies to the decks together.
                 Dim storedSheets = New List(Of IStoredSheet) From {Build(sheet, index, firstSheetIndex)}
@@ -82,14 +82,14 @@ Namespace LibraryV2.Storage.Excel.SheetDeck
             Return GetText(excelSheet.Sheet)
         End Function
 
-        Private Shared Function GetText(excelWorksheet As Excel.Worksheet) As String
+        Private Shared Function GetText(excelWorksheet As MsExcel.Worksheet) As String
             ' Each cell's text is added after a leading space. On an exception, the text gathered
             ' so far is returned.
             Dim text As String = ""
             Try
                 Dim cells = GetCellsToParse(excelWorksheet)
                 If cells Is Nothing Then Return Nothing
-                For Each cell As Excel.Range In cells
+                For Each cell As MsExcel.Range In cells
                     text &= " " & CStr(cell.Text)
                 Next
             Catch ex As Exception
@@ -98,16 +98,16 @@ Namespace LibraryV2.Storage.Excel.SheetDeck
             Return text
         End Function
 
-        Private Shared Function GetCellsToParse(excelWorksheet As Excel.Worksheet) As Excel.Range
-            Dim firstCells As Excel.Range = excelWorksheet.UsedRange
-            Dim rows As Excel.Range = firstCells.Rows
-            Dim columns As Excel.Range = firstCells.Columns
+        Private Shared Function GetCellsToParse(excelWorksheet As MsExcel.Worksheet) As MsExcel.Range
+            Dim firstCells As MsExcel.Range = excelWorksheet.UsedRange
+            Dim rows As MsExcel.Range = firstCells.Rows
+            Dim columns As MsExcel.Range = firstCells.Columns
             ' Only the top-left block of the used range, at most 10 by 10, is read. For example, a
             ' 50-row by 3-column used range is scanned as 10 by 3.
             Dim maxRowsCount As Integer = Math.Min(10, rows.Count)
             Dim maxColumnsCount As Integer = Math.Min(10, columns.Count)
 
-            Dim resizedCells As Excel.Range = firstCells.Resize(maxRowsCount, maxColumnsCount)
+            Dim resizedCells As MsExcel.Range = firstCells.Resize(maxRowsCount, maxColumnsCount)
 
             Return GetCellsWithText(resizedCells)
         End Function
@@ -116,24 +116,24 @@ Namespace LibraryV2.Storage.Excel.SheetDeck
         ''' Checks if one of the cells has text
         ''' </summary>
         ''' <returns>Nothing if no cells with text</returns>
-        Private Shared Function GetCellsWithText(firstCells As Excel.Range) As Excel.Range
+        Private Shared Function GetCellsWithText(firstCells As MsExcel.Range) As MsExcel.Range
             Try
                 ' SpecialCells raises an error when no cell matches, so the Catch turns "no text
                 ' cells" into Nothing.
-                Return firstCells.SpecialCells(Excel.XlCellType.xlCellTypeConstants, Excel.XlSpecialCellsValue.xlTextValues)
+                Return firstCells.SpecialCells(MsExcel.XlCellType.xlCellTypeConstants, Excel.XlSpecialCellsValue.xlTextValues)
             Catch
                 Return Nothing
             End Try
         End Function
 
         Private Function GetSheetThumbnail(sheet As Object) As Byte()
-            Dim excelSheet = TryCast(sheet, Excel.Worksheet)
+            Dim excelSheet = TryCast(sheet, MsExcel.Worksheet)
             If excelSheet IsNot Nothing Then
                 Return ThumbnailCreator.CreateThumbnail(excelSheet)
             End If
 
             ' Anything that is not a worksheet is handed on as a chart.
-            Dim excelChart = TryCast(sheet, Excel.Chart)
+            Dim excelChart = TryCast(sheet, MsExcel.Chart)
             Return ThumbnailCreator.CreateThumbnail(excelChart)
         End Function
     End Class

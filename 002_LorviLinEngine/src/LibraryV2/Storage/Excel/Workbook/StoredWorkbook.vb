@@ -16,18 +16,18 @@ Namespace LibraryV2.Storage.Excel.Workbook
             Me.ThumbnailCreator = thumbnailCreator
         End Sub
 
-        Public Function Build(workbook As Excel.Workbook, name As String, id As String, tags As Tags) As IStoredWorkbook
+        Public Function Build(workbook As MsExcel.Workbook, name As String, id As String, tags As Tags) As IStoredWorkbook
             ' Stamps the item with the current Windows user and the current time in UTC.
             Return Build(workbook, name, id, Environment.UserName, Date.Now.ToUniversalTime(), tags)
         End Function
 
-        Public Function Build(workbook As Excel.Workbook, name As String, lastEditor As String, lastModificationDate As DateTime) As IStoredWorkbook
+        Public Function Build(workbook As MsExcel.Workbook, name As String, lastEditor As String, lastModificationDate As DateTime) As IStoredWorkbook
             ' Id and tags are Nothing here. The private Build replaces them with a new GUID and
             ' empty tags.
             Return Build(workbook, name, Nothing, lastEditor, lastModificationDate, Nothing)
         End Function
 
-        Private Function Build(workbook As Excel.Workbook, name As String, id As String, lastEditor As String, lastModificationDate As DateTime, tags As Tags) As IStoredWorkbook
+        Private Function Build(workbook As MsExcel.Workbook, name As String, id As String, lastEditor As String, lastModificationDate As DateTime, tags As Tags) As IStoredWorkbook
             If id Is Nothing Then id = Guid.NewGuid.ToString
             If tags Is Nothing Then tags = New Tags
             Dim subDeckFactory As New StoredSheetDeckFactory(ThumbnailCreator)

@@ -13,11 +13,11 @@ Public Structure LocalisedR1C1Reference
         Me.Value = value
     End Sub
 
-    Public Function Unlocalize(worksheet As Excel.Worksheet) As R1C1Reference
-        Dim cell As Excel.Range = CType(worksheet.Cells.Item(1, 1), Excel.Range)
+    Public Function Unlocalize(worksheet As MsExcel.Worksheet) As R1C1Reference
+        Dim cell As MsExcel.Range = CType(worksheet.Cells.Item(1, 1), MsExcel.Range)
         ' Cell (1,1) in local R1C1 style reads as row letter, 1, column letter, 1. In English
         ' "R1C1".Split("1") gives "R", "C", "", and Take(2) keeps "R" and "C".
-        Dim r1C1NameForOneTwo As String = cell.AddressLocal(ReferenceStyle:=Excel.XlReferenceStyle.xlR1C1)
+        Dim r1C1NameForOneTwo As String = cell.AddressLocal(ReferenceStyle:=MsExcel.XlReferenceStyle.xlR1C1)
         Dim cellLetterRowLetter As List(Of String) = r1C1NameForOneTwo.Split("1"c).Take(2).ToList()
         Dim rowLetter = cellLetterRowLetter.First()
         Dim colLetter = cellLetterRowLetter.Last()

@@ -4,7 +4,7 @@ Imports Microsoft.Office.Interop
 
 Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Algorithms
     Public MustInherit Class BaseAlgo
-        Protected ListOfShapes As IList(Of PowerPoint.Shape)
+        Protected ListOfShapes As IList(Of MsPowerPoint.Shape)
         Protected Container As Model.Container
         Private ReadOnly _tocHeaderOrFooterDetector As ITocHeaderOrFooterDetector
 
@@ -18,7 +18,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Algorithms
         ''' Replaces the caller's list with the filtered one, and throws ErrorMessageException when
         ''' no shape remains.
         ''' </summary>
-        Protected Sub FilterShapeListFromLorviLinTocShapes(ByRef shapeList As IList(Of PowerPoint.Shape))
+        Protected Sub FilterShapeListFromLorviLinTocShapes(ByRef shapeList As IList(Of MsPowerPoint.Shape))
             shapeList = _tocHeaderOrFooterDetector.RemoveHeadersAndFootersFromList(shapeList)
 
             If shapeList.Count = 0 Then

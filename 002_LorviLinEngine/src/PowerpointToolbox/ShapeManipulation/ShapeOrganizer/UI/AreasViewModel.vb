@@ -103,7 +103,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.UI
             ShowAreas()
         End Sub
 
-        Public Sub RefreshContainerListAndSelect(selectedShapes As List(Of PowerPoint.Shape), slide As PowerPoint.Slide, presentation As PowerPoint.Presentation, ignoreBoundingBox As Boolean)
+        Public Sub RefreshContainerListAndSelect(selectedShapes As List(Of MsPowerPoint.Shape), slide As MsPowerPoint.Slide, presentation As MsPowerPoint.Presentation, ignoreBoundingBox As Boolean)
             ' Capture the selection before the list is cleared. A similar container is reselected
             ' afterwards.
             Dim selectedContainer As AreaViewModel = SelectedArea
@@ -111,7 +111,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.UI
             SelectedArea = GetMatchingContainerOrFirstContainer(selectedContainer?.Container)
         End Sub
 
-        Private Sub RefreshContainerList(selectedShapes As List(Of PowerPoint.Shape), slide As PowerPoint.Slide, presentation As PowerPoint.Presentation, ignoreBoundingBox As Boolean)
+        Private Sub RefreshContainerList(selectedShapes As List(Of MsPowerPoint.Shape), slide As MsPowerPoint.Slide, presentation As MsPowerPoint.Presentation, ignoreBoundingBox As Boolean)
             ' The margin mode is passed on as a flag that is true only for MarginsText.
             Dim containers As List(Of Container) = Container.GetPotentialContainers(selectedShapes, slide, _advancedSettingsViewModel.MarginMode = ArrangeMarginModes.MarginsText, ignoreBoundingBox)
             Areas.Clear()
@@ -131,7 +131,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.UI
             Return matchingContainer
         End Function
 
-        Private Sub ShowHighlight(rectangle As RectangleWithRotation, presentation As PowerPoint.Presentation)
+        Private Sub ShowHighlight(rectangle As RectangleWithRotation, presentation As MsPowerPoint.Presentation)
             ' Close any open preview first, because the shared field holds only one.
             HideHighlight()
             Dim selectionChangeWasIgnored As Boolean = False

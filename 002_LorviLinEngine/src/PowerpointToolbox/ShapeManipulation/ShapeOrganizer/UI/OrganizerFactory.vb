@@ -5,11 +5,11 @@ Imports LorviLin.Engine.PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model
 Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.UI
 Public Class OrganizerFactory
 
-    Private ReadOnly _slide As PowerPoint.Slide
+    Private ReadOnly _slide As MsPowerPoint.Slide
     Private ReadOnly _doNotRefreshPaneNext As System.Action
 
 
-    Public Sub New(slide As PowerPoint.Slide, doNotRefreshPaneNext As System.Action)
+    Public Sub New(slide As MsPowerPoint.Slide, doNotRefreshPaneNext As System.Action)
         _slide = slide
         _doNotRefreshPaneNext = doNotRefreshPaneNext
     End Sub

@@ -6,10 +6,10 @@ Namespace Tools.UI.Validation.Requirements
 Public Class PowerPointViewRequirement
     Implements IRequirement
 
-    Private ReadOnly _application As PowerPoint.Application
-    Private ReadOnly _expectedViews As IReadOnlyCollection(Of PowerPoint.PpViewType)
+    Private ReadOnly _application As MsPowerPoint.Application
+    Private ReadOnly _expectedViews As IReadOnlyCollection(Of MsPowerPoint.PpViewType)
 
-    Public Sub New(application As PowerPoint.Application, ParamArray expectedViews() As PowerPoint.PpViewType)
+    Public Sub New(application As MsPowerPoint.Application, ParamArray expectedViews() As MsPowerPoint.PpViewType)
         _application = application
         _expectedViews = expectedViews
     End Sub

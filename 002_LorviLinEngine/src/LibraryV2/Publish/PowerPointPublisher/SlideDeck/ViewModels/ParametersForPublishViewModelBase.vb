@@ -26,7 +26,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck.ViewModels
 
 		Public Event ParametersChanged()
 
-		Protected ReadOnly Property SlideRange As PowerPoint.SlideRange
+		Protected ReadOnly Property SlideRange As MsPowerPoint.SlideRange
 		Public ReadOnly Property LinkToSource As String
 		Public ReadOnly Property Slides As IList(Of SelectableSlideViewModel)
 		Public MustOverride ReadOnly Property LockCheckBoxLabel As String
@@ -178,7 +178,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck.ViewModels
 			End Get
 		End Property
 
-		Public Sub New(slideRange As PowerPoint.SlideRange, libraryIndividualSlideEnabling As ILibraryIndividualSlideEnabling, _
+		Public Sub New(slideRange As MsPowerPoint.SlideRange, libraryIndividualSlideEnabling As ILibraryIndividualSlideEnabling, _
 		               titleSlideService As ITitleSlideService, officeVersionAllowsLocking As Boolean)
 			_libraryIndividualSlideEnabling = libraryIndividualSlideEnabling
 			_titleSlideService = titleSlideService
@@ -227,7 +227,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck.ViewModels
 			Next
 		End Sub
 
-		Private Function ToViewModel(slide As PowerPoint.Slide) As SelectableSlideViewModel
+		Private Function ToViewModel(slide As MsPowerPoint.Slide) As SelectableSlideViewModel
 			Dim selectableSlideViewModel = New SelectableSlideViewModel(slide)
 			AddHandler selectableSlideViewModel.IsSelectedChanged, AddressOf UpdateSelectAllChecked
 
@@ -277,7 +277,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck.ViewModels
 			End If
 		End Sub
 
-		Protected Function GetPublisherFromFactory(slidePublisherFactory As SlidePublisherFactory, presentation As PowerPoint.Presentation) _
+		Protected Function GetPublisherFromFactory(slidePublisherFactory As SlidePublisherFactory, presentation As MsPowerPoint.Presentation) _
 			As IPublisherWithParameters
 			Dim pptApp = Engine.PowerPoint.Application
 
@@ -290,7 +290,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck.ViewModels
 		End Function
 
 		Protected Function WithTemporaryForbidLinkingLibraryIndividualSlides(slidePublisherFactory As SlidePublisherFactory, _
-		                                                                     activePresentation As PowerPoint.Presentation) _
+		                                                                     activePresentation As MsPowerPoint.Presentation) _
 			As IPublisherWithParameters
 			' Unselected library slides are kept from being linked while this publisher runs. The
 			' query is lazy, so it reads selection when enumerated, not now.

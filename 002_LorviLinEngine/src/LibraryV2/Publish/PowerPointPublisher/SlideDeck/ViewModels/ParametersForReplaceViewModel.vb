@@ -45,7 +45,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck.ViewModels
 		Public Overrides Property PublishAsDeck As Boolean
 
 		Public Sub New(slidesReplacer As SlidePublisherFactory, linkedSlideReplacer As SlidePublisherFactory, _
-		               selectedSlides As PowerPoint.SlideRange, libraryIndividualSlideEnabling As LibraryIndividualSlideEnabling, _
+		               selectedSlides As MsPowerPoint.SlideRange, libraryIndividualSlideEnabling As LibraryIndividualSlideEnabling, _
 		               cachedItem As ICache(Of IStoredSlideDeck), titleSlideService As ITitleSlideService, _
 		               officeVersionAllowsLocking As Boolean)
 			MyBase.New(selectedSlides, libraryIndividualSlideEnabling, titleSlideService, officeVersionAllowsLocking)

@@ -10,11 +10,11 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck.ViewModels
         Inherits NotifyPropertyChangedBase
 
 
-        Public ReadOnly Property Slide As PowerPoint.Slide
+        Public ReadOnly Property Slide As MsPowerPoint.Slide
 
         Public Delegate Sub IsSelectedChangedEventHandler(sender As SelectableSlideViewModel)
 
-        Public Sub New(slide As PowerPoint.Slide)
+        Public Sub New(slide As MsPowerPoint.Slide)
             Me.Slide = slide
             ' Null or empty titles show UntitledSlide.
             Title = If(String.IsNullOrEmpty(Me.Slide.Title()), UntitledSlide, Me.Slide.Title())

@@ -8,10 +8,10 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model.DuplicateSlid
         Implements IOrganizer
 
         Private ReadOnly _numberOfShapesPerSlide As Integer
-        Private ReadOnly _referenceSlide As PowerPoint.Slide
+        Private ReadOnly _referenceSlide As MsPowerPoint.Slide
         Private ReadOnly _doNotRefreshPaneNext As Action
 
-        Friend Sub New(ByVal slide As PowerPoint.Slide, ByVal numberOfShapesPerSlide As Integer, Optional doNotRefreshPaneNext As Action = Nothing)
+        Friend Sub New(ByVal slide As MsPowerPoint.Slide, ByVal numberOfShapesPerSlide As Integer, Optional doNotRefreshPaneNext As Action = Nothing)
             ' A no-op replaces Nothing, so the solutions built below always receive a callable
             ' action.
             If doNotRefreshPaneNext Is Nothing Then
@@ -31,7 +31,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model.DuplicateSlid
         ''' <param name="container">Parent container to organize shapes against</param>
         ''' <param name="fillmode">Margin fill options</param>
         ''' <returns>solutions</returns>
-        Public Function ComputeSolutions(ByVal shapes As List(Of PowerPoint.Shape), ByVal container As Container, ByVal fillmode As ArrangeMarginModes) As IEnumerable(Of ISolution) Implements IOrganizer.ComputeSolutions
+        Public Function ComputeSolutions(ByVal shapes As List(Of MsPowerPoint.Shape), ByVal container As Container, ByVal fillmode As ArrangeMarginModes) As IEnumerable(Of ISolution) Implements IOrganizer.ComputeSolutions
             ' This runs before the split because groups are cut from the list in its current
             ' order.
             Algorithms.BaseAlgo.OrderShapesLineBased(shapes)
@@ -69,8 +69,8 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model.DuplicateSlid
             Return solutions
         End Function
 
-        Private Function SplitShapesInGroups(ByVal shapes As List(Of PowerPoint.Shape)) As List(Of List(Of PowerPoint.Shape))
-            Dim res = New List(Of List(Of PowerPoint.Shape))
+        Private Function SplitShapesInGroups(ByVal shapes As List(Of MsPowerPoint.Shape)) As List(Of List(Of MsPowerPoint.Shape))
+            Dim res = New List(Of List(Of MsPowerPoint.Shape))
 
             ' This guards the Mod below, since a zero count would divide by zero. Negative counts
             ' also yield no groups.
@@ -83,7 +83,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model.DuplicateSlid
                 ' A new group starts every N shapes. With 7 shapes and 3 per slide, the groups are
                 ' 3, 3 and 1, so the last group may be short.
                 If i Mod _numberOfShapesPerSlide = 0 Then
-                    res.Add(New List(Of PowerPoint.Shape))
+                    res.Add(New List(Of MsPowerPoint.Shape))
                 End If
 
                 res.Last().Add(shapes.ElementAt(i))
