@@ -39,6 +39,8 @@ namespace Microsoft.Office.Interop.Excel
         public float Transparency { get; set; }
         public MsoLineDashStyle DashStyle { get; set; } = MsoLineDashStyle.msoLineSolid;
         public MsoLineStyle Style { get; set; } = MsoLineStyle.msoLineSingle;
+        public MsoArrowheadStyle BeginArrowheadStyle { get; set; } = MsoArrowheadStyle.msoArrowheadNone;
+        public MsoArrowheadStyle EndArrowheadStyle { get; set; } = MsoArrowheadStyle.msoArrowheadNone;
     }
 
     public class TextFrame
@@ -99,7 +101,7 @@ namespace Microsoft.Office.Interop.Excel
             shape.chartObject = new ChartObject(shape);
             if (XlChartType != null) shape.chartObject.Chart.ChartType = (XlChartType)Convert.ToInt32(XlChartType);
             var sheet = Parent as Worksheet;
-            sheet?.Application.OnNewChart(sheet.Parent, shape.chartObject.Chart);
+            sheet?.Application.OnNewChart(sheet.Owner, shape.chartObject.Chart);
             return shape;
         }
 
@@ -154,9 +156,9 @@ namespace Microsoft.Office.Interop.Excel
         {
             var sheet = (Worksheet)owner.Parent;
             int column = 1, row = 1;
-            for (double left = 0; column < Worksheet.ColumnCount; column++) { left += Convert.ToDouble(sheet.Cells[1, column].Width); if (left > x) break; }
-            for (double top = 0; row < Worksheet.RowCount; row++) { top += Convert.ToDouble(sheet.Cells[row, 1].Height); if (top > y) break; }
-            return sheet.Cells[row, column];
+            for (double left = 0; column < Worksheet.ColumnCount; column++) { left += Convert.ToDouble(sheet.Cells.ItemOf(1, column).Width); if (left > x) break; }
+            for (double top = 0; row < Worksheet.RowCount; row++) { top += Convert.ToDouble(sheet.Cells.ItemOf(row, 1).Height); if (top > y) break; }
+            return sheet.Cells.ItemOf(row, column);
         }
 
         public void IncrementLeft(float Increment) => Left += Increment;
@@ -185,6 +187,7 @@ namespace Microsoft.Office.Interop.Excel
         internal ShapeRange(IEnumerable<Shape> shapes) { items.AddRange(shapes); }
         Shape First => items[0];
         public string Name { get => First.Name; set => First.Name = value; }
+        public string AlternativeText { get => First.AlternativeText; set { foreach (var shape in items) shape.AlternativeText = value; } }
         public float Left { get => First.Left; set { foreach (var shape in items) shape.Left = value; } }
         public float Top { get => First.Top; set { foreach (var shape in items) shape.Top = value; } }
         public Shape ParentGroup => First.ParentGroup;
@@ -221,13 +224,14 @@ namespace Microsoft.Office.Interop.Excel
 
     public class ChartObject
     {
-        internal ChartObject(Shape shape) { ShapeRange = new ShapeRange(new[] { shape }); this.shape = shape; Chart = new Chart(((Worksheet)shape.owner.Parent).Parent, this); }
+        internal ChartObject(Shape shape) { ShapeRange = new ShapeRange(new[] { shape }); this.shape = shape; Chart = new Chart(((Worksheet)shape.owner.Parent).Owner, this); }
         readonly Shape shape;
 
         public Chart Chart { get; }
         public ShapeRange ShapeRange { get; }
-        public Worksheet Parent => (Worksheet)shape.owner.Parent;
-        public Application Application => Parent.Application;
+        public object Parent => Owner;
+        internal Worksheet Owner => (Worksheet)shape.owner.Parent;
+        public Application Application => Owner.Application;
         public string Name { get => shape.Name; set => shape.Name = value; }
         public double Left { get => shape.Left; set => shape.Left = (float)value; }
         public double Top { get => shape.Top; set => shape.Top = (float)value; }
@@ -237,8 +241,8 @@ namespace Microsoft.Office.Interop.Excel
         public bool Visible { get => shape.Visible != MsoTriState.msoFalse; set => shape.Visible = value ? MsoTriState.msoTrue : MsoTriState.msoFalse; }
         public Range TopLeftCell => shape.TopLeftCell;
         public Range BottomRightCell => shape.BottomRightCell;
-        public int Index => Parent.Shapes.Where(s => s.chartObject != null).ToList().IndexOf(shape) + 1;
-        public object Select(object Replace = null) { Parent.Application.selection = this; return true; }
+        public int Index => Owner.Shapes.Where(s => s.chartObject != null).ToList().IndexOf(shape) + 1;
+        public object Select(object Replace = null) { Owner.Application.selection = this; return true; }
         public object Activate() => Select();
         public object Delete() { shape.Delete(); return true; }
         public object Copy() => throw StandIn.Cannot("copy to the clipboard");
@@ -352,13 +356,14 @@ namespace Microsoft.Office.Interop.Excel
 
     public class ChartGroup
     {
-        internal ChartGroup(Chart chart, XlAxisGroup group) { Parent = chart; AxisGroup = group; }
-        public Chart Parent { get; }
+        internal ChartGroup(Chart chart, XlAxisGroup group) { Owner = chart; AxisGroup = group; }
+        internal Chart Owner { get; }
+        public object Parent => Owner;
         public XlAxisGroup AxisGroup { get; }
         public int GapWidth { get; set; } = 150;
         public int Overlap { get; set; }
         public bool HasSeriesLines { get; set; }
-        public object SeriesCollection(object Index = null) => Parent.SeriesCollection(Index);
+        public object SeriesCollection(object Index = null) => Owner.SeriesCollection(Index);
     }
 
     public class ChartGroups : IEnumerable
@@ -376,7 +381,8 @@ namespace Microsoft.Office.Interop.Excel
         readonly List<Series> series;
         internal SeriesCollection(Chart chart, List<Series> series) { this.chart = chart; this.series = series; }
 
-        public Chart Parent => chart;
+        public object Parent => Owner;
+        internal Chart Owner => chart;
         public int Count => series.Count;
 
         [IndexerName("Item")]
@@ -404,7 +410,8 @@ namespace Microsoft.Office.Interop.Excel
 
         internal Series(Chart chart) { this.chart = chart; ChartType = chart.ChartType; }
 
-        public Chart Parent => chart;
+        public object Parent => Owner;
+        internal Chart Owner => chart;
         public string Name { get; set; }
         public XlChartType ChartType { get; set; }
         public XlAxisGroup AxisGroup { get; set; } = XlAxisGroup.xlPrimary;
@@ -469,8 +476,9 @@ namespace Microsoft.Office.Interop.Excel
 
     public class Point
     {
-        internal Point(Series series) { Parent = series; }
-        public Series Parent { get; }
+        internal Point(Series series) { Owner = series; }
+        internal Series Owner { get; }
+        public object Parent => Owner;
         public bool HasDataLabel { get; set; }
         public DataLabel DataLabel { get; } = new DataLabel();
         public Border Border { get; } = new Border();
@@ -495,10 +503,11 @@ namespace Microsoft.Office.Interop.Excel
     /// <summary>What the formatted parts of a chart share: a border, an interior, a font and formats.</summary>
     public abstract class ChartElement
     {
+        protected ChartElement() { Font = new Font { Parent = this }; }
         public Border Border { get; } = new Border();
         public Interior Interior { get; } = new Interior();
         public ChartFillFormat Fill { get; } = new ChartFillFormat();
-        public Font Font { get; } = new Font();
+        public Font Font { get; }
         public ChartFormat Format { get; } = new ChartFormat();
         public double Left { get; set; }
         public double Top { get; set; }
@@ -534,6 +543,7 @@ namespace Microsoft.Office.Interop.Excel
     public class ChartTitle : ChartElement
     {
         public string Text { get; set; } = "";
+        public string Formula { get; set; } = "";
         public string Caption { get => Text; set => Text = value; }
         public object Delete() => true;
     }
@@ -557,7 +567,7 @@ namespace Microsoft.Office.Interop.Excel
     public class LegendEntry { public LegendKey LegendKey { get; } = new LegendKey(); public Font Font { get; } = new Font(); public object Delete() => true; }
     public class LegendKey : ChartElement { }
     public class PlotArea : ChartElement { public double InsideLeft { get; set; } public double InsideTop { get; set; } public double InsideWidth { get; set; } = 300; public double InsideHeight { get; set; } = 180; }
-    public class ChartArea : ChartElement { public object Clear() => true; }
+    public class ChartArea : ChartElement { public object Clear() => true; public object Copy() => throw StandIn.Cannot("copy to the clipboard"); }
     public class DataTable : ChartElement { public bool ShowLegendKey { get; set; } public object Delete() => true; }
     public class Gridlines : ChartElement { public object Delete() => true; }
     public class TickLabels { public Font Font { get; } = new Font(); public ChartFormat Format { get; } = new ChartFormat(); public object NumberFormat { get; set; } = "General"; public int Offset { get; set; } = 100; public object Orientation { get; set; } }
@@ -574,8 +584,9 @@ namespace Microsoft.Office.Interop.Excel
 
     public class Axis
     {
-        internal Axis(Chart chart, XlAxisType type) { Parent = chart; Type = type; }
-        public Chart Parent { get; }
+        internal Axis(Chart chart, XlAxisType type) { Owner = chart; Type = type; }
+        internal Chart Owner { get; }
+        public object Parent => Owner;
         public XlAxisType Type { get; }
         public XlAxisGroup AxisGroup { get; set; } = XlAxisGroup.xlPrimary;
         public bool HasTitle { get; set; }
@@ -605,7 +616,7 @@ namespace Microsoft.Office.Interop.Excel
         public double Top { get; set; }
         public double Width { get; set; }
         public double Height { get; set; }
-        public object Delete() { Parent[Type, AxisGroup] = false; return true; }
+        public object Delete() { Owner[Type, AxisGroup] = false; return true; }
         public object Select() => true;
     }
 

@@ -68,6 +68,10 @@ namespace Microsoft.Office.Interop.Excel
         public ErrorCheckingOptions ErrorCheckingOptions { get; } = new ErrorCheckingOptions();
         public Watches Watches { get; } = new Watches();
         public string Name => "Microsoft Excel";
+        public string Caption { get; set; } = "Excel";
+        public string StandardFont { get; set; } = "Calibri";
+        public double StandardFontSize { get; set; } = 11;
+        public object WorksheetFunction => throw StandIn.Cannot("calculate worksheet functions");
         public string Version { get; set; } = "16.0";
         public string Build { get; set; } = "0";
         public int Hwnd { get; set; } = 1;
@@ -90,7 +94,8 @@ namespace Microsoft.Office.Interop.Excel
         public string ThousandsSeparator { get; set; } = ",";
         public bool UseSystemSeparators { get; set; } = true;
         public object ActiveProtectedViewWindow => null;
-        public Application Parent => this;
+        public object Parent => Owner;
+        internal Application Owner => this;
         internal object selection;
 
         public Window ActiveWindow => Windows.LastActive;
@@ -104,8 +109,7 @@ namespace Microsoft.Office.Interop.Excel
         public Range Columns => (ActiveSheet as Worksheet)?.Columns;
         public Sheets Sheets => ActiveWorkbook?.Sheets;
         public Sheets Worksheets => ActiveWorkbook?.Worksheets;
-        public Range get_Range(object Cell1, object Cell2 = null) => ((Worksheet)ActiveSheet).get_Range(Cell1, Cell2);
-        public Range Range(object Cell1, object Cell2 = null) => get_Range(Cell1, Cell2);
+        public Range Range(object Cell1, object Cell2 = null) => ((Worksheet)ActiveSheet).CellsOf(Cell1, Cell2);
 
         public FileDialog FileDialog(MsoFileDialogType fileDialogType) => new FileDialog { DialogType = fileDialogType };
         public object InputBox(string Prompt, object Title = null, object Default = null, object Left = null, object Top = null, object HelpFile = null, object HelpContextID = null, object Type = null) =>
@@ -238,7 +242,8 @@ namespace Microsoft.Office.Interop.Excel
         readonly Dictionary<int, int> colors = new Dictionary<int, int>();
 
         public Application Application { get; }
-        public Application Parent => Application;
+        public object Parent => Owner;
+        internal Application Owner => Application;
         public string Name { get; private set; }
         public string Path { get; private set; } = "";
         public string FullName => Path.Length == 0 ? Name : System.IO.Path.Combine(Path, Name);
@@ -347,7 +352,8 @@ namespace Microsoft.Office.Interop.Excel
         internal static List<object> All(Workbook workbook) => workbook.sheets;
         IEnumerable<object> Visible => workbook.sheets.Where(sheet => kinds == SheetKinds.All || (kinds == SheetKinds.Worksheets ? sheet is Worksheet : sheet is Chart));
 
-        public Workbook Parent => workbook;
+        public object Parent => Owner;
+        internal Workbook Owner => workbook;
         public Application Application => workbook.Application;
         public int Count => Visible.Count();
 
@@ -405,7 +411,8 @@ namespace Microsoft.Office.Interop.Excel
         internal Window(Workbook workbook) { Workbook = workbook; }
 
         public Workbook Workbook { get; }
-        public Workbook Parent => Workbook;
+        public object Parent => Owner;
+        internal Workbook Owner => Workbook;
         public Application Application => Workbook.Application;
         public string Caption { get; set; }
         public int Hwnd { get; } = nextHwnd++;
@@ -430,7 +437,7 @@ namespace Microsoft.Office.Interop.Excel
         public Pane ActivePane { get; } = new Pane();
         public object Selection => Application.Selection;
         public Sheets SelectedSheets => new Sheets(Workbook, SheetKinds.All);
-        public Range VisibleRange => (ActiveSheet as Worksheet)?.get_Range("A1:T40");
+        public Range VisibleRange => (ActiveSheet as Worksheet)?.CellsOf("A1:T40");
 
         public void Activate()
         {
@@ -512,9 +519,9 @@ namespace Microsoft.Office.Interop.Excel
                 var text = RefersTo?.ToString().TrimStart('=') ?? "";
                 var bang = text.LastIndexOf('!');
                 if (bang < 0) throw new COMException("The name does not refer to a range.");
-                var book = owner.Parent as Workbook ?? (owner.Parent as Worksheet)?.Parent;
+                var book = owner.Parent as Workbook ?? (owner.Parent as Worksheet)?.Owner;
                 var sheet = (Worksheet)book.Worksheets[text.Substring(0, bang).Trim('\'')];
-                return sheet.get_Range(text.Substring(bang + 1));
+                return sheet.CellsOf(text.Substring(bang + 1));
             }
         }
 

@@ -26,19 +26,22 @@ namespace Microsoft.Office.Interop.Excel
         internal readonly Dictionary<int, double> rowHeights = new Dictionary<int, double>();
         internal readonly Dictionary<int, double> columnWidths = new Dictionary<int, double>();
         internal readonly List<Area> merged = new List<Area>();
+        internal readonly HashSet<int> hiddenRows = new HashSet<int>();
+        internal readonly HashSet<int> hiddenColumns = new HashSet<int>();
         internal Range activeCell;
         string name;
 
         internal Worksheet(Workbook workbook, string name)
         {
-            Parent = workbook; this.name = name;
+            Owner = workbook; this.name = name;
             Shapes = new Shapes(this);
             Names = new Names(this);
-            activeCell = get_Range("A1");
+            activeCell = CellsOf("A1");
         }
 
-        public Workbook Parent { get; }
-        public Application Application => Parent.Application;
+        internal Workbook Owner { get; }
+        public object Parent => Owner;
+        public Application Application => Owner.Application;
         public Shapes Shapes { get; }
         public Names Names { get; }
         public PageSetup PageSetup { get; } = new PageSetup();
@@ -56,14 +59,14 @@ namespace Microsoft.Office.Interop.Excel
         public double StandardHeight => DefaultRowHeight;
         public XlSheetType Type => XlSheetType.xlWorksheet;
         public string CodeName => name;
-        public int Index => Sheets.All(Parent).IndexOf(this) + 1;
+        public int Index => Sheets.All(Owner).IndexOf(this) + 1;
 
         public string Name
         {
             get => name;
             set
             {
-                if (Sheets.All(Parent).Any(sheet => sheet != this && string.Equals(Sheets.SheetName(sheet), value, StringComparison.OrdinalIgnoreCase)))
+                if (Sheets.All(Owner).Any(sheet => sheet != this && string.Equals(Sheets.SheetName(sheet), value, StringComparison.OrdinalIgnoreCase)))
                     throw new COMException("That name is already taken. Try a different one.");
                 name = value;
             }
@@ -78,12 +81,16 @@ namespace Microsoft.Office.Interop.Excel
             get
             {
                 var used = cells.Where(cell => cell.Value.Count > 0).Select(cell => cell.Key).ToList();
-                if (used.Count == 0) return get_Range("A1");
+                if (used.Count == 0) return CellsOf("A1");
                 return new Range(this, new[] { new Area(used.Min(c => c.Row), used.Min(c => c.Column), used.Max(c => c.Row), used.Max(c => c.Column)) });
             }
         }
 
-        public Range get_Range(object Cell1, object Cell2 = null)
+        /// <summary>The worksheet's default member: ws("A1"), ws.Range("A1", "B2").</summary>
+        [IndexerName("Range")]
+        public Range this[object Cell1, object Cell2 = null] => CellsOf(Cell1, Cell2);
+
+        internal Range CellsOf(object Cell1, object Cell2 = null)
         {
             var first = Cell1 is Range range1 ? range1 : new Range(this, Area.ParseAll((string)Cell1, this));
             if (Cell2 == null) return first;
@@ -91,8 +98,6 @@ namespace Microsoft.Office.Interop.Excel
             var a = first.areas[0]; var b = second.areas[second.areas.Count - 1];
             return new Range(this, new[] { new Area(Math.Min(a.Top, b.Top), Math.Min(a.Left, b.Left), Math.Max(a.Bottom, b.Bottom), Math.Max(a.Right, b.Right)) });
         }
-
-        public Range Range(object Cell1, object Cell2 = null) => get_Range(Cell1, Cell2);
 
         public object ChartObjects(object Index = null)
         {
@@ -108,8 +113,8 @@ namespace Microsoft.Office.Interop.Excel
 
         public void Activate()
         {
-            var previous = Parent.activeSheet;
-            Parent.activeSheet = this;
+            var previous = Owner.activeSheet;
+            Owner.activeSheet = this;
             Application.OnSheetActivate(previous, this);
         }
 
@@ -117,14 +122,14 @@ namespace Microsoft.Office.Interop.Excel
 
         public void Delete()
         {
-            if (Sheets.All(Parent).Count == 1) throw new COMException("A workbook must contain at least one visible worksheet.");
-            Sheets.All(Parent).Remove(this);
-            if (Parent.activeSheet == this) Parent.activeSheet = null;
+            if (Sheets.All(Owner).Count == 1) throw new COMException("A workbook must contain at least one visible worksheet.");
+            Sheets.All(Owner).Remove(this);
+            if (Owner.activeSheet == this) Owner.activeSheet = null;
         }
 
         public void Copy(object Before = null, object After = null)
         {
-            var copy = new Worksheet(Parent, name + " (2)");
+            var copy = new Worksheet(Owner, name + " (2)");
             foreach (var cell in cells) copy.cells[cell.Key] = new Dictionary<string, object>(cell.Value);
             foreach (var row in rowHeights) copy.rowHeights[row.Key] = row.Value;
             foreach (var column in columnWidths) copy.columnWidths[column.Key] = column.Value;
@@ -133,16 +138,16 @@ namespace Microsoft.Office.Interop.Excel
 
         public void Move(object Before = null, object After = null)
         {
-            Sheets.All(Parent).Remove(this);
+            Sheets.All(Owner).Remove(this);
             Place(this, Before, After);
         }
 
         void Place(Worksheet sheet, object before, object after)
         {
-            var all = Sheets.All(Parent);
+            var all = Sheets.All(Owner);
             var at = before != null ? all.IndexOf(before) : after != null ? all.IndexOf(after) + 1 : all.Count;
             all.Insert(Math.Max(0, Math.Min(at, all.Count)), sheet);
-            Parent.activeSheet = sheet;
+            Owner.activeSheet = sheet;
         }
 
         public void Protect(object Password = null, object DrawingObjects = null, object Contents = null, object Scenarios = null, object UserInterfaceOnly = null,
@@ -196,6 +201,10 @@ namespace Microsoft.Office.Interop.Excel
         public Graphic RightFooterPicture { get; } = new Graphic();
         public string PrintArea { get; set; } = "";
         public string PrintTitleRows { get; set; } = "";
+        public string PrintTitleColumns { get; set; } = "";
+        public bool PrintHeadings { get; set; }
+        public bool PrintGridlines { get; set; }
+        public bool BlackAndWhite { get; set; }
         public object Zoom { get; set; } = 100;
         public object FitToPagesWide { get; set; } = 1;
         public object FitToPagesTall { get; set; } = 1;
@@ -261,7 +270,7 @@ namespace Microsoft.Office.Interop.Excel
 
         public static List<Area> ParseAll(string text, Worksheet sheet)
         {
-            var name = sheet.Names.FirstOrDefault(n => n.Name == text) ?? sheet.Parent.Names.FirstOrDefault(n => n.Name == text);
+            var name = sheet.Names.FirstOrDefault(n => n.Name == text) ?? sheet.Owner.Names.FirstOrDefault(n => n.Name == text);
             if (name != null) return name.RefersToRange.areas;
             var bang = text.LastIndexOf('!');
             if (bang >= 0) text = text.Substring(bang + 1);

@@ -10,7 +10,13 @@ using System.Runtime.InteropServices;
 
 namespace Microsoft.Office.Interop.Excel
 {
-    public class Range : IEnumerable
+    /// <summary>Holds Range.Range, which C# cannot declare on a class called Range.</summary>
+    public abstract class RangeBase
+    {
+        public Range Range(object Cell1, object Cell2 = null) => ((Range)this).get_Range(Cell1, Cell2);
+    }
+
+    public class Range : RangeBase, IEnumerable
     {
         internal readonly Worksheet sheet;
         internal readonly List<Area> areas;
@@ -24,7 +30,8 @@ namespace Microsoft.Office.Interop.Excel
 
         Area First => areas[0];
         public Worksheet Worksheet => sheet;
-        public Worksheet Parent => sheet;
+        public object Parent => Owner;
+        internal Worksheet Owner => sheet;
         public Application Application => sheet.Application;
         public int Row => First.Top;
         public int Column => First.Left;
@@ -43,9 +50,14 @@ namespace Microsoft.Office.Interop.Excel
 
         /// <summary>The n-th cell (row by row), the n-th row or column, or the cell at (row, column) from the range's top left.</summary>
         [IndexerName("Item")]
-        public Range this[object RowIndex, object ColumnIndex = null]
+        public object this[object RowIndex, object ColumnIndex = null]
         {
-            get
+            get => ItemOf(RowIndex, ColumnIndex);
+            set => ItemOf(RowIndex, ColumnIndex).Value = value is Range range ? range.Value : value;
+        }
+
+        internal Range ItemOf(object RowIndex, object ColumnIndex = null)
+        {
             {
                 if (ColumnIndex != null)
                 {
@@ -63,7 +75,7 @@ namespace Microsoft.Office.Interop.Excel
 
         public Range get_Range(object Cell1, object Cell2 = null)
         {
-            var relative = sheet.get_Range(Cell1, Cell2);
+            var relative = sheet.CellsOf(Cell1, Cell2);
             return Offset(relative.Row - 1 + First.Top - 1 - (First.Top - 1), relative.Column - 1).Resize(relative.areas[0].Rows, relative.areas[0].Columns);
         }
 
@@ -220,9 +232,28 @@ namespace Microsoft.Office.Interop.Excel
 
         public Name Name
         {
-            get => sheet.Parent.Names.FirstOrDefault(name => name.RefersTo?.ToString() == "=" + sheet.Name + "!" + get_Address());
-            set => sheet.Parent.Names.Add(value?.ToString() ?? (object)value, this);
+            get => sheet.Owner.Names.FirstOrDefault(name => name.RefersTo?.ToString() == "=" + sheet.Name + "!" + get_Address());
+            set => sheet.Owner.Names.Add(value?.ToString() ?? (object)value, this);
         }
+
+        /// <summary>Whether the rows (an entire-row range) or the columns (an entire-column range) are hidden.</summary>
+        public object Hidden
+        {
+            get => mode == RangeMode.Columns || (First.Top == 1 && First.Bottom == Worksheet.RowCount)
+                ? Enumerable.Range(First.Left, First.Columns).All(sheet.hiddenColumns.Contains)
+                : Enumerable.Range(First.Top, Math.Min(First.Rows, 100000)).All(sheet.hiddenRows.Contains);
+            set
+            {
+                var columns = mode == RangeMode.Columns || (First.Top == 1 && First.Bottom == Worksheet.RowCount);
+                var set = columns ? sheet.hiddenColumns : sheet.hiddenRows;
+                var indexes = columns ? Enumerable.Range(First.Left, First.Columns) : Enumerable.Range(First.Top, Math.Min(First.Rows, 100000));
+                foreach (var index in indexes) if (Convert.ToBoolean(value)) set.Add(index); else set.Remove(index);
+            }
+        }
+
+        public Range Next => Single(Row, Math.Min(Column + 1, Worksheet.ColumnCount));
+        public Range Previous => Single(Row, Math.Max(Column - 1, 1));
+        public void ClearComments() => Set("Comment", null);
 
         public object MergeCells
         {
@@ -258,7 +289,7 @@ namespace Microsoft.Office.Interop.Excel
         public string get_Address(object RowAbsolute = null, object ColumnAbsolute = null, XlReferenceStyle ReferenceStyle = XlReferenceStyle.xlA1, object External = null, object RelativeTo = null)
         {
             var text = string.Join(",", areas.Select(a => a.Address(RowAbsolute == null || Convert.ToBoolean(RowAbsolute), ColumnAbsolute == null || Convert.ToBoolean(ColumnAbsolute))));
-            return External != null && Convert.ToBoolean(External) ? "[" + sheet.Parent.Name + "]" + sheet.Name + "!" + text : text;
+            return External != null && Convert.ToBoolean(External) ? "[" + sheet.Owner.Name + "]" + sheet.Name + "!" + text : text;
         }
 
         public string Address(object RowAbsolute = null, object ColumnAbsolute = null, XlReferenceStyle ReferenceStyle = XlReferenceStyle.xlA1, object External = null, object RelativeTo = null) =>
@@ -430,8 +461,10 @@ namespace Microsoft.Office.Interop.Excel
         readonly string prefix;
         readonly Dictionary<string, object> own = new Dictionary<string, object>();
 
-        internal Font(Range range, string prefix) { this.range = range; this.prefix = prefix; }
+        internal Font(Range range, string prefix) { this.range = range; this.prefix = prefix; Parent = range; }
         public Font() { }
+
+        public object Parent { get; internal set; }
 
         object Get(string key, object fallback) => range != null ? range.Get(prefix + key, fallback) : own.TryGetValue(key, out var value) ? value : fallback;
         void Set(string key, object value) { if (range != null) range.Set(prefix + key, value); else own[key] = value; }
@@ -499,13 +532,14 @@ namespace Microsoft.Office.Interop.Excel
         static readonly XlBordersIndex[] Edges = { XlBordersIndex.xlEdgeLeft, XlBordersIndex.xlEdgeTop, XlBordersIndex.xlEdgeBottom, XlBordersIndex.xlEdgeRight };
 
         [IndexerName("Item")]
-        public Border this[XlBordersIndex Index] => new Border(range, "Border" + (int)Index + ".");
+        public object this[XlBordersIndex Index] => Edge(Index);
+        Border Edge(XlBordersIndex index) => new Border(range, "Border" + (int)index + ".");
         public int Count => 6;
-        public object Color { get => this[XlBordersIndex.xlEdgeTop].Color; set { foreach (var edge in Edges) this[edge].Color = value; } }
-        public object ColorIndex { get => this[XlBordersIndex.xlEdgeTop].ColorIndex; set { foreach (var edge in Edges) this[edge].ColorIndex = value; } }
-        public object LineStyle { get => this[XlBordersIndex.xlEdgeTop].LineStyle; set { foreach (var edge in Edges) this[edge].LineStyle = value; } }
-        public object Weight { get => this[XlBordersIndex.xlEdgeTop].Weight; set { foreach (var edge in Edges) this[edge].Weight = value; } }
-        public IEnumerator GetEnumerator() => Edges.Select(edge => this[edge]).GetEnumerator();
+        public object Color { get => Edge(XlBordersIndex.xlEdgeTop).Color; set { foreach (var edge in Edges) Edge(edge).Color = value; } }
+        public object ColorIndex { get => Edge(XlBordersIndex.xlEdgeTop).ColorIndex; set { foreach (var edge in Edges) Edge(edge).ColorIndex = value; } }
+        public object LineStyle { get => Edge(XlBordersIndex.xlEdgeTop).LineStyle; set { foreach (var edge in Edges) Edge(edge).LineStyle = value; } }
+        public object Weight { get => Edge(XlBordersIndex.xlEdgeTop).Weight; set { foreach (var edge in Edges) Edge(edge).Weight = value; } }
+        public IEnumerator GetEnumerator() => Edges.Select(Edge).GetEnumerator();
     }
 
     /// <summary>Part of a cell's text.</summary>

@@ -40,6 +40,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public COMAddIns COMAddIns { get; } = new COMAddIns();
         public LanguageSettings LanguageSettings { get; } = new LanguageSettings();
         public string Name => "Microsoft PowerPoint";
+        public string Caption { get; set; } = "PowerPoint";
         public string Version { get; set; } = "16.0";
         public string Build { get; set; } = "0";
         public string Path { get; set; } = "";
@@ -127,6 +128,7 @@ namespace Microsoft.Office.Interop.PowerPoint
             Application = application; Name = name;
             Slides = new Slides(this);
             Designs = new Designs(this);
+            SectionProperties = new SectionProperties(this);
             var design = Designs.Add("Office Theme");
             foreach (var name1 in new[] { "Title Slide", "Title and Content", "Section Header", "Title Only", "Blank" })
                 design.SlideMaster.CustomLayouts.Add(name1);
@@ -135,7 +137,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         internal int NextSlideId() => nextSlideId++;
 
         public Application Application { get; }
-        public Application Parent => Application;
+        public object Parent => Owner;
+        internal Application Owner => Application;
         public string Name { get; private set; }
         public string Path { get; private set; } = "";
         public string FullName => Path.Length == 0 ? Name : System.IO.Path.Combine(Path, Name);
@@ -149,7 +152,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public DocumentWindows Windows { get; } = new DocumentWindows();
         public Fonts Fonts { get; } = new Fonts();
         public ExtraColors ExtraColors { get; } = new ExtraColors();
-        public SectionProperties SectionProperties { get; } = new SectionProperties();
+        public SectionProperties SectionProperties { get; }
         public CustomXMLParts CustomXMLParts { get; } = new CustomXMLParts();
         public DocumentProperties BuiltInDocumentProperties { get; } = new DocumentProperties();
         public DocumentProperties CustomDocumentProperties { get; } = new DocumentProperties();
@@ -230,15 +233,35 @@ namespace Microsoft.Office.Interop.PowerPoint
 
     public class SectionProperties
     {
-        readonly List<(string Name, int FirstSlide)> sections = new List<(string, int)>();
+        class Section { public string Name; public int FirstSlide; public string Id = Guid.NewGuid().ToString("B").ToUpperInvariant(); }
+        readonly List<Section> sections = new List<Section>();
+        readonly Presentation presentation;
+        internal SectionProperties(Presentation presentation) { this.presentation = presentation; }
+
         public int Count => sections.Count;
         public string Name(int sectionIndex) => sections[sectionIndex - 1].Name;
         public int FirstSlide(int sectionIndex) => sections[sectionIndex - 1].FirstSlide;
-        public int AddBeforeSlide(int SlideIndex, string sectionName) { sections.Add((sectionName, SlideIndex)); sections.Sort((a, b) => a.FirstSlide.CompareTo(b.FirstSlide)); return sections.FindIndex(s => s.Name == sectionName && s.FirstSlide == SlideIndex) + 1; }
-        public int AddSection(int sectionIndex, string sectionName = null) { sections.Insert(sectionIndex - 1, (sectionName, 1)); return sectionIndex; }
+        public string SectionID(int sectionIndex) => sections[sectionIndex - 1].Id;
+
+        public int AddBeforeSlide(int SlideIndex, string sectionName)
+        {
+            var section = new Section { Name = sectionName, FirstSlide = SlideIndex };
+            sections.Add(section);
+            sections.Sort((a, b) => a.FirstSlide.CompareTo(b.FirstSlide));
+            return sections.IndexOf(section) + 1;
+        }
+
+        public int AddSection(int sectionIndex, string sectionName = null)
+        {
+            sections.Insert(sectionIndex - 1, new Section { Name = sectionName, FirstSlide = sectionIndex == 1 ? 1 : sections[sectionIndex - 2].FirstSlide });
+            return sectionIndex;
+        }
+
+        public int SlidesCount(int sectionIndex) =>
+            (sectionIndex < sections.Count ? sections[sectionIndex].FirstSlide : presentation.Slides.Count + 1) - sections[sectionIndex - 1].FirstSlide;
+
         public void Delete(int sectionIndex, bool deleteSlides) => sections.RemoveAt(sectionIndex - 1);
-        public void Rename(int sectionIndex, string sectionName) => sections[sectionIndex - 1] = (sectionName, sections[sectionIndex - 1].FirstSlide);
-        public int SlidesCount(int sectionIndex) => 0;
+        public void Rename(int sectionIndex, string sectionName) => sections[sectionIndex - 1].Name = sectionName;
     }
 
     public class Tags
@@ -291,18 +314,19 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         internal Design(Presentation presentation, string name)
         {
-            Parent = presentation; Name = name; SlideMaster = new Master(this);
+            Owner = presentation; Name = name; SlideMaster = new Master(this);
         }
 
-        public Presentation Parent { get; }
-        public Application Application => Parent.Application;
+        internal Presentation Owner { get; }
+        public object Parent => Owner;
+        public Application Application => Owner.Application;
         public string Name { get; set; }
         public Master SlideMaster { get; }
         public Master TitleMaster => null;
         public MsoTriState HasTitleMaster => MsoTriState.msoFalse;
         public MsoTriState Preserved { get; set; } = MsoTriState.msoFalse;
-        public int Index => Parent.Designs.IndexOf(this);
-        public void Delete() => Parent.Designs.Forget(this);
+        public int Index => Owner.Designs.IndexOf(this);
+        public void Delete() => Owner.Designs.Forget(this);
     }
 
     /// <summary>What slides, layouts and masters share: shapes, tags, a size and a background.</summary>
@@ -331,8 +355,9 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public Design Design { get; }
         public CustomLayouts CustomLayouts { get; }
-        public override Presentation Presentation => Design.Parent;
-        public Design Parent => Design;
+        public override Presentation Presentation => Design.Owner;
+        public object Parent => Owner;
+        internal Design Owner => Design;
         public void Delete() => Design.Delete();
     }
 
@@ -361,7 +386,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         internal CustomLayout(Master master) { Master = master; }
 
         public Master Master { get; }
-        public Master Parent => Master;
+        public object Parent => Owner;
+        internal Master Owner => Master;
         public Design Design => Master.Design;
         public override Presentation Presentation => Master.Presentation;
         public int Index => Master.CustomLayouts.IndexOf(this);
@@ -448,37 +474,38 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         internal Slide(Presentation presentation, CustomLayout layout, int id)
         {
-            Parent = presentation; CustomLayout = layout; SlideID = id; Name = "Slide" + id;
+            Owner = presentation; CustomLayout = layout; SlideID = id; Name = "Slide" + id;
         }
 
-        public Presentation Parent { get; }
-        public override Presentation Presentation => Parent;
+        internal Presentation Owner { get; }
+        public object Parent => Owner;
+        public override Presentation Presentation => Owner;
         public CustomLayout CustomLayout { get; set; }
         public Design Design { get => CustomLayout.Design; set => CustomLayout = value.SlideMaster.CustomLayouts[1]; }
         public Master Master => CustomLayout.Master;
         public PpSlideLayout Layout { get; set; } = PpSlideLayout.ppLayoutCustom;
         public int SlideID { get; }
-        public int SlideIndex => Parent.Slides.IndexOf(this);
-        public int SlideNumber => SlideIndex + Parent.PageSetup.FirstSlideNumber - 1;
+        public int SlideIndex => Owner.Slides.IndexOf(this);
+        public int SlideNumber => SlideIndex + Owner.PageSetup.FirstSlideNumber - 1;
         public Comments Comments { get; } = new Comments();
         public MsoTriState HasNotesPage => MsoTriState.msoTrue;
-        public SlideRange NotesPage => new SlideRange(new[] { notes ?? (notes = new Slide(Parent, CustomLayout, 0) { Name = "Notes" }) });
+        public SlideRange NotesPage => new SlideRange(new[] { notes ?? (notes = new Slide(Owner, CustomLayout, 0) { Name = "Notes" }) });
         Slide notes;
         public MsoTriState Hidden { get => SlideShowTransition.Hidden; set => SlideShowTransition.Hidden = value; }
         public SlideShowTransition SlideShowTransition { get; } = new SlideShowTransition();
         public TimeLine TimeLine { get; } = new TimeLine();
         public int sectionIndex { get; set; } = 1;
 
-        public void Delete() => Parent.Slides.Forget(this);
-        public void Select() => Parent.Windows.LastActive?.Select(new SlideRange(new[] { this }));
-        public void MoveTo(int toPos) => Parent.Slides.Move(this, toPos);
+        public void Delete() => Owner.Slides.Forget(this);
+        public void Select() => Owner.Windows.LastActive?.Select(new SlideRange(new[] { this }));
+        public void MoveTo(int toPos) => Owner.Slides.Move(this, toPos);
         public void Copy() => throw StandIn.Cannot("copy to the clipboard");
         public void Cut() => throw StandIn.Cannot("cut to the clipboard");
         public void Export(string FileName, string FilterName, int ScaleWidth = 0, int ScaleHeight = 0) => throw StandIn.Cannot("render a slide to " + FileName);
 
         public SlideRange Duplicate()
         {
-            var copy = Parent.Slides.AddSlide(SlideIndex + 1, CustomLayout);
+            var copy = Owner.Slides.AddSlide(SlideIndex + 1, CustomLayout);
             foreach (var shape in copy.Shapes.ToList()) shape.Delete();
             Shapes.CopyInto(copy.Shapes);
             Tags.CopyTo(copy.Tags);
@@ -492,10 +519,10 @@ namespace Microsoft.Office.Interop.PowerPoint
     public class TimeLine { public Sequence MainSequence { get; } = new Sequence(); }
     public class Sequence { public int Count => 0; }
 
-    public class Comment { public string Text { get; set; } public string Author { get; set; } public float Left { get; set; } public float Top { get; set; } }
+    public class Comment { internal Comments Owner; public string Text { get; set; } public string Author { get; set; } public float Left { get; set; } public float Top { get; set; } public void Delete() => Owner.Remove(this); }
     public class Comments : StandInCollection<Comment>
     {
-        public Comment Add(float Left, float Top, string Author, string AuthorInitials, string Text) => Add(new Comment { Left = Left, Top = Top, Author = Author, Text = Text });
+        public Comment Add(float Left, float Top, string Author, string AuthorInitials, string Text) => Add(new Comment { Left = Left, Top = Top, Author = Author, Text = Text, Owner = this });
     }
 
     /// <summary>Several slides at once: each call reaches every slide, a read reaches the first.</summary>
@@ -504,7 +531,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         public SlideRange(IEnumerable<Slide> slides) { items.AddRange(slides); }
 
         Slide First => items.Count > 0 ? items[0] : throw new COMException("SlideRange: the range is empty.");
-        public Presentation Parent => First.Parent;
+        public object Parent => Owner;
+        internal Presentation Owner => First.Owner;
         public Application Application => First.Application;
         public Shapes Shapes => First.Shapes;
         public Tags Tags => First.Tags;
@@ -521,7 +549,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public SlideShowTransition SlideShowTransition => First.SlideShowTransition;
         public SlideRange NotesPage => First.NotesPage;
         public void Delete() { foreach (var slide in items) slide.Delete(); }
-        public void Select() { if (items.Count > 0) First.Parent.Windows.LastActive?.Select(this); }
+        public void Select() { if (items.Count > 0) First.Owner.Windows.LastActive?.Select(this); }
         public void MoveTo(int toPos) { foreach (var slide in items.AsEnumerable().Reverse()) slide.MoveTo(toPos); }
         public void Copy() => throw StandIn.Cannot("copy to the clipboard");
         public void Cut() => throw StandIn.Cannot("cut to the clipboard");
@@ -594,6 +622,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         }
 
         public Shape AddChart2(int Style = -1, object Type = null, float Left = -1, float Top = -1, float Width = -1, float Height = -1, bool NewLayout = true) =>
+            throw StandIn.Cannot("make a chart, which needs Excel");
+
+        public Shape AddChart(object Type = null, float Left = -1, float Top = -1, float Width = -1, float Height = -1) =>
             throw StandIn.Cannot("make a chart, which needs Excel");
 
         public Shape AddOLEObject(float Left = 0, float Top = 0, float Width = -1, float Height = -1, string ClassName = "", string FileName = "", MsoTriState DisplayAsIcon = MsoTriState.msoFalse, string IconFileName = "", int IconIndex = 0, string IconLabel = "", MsoTriState Link = MsoTriState.msoFalse) =>

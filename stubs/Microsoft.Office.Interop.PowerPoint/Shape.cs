@@ -60,7 +60,10 @@ namespace Microsoft.Office.Interop.PowerPoint
         public ConnectorFormat ConnectorFormat { get; } = new ConnectorFormat();
         public TextEffectFormat TextEffect { get; } = new TextEffectFormat();
         public Adjustments Adjustments { get; } = new Adjustments();
-        public ActionSettings ActionSettings { get; } = new ActionSettings();
+        public ActionSettings ActionSettings => actionSettings ?? (actionSettings = new ActionSettings(this));
+        ActionSettings actionSettings;
+        public AnimationSettings AnimationSettings { get; } = new AnimationSettings();
+        public SoftEdgeFormat SoftEdge { get; } = new SoftEdgeFormat();
         public MsoTriState HasSmartArt => Type == MsoShapeType.msoSmartArt ? MsoTriState.msoTrue : MsoTriState.msoFalse;
         public MsoTriState HasChart => Type == MsoShapeType.msoChart ? MsoTriState.msoTrue : MsoTriState.msoFalse;
         public object Chart => throw StandIn.Cannot("hold a chart, which needs Excel");
@@ -196,6 +199,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public float Rotation { get => First.Rotation; set => Each(shape => shape.Rotation = value); }
         public MsoTriState Visible { get => First.Visible; set => Each(shape => shape.Visible = value); }
         public MsoTriState LockAspectRatio { get => First.LockAspectRatio; set => Each(shape => shape.LockAspectRatio = value); }
+        public string AlternativeText { get => First.AlternativeText; set => Each(shape => shape.AlternativeText = value); }
         public Tags Tags => First.Tags;
         public FillFormat Fill => First.Fill;
         public LineFormat Line => First.Line;
@@ -279,6 +283,20 @@ namespace Microsoft.Office.Interop.PowerPoint
         public MsoFillType Type { get; set; } = MsoFillType.msoFillSolid;
         public void Solid() { Type = MsoFillType.msoFillSolid; Visible = MsoTriState.msoTrue; }
         public void Background() => Type = MsoFillType.msoFillBackground;
+        public MsoPatternType Pattern { get; private set; } = MsoPatternType.msoPatternMixed;
+        public MsoTextureType TextureType { get; private set; } = MsoTextureType.msoTextureTypeMixed;
+        public MsoPresetTexture PresetTexture { get; private set; } = MsoPresetTexture.msoPresetTextureMixed;
+        public MsoGradientColorType GradientColorType { get; private set; } = MsoGradientColorType.msoGradientColorMixed;
+        public MsoGradientStyle GradientStyle { get; private set; } = MsoGradientStyle.msoGradientMixed;
+        public int GradientVariant { get; private set; }
+        public float GradientDegree { get; private set; }
+        public MsoPresetGradientType PresetGradientType { get; private set; } = MsoPresetGradientType.msoPresetGradientMixed;
+        public void Patterned(MsoPatternType Pattern) { Type = MsoFillType.msoFillPatterned; this.Pattern = Pattern; }
+        public void PresetTextured(MsoPresetTexture PresetTexture) { Type = MsoFillType.msoFillTextured; TextureType = MsoTextureType.msoTexturePreset; this.PresetTexture = PresetTexture; }
+        public void OneColorGradient(MsoGradientStyle Style, int Variant, float Degree) { Gradient(MsoGradientColorType.msoGradientOneColor, Style, Variant); GradientDegree = Degree; }
+        public void TwoColorGradient(MsoGradientStyle Style, int Variant) => Gradient(MsoGradientColorType.msoGradientTwoColors, Style, Variant);
+        public void PresetGradient(MsoGradientStyle Style, int Variant, MsoPresetGradientType PresetGradientType) { Gradient(MsoGradientColorType.msoGradientPresetColors, Style, Variant); this.PresetGradientType = PresetGradientType; }
+        void Gradient(MsoGradientColorType colors, MsoGradientStyle style, int variant) { Type = MsoFillType.msoFillGradient; GradientColorType = colors; GradientStyle = style; GradientVariant = variant; }
         public void UserPicture(string PictureFile) { Type = MsoFillType.msoFillPicture; TextureName = PictureFile; }
         public string TextureName { get; private set; }
     }
@@ -304,23 +322,11 @@ namespace Microsoft.Office.Interop.PowerPoint
         public float CropTop { get; set; }
         public float CropRight { get; set; }
         public float CropBottom { get; set; }
-        public Crop Crop { get; } = new Crop();
+        public Microsoft.Office.Core.Crop Crop { get; } = new Microsoft.Office.Core.Crop();
         public float Brightness { get; set; } = 0.5f;
         public float Contrast { get; set; } = 0.5f;
         public int TransparencyColor { get; set; }
         public MsoTriState TransparentBackground { get; set; } = MsoTriState.msoFalse;
-    }
-
-    public class Crop
-    {
-        public float ShapeLeft { get; set; }
-        public float ShapeTop { get; set; }
-        public float ShapeWidth { get; set; }
-        public float ShapeHeight { get; set; }
-        public float PictureOffsetX { get; set; }
-        public float PictureOffsetY { get; set; }
-        public float PictureWidth { get; set; }
-        public float PictureHeight { get; set; }
     }
 
     public class PlaceholderFormat
@@ -350,8 +356,24 @@ namespace Microsoft.Office.Interop.PowerPoint
         public void EndDisconnect() { EndConnectedShape = null; EndConnected = MsoTriState.msoFalse; }
     }
 
+    public class AnimationSettings
+    {
+        public MsoTriState Animate { get; set; } = MsoTriState.msoFalse;
+        public PpEntryEffect EntryEffect { get; set; } = PpEntryEffect.ppEffectNone;
+        public PpAdvanceMode AdvanceMode { get; set; } = PpAdvanceMode.ppAdvanceOnClick;
+        public PpAfterEffect AfterEffect { get; set; } = PpAfterEffect.ppAfterEffectNothing;
+        public PpTextLevelEffect TextLevelEffect { get; set; } = PpTextLevelEffect.ppAnimateLevelNone;
+        public PpTextUnitEffect TextUnitEffect { get; set; } = PpTextUnitEffect.ppAnimateByParagraph;
+        public int AnimationOrder { get; set; }
+        public float AdvanceTime { get; set; }
+    }
+
+    public class SoftEdgeFormat { public MsoSoftEdgeType Type { get; set; } = MsoSoftEdgeType.msoSoftEdgeTypeNone; public float Radius { get; set; } }
+
     public class TextEffectFormat
     {
+        public MsoTriState FontBold { get; set; } = MsoTriState.msoFalse;
+        public MsoTriState FontItalic { get; set; } = MsoTriState.msoFalse;
         public string Text { get; set; } = "";
         public MsoTextEffectAlignment Alignment { get; set; } = MsoTextEffectAlignment.msoTextEffectAlignmentCentered;
         public string FontName { get; set; } = "Calibri";
@@ -366,9 +388,12 @@ namespace Microsoft.Office.Interop.PowerPoint
         public float this[int Index] { get => values.TryGetValue(Index, out var value) ? value : 0; set => values[Index] = value; }
     }
 
+    /// <summary>What a click on, or a move over, a shape or a span of text does.</summary>
     public class ActionSettings
     {
         readonly Dictionary<PpMouseActivation, ActionSetting> settings = new Dictionary<PpMouseActivation, ActionSetting>();
+        internal readonly object owner;
+        internal ActionSettings(object owner) { this.owner = owner; }
         public int Count => 2;
         [IndexerName("Item")]
         public ActionSetting this[PpMouseActivation Index] => settings.TryGetValue(Index, out var setting) ? setting : settings[Index] = new ActionSetting(this);
@@ -376,8 +401,8 @@ namespace Microsoft.Office.Interop.PowerPoint
 
     public class ActionSetting
     {
-        internal ActionSetting(ActionSettings parent) { Parent = parent; Hyperlink = new Hyperlink(this); }
-        public ActionSettings Parent { get; }
+        internal ActionSetting(ActionSettings parent) { Parent = parent.owner; Hyperlink = new Hyperlink(this); }
+        public object Parent { get; }
         public PpActionType Action { get; set; } = PpActionType.ppActionNone;
         public string Run { get; set; } = "";
         public Hyperlink Hyperlink { get; }
@@ -387,12 +412,12 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         internal Hyperlink(object parent) { Parent = parent; }
         public object Parent { get; }
-        public Application Application => null;
+        public Application Application => ((Parent as ActionSetting)?.Parent as Shape)?.Application ?? ((Parent as ActionSetting)?.Parent as TextRange)?.Application;
         public string Address { get; set; } = "";
         public string SubAddress { get; set; } = "";
         public string ScreenTip { get; set; } = "";
         public string TextToDisplay { get; set; } = "";
-        public MsoHyperlinkType Type => Parent is TextRange ? MsoHyperlinkType.msoHyperlinkRange : MsoHyperlinkType.msoHyperlinkShape;
+        public MsoHyperlinkType Type => (Parent as ActionSetting)?.Parent is TextRange ? MsoHyperlinkType.msoHyperlinkRange : MsoHyperlinkType.msoHyperlinkShape;
         public void Delete() { Address = ""; SubAddress = ""; ScreenTip = ""; }
         public void Follow() => throw StandIn.Cannot("follow a hyperlink");
     }
@@ -400,10 +425,12 @@ namespace Microsoft.Office.Interop.PowerPoint
     public class TextFrame
     {
         internal string text = "";
+        internal readonly Dictionary<(int, int), ActionSettings> textActions = new Dictionary<(int, int), ActionSettings>();
         readonly Shape shape;
         internal TextFrame(Shape shape) { this.shape = shape; }
 
-        public Shape Parent => shape;
+        public object Parent => Owner;
+        internal Shape Owner => shape;
         public TextRange TextRange => new TextRange(this, 1, -1);
         public MsoTriState HasText => text.Length > 0 ? MsoTriState.msoTrue : MsoTriState.msoFalse;
         public PpAutoSize AutoSize { get; set; } = PpAutoSize.ppAutoSizeNone;
@@ -442,6 +469,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public float MarginRight { get => frame.MarginRight; set => frame.MarginRight = value; }
         public float MarginTop { get => frame.MarginTop; set => frame.MarginTop = value; }
         public float MarginBottom { get => frame.MarginBottom; set => frame.MarginBottom = value; }
+        public void DeleteText() => frame.DeleteText();
     }
 
     /// <summary>A span of a text frame's text (1-based Start, Length); paragraphs end with a carriage return.</summary>
@@ -458,18 +486,19 @@ namespace Microsoft.Office.Interop.PowerPoint
         string All => frame.text;
         public int Start => start;
         public int Length => length < 0 ? All.Length - start + 1 : Math.Max(0, Math.Min(length, All.Length - start + 1));
-        public TextFrame Parent => frame;
-        public Application Application => frame.Parent.Application;
+        public object Parent => Owner;
+        internal TextFrame Owner => frame;
+        public Application Application => frame.Owner.Application;
         public int Count => 1;
         public Font Font => font ?? (font = new Font());
         public ParagraphFormat ParagraphFormat => paragraphFormat ?? (paragraphFormat = new ParagraphFormat());
-        public ActionSettings ActionSettings { get; } = new ActionSettings();
+        public ActionSettings ActionSettings => frame.textActions.TryGetValue((start, Length), out var settings) ? settings : frame.textActions[(start, Length)] = new ActionSettings(this);
         public int IndentLevel { get; set; } = 1;
         public MsoLanguageID LanguageID { get; set; } = MsoLanguageID.msoLanguageIDEnglishUS;
-        public float BoundLeft => frame.Parent.Left + frame.MarginLeft;
-        public float BoundTop => frame.Parent.Top + frame.MarginTop;
-        public float BoundWidth => frame.Parent.Width - frame.MarginLeft - frame.MarginRight;
-        public float BoundHeight => frame.Parent.Height - frame.MarginTop - frame.MarginBottom;
+        public float BoundLeft => frame.Owner.Left + frame.MarginLeft;
+        public float BoundTop => frame.Owner.Top + frame.MarginTop;
+        public float BoundWidth => frame.Owner.Width - frame.MarginLeft - frame.MarginRight;
+        public float BoundHeight => frame.Owner.Height - frame.MarginTop - frame.MarginBottom;
 
         public string Text
         {
@@ -625,7 +654,8 @@ namespace Microsoft.Office.Interop.PowerPoint
             return table;
         }
 
-        public Shape Parent => shape;
+        public object Parent => Owner;
+        internal Shape Owner => shape;
         public Rows Rows => new Rows(this, rows);
         public Columns Columns => new Columns(this, columns);
         public Cell Cell(int Row, int Column) => rows[Row - 1].cells[Column - 1];
@@ -681,7 +711,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         public Shape Shape { get; }
         public bool Selected { get; set; }
         public Borders Borders { get; } = new Borders();
-        public Table Parent => table;
+        public object Parent => Owner;
+        internal Table Owner => table;
         public void Merge(Cell MergeTo) { }
         public void Split(int NumRows, int NumColumns) { }
         public void Select() => Selected = true;
@@ -708,7 +739,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         internal Row(Table table) { this.table = table; }
         public float Height { get; set; }
         public CellRange Cells => new CellRange(cells);
-        public Table Parent => table;
+        public object Parent => Owner;
+        internal Table Owner => table;
         public void Delete() => table.DeleteRow(this);
         public void Select() { foreach (var cell in cells) cell.Selected = true; }
     }
@@ -719,7 +751,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         internal Column(Table table) { this.table = table; }
         public float Width { get; set; }
         public CellRange Cells => new CellRange(table.CellsOfColumn(this));
-        public Table Parent => table;
+        public object Parent => Owner;
+        internal Table Owner => table;
         public void Delete() => table.DeleteColumn(this);
         public void Select() { foreach (var cell in table.CellsOfColumn(this)) cell.Selected = true; }
     }

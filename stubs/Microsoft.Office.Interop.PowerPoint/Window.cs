@@ -35,7 +35,8 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public Presentation Presentation { get; }
         public Application Application => Presentation.Application;
-        public Application Parent => Application;
+        public object Parent => Owner;
+        internal Application Owner => Application;
         public Selection Selection { get; private set; }
         public View View { get; }
         public Panes Panes { get; }
@@ -154,7 +155,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         readonly DocumentWindow window;
         internal Pane(DocumentWindow window, PpViewType viewType) { this.window = window; ViewType = viewType; }
         public PpViewType ViewType { get; }
-        public DocumentWindow Parent => window;
+        public object Parent => Owner;
+        internal DocumentWindow Owner => window;
         public MsoTriState Active => window.ActivePane == this ? MsoTriState.msoTrue : MsoTriState.msoFalse;
         public void Activate() { }
     }
@@ -168,7 +170,8 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         internal Selection(DocumentWindow window) { this.window = window; }
 
-        public DocumentWindow Parent => window;
+        public object Parent => Owner;
+        internal DocumentWindow Owner => window;
         public Application Application => window.Application;
         public PpSelectionType Type { get; internal set; } = PpSelectionType.ppSelectionNone;
 

@@ -92,6 +92,20 @@ namespace Microsoft.Office.Interop.Word
             end += Text.Length;
         }
 
+        public Range Next(object Unit = null, object Count = null)
+        {
+            var from = end;
+            return from >= story.Text.Length ? null : new Range(story, from, from + 1);
+        }
+
+        public int MoveEndUntil(object Cset, object Count = null)
+        {
+            var stops = Cset?.ToString() ?? "";
+            var before = end;
+            while (end < story.Text.Length && stops.IndexOf(story.Text[end]) < 0) end++;
+            return end - before;
+        }
+
         public void InsertParagraphAfter() => InsertAfter("\r");
         public void InsertParagraphBefore() => InsertBefore("\r");
         public void InsertParagraph() => Text = "\r";
@@ -160,7 +174,24 @@ namespace Microsoft.Office.Interop.Word
 
     public class ContentControl { public Range Range { get; internal set; } public string Title { get; set; } public string Tag { get; set; } }
 
-    public class Borders { public bool Enable { get; set; } public int OutsideLineStyle { get; set; } }
+    public class Border
+    {
+        public WdColor Color { get; set; } = WdColor.wdColorAutomatic;
+        public int LineStyle { get; set; }
+        public int LineWidth { get; set; } = 4;
+        public bool Visible { get; set; }
+    }
+
+    public class Borders : IEnumerable
+    {
+        readonly Dictionary<WdBorderType, Border> borders = new Dictionary<WdBorderType, Border>();
+        [IndexerName("Item")]
+        public Border this[WdBorderType Index] => borders.TryGetValue(Index, out var border) ? border : borders[Index] = new Border();
+        public int Count => 4;
+        public bool Enable { get; set; }
+        public int OutsideLineStyle { get; set; }
+        public IEnumerator GetEnumerator() => new[] { WdBorderType.wdBorderTop, WdBorderType.wdBorderLeft, WdBorderType.wdBorderBottom, WdBorderType.wdBorderRight }.Select(type => this[type]).GetEnumerator();
+    }
 
     public class Font
     {
@@ -170,6 +201,8 @@ namespace Microsoft.Office.Interop.Word
         public int Italic { get; set; }
         public int Underline { get; set; }
         public WdColor Color { get; set; } = WdColor.wdColorAutomatic;
+        public WdColor UnderlineColor { get; set; } = WdColor.wdColorAutomatic;
+        public Borders Borders { get; } = new Borders();
         public int ColorIndex { get; set; }
         public int Hidden { get; set; }
         public int StrikeThrough { get; set; }
@@ -200,6 +233,8 @@ namespace Microsoft.Office.Interop.Word
         public Range Range { get; }
         public object Style { get => Range.Style; set => Range.Style = value; }
         public WdParagraphAlignment Alignment { get => Range.ParagraphFormat.Alignment; set => Range.ParagraphFormat.Alignment = value; }
+        public float LeftIndent { get => Range.ParagraphFormat.LeftIndent; set => Range.ParagraphFormat.LeftIndent = value; }
+        public float RightIndent { get => Range.ParagraphFormat.RightIndent; set => Range.ParagraphFormat.RightIndent = value; }
         public Paragraph Next(object Count = null) => Range.Document.Range(Range.End, Range.Document.Content.End).Paragraphs.FirstOrDefault();
         public Paragraph Previous(object Count = null) => Range.Start == 0 ? null : Range.Document.Range(0, Range.Start).Paragraphs.LastOrDefault();
     }
@@ -232,6 +267,7 @@ namespace Microsoft.Office.Interop.Word
         public bool MatchWildcards { get; set; }
         public bool MatchSoundsLike { get; set; }
         public bool MatchAllWordForms { get; set; }
+        public bool MatchFuzzy { get; set; }
         public int Highlight { get; set; } = (int)WdConstants.wdUndefined;
         public Font Font { get; } = new Font();
         public bool Found { get; private set; }
@@ -305,6 +341,9 @@ namespace Microsoft.Office.Interop.Word
 
         public object Information(WdInformation Type) => Range.Information(Type);
         public void Collapse(object Direction = null) => Range.Collapse(Direction);
+        public int Move(object Unit = null, object Count = null) => Range.Move(Unit, Count);
+        public int MoveLeft(object Unit = null, object Count = null, object Extend = null) { var count = Count == null ? 1 : Convert.ToInt32(Count); return Extend != null && Convert.ToInt32(Extend) == 1 ? -Range.MoveStart(Unit, -count) : -Range.Move(Unit, -count); }
+        public int MoveRight(object Unit = null, object Count = null, object Extend = null) { var count = Count == null ? 1 : Convert.ToInt32(Count); return Extend != null && Convert.ToInt32(Extend) == 1 ? Range.MoveEnd(Unit, count) : Range.Move(Unit, count); }
         public void SetRange(int Start, int End) => Range.SetRange(Start, End);
         public void TypeText(string Text) { Range.Text = Text; Range.Collapse(WdCollapseDirection.wdCollapseEnd); }
         public void InsertAfter(string Text) => Range.InsertAfter(Text);

@@ -95,7 +95,9 @@ namespace Microsoft.Office.Interop.Word
         public float RightPadding { get; set; } = 5.4f;
         public float Width { get; set; } = 72;
         public float Height { get; set; } = 14;
-        public Table Parent => table;
+        public WdRowHeightRule HeightRule { get; set; } = WdRowHeightRule.wdRowHeightAtLeast;
+        public object Parent => Owner;
+        internal Table Owner => table;
         public void Select() => Range.Select();
     }
 
@@ -113,6 +115,7 @@ namespace Microsoft.Office.Interop.Word
         public float CropBottom { get; set; }
         public float Brightness { get; set; } = 0.5f;
         public float Contrast { get; set; } = 0.5f;
+        public Crop Crop { get; } = new Crop();
     }
 
     public class WrapFormat
@@ -130,6 +133,7 @@ namespace Microsoft.Office.Interop.Word
     {
         internal TextFrame(Document document) { TextRange = new Range(new Story(document, WdStoryType.wdTextFrameStory) { Text = "\r" }, 0, 0); }
         public Range TextRange { get; }
+        public Range ContainingRange => new Range(TextRange.story, 0, TextRange.story.Text.Length);
         public int HasText => TextRange.story.Text.Trim('\r').Length > 0 ? -1 : 0;
         public float MarginLeft { get; set; } = 7.2f;
         public float MarginRight { get; set; } = 7.2f;
@@ -144,7 +148,8 @@ namespace Microsoft.Office.Interop.Word
 
         internal Range Anchor { get; }
         public Application Application => document.Application;
-        public Document Parent => document;
+        public object Parent => Owner;
+        internal Document Owner => document;
         public Range Range => Anchor;
         public WdInlineShapeType Type { get; }
         public float Width { get; set; } = 100;
@@ -197,7 +202,8 @@ namespace Microsoft.Office.Interop.Word
         internal Shape(Document document, MsoShapeType type, Range anchor) { this.document = document; Type = type; Anchor = anchor; ID = ++ids; AnchorID = ID; }
 
         public Application Application => document.Application;
-        public Document Parent => document;
+        public object Parent => Owner;
+        internal Document Owner => document;
         public MsoShapeType Type { get; }
         public Range Anchor { get; }
         public int ID { get; }
@@ -231,11 +237,11 @@ namespace Microsoft.Office.Interop.Word
         public void PickUp() => document.Application.pickedUp = this;
         public void Apply() { var source = document.Application.pickedUp ?? throw new COMException("No format was picked up."); WrapFormat.Type = source.WrapFormat.Type; }
 
-        public ShapeRange Duplicate()
+        public Shape Duplicate()
         {
             var copy = document.Shapes.Place(new Shape(document, Type, Anchor.Duplicate), Left + 10, Top + 10, Width, Height);
             copy.Title = Title; copy.AlternativeText = AlternativeText;
-            return new ShapeRange(new[] { copy });
+            return copy;
         }
 
         public InlineShape ConvertToInlineShape()

@@ -43,6 +43,7 @@ namespace Microsoft.Office.Interop.Word
         public Options Options { get; } = new Options();
         public UndoRecord UndoRecord { get; } = new UndoRecord();
         public string Name => "Microsoft Word";
+        public string Caption { get; set; } = "Word";
         public string Version { get; set; } = "16.0";
         public string Build { get; set; } = "0";
         public string UserName { get; set; } = Environment.UserName;
@@ -57,7 +58,8 @@ namespace Microsoft.Office.Interop.Word
         public bool ShowWindowsInTaskbar { get; set; } = true;
         public object DisplayAlerts { get; set; } = -1;
         public object ActiveProtectedViewWindow => null;
-        public Application Parent => this;
+        public object Parent => Owner;
+        internal Application Owner => this;
 
         public Window ActiveWindow => Windows.LastActive ?? throw new COMException("This command is not available because no document is open.");
         public Document ActiveDocument => Windows.LastActive?.Document ?? throw new COMException("This command is not available because no document is open.");
@@ -109,6 +111,7 @@ namespace Microsoft.Office.Interop.Word
         public bool SmartCutPaste { get; set; } = true;
         public bool PasteAdjustWordSpacing { get; set; } = true;
         public int DefaultHighlightColorIndex { get; set; } = 7;
+        public WdWrapTypeMerged PictureWrapType { get; set; } = WdWrapTypeMerged.wdWrapMergeInline;
     }
 
     public class UndoRecord
@@ -169,7 +172,8 @@ namespace Microsoft.Office.Interop.Word
         }
 
         public Application Application { get; }
-        public Application Parent => Application;
+        public object Parent => Owner;
+        internal Application Owner => Application;
         public string Name { get; private set; }
         public string Path { get; private set; } = "";
         public string FullName => Path.Length == 0 ? Name : System.IO.Path.Combine(Path, Name);
@@ -252,6 +256,7 @@ namespace Microsoft.Office.Interop.Word
         public void Protect(WdProtectionType Type, object NoReset = null, object Password = null, object UseIRM = null, object EnforceStyleLock = null) => ProtectionType = Type;
         public void Unprotect(object Password = null) => ProtectionType = WdProtectionType.wdNoProtection;
         public void Undo(object Times = null) => throw StandIn.Cannot("undo");
+        public void UndoClear() { }
         public void PrintOut(object Background = null) => throw StandIn.Cannot("print");
         public Rectangle GetRectangle() => throw StandIn.Cannot("lay out a document");
 
@@ -270,7 +275,7 @@ namespace Microsoft.Office.Interop.Word
     }
 
     public class Rectangle { public int Left { get; set; } public int Top { get; set; } public int Width { get; set; } public int Height { get; set; } }
-    public class CoAuthoring { public bool Locks => false; public bool PendingUpdates => false; public bool CanShare => false; public bool CanMerge => false; }
+    public class CoAuthoring { public List<string> Authors { get; } = new List<string>(); public bool Locks => false; public bool PendingUpdates => false; public bool CanShare => false; public bool CanMerge => false; }
     public class Revision { public Range Range { get; internal set; } public WdRevisionType Type { get; internal set; } public void Accept() { } public void Reject() { } }
     public class Revisions : StandInCollection<Revision> { public void AcceptAll() { } public void RejectAll() { } }
 
@@ -294,7 +299,7 @@ namespace Microsoft.Office.Interop.Word
         public IEnumerator GetEnumerator() => columns.GetEnumerator();
     }
 
-    public class Style { public string NameLocal { get; set; } public object Font { get; set; } public bool InUse => true; public void Delete() { } }
+    public class Style { public string NameLocal { get; set; } public Font Font { get; set; } = new Font(); public Borders Borders { get; } = new Borders(); public bool InUse => true; public void Delete() { } }
     public class Styles : StandInCollection<Style>
     {
         public Styles() { Add(new Style { NameLocal = "Normal" }); }
@@ -334,7 +339,8 @@ namespace Microsoft.Office.Interop.Word
 
         public Document Document { get; }
         public Application Application => Document.Application;
-        public Application Parent => Application;
+        public object Parent => Owner;
+        internal Application Owner => Application;
         public Selection Selection { get; internal set; }
         public View View { get; } = new View();
         public string Caption => Document.Name;
@@ -373,6 +379,7 @@ namespace Microsoft.Office.Interop.Word
         public WdSeekView SeekView { get; set; } = WdSeekView.wdSeekMainDocument;
         public WdSpecialPane SplitSpecial { get; set; } = WdSpecialPane.wdPaneNone;
         public bool ShowFieldCodes { get; set; }
+        public WdFieldShading FieldShading { get; set; } = WdFieldShading.wdFieldShadingWhenSelected;
         public bool ShowAll { get; set; }
         public Zoom Zoom { get; } = new Zoom();
     }

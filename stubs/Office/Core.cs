@@ -150,12 +150,12 @@ namespace Microsoft.Office.Core
     {
         object accParent { get; }
         int accChildCount { get; }
-        object get_accChild(object varChild);
-        string get_accName(object varChild = null);
-        string get_accValue(object varChild = null);
-        object get_accRole(object varChild = null);
-        object get_accState(object varChild = null);
-        string get_accDefaultAction(object varChild = null);
+        object accChild(object varChild);
+        string accName(object varChild = null);
+        string accValue(object varChild = null);
+        object accRole(object varChild = null);
+        object accState(object varChild = null);
+        string accDefaultAction(object varChild = null);
         void accDoDefaultAction(object varChild = null);
         void accLocation(out int pxLeft, out int pyTop, out int pcxWidth, out int pcyHeight, object varChild = null);
     }
@@ -263,6 +263,8 @@ namespace Microsoft.Office.Core
         public MsoTextUnderlineType UnderlineStyle { get; set; } = MsoTextUnderlineType.msoNoUnderline;
         public ColorFormat UnderlineColor { get; } = new ColorFormat();
         public FillFormat Fill { get; } = new FillFormat();
+        public float Spacing { get; set; }
+        public ColorFormat Highlight { get; } = new ColorFormat();
     }
 
     public class ParagraphFormat2
@@ -411,7 +413,36 @@ namespace Microsoft.Office.Core
     {
         public ThemeFonts MajorFont { get; } = new ThemeFonts();
         public ThemeFonts MinorFont { get; } = new ThemeFonts();
+
+        public void Save(string FileName) =>
+            System.IO.File.WriteAllLines(FileName, new[] { MajorFont[MsoFontLanguageIndex.msoThemeLatin].Name, MinorFont[MsoFontLanguageIndex.msoThemeLatin].Name });
+
+        public void Load(string FileName)
+        {
+            var lines = System.IO.File.ReadAllLines(FileName);
+            MajorFont[MsoFontLanguageIndex.msoThemeLatin].Name = lines[0];
+            MinorFont[MsoFontLanguageIndex.msoThemeLatin].Name = lines[1];
+        }
     }
+
+    public class Crop
+    {
+        public float ShapeLeft { get; set; }
+        public float ShapeTop { get; set; }
+        public float ShapeWidth { get; set; }
+        public float ShapeHeight { get; set; }
+        public float PictureOffsetX { get; set; }
+        public float PictureOffsetY { get; set; }
+        public float PictureWidth { get; set; }
+        public float PictureHeight { get; set; }
+    }
+
+    public enum MsoTextureType { msoTextureTypeMixed = -2, msoTexturePreset = 1, msoTextureUserDefined = 2 }
+    public enum MsoPatternType { msoPatternMixed = -2, msoPattern5Percent = 1, msoPattern10Percent = 2, msoPattern20Percent = 3, msoPattern25Percent = 4, msoPattern30Percent = 5, msoPattern40Percent = 6, msoPattern50Percent = 7 }
+    public enum MsoGradientColorType { msoGradientColorMixed = -2, msoGradientOneColor = 1, msoGradientTwoColors = 2, msoGradientPresetColors = 3, msoGradientMultiColor = 4 }
+    public enum MsoGradientStyle { msoGradientMixed = -2, msoGradientHorizontal = 1, msoGradientVertical = 2, msoGradientDiagonalUp = 3, msoGradientDiagonalDown = 4, msoGradientFromCorner = 5, msoGradientFromTitle = 6, msoGradientFromCenter = 7 }
+    public enum MsoPresetGradientType { msoPresetGradientMixed = -2, msoGradientEarlySunset = 1, msoGradientLateSunset = 2, msoGradientNightfall = 3, msoGradientDaybreak = 4, msoGradientHorizon = 5 }
+    public enum MsoPresetTexture { msoPresetTextureMixed = -2, msoTexturePapyrus = 1, msoTextureCanvas = 2, msoTextureDenim = 3 }
 
     public class OfficeTheme
     {

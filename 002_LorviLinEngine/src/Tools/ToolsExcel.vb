@@ -35,7 +35,7 @@ Namespace Tools
                 appE.ScreenUpdating = True
                 If type = ImportExcel.ExportTypes.Range Then
                     Dim rng As MsExcel.Range = CType(rngOrChart, MsExcel.Range)
-                    rng.CopyPicture(MsExcel.XlPictureAppearance.xlScreen, Excel.XlCopyPictureFormat.xlBitmap)
+                    rng.CopyPicture(MsExcel.XlPictureAppearance.xlScreen, MsExcel.XlCopyPictureFormat.xlBitmap)
                 Else
                     Dim chart As MsExcel.Chart = CType(rngOrChart, MsExcel.Chart)
                     chart.ChartArea.Copy()

@@ -20,7 +20,7 @@ Namespace Tools.Extensions
             With layout.Design
                 ' For example, design "Corporate" and layout "Title Only" give "Corporate || Title
                 ' Only".
-                Return $"{ .Name } || { CType(layout, PowerPoint.CustomLayout).Name }"
+                Return $"{ .Name } || { CType(layout, MsPowerPoint.CustomLayout).Name }"
             End With
         End Function
 

@@ -53,7 +53,7 @@ Namespace WordToolbox.Integrator
             waitForm.ShowM(500)
 #Disable Warning BC42025 ' Access of shared member, constant member, enum member or nested type through an instance
             Try
-                For Each s As Word.Style In doc.Styles
+                For Each s As MsWord.Style In doc.Styles
                     ' Unused styles are skipped, which leaves the many built-in styles untouched.
                     If s.InUse = True Then
                         ReplaceInStyle(s)
@@ -73,7 +73,7 @@ Namespace WordToolbox.Integrator
 #Enable Warning BC42025 ' Access of shared member, constant member, enum member or nested type through an instance
         End Sub
 
-        Private Sub ReplaceInStyle(ByVal s As Word.Style)
+        Private Sub ReplaceInStyle(ByVal s As MsWord.Style)
             ' Separate Try blocks keep a border failure from skipping the font.
             Try
                 ReplaceInBorders(s.Borders)
@@ -86,7 +86,7 @@ Namespace WordToolbox.Integrator
             End Try
         End Sub
 
-        Private Sub ReplaceInFont(ByVal f As Word.Font)
+        Private Sub ReplaceInFont(ByVal f As MsWord.Font)
             Replacer.ApplyInColorProperty(f)
 
             ' Underline color is not covered by ApplyInColorProperty, so it is checked separately.
@@ -97,8 +97,8 @@ Namespace WordToolbox.Integrator
 
         Private Sub ReplaceInText(ByVal mainRng As MsWord.Range)
             Dim f As MsWord.Find = mainRng.Find
-            Dim fnt As Word.Font = f.Font
-            Dim replacementFnt As Word.Font = f.Replacement.Font
+            Dim fnt As MsWord.Font = f.Font
+            Dim replacementFnt As MsWord.Font = f.Replacement.Font
             ' Clears the previous pass's criterion so the color and underline searches do not
             ' narrow each other.
             f.ClearFormatting()
@@ -156,7 +156,7 @@ Namespace WordToolbox.Integrator
             For Each inlineSh As MsWord.InlineShape In rngInlineShapes
                 ReplaceInShape(inlineSh)
             Next
-            Dim rngTables As Word.Tables = rng.Tables
+            Dim rngTables As MsWord.Tables = rng.Tables
             For Each tab As MsWord.Table In rngTables
                 ReplaceInTable(tab)
             Next
@@ -172,15 +172,15 @@ Namespace WordToolbox.Integrator
         End Sub
 
         Private Sub ReplaceInTable(ByVal table As MsWord.Table)
-            For Each row As Word.Row In table.Rows
+            For Each row As MsWord.Row In table.Rows
                 For Each c As MsWord.Cell In row.Cells
                     ReplaceInBorders(c.Borders)
                 Next
             Next
         End Sub
 
-        Private Sub ReplaceInBorders(ByVal obj As Word.Borders)
-            For Each brd As Word.Border In obj
+        Private Sub ReplaceInBorders(ByVal obj As MsWord.Borders)
+            For Each brd As MsWord.Border In obj
                 ' One failing border does not stop the remaining ones.
                 Try
                     Replacer.ApplyInColorProperty(brd)

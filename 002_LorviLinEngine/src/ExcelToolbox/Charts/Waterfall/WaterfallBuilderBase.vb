@@ -72,7 +72,7 @@ Namespace ExcelToolbox.Charts.Waterfall
             If sourceRange Is Nothing Then
                 Return
             End If
-            Log.Info($"ChartsUpdater, UpdateWaterfallSourceData: updating from {sourceRange.Address(, , Excel.XlReferenceStyle.xlA1)}")
+            Log.Info($"ChartsUpdater, UpdateWaterfallSourceData: updating from {sourceRange.Address(, , MsExcel.XlReferenceStyle.xlA1)}")
 
             Dim options As StackedWaterfallOptions
 

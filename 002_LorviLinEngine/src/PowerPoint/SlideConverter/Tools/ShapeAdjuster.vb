@@ -70,7 +70,7 @@ Namespace PowerPoint.SlideConverter.Tools
                     ' A source shape with no pasted counterpart is logged and skipped, and the
                     ' rest of the list is still processed. The DirectCast requires the shape's
                     ' parent to be a Slide.
-                    Log.[Error]($"Shape Adjuster: failure to find the corresponding pasted shape (slide {DirectCast(sourceShape.Parent, PowerPoint.Slide).SlideNumber}, shape {sourceShape.Name}")
+                    Log.[Error]($"Shape Adjuster: failure to find the corresponding pasted shape (slide {DirectCast(sourceShape.Parent, MsPowerPoint.Slide).SlideNumber}, shape {sourceShape.Name}")
                     Continue For
                 End If
 

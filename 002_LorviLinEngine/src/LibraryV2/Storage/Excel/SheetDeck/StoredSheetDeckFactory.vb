@@ -120,7 +120,7 @@ Namespace LibraryV2.Storage.Excel.SheetDeck
             Try
                 ' SpecialCells raises an error when no cell matches, so the Catch turns "no text
                 ' cells" into Nothing.
-                Return firstCells.SpecialCells(MsExcel.XlCellType.xlCellTypeConstants, Excel.XlSpecialCellsValue.xlTextValues)
+                Return firstCells.SpecialCells(MsExcel.XlCellType.xlCellTypeConstants, MsExcel.XlSpecialCellsValue.xlTextValues)
             Catch
                 Return Nothing
             End Try
