@@ -201,7 +201,7 @@ namespace Microsoft.Office.Interop.Excel
 
         public Workbook Add(object Template = null)
         {
-            var workbook = Add(new Workbook(application, "Book" + (++created)));
+            var workbook = Keep(new Workbook(application, "Book" + (++created)));
             var chartOnly = Template != null && Convert.ToInt32(Template) == (int)XlWBATemplate.xlWBATChart;
             if (chartOnly) workbook.Sheets.Add(Type: XlSheetType.xlChart);
             else workbook.Sheets.Add();
@@ -282,8 +282,8 @@ namespace Microsoft.Office.Interop.Excel
         public Window NewWindow()
         {
             var window = new Window(this);
-            Windows.Add(window);
-            Application.Windows.Add(window);
+            Windows.Keep(window);
+            Application.Windows.Keep(window);
             window.Activate();
             return window;
         }
@@ -483,7 +483,7 @@ namespace Microsoft.Office.Interop.Excel
             var refersTo = RefersTo ?? RefersToLocal;
             var existing = Find(text);
             if (existing != null) items.Remove(existing);
-            return Add(new Name(this)
+            return Keep(new Name(this)
             {
                 Name = text,
                 RefersTo = refersTo is Range range ? "=" + range.Worksheet.Name + "!" + range.get_Address() : refersTo?.ToString(),

@@ -228,7 +228,7 @@ namespace Microsoft.Office.Interop.Excel
     public class Hyperlinks : StandInCollection<Hyperlink>
     {
         public Hyperlink Add(object Anchor, string Address, object SubAddress = null, object ScreenTip = null, object TextToDisplay = null) =>
-            Add(new Hyperlink { Address = Address, SubAddress = SubAddress?.ToString() ?? "", ScreenTip = ScreenTip?.ToString() ?? "", TextToDisplay = TextToDisplay?.ToString() ?? "" });
+            Keep(new Hyperlink { Address = Address, SubAddress = SubAddress?.ToString() ?? "", ScreenTip = ScreenTip?.ToString() ?? "", TextToDisplay = TextToDisplay?.ToString() ?? "" });
     }
 
     /// <summary>A rectangle of cells, 1-based and inclusive.</summary>

@@ -103,7 +103,7 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public Presentation Add(MsoTriState WithWindow = MsoTriState.msoTrue)
         {
-            var presentation = Add(new Presentation(application, "Presentation" + (items.Count + 1)));
+            var presentation = Keep(new Presentation(application, "Presentation" + (items.Count + 1)));
             if (WithWindow != MsoTriState.msoFalse) presentation.NewWindow();
             application.OnNewPresentation(presentation);
             return presentation;
@@ -168,8 +168,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         public DocumentWindow NewWindow()
         {
             var window = new DocumentWindow(this);
-            Windows.Add(window);
-            Application.Windows.Add(window);
+            Windows.Keep(window);
+            Application.Windows.Keep(window);
             window.Activate();
             return window;
         }
@@ -378,6 +378,7 @@ namespace Microsoft.Office.Interop.PowerPoint
 
         public ShapeRange Paste(int Index = -1) => throw StandIn.Cannot("paste from the clipboard");
         internal void Forget(CustomLayout layout) => items.Remove(layout);
+        internal void Move(CustomLayout layout, int to) { items.Remove(layout); items.Insert(Math.Max(0, Math.Min(to - 1, items.Count)), layout); }
         protected override string NameOf(CustomLayout item) => item.Name;
     }
 
@@ -405,7 +406,7 @@ namespace Microsoft.Office.Interop.PowerPoint
             return copy;
         }
 
-        public void MoveTo(int ToPos) { Master.CustomLayouts.Forget(this); Master.CustomLayouts.Add(ToPos); }
+        public void MoveTo(int ToPos) => Master.CustomLayouts.Move(this, ToPos);
     }
 
     public class ColorScheme
@@ -522,7 +523,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     public class Comment { internal Comments Owner; public string Text { get; set; } public string Author { get; set; } public float Left { get; set; } public float Top { get; set; } public void Delete() => Owner.Remove(this); }
     public class Comments : StandInCollection<Comment>
     {
-        public Comment Add(float Left, float Top, string Author, string AuthorInitials, string Text) => Add(new Comment { Left = Left, Top = Top, Author = Author, Text = Text, Owner = this });
+        public Comment Add(float Left, float Top, string Author, string AuthorInitials, string Text) => Keep(new Comment { Left = Left, Top = Top, Author = Author, Text = Text, Owner = this });
     }
 
     /// <summary>Several slides at once: each call reaches every slide, a read reaches the first.</summary>

@@ -163,7 +163,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         {
             if (members == null) throw new COMException("This shape is not a group.");
             var freed = members.ToList();
-            foreach (var member in freed) { member.group = null; owner.Add(member); }
+            foreach (var member in freed) { member.group = null; owner.Keep(member); }
             owner.Forget(this);
             return new ShapeRange(freed);
         }

@@ -144,9 +144,9 @@ namespace Microsoft.Office.Interop.PowerPoint
         internal Panes(DocumentWindow window)
         {
             Parent = window;
-            Add(new Pane(window, PpViewType.ppViewThumbnails));
-            Add(new Pane(window, PpViewType.ppViewSlide));
-            Add(new Pane(window, PpViewType.ppViewNotesPage));
+            Keep(new Pane(window, PpViewType.ppViewThumbnails));
+            Keep(new Pane(window, PpViewType.ppViewSlide));
+            Keep(new Pane(window, PpViewType.ppViewNotesPage));
         }
     }
 

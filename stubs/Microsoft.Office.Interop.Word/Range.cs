@@ -384,7 +384,7 @@ namespace Microsoft.Office.Interop.Word
             var at = (Range as Range)?.Duplicate ?? document.Range(0, 0);
             var existing = Find(Name);
             if (existing != null) document.Bookmarks.items.Remove(existing);
-            return document.Bookmarks.Add(new Bookmark(document, Name, at));
+            return document.Bookmarks.Keep(new Bookmark(document, Name, at));
         }
 
         public bool Exists(string Name) => document.Bookmarks.Find(Name) != null;

@@ -37,7 +37,7 @@ namespace Microsoft.Office.Interop.Word
         public string Title { get; set; } = "";
         public string Descr { get; set; } = "";
         public Cell Cell(int Row, int Column) => rows[Row - 1].cells[Column - 1];
-        public void Delete() { document.tables.Remove(this); Anchor.Text = ""; }
+        public void Delete() => document.tables.Remove(this);
         public void Select() => Anchor.Select();
         public Borders Borders { get; } = new Borders();
     }
@@ -49,7 +49,9 @@ namespace Microsoft.Office.Interop.Word
 
         public Table Add(Range Range, int NumRows, int NumColumns, object DefaultTableBehavior = null, object AutoFitBehavior = null)
         {
-            var table = new Table(document, Range.Duplicate, NumRows, NumColumns);
+            var anchor = Range.Duplicate;
+            anchor.Text = "";
+            var table = new Table(document, anchor, NumRows, NumColumns);
             document.tables.Add(table);
             items.Add(table);
             return table;

@@ -132,7 +132,7 @@ namespace Microsoft.Office.Interop.Word
 
         public Document Add(object Template = null, object NewTemplate = null, object DocumentType = null, object Visible = null)
         {
-            var document = Add(new Document(application, "Document" + (++created)));
+            var document = Keep(new Document(application, "Document" + (++created)));
             if (Visible == null || Convert.ToBoolean(Visible)) document.NewWindow();
             application.OnNewDocument(document);
             return document;
@@ -211,8 +211,8 @@ namespace Microsoft.Office.Interop.Word
         public Window NewWindow()
         {
             var window = new Window(this);
-            Windows.Add(window);
-            Application.Windows.Add(window);
+            Windows.Keep(window);
+            Application.Windows.Keep(window);
             window.Activate();
             return window;
         }
@@ -302,16 +302,15 @@ namespace Microsoft.Office.Interop.Word
     public class Style { public string NameLocal { get; set; } public Font Font { get; set; } = new Font(); public Borders Borders { get; } = new Borders(); public bool InUse => true; public void Delete() { } }
     public class Styles : StandInCollection<Style>
     {
-        public Styles() { Add(new Style { NameLocal = "Normal" }); }
-        public Style Add(string Name, object Type = null) => Add(new Style { NameLocal = Name });
+        public Styles() { Keep(new Style { NameLocal = "Normal" }); }
+        public Style Add(string Name, object Type = null) => Keep(new Style { NameLocal = Name });
         protected override string NameOf(Style item) => item.NameLocal;
     }
 
     public class Variable { internal Variables Owner; public string Name { get; set; } public string Value { get; set; } public int Index => Owner.IndexOf(this); public void Delete() => Owner.Remove(this); }
     public class Variables : StandInCollection<Variable>
     {
-        public Variable Add(string Name, object Value = null) => Add(new Variable { Name = Name, Value = Value?.ToString() ?? "", Owner = this });
-        public override Variable this[object index] => Find(index) ?? (index is string name ? Add(new Variable { Name = name, Value = null, Owner = this }) : base[index]);
+        public Variable Add(string Name, object Value = null) => Keep(new Variable { Name = Name, Value = Value?.ToString() ?? "", Owner = this });
         protected override string NameOf(Variable item) => item.Name;
     }
 

@@ -8,6 +8,11 @@ using System.Linq;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 
+[assembly: InternalsVisibleTo("Microsoft.Office.Interop.PowerPoint")]
+[assembly: InternalsVisibleTo("Microsoft.Office.Interop.Excel")]
+[assembly: InternalsVisibleTo("Microsoft.Office.Interop.Word")]
+[assembly: InternalsVisibleTo("Microsoft.Office.Tools.Common")]
+
 namespace Microsoft.Office.Core
 {
     /// <summary>An Office collection held in memory: 1-based Item by index or name, Count, enumeration.</summary>
@@ -29,9 +34,9 @@ namespace Microsoft.Office.Core
         }
 
         protected virtual string NameOf(T item) => null;
-        public T Add(T item) { items.Add(item); return item; }
-        public void Remove(T item) => items.Remove(item);
-        public int IndexOf(T item) => items.IndexOf(item) + 1;
+        internal T Keep(T item) { items.Add(item); return item; }
+        internal void Remove(T item) => items.Remove(item);
+        internal int IndexOf(T item) => items.IndexOf(item) + 1;
         public IEnumerator<T> GetEnumerator() => items.ToList().GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
@@ -351,7 +356,7 @@ namespace Microsoft.Office.Core
         public CustomXMLPart Add(string XML = "", object SchemaCollection = null)
         {
             var ns = System.Text.RegularExpressions.Regex.Match(XML ?? "", "xmlns=\"([^\"]*)\"").Groups[1].Value;
-            return Add(new CustomXMLPart { XML = XML, NamespaceURI = ns, Owner = this });
+            return Keep(new CustomXMLPart { XML = XML, NamespaceURI = ns, Owner = this });
         }
 
         public List<CustomXMLPart> SelectByNamespace(string NamespaceURI) => items.Where(part => part.NamespaceURI == NamespaceURI).ToList();
@@ -462,7 +467,7 @@ namespace Microsoft.Office.Core
     public class DocumentProperties : StandInCollection<DocumentProperty>
     {
         public DocumentProperty Add(string Name, bool LinkToContent, object Type = null, object Value = null, object LinkSource = null) =>
-            Add(new DocumentProperty { Name = Name, Value = Value, Type = Type == null ? MsoDocProperties.msoPropertyTypeString : (MsoDocProperties)Convert.ToInt32(Type), Owner = this });
+            Keep(new DocumentProperty { Name = Name, Value = Value, Type = Type == null ? MsoDocProperties.msoPropertyTypeString : (MsoDocProperties)Convert.ToInt32(Type), Owner = this });
 
         protected override string NameOf(DocumentProperty item) => item.Name;
     }
