@@ -130,8 +130,8 @@ namespace Microsoft.Office.Interop.PowerPoint
             Designs = new Designs(this);
             SectionProperties = new SectionProperties(this);
             var design = Designs.Add("Office Theme");
-            foreach (var name1 in new[] { "Title Slide", "Title and Content", "Section Header", "Title Only", "Blank" })
-                design.SlideMaster.CustomLayouts.Add(name1);
+            foreach (var layoutName in new[] { "Title Slide", "Title and Content", "Section Header", "Title Only", "Blank" })
+                design.SlideMaster.CustomLayouts.Add(layoutName);
         }
 
         internal int NextSlideId() => nextSlideId++;

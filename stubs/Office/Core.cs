@@ -174,6 +174,7 @@ namespace Microsoft.Office.Core
 
         public void ExecuteMso(string idMso)
         {
+            if (idMso.StartsWith("Paste") || idMso == "Copy" || idMso == "Cut") throw StandIn.Cannot("reach the clipboard (" + idMso + ")");
             Executed.Add(idMso);
             if (!pressed.Remove(idMso)) pressed.Add(idMso);
         }
