@@ -89,7 +89,7 @@ namespace LorviLin.Common
                 // of the right type. Returning 'application" avoids that.
 
                 if (EnvironmentDetector.IsRunningFromTests)
-                    return nameof(OfficeAppType.Application);
+                    return "Application";
                 else
                     if (appType == null)
                     throw new NotSupportedException("Unidentified application");

@@ -5,6 +5,7 @@ using System.Diagnostics;
 using System.Linq;
 using System.Net.Http;
 using System.Threading.Tasks;
+using LorviLin.Common.Authentication.Cache;
 using LorviLin.Common.Enums;
 using LorviLin.Common.Helpers;
 using LorviLin.Common.Logging;

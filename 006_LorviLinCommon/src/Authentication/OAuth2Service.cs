@@ -4,7 +4,6 @@ using System.Linq;
 using System.Net;
 using System.Net.Http;
 using System.Security.Authentication;
-using Microsoft.IdentityModel.SecurityTokenService;
 using System.Threading;
 using System.Threading.Tasks;
 using Newtonsoft.Json;

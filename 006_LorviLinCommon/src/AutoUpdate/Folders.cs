@@ -150,7 +150,7 @@ namespace LorviLin.Common.AutoUpdate
             {
                 return new OnlineFolder(
                     new SharePointDocumentLibraryWrapper(SharePointService.Instance.SharePointContextFactory.BuildForAutoUpdate(sourcePath)),
-                    sourcePath);
+                    (UrlLikePath)sourcePath);
             }
             return new LocalFolder(sourcesUrl.ToString());
         }

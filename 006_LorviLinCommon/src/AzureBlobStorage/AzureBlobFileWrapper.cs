@@ -113,7 +113,7 @@ namespace LorviLin.Common.AzureBlobStorage
         {
             // Works only with folders from this storage; any other IOnlineFolderWrapper fails the
             // cast with InvalidCastException.
-            return Path.ToStructuredPath().RelativePathFrom(((AzureBlobFolderWrapper)folder).Path);
+            return (UrlLikePath)Path.ToStructuredPath().RelativePathFrom(((AzureBlobFolderWrapper)folder).Path);
         }
     }
 }

@@ -17,9 +17,9 @@ namespace LorviLin.Common.Config
         /// must stay above DisplayCompatibilityModeKeys, because static initializers run in textual
         /// order and the dictionary would otherwise capture nulls.
         /// </summary>
-        private static readonly string ExcelDisplayCompatibilityModeKey = OfficeApplicationOptionsPath((int)OfficeVersions.Office2016, "Excel");
-        private static readonly string WordDisplayCompatibilityModeKey = OfficeApplicationOptionsPath((int)OfficeVersions.Office2016, "Word");
-        private static readonly string PowerpointDisplayCompatibilityModeKey = OfficeApplicationOptionsPath((int)OfficeVersions.Office2016, "PowerPoint");
+        private static readonly string ExcelDisplayCompatibilityModeKey = OfficeApplicationOptionsPath((int)OfficeVersions.v2016, "Excel");
+        private static readonly string WordDisplayCompatibilityModeKey = OfficeApplicationOptionsPath((int)OfficeVersions.v2016, "Word");
+        private static readonly string PowerpointDisplayCompatibilityModeKey = OfficeApplicationOptionsPath((int)OfficeVersions.v2016, "PowerPoint");
         private const string PathToConfigFolderRegistryValueName = "PathToConfigFolder";
         private const string OverridePointerModeValueName = "OverridePointerMode";
         private const string DisplayCompatibilityModeValueName = "RenderForMonitorDpi";
@@ -249,7 +249,7 @@ namespace LorviLin.Common.Config
         public static string GetAzureActiveDirectoryEmail(OfficeVersions officeVersion)
         {
             // Versions older than Office2016 return null without touching the registry.
-            if ((int)officeVersion < (int)OfficeVersions.Office2016)
+            if ((int)officeVersion < (int)OfficeVersions.v2016)
             {
                 return null;
             }
@@ -261,7 +261,7 @@ namespace LorviLin.Common.Config
 
         public static void TryDisableDesignIdeasPane(OfficeVersions officeVersion)
         {
-            if ((int)officeVersion < (int)OfficeVersions.Office2016)
+            if ((int)officeVersion < (int)OfficeVersions.v2016)
             {
                 return;
             }

@@ -33,12 +33,12 @@ namespace LorviLin.Common.FileOrFolder
         /// <summary>
         /// Built with the absolute-path constructor, whose edit callback does nothing.
         /// </summary>
-        public IFolder Parent => new OnlineFolder(OnlineFileStorage, FullName.ToStructuredPath().Parent());
+        public IFolder Parent => new OnlineFolder(OnlineFileStorage, (UrlLikePath)FullName.ToStructuredPath().Parent());
 
         public StructuredPath RenameNode(string newNodeName)
         {
             string newName = GetNewFileOrFolderName(newNodeName);
-            UrlLikePath newRelativePath = RelativePath.Parent().Combine(newName);
+            UrlLikePath newRelativePath = (UrlLikePath)RelativePath.Parent().Combine(newName);
             // The collision check runs before the rename, so an existing target leaves this item
             // unchanged.
             AssertFileOrFolderDoesNotAlreadyExist(newRelativePath);
@@ -55,7 +55,7 @@ namespace LorviLin.Common.FileOrFolder
             UrlLikePath newPath = new UrlLikePath(newPathAsString);
             // The relative form is used only for the collision check. MoveTo receives the original
             // full string.
-            UrlLikePath newRelativePath = newPath.RelativePathFrom(OnlineFileStorage.Path);
+            UrlLikePath newRelativePath = (UrlLikePath)newPath.RelativePathFrom(OnlineFileStorage.Path);
             AssertFileOrFolderDoesNotAlreadyExist(newRelativePath);
             MoveTo(newPathAsString);
             EditPathCallback();

@@ -29,7 +29,7 @@ namespace LorviLin.Common.FileOrFolder
         /// made through this instance notify nobody.
         /// </summary>
         public OnlineFolder(IOnlineFileStorageWrapper onlineFileStorage, UrlLikePath absolutePath) :
-            base(onlineFileStorage, absolutePath.RelativePathFrom(onlineFileStorage.Path), () => { })
+            base(onlineFileStorage, (UrlLikePath)absolutePath.RelativePathFrom(onlineFileStorage.Path), () => { })
         {
             _lazyFolder = new Lazy<IOnlineFolderWrapper>(() => OnlineFileStorage.GetFolderOrNothing(RelativePath));
         }
@@ -109,7 +109,7 @@ namespace LorviLin.Common.FileOrFolder
             // The path relative to this folder keeps any subfolders, so files found by the
             // recursive search still point to their real location.
             string relativePathFromCurrentFolder = file.RelativePathFrom(Folder).PathAsString;
-            UrlLikePath newRelativePath = RelativePath.Combine(relativePathFromCurrentFolder);
+            UrlLikePath newRelativePath = (UrlLikePath)RelativePath.Combine(relativePathFromCurrentFolder);
             return new OnlineFile(OnlineFileStorage, newRelativePath, EditPathCallback);
         }
 
@@ -118,7 +118,7 @@ namespace LorviLin.Common.FileOrFolder
             // Folders() yields direct children only, so the name alone is enough to extend the
             // path.
             string relativePathFromCurrentFolder = folder.Path.FileOrFolderName;
-            UrlLikePath newRelativePath = RelativePath.Combine(relativePathFromCurrentFolder);
+            UrlLikePath newRelativePath = (UrlLikePath)RelativePath.Combine(relativePathFromCurrentFolder);
             return new OnlineFolder(OnlineFileStorage, newRelativePath, EditPathCallback);
         }
     }

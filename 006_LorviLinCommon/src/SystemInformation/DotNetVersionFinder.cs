@@ -1,5 +1,6 @@
 using Microsoft.Win32;
 using LorviLin.Common.SystemInformation.VSTOKeys;
+using RegistryKey = Microsoft.Win32.RegistryKey;
 
 namespace LorviLin.Common.SystemInformation
 {

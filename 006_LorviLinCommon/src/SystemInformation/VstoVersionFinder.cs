@@ -2,6 +2,7 @@ using System;
 using System.Linq;
 using Microsoft.Win32;
 using LorviLin.Common.SystemInformation.VSTOKeys;
+using RegistryKey = Microsoft.Win32.RegistryKey;
 
 namespace LorviLin.Common.SystemInformation
 {
@@ -17,7 +18,7 @@ namespace LorviLin.Common.SystemInformation
             using (var hklm32 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32))
             using (var hklm64 = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64))
             {
-                return Constants.VstoKeys.Any(subKeyPath =>
+                return VSTOKeys.Constants.VstoKeys.Any(subKeyPath =>
                         CheckMinVersionAndFeatures(hklm32, subKeyPath, minVersion, features) ||
                         CheckMinVersionAndFeatures(hklm64, subKeyPath, minVersion, features));
             }

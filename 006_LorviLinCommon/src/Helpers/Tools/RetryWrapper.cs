@@ -243,4 +243,18 @@ namespace LorviLin.Common.Helpers.Tools
             return result;
         }
     }
+
+    /// <summary>
+    /// Retries on any exception.
+    /// </summary>
+    public class RetryWrapper : RetryWrapper<Exception>
+    {
+        public RetryWrapper()
+        {
+        }
+
+        public RetryWrapper(params int[] waitTimeInMs) : base(waitTimeInMs)
+        {
+        }
+    }
 }

@@ -58,7 +58,7 @@ namespace LorviLin.Common.SystemInformation.VSTOKeys
             var registryView = use32View ? RegistryView.Registry32 : RegistryView.Registry64;
             var relativePaths = GetLorviLinRegistryKeysRelativePath(Constants.LocalMachineKeysRelativePathForAddins).ToList();
 
-            using (var hklm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, registryView))
+            using (var hklm = Microsoft.Win32.RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, registryView))
             {
                 foreach (var relativePath in relativePaths)
                 {

@@ -79,7 +79,7 @@ namespace LorviLin.Common.SystemInformation.VSTOKeys
             var registryView = use32View ? RegistryView.Registry32 : RegistryView.Registry64;
             var localMachineKeys = new List<LocalMachineKey>();
             
-            using (var hklm = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, registryView))
+            using (var hklm = Microsoft.Win32.RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, registryView))
             {
                 foreach (var addInKeysInLocalMachine in Constants.LocalMachineKeysRelativePathForAddins)
                 {

@@ -50,12 +50,12 @@ public class RegistryKey : NotifyPropertyChangedBase
     /// </summary>
     private static string GetLoadBehaviorText(LoadBehavior loadBehavior)
     {
-        if (loadBehavior == LoadBehavior.Loaded_LoadAtStartup)
+        if (loadBehavior == Enums.LoadBehavior.Loaded_LoadAtStartup)
         {
             return $"ON - {loadBehavior}";
         }
 
-        if (loadBehavior == LoadBehavior.Unloaded_LoadAtStartup)
+        if (loadBehavior == Enums.LoadBehavior.Unloaded_LoadAtStartup)
         {
             return $"OFF - {loadBehavior}";
         }

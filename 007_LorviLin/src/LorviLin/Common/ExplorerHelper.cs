@@ -7,7 +7,7 @@ using LorviLin.Common.Language;
 
 namespace LorviLin.Common
 {
-  internal static class ExplorerHelper
+  public static class ExplorerHelper
   {
     /// <summary>
     /// Only DirectoryInfo and FileInfo are handled; other subtypes throw.

@@ -6,7 +6,7 @@ namespace LorviLin.Common.Attributes
   /// Several may be placed on one member, and subclasses do not inherit them.
   /// </summary>
   [AttributeUsage(AttributeTargets.Class | AttributeTargets.Struct | AttributeTargets.Enum | AttributeTargets.Field | AttributeTargets.Interface | AttributeTargets.Delegate, AllowMultiple = true, Inherited = false)]
-  internal class SerializedInAttribute : Attribute
+  public class SerializedInAttribute : Attribute
   {
     /// <summary>
     /// Arguments are not stored; the attribute only marks code.

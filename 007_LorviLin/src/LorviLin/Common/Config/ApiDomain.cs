@@ -3,7 +3,7 @@ namespace LorviLin.Common.Config
     /// <summary>
     /// Webservices with routes depending on LorviLin self-hoisted service or FunctionApp
     /// </summary>
-    internal enum ApiDomain
+    public enum ApiDomain
     {
         /// <summary>
         /// Members take implicit values 0 to 4; reordering changes them.

@@ -3,10 +3,11 @@ using System.Collections.Generic;
 using System.Linq;
 using LorviLin.Common.Extensions;
 using LorviLin.Common.Logging;
+using LorviLin.Common.Processes;
 
 namespace LorviLin.Common.Config
 {
-    internal static class EnvironmentDetector
+    public static class EnvironmentDetector
     {
         public static readonly bool IsRunningFromTests;
         public static readonly bool IsRunningFromCI;

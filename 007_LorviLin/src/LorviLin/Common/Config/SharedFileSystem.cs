@@ -8,7 +8,7 @@ namespace LorviLin.Common.Config
     /// <summary>
     /// This class can be used to design the install folder structure of LorviLin
     /// </summary>
-    static class SharedFileSystem
+    public static class SharedFileSystem
     {
         public const string LorviLinService = "LorviLinService";
         public const string UpdateServiceLogFileBaseName = "UpdateServiceLog";

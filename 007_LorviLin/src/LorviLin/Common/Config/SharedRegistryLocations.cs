@@ -7,7 +7,7 @@ namespace LorviLin.Common.Config
     /// <summary>
     /// Shared between the installer and the Addin, so default values MUST be the same
     /// </summary>
-    static class SharedRegistryLocations
+    public static class SharedRegistryLocations
     {
         /// <summary>
         /// Part of the settings key path read by both sides. Changing it points to a different key

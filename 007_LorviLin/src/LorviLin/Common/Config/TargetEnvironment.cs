@@ -5,7 +5,7 @@ namespace LorviLin.Common.Config
     /// <summary>
     ///     Environments targets
     /// </summary>
-    internal enum TargetEnvironment
+    public enum TargetEnvironment
     {
         /// <summary>
         ///     Production: w/ ADFS

@@ -8,7 +8,7 @@ namespace LorviLin.Common.Enums
     /// </summary>
     [Serializable]
     [SerializedIn("Auto-update lock file to prevent concurrency issues. Do not rename the values", Method.AdHoc)]
-    internal enum OfficeAppType
+    public enum OfficeAppType
     {
         /// <summary>
         /// Excel

@@ -3,7 +3,7 @@ namespace LorviLin.Common.Enums
     /// <summary>
     /// Office versions
     /// </summary>
-    internal enum OfficeVersions
+    public enum OfficeVersions
     {
         /// <summary>
         /// 2010

@@ -4,7 +4,7 @@ using LorviLin.Common.FileIO;
 
 namespace LorviLin.Common.Extensions
 {
-    static class FileInfoExtensions
+    public static class FileInfoExtensions
     {
         public const string OfficeTempFilePrefix = "~$";
         public static void SaferDelete(this FileInfo fileInfo)

@@ -2,7 +2,7 @@ using System.IO;
 
 namespace LorviLin.Common.Extensions
 {
-  internal static class FileSystemInfoExtensions
+  public static class FileSystemInfoExtensions
   {
     /// <summary>
     /// Opens Explorer, selecting the item when it is a file.

@@ -2,7 +2,7 @@ using System.IO;
 
 namespace LorviLin.Common.Extensions
 {
-  internal static class IOExceptionExtensions
+  public static class IOExceptionExtensions
   {
     /// <summary>
     /// Matches one exact HResult only; every other IOException returns false.

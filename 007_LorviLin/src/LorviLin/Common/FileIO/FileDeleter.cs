@@ -10,7 +10,7 @@ namespace LorviLin.Common.FileIO
     /// <summary>
     /// Custom IO file deletion that tries harder to delete a file than System.IO.FileInfo.Delete()
     /// </summary>
-    class FileDeleter
+    public class FileDeleter
     {
         
         /// <summary>

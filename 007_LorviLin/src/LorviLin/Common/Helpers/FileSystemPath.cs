@@ -6,7 +6,7 @@ using LorviLin.Common.PathAndNameValidation;
 
 namespace LorviLin.Common.Helpers
 {
-  internal class FileSystemPath : StructuredPath
+  public class FileSystemPath : StructuredPath
   {
     protected override char Separator => PathHelper.WindowsPathSeparator;
 

@@ -13,7 +13,7 @@ using LorviLin.Common.SharePoint.DocumentLibrary;
 
 namespace LorviLin.Common.Helpers
 {
-  internal static class PathHelper
+  public static class PathHelper
   {
     public const char WindowsPathSeparator = '\\';
     public const char UrlLikePathSeparator = '/';

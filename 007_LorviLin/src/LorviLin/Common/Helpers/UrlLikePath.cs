@@ -6,7 +6,7 @@ using LorviLin.Common.PathAndNameValidation;
 
 namespace LorviLin.Common.Helpers
 {
-  internal class UrlLikePath : StructuredPath
+  public class UrlLikePath : StructuredPath
   {
     protected override char Separator => PathHelper.UrlLikePathSeparator;
 

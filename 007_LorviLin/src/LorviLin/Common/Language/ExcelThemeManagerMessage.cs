@@ -2,7 +2,7 @@ using System;
 
 namespace LorviLin.Common.Language
 {
-    static class ExcelThemeManagerMessage
+    public static class ExcelThemeManagerMessage
     {
         /// <summary>
         /// Matching is exact and case-sensitive: "EN", "en-US", an empty string or null all reach

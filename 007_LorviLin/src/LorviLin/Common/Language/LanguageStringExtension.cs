@@ -2,7 +2,7 @@ using System.ComponentModel;
 
 namespace LorviLin.Common.Language
 {
-    internal static class LanguageStringExtension
+    public static class LanguageStringExtension
     {
 
 

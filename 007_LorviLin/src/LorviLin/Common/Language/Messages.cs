@@ -11,7 +11,7 @@ namespace LorviLin.Common.Language
     /// The nested static classes keep their values in static properties shared by every Messages
     /// object, so replacing Instance through ForceLanguage does not change them.
     /// </summary>
-    internal class Messages
+    public class Messages
     {
         #region Messages
 
@@ -617,13 +617,13 @@ namespace LorviLin.Common.Language
         /// Set only in the Messages constructor, from the French branch or the fallback branch.
         /// Being get-only, it cannot change for the life of one Messages object.
         /// </summary>
-        internal string LorviLinCustomizationCorrupted { get; }
+        public string LorviLinCustomizationCorrupted { get; }
 
         /// <summary>
         /// Ends with a path label and is set in the Messages constructor. The path itself is not
         /// part of the stored text.
         /// </summary>
-        internal string ConfigFolderInaccessible { get; }
+        public string ConfigFolderInaccessible { get; }
 
         /// <summary>
         /// Shared labels kept in static properties. Nothing in this class assigns them, so each
@@ -3067,7 +3067,6 @@ namespace LorviLin.Common.Language
             LorviLin.Common.Language.UiMessages.BrokenTextExportsMessages.SetTranslations(lang);
             ExcelThemeManagerMessage.SetTranslations(lang);
             LorviLin.Common.Language.UiMessages.PowerBiLinkMessages.SetTranslations(lang);
-            RibbonMessages.SetTranslations(lang);
             ExcelCommonMessages.SetTranslations(lang);
             #endregion Initialize messages static classes
         }
@@ -3173,7 +3172,7 @@ namespace LorviLin.Common.Language
         /// exception repeats until ForceLanguage is called again. A region culture such as fr-FR
         /// gives the code "fr-FR", which the "en"/"fr" switches in OnboardingMessages do not match.
         /// </summary>
-        internal static void ForceLanguage(CultureInfo culture)
+        public static void ForceLanguage(CultureInfo culture)
         {
             // CultureInfo.ToString returns Name, so this code has the same form as the one used by
             // the default factory.

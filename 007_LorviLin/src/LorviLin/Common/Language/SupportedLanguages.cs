@@ -3,7 +3,7 @@ namespace LorviLin.Common.Language
     /// <summary>
     /// Known and LorviLin-Coded languages
     /// </summary>
-    internal enum SupportedLanguages
+    public enum SupportedLanguages
     {
         /// <summary>
         /// French

@@ -3,7 +3,7 @@ namespace LorviLin.Common.PathAndNameValidation
     /// <summary>
     /// Node name validator - should be able to detect if the name is allowed or not
     /// </summary>
-    internal interface INameValidator
+    public interface INameValidator
     {
         /// <summary>
         /// Throws an exception if the specified name is invalid.

@@ -3,7 +3,7 @@ namespace LorviLin.Common.PathAndNameValidation
     /// <summary>
     /// Name validator provider depending on the type of the repository
     /// </summary>
-    internal interface INameValidatorProvider
+    public interface INameValidatorProvider
     {
         /// <summary>
         /// Gets the appropriate name validator for the current folder

@@ -3,7 +3,7 @@ namespace LorviLin.Common.PathAndNameValidation
     /// <summary>
     /// Name validities
     /// </summary>
-    internal enum NameValidity
+    public enum NameValidity
     {
         /// <summary>
         /// Valid is zero, so a default NameValidity value reads as valid.

@@ -4,7 +4,7 @@ using System.Collections.ObjectModel;
 namespace LorviLin.Common.Wpf
 {
     // workaround for use on WPF UI of clones of PowerPoint Top Toolbar
-    internal class ObservableSet<T> : ObservableCollection<T>
+    public class ObservableSet<T> : ObservableCollection<T>
     {
         /// <summary>
         /// The base constructor copies the items without going through InsertItem, so the set

@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// names that read the same in both languages such as "Powerpoint" and "Word", so a language
     /// switch overwrites all of them.
     /// </summary>
-    static class AdvancedExportMessages
+    public static class AdvancedExportMessages
     {
         public static void SetTranslations(string language)
         {

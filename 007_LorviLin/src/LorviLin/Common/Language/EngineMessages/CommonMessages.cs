@@ -1,6 +1,6 @@
 namespace LorviLin.Common.Language.EngineMessages
 {
-    static class CommonMessages
+    public static class CommonMessages
     {
         public static void SetTranslations(string language)
         {

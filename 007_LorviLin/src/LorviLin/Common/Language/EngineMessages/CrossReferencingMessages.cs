@@ -4,7 +4,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// Fills the cross-reference pane text in Messages for "en" or "fr". Any other code, including
     /// null, leaves the current values as they are.
     /// </summary>
-    internal static class CrossReferencingMessages
+    public static class CrossReferencingMessages
     {
         /// <summary>
         /// Both branches assign the same members, so switching language replaces every text in the

@@ -1,6 +1,6 @@
 namespace LorviLin.Common.Language.EngineMessages
 {
-    internal static class DebugPaneMessages
+    public static class DebugPaneMessages
     {
 
         public static void SetTranslations(string language)

@@ -4,7 +4,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// Sets the titles and text of two error dialogs, UnmanagedErrorWindow and ErrorWindow, in one
     /// call. Any code other than "en" or "fr" leaves both unchanged.
     /// </summary>
-    internal static class ErrorMessages
+    public static class ErrorMessages
     {
         public static void SetTranslations(string language)
         {

@@ -1,6 +1,6 @@
 namespace LorviLin.Common.Language.EngineMessages
 {
-    internal static class ExplorerPaneMessages
+    public static class ExplorerPaneMessages
     {
         public static void SetTranslations(string language)
         {

@@ -4,7 +4,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// Fills the finalize-presentation window text in Messages, including the nested AddPdf group,
     /// for "en" or "fr". Other codes leave every value unchanged.
     /// </summary>
-    internal static class FinalizeMessages
+    public static class FinalizeMessages
     {
         public static void SetTranslations(string language)
         {

@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// saving or closing. Title and message are separate keys, so each pair must be set in the same
     /// language.
     /// </summary>
-    static class HighlightsFailures
+    public static class HighlightsFailures
     {
         public static void SetTranslations(string language)
         {

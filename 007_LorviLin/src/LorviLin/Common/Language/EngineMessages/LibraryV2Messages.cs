@@ -7,7 +7,7 @@ namespace LorviLin.Common.Language.EngineMessages
 	/// Holds no state of its own. Every text lives in the static fields of Messages.LibraryV2,
 	/// which this class only assigns.
 	/// </summary>
-	internal static class LibraryV2Messages
+	public static class LibraryV2Messages
 	{
 		/// <summary>
 		/// Overwrites the static texts in Messages.LibraryV2 for the given language. Only the

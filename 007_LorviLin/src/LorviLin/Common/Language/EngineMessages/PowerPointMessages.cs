@@ -7,7 +7,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// the shared Messages.PowerPoint fields. Nothing is kept here. Callers read the fields after
     /// SetTranslations has run.
     /// </summary>
-    internal static class PowerPointMessages
+    public static class PowerPointMessages
     {
         /// <summary>
         /// Overwrites the shared static texts under Messages.PowerPoint with one language's set.

@@ -3,7 +3,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// <summary>
     /// Texts for the sample document window, split into shared keys and the keys under Ppt and Xls.
     /// </summary>
-    static class SampleDocumentWindowMessages
+    public static class SampleDocumentWindowMessages
     {
         /// <summary>
         /// Unknown languages, null included, match no case and leave the texts unchanged.

@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// its own. Every value it writes lives in the shared Messages groups, so the most recent call
     /// decides the text for every reader.
     /// </summary>
-    internal static class SettingsWindowMessages
+    public static class SettingsWindowMessages
     {
         /// <summary>
         /// language is matched exactly and case-sensitively against "en" and "fr". Anything else,

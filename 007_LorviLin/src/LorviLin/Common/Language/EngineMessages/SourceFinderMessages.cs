@@ -4,7 +4,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// Texts for the Excel link information window: last update details, candidate sources among
     /// open workbooks, and the actions on a chosen source.
     /// </summary>
-    static class SourceFinderMessages
+    public static class SourceFinderMessages
     {
         /// <summary>
         /// Only an exact "en" or "fr" matches. Anything else, null included, leaves the current

@@ -4,7 +4,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// Window title and the "No tags" text. "Tags" is set in both branches even though the wording
     /// matches.
     /// </summary>
-    static class TagsMessages
+    public static class TagsMessages
     {
         public static void SetTranslations(string language)
         {

@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// assign the same keys, or a language switch leaves the previous language in place for the
     /// missing ones.
     /// </summary>
-    static class TemplateWizardMessages
+    public static class TemplateWizardMessages
     {
         public static void SetTranslations(string language)
         {

@@ -4,7 +4,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// Fills the text-export window text in Messages for "en" or "fr". Any other code leaves it
     /// unchanged.
     /// </summary>
-    internal static class TextExportMessages
+    public static class TextExportMessages
     {
         public static void SetTranslations(string language)
         {

@@ -4,7 +4,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// Texts for the update-all window. Both branches set the same keys, so a language switch
     /// replaces every one of them.
     /// </summary>
-    static class UpdateAllMessages
+    public static class UpdateAllMessages
     {
         public static void SetTranslations(string language)
         {

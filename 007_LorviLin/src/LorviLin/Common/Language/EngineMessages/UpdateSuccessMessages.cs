@@ -4,7 +4,7 @@ namespace LorviLin.Common.Language.EngineMessages
     /// Texts of the update confirmation, including the label of its opt-out checkbox. Other
     /// languages leave both unchanged.
     /// </summary>
-    static class UpdateSuccessMessages
+    public static class UpdateSuccessMessages
     {
         public static void SetTranslations(string language)
         {

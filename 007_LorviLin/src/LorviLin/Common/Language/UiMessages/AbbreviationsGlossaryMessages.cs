@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Texts for the glossary slides, their table headers and the reset prompt. Every property has
     /// a public setter, so any text can be replaced after construction.
     /// </summary>
-    internal class AbbreviationsGlossaryMessages
+    public class AbbreviationsGlossaryMessages
     {
         public string SlideTitle { get; set; }
         public string AbbreviationColumnTitle { get; set; }

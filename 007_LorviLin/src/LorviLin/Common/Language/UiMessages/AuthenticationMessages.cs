@@ -1,6 +1,6 @@
 namespace LorviLin.Common.Language.UiMessages
 {
-    class AuthenticationMessages
+    public class AuthenticationMessages
     {
         public static void SetTranslations(string language)
         {

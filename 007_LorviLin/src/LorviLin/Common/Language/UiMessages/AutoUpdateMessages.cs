@@ -7,7 +7,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Auto-update wording for a single language, fixed when the instance is built. Every field is
     /// readonly, so changing language means building a new instance.
     /// </summary>
-    class AutoUpdateMessages
+    public class AutoUpdateMessages
     {
         public readonly string UpdateSuccessful;
         public readonly string SomethingWentWrong;

@@ -4,7 +4,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Only "en" and "fr" set anything here. Any other value, including null or "EN", leaves every
     /// field as it was, unlike the theme texts, which throw.
     /// </summary>
-    internal static class BrokenTextExportsMessages
+    public static class BrokenTextExportsMessages
     {
         public static void SetTranslations(string language)
         {

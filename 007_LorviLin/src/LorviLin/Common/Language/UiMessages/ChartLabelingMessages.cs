@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// <summary>
     /// Data-label errors and label position names for a single language.
     /// </summary>
-    class ChartLabelingMessages
+    public class ChartLabelingMessages
     {
         public readonly string SeriesCanNotBeLabeled;
         public readonly string WrongAddress;

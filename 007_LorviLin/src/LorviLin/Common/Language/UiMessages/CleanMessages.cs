@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// exact and case-sensitive, so "EN", "fr-FR" or null change nothing and the previous texts
     /// stay in place.
     /// </summary>
-    static class CleanMessages
+    public static class CleanMessages
     {
         /// <summary>
         /// Call this again whenever the language changes. It overwrites the shared texts in place.

@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// variants keep the same placeholder indices and format specifiers so the same arguments fit
     /// both.
     /// </summary>
-    static class CleanSuccessMessages
+    public static class CleanSuccessMessages
     {
         public static void SetTranslations(string language)
         {

@@ -4,7 +4,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Sets the single wait-window caption. Any language other than "en" or "fr" leaves it
     /// untouched.
     /// </summary>
-    static class CleanWaitMessages
+    public static class CleanWaitMessages
     {
         public static void SetTranslations(string language)
         {

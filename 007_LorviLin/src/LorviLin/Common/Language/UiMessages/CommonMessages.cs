@@ -8,7 +8,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// ArgumentException. Every text property is get-only and is assigned only in a constructor, so
     /// it cannot be changed after construction.
     /// </summary>
-    internal class CommonMessages
+    public class CommonMessages
     {
         /// <summary>
         /// Builds the whole message tree eagerly: first the top-level texts, then one instance of

@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// <summary>
     /// Errors shown when an Excel link cannot be created from the context menu.
     /// </summary>
-    class ContextualMenuMessages
+    public class ContextualMenuMessages
     {
         public readonly string ErrorSelectionSource;
         public readonly string ErrorClipboardChanged;

@@ -6,7 +6,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Errors and result texts for waterfall, stacked waterfall, Marimekko and CAGR commands, for a
     /// single language.
     /// </summary>
-    class CustomChartsMessages
+    public class CustomChartsMessages
     {
         public readonly string WrongWaterfallSelectionSmall;
         public readonly string WrongWaterfallSelectionInsufficientCells;

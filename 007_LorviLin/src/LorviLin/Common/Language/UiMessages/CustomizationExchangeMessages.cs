@@ -6,7 +6,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Wording for publishing, downloading, installing and deleting Templates &amp; Styles. It also
     /// builds the installation progress texts.
     /// </summary>
-    class CustomizationExchangeMessages
+    public class CustomizationExchangeMessages
     {
         public readonly string DestinationFolderDoesNotExist;
         public readonly string InstallationPendingTitle;

@@ -8,7 +8,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// customization branches, and requesting setup generation. An instance holds one language,
     /// chosen at construction.
     /// </summary>
-    internal class CustomizationMessages
+    public class CustomizationMessages
     {
         /// <summary>
         /// Get-only and set only in the constructor, so each language branch must assign every

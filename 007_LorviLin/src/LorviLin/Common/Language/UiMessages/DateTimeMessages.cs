@@ -7,7 +7,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Time-unit words and day counts for a single language. The date and time patterns come from
     /// the current culture, not from this language.
     /// </summary>
-    class DateTimeMessages
+    public class DateTimeMessages
     {
         public readonly string Second;
         public readonly string Minute;

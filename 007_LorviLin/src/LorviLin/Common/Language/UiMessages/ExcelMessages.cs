@@ -8,7 +8,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// language. Showing another language means building a new instance. Every nested group
     /// receives the same language string, so the whole tree of messages is always in one language.
     /// </summary>
-    internal class ExcelMessages
+    public class ExcelMessages
     {
         /// <summary>
         ///     Constructor, choose the language as parameter

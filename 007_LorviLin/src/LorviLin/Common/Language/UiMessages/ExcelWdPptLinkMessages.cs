@@ -11,7 +11,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// link removal, recolor and the sizing guide. All text is fixed at construction, and only "en"
     /// and "fr" are accepted.
     /// </summary>
-    class ExcelWdPptLinkMessages
+    public class ExcelWdPptLinkMessages
     {
         /// <summary>
         /// Built last in the constructor, after every string field and the other nested groups.

@@ -6,7 +6,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// built before the switch. An unknown language therefore throws first from the TabMessages
     /// constructor, still as an ArgumentException for "language".
     /// </summary>
-    internal class FootnoteMessages
+    public class FootnoteMessages
     {
         public string ErrorMultipleShapesSelected { get; }
         public string ErrorNoShapeSelected { get; }

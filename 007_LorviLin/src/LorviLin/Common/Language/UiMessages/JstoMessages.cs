@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Texts for the Power BI to PowerPoint flow: progress steps, network and policy errors, and
     /// the confirmation dialogs. All fields are readonly and set only by this constructor.
     /// </summary>
-    internal class JstoMessages
+    public class JstoMessages
     {
         public readonly string UpdateWindowTitle;
         public readonly string CleaningUpBinaries;

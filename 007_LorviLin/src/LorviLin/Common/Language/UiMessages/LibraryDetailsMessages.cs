@@ -6,7 +6,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Holds the no-results text for library details. Only "en" and "fr" are accepted; any other
     /// code throws.
     /// </summary>
-    internal class LibraryDetailsMessages
+    public class LibraryDetailsMessages
     {
         public readonly string NoResult;
 

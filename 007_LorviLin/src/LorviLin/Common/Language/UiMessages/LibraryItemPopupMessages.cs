@@ -6,7 +6,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Labels for a slide-library item's popup and tooltip. Apart from the two settable tooltip
     /// titles, the properties are set only here.
     /// </summary>
-    internal class LibraryItemPopupMessages
+    public class LibraryItemPopupMessages
     {
         public string LastEditionDetails { get; }
         /// <summary>

@@ -6,7 +6,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Trial, licence and activation texts. The get-only auto-properties can be set only in this
     /// constructor, and a property left out of one branch stays null for that language.
     /// </summary>
-    class LicensingMessages
+    public class LicensingMessages
     {
         public string TrialExpiresToday { get; }
         public string TrialExpiresInXx

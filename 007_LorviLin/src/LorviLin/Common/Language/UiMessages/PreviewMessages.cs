@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Texts for the preview-mode toggle and its explanation. All properties are get-only, so they
     /// are fixed once constructed.
     /// </summary>
-    internal class PreviewMessages
+    public class PreviewMessages
     {
         public string PreviewToggleLabel { get; }
         public string ToolTipPreviewMode { get; }

@@ -8,7 +8,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// placeholder text and the side notes telling the reviewer what to verify on each slide. An
     /// instance holds one language, fixed at construction.
     /// </summary>
-    internal class SampleDocumentMessages
+    public class SampleDocumentMessages
     {
         /// <summary>
         /// All properties are get-only and assigned only in the constructor, so each language

@@ -7,7 +7,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// for the prompts shown when the guide cannot be removed on save or close. The get-only
     /// properties can be set only in this constructor.
     /// </summary>
-    internal class SizingGuideMessages
+    public class SizingGuideMessages
     {
         public string ConfirmSaving { get; }
         public string ConfirmSavingMessage { get; }

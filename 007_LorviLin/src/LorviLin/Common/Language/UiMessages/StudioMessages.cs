@@ -5,7 +5,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Texts for the slide-guide dialog. Get-only properties are fixed here. OneSlideOnly alone has
     /// a public setter, so callers can replace it after construction.
     /// </summary>
-    internal class StudioMessages
+    public class StudioMessages
     {
         public string ErrorTitle { get; }
         public string InvalidInputs { get; }

@@ -6,7 +6,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Holds the texts for sending a request to the server. Like every class in this file, it picks
     /// one language when it is built and its texts never change afterwards.
     /// </summary>
-    internal class ServerRequestMessages
+    public class ServerRequestMessages
     {
         public string SendRequest { get; }
         public readonly string RequestSent;
@@ -47,7 +47,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Each text here takes exactly one argument, {0}, which is the item, path or library named in
     /// the error.
     /// </summary>
-    internal class OnlineFileStorageMessages
+    public class OnlineFileStorageMessages
     {
         public readonly string FolderAlreadyExists;
         public readonly string NoConnection;
@@ -84,7 +84,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Holds the texts for sharing, exporting and importing databases, and for reporting duplicate
     /// databases found in the libraries.
     /// </summary>
-    internal class TombstoneMessages
+    public class TombstoneMessages
     {
         /// <summary>
         /// Both language versions of each column name are public constants. A caller can therefore
@@ -194,7 +194,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Groups the typography check texts: the error text, the per-warning descriptions, the warning
     /// names and the panel labels.
     /// </summary>
-    internal class SmartCheckMessages
+    public class SmartCheckMessages
     {
         public readonly string ErrorInCorrectText;
         public readonly WarningDescriptionMessages WarningDescription;
@@ -509,7 +509,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// NoNewOutlookSupportAlternateActionsToContactSupport takes an argument, {0}, the address the
     /// file should be sent to. All the others are used as they stand.
     /// </summary>
-    internal class MailMessages
+    public class MailMessages
     {
         public readonly string OutlookMissing;
         public readonly string LotusMissing;
@@ -598,7 +598,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Texts shown on wait screens while a long operation runs. Each one is a complete sentence and
     /// takes no arguments.
     /// </summary>
-    internal class WaitFormMessages
+    public class WaitFormMessages
     {
         public readonly string CheckPrintVersion;
         public readonly string CreatePrintVersion;

@@ -6,7 +6,7 @@ namespace LorviLin.Common.Language.UiMessages
     /// Holds the English or French texts for word-processor actions, chosen once at construction.
     /// Every field is readonly, so using another language means building a new instance.
     /// </summary>
-    internal class WordMessages
+    public class WordMessages
     {
         public readonly string NoDocumentOpened;
         public readonly string ViewIsNotNormal;

@@ -8,7 +8,7 @@ namespace LorviLin.Common.SharePoint.DocumentLibrary
     /// </summary>
     [Serializable]
     [SerializedIn("Settings and between the client and the server", Method.JSON)]
-    internal enum PathType
+    public enum PathType
     {
         /// <summary>
         /// Type of the location on disk, SharePoint or Azure Blob

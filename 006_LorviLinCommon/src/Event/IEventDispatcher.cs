@@ -1,0 +1,8 @@
+namespace LorviLin.Common.Event
+{
+    public interface IEventDispatcher
+    {
+        void Subscribe<TEvent>(IEventProcessor processor) where TEvent : IEvent;
+        void Dispatch(IEvent e);
+    }
+}

@@ -1,0 +1,18 @@
+using System;
+
+namespace LorviLin.Common.Exceptions
+{
+    /// <summary>
+    /// An exception whose message is meant for the user, as it stands.
+    /// </summary>
+    public class MessageException : Exception
+    {
+        public MessageException(string message) : base(message)
+        {
+        }
+
+        public MessageException(string message, Exception innerException) : base(message, innerException)
+        {
+        }
+    }
+}

@@ -1,0 +1,27 @@
+using System;
+using System.IO;
+using LorviLin.Common.Helpers;
+
+namespace LorviLin.Common.Extensions
+{
+    public static class StructuredPathExtensions
+    {
+        /// <summary>
+        /// An http(s) address gives a UrlLikePath, anything else a FileSystemPath.
+        /// </summary>
+        public static StructuredPath ToStructuredPath(this string path)
+        {
+            return PathHelper.IsHttpOrHttps(path) ? (StructuredPath)new UrlLikePath(path) : new FileSystemPath(path);
+        }
+
+        public static StructuredPath ToStructuredPath(this FileSystemInfo fileOrFolder)
+        {
+            return new FileSystemPath(fileOrFolder.FullName);
+        }
+
+        public static UrlLikePath ToUrlLikePath(this Uri uri)
+        {
+            return new UrlLikePath(uri.AbsoluteUri);
+        }
+    }
+}

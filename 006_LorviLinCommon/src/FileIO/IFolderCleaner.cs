@@ -1,0 +1,7 @@
+namespace LorviLin.Common.FileIO
+{
+    public interface IFolderCleaner
+    {
+        void Clean();
+    }
+}
