@@ -58,7 +58,7 @@ namespace LorviLin.Scripting
                 case Nodes.ArrayExpression:
                     // WhenAll returns results in element order, but a later element can start
                     // evaluating before an earlier one that awaits has finished.
-                    return new ArrayWrapper(await Task.WhenAll(expression.Cast<ArrayExpression>().ElementsAsArray().Select(VisitExpressionAsync)));
+                    return new ArrayWrapper(await Task.WhenAll(expression.Cast<ArrayExpression>().Elements.Select(VisitExpressionAsync)));
                 default:
                     throw new ScriptException($"Unsupported expression type: {expression.Type}", expression.Location);
             }
@@ -72,7 +72,7 @@ namespace LorviLin.Scripting
                 // Identifier keys are taken by name. Any other key, such as a string literal, is
                 // evaluated and must yield a StringWrapper.
                 string propName = prop.Key.Type == Nodes.Identifier ? prop.Key.Cast<Identifier>().Name : (await VisitExpressionAsync(prop.Key)).Cast<StringWrapper>().Value;
-                var valueWrapper = await VisitExpressionAsync(prop.Value);
+                var valueWrapper = await VisitExpressionAsync((Expression) prop.Value);
                 obj.SetMember(propName, valueWrapper);
             }
             return obj;
@@ -144,9 +144,9 @@ namespace LorviLin.Scripting
                 case AssignmentOperator.Assign:
                     return rightValue;
                 case AssignmentOperator.PlusAssign:
-                    return (await VisitExpressionAsync(assignment.Left)).ApplyBinaryOperator(BinaryOperator.Plus, rightValue);
+                    return (await VisitExpressionAsync((Expression) assignment.Left)).ApplyBinaryOperator(BinaryOperator.Plus, rightValue);
                 case AssignmentOperator.MinusAssign:
-                    return (await VisitExpressionAsync(assignment.Left)).ApplyBinaryOperator(BinaryOperator.Minus, rightValue);
+                    return (await VisitExpressionAsync((Expression) assignment.Left)).ApplyBinaryOperator(BinaryOperator.Minus, rightValue);
                 default:
                     throw new ScriptException($"Unsupported assignment operator {assignment.Operator}", assignment.Location);
             }
@@ -163,7 +163,7 @@ namespace LorviLin.Scripting
         {
             // All arguments are evaluated before the callee, even when the callee turns out not to
             // be a function.
-            var argumentValues = await Task.WhenAll(expr.ArgumentsAsArray().Select(VisitExpressionAsync));
+            var argumentValues = await Task.WhenAll(expr.Arguments.Select(VisitExpressionAsync));
             var callee = (await VisitExpressionAsync(expr.Callee)).Cast<FunctionWrapper>(() =>
                 new ScriptException("Expression is not a function", expr.Location));
             // Script-defined functions are called without wrapping, so their own ScriptException

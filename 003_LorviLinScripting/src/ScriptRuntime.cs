@@ -42,10 +42,9 @@ namespace LorviLin.Scripting
         /// <returns>A <see cref="ScriptRuntime"/> object wrapping the scope after running the whole script.</returns>
         public static ScriptRuntime RunScript(string scriptText, Scope? context = null)
         {
-            // Locations are needed for the line number that ScriptException adds to its message.
-            var options = new ParserOptions { Loc = true };
-            // A null text is parsed as an empty script.
-            Script script = new JavaScriptParser(scriptText ?? "", options).ParseScript();
+            // Esprima records the locations that ScriptException needs for the line number it adds to
+            // its message. A null text is parsed as an empty script.
+            Script script = new JavaScriptParser().ParseScript(scriptText ?? "");
 
             // Functions are hoisted into the root scope before any statement runs. A supplied
             // context is used as the root and is extended in place.

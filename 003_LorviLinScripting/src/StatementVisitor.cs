@@ -127,7 +127,7 @@ namespace LorviLin.Scripting
                 case Nodes.EmptyStatement:
                     break;
                 default:
-                    _statementStack.Push(AsyncBlockStatementIterator.FromSingleStatement(statement, currentScope, label));
+                    _statementStack.Push(AsyncBlockStatementIterator.FromSingleStatement(statement.Body, currentScope, label));
                     break;
             }
         }

@@ -17,7 +17,7 @@ namespace LorviLin.Scripting.Wrappers
 
 		private readonly Statement _body;
 		private readonly Scope _parentScope;
-		private readonly NodeList<Expression> _params;
+		private readonly NodeList<Node> _params;
 
 		public JsFunctionWrapper(FunctionDeclaration declaration, Scope parentScope)
 		{
@@ -80,7 +80,7 @@ namespace LorviLin.Scripting.Wrappers
 			var argumentEnumerator = arguments.GetEnumerator();
 			// Parameters without a matching argument stay unbound, so their name resolves through
 			// the parent scopes or throws. Duplicate parameter names fail on Add.
-			foreach (Expression param in _params)
+			foreach (Node param in _params)
 			{
 				// Remaining arguments will be ignored
 				if (!argumentEnumerator.MoveNext())
