@@ -15,15 +15,12 @@ namespace LorviLin.Scripting.AsyncStatementIterators
 
         public Scope Scope { get; }
 
-        public string? Label { get; }
-
         public Statement Current => _statements.Current;
 
         public AsyncBlockStatementIterator(IEnumerable<Statement> statements, Scope scope, string? label = null)
         {
             _statements = statements.GetEnumerator();
             Scope = scope;
-            Label = label;
         }
 
         public static AsyncBlockStatementIterator FromSingleStatement(Statement statement, Scope scope, string? label = null)

@@ -18,18 +18,15 @@ namespace LorviLin.Scripting.AsyncStatementIterators
 
         public Scope Scope { get; private set; }
 
-        public string? Label { get; }
-
         public Statement Current => _statement.Body;
 
-        private AsyncForOfStatementIterator(ForOfStatement statement, Scope scope, string variableName, IEnumerable<ValueWrapper> elements, string? label)
+        private AsyncForOfStatementIterator(ForOfStatement statement, Scope scope, string variableName, IEnumerable<ValueWrapper> elements)
         {
             _statement = statement;
             _parentScope = scope;
             _variableName = variableName;
             _elements = elements.GetEnumerator();
             Scope = scope;
-            Label = label;
         }
 
         public static async Task<AsyncForOfStatementIterator> BuildAsync(ForOfStatement statement, Scope scope, string? label = null)
@@ -39,7 +36,7 @@ namespace LorviLin.Scripting.AsyncStatementIterators
             string name = declaration.Declarations[0].Id.Cast<Identifier>().Name!;
             ValueWrapper iterable = await new ExpressionVisitor(scope).VisitExpressionAsync(statement.Right);
             ArrayWrapper array = iterable.Cast<ArrayWrapper>(() => new ScriptException("for...of needs an array", statement.Right.Location));
-            return new AsyncForOfStatementIterator(statement, scope, name, array.Elements.ToArray(), label);
+            return new AsyncForOfStatementIterator(statement, scope, name, array.Elements.ToArray());
         }
 
         public Task<bool> MoveNextAsync()

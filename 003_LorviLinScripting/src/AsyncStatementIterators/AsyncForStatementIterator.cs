@@ -14,15 +14,12 @@ namespace LorviLin.Scripting.AsyncStatementIterators
 
         public Scope Scope { get; }
 
-        public string? Label { get; }
-
         public Statement Current => _statement.Body;
 
         public AsyncForStatementIterator(ForStatement statement, Scope scope, string? label = null)
         {
             _statement = statement;
             Scope = scope.CreateChild();
-            Label = label;
         }
 
         public async Task<bool> MoveNextAsync()

@@ -12,15 +12,12 @@ namespace LorviLin.Scripting.AsyncStatementIterators
 
         public Scope Scope { get; }
 
-        public string? Label { get; }
-
         public Statement Current => _statement.Body;
 
         public AsyncWhileStatementIterator(WhileStatement statement, Scope scope, string? label = null)
         {
             _statement = statement;
             Scope = scope;
-            Label = label;
         }
 
         public Task<bool> MoveNextAsync()

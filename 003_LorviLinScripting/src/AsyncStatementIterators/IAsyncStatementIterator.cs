@@ -5,6 +5,8 @@ namespace LorviLin.Scripting.AsyncStatementIterators
 {
     /// <summary>
     /// Hands the statements of one block, loop or branch to the StatementVisitor one at a time.
+    /// The iterators are handed the statement's label, if any, and leave it unused, since break and
+    /// continue are not supported.
     /// </summary>
     internal interface IAsyncStatementIterator
     {
