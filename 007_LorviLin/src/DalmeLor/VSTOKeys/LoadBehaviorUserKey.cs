@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using Microsoft.Win32;
 using LorviLin.Common.SystemInformation.VSTOKeys;
+using RegistryKey = Microsoft.Win32.RegistryKey;
 
 namespace DalmeLor.VSTOKeys
 {
