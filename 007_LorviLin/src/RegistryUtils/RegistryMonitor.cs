@@ -32,6 +32,7 @@ namespace RegistryUtils
 
         /// <summary>
         /// Takes a full name such as "HKEY_USERS\&lt;user&gt;\SOFTWARE\...", opened in the default view.
+        /// Its callers build it with Path.Combine, which joins with '/' under Mono.
         /// </summary>
         public RegistryMonitor(string keyFullName)
             : this(GetHive(keyFullName.Split(new[] { '\\', '/' }, 2)[0]), keyFullName.Split(new[] { '\\', '/' }, 2)[1], keyFullName, RegistryView.Default)

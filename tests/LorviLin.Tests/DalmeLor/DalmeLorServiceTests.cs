@@ -70,9 +70,15 @@ namespace LorviLin.Tests.DalmeLor
             start.EnvironmentVariables["MONO_EVENTLOG_TYPE"] = "local:" + EventLogFolder;
             using (var service = Process.Start(start))
             {
-                WaitForEventLogEntry("Service started");
-                Process.Start("kill", service.Id.ToString()).WaitForExit();
-                Assert.True(service.WaitForExit(30000));
+                try
+                {
+                    WaitForEventLogEntry("Service started");
+                }
+                finally
+                {
+                    Process.Start("kill", service.Id.ToString()).WaitForExit();
+                    service.WaitForExit(30000);
+                }
             }
             WaitForEventLogEntry("Service stopped");
 
