@@ -67,13 +67,13 @@ Public Class NativeButtonTracker
 
         If Engine.IsExcel Then
             languageSettings = Engine.Excel.Application.LanguageSettings
-            action = LorviLinActions.NativeButtonClickExcel
+            action = LorviLinActions.XLSNativeButtons
         ElseIf Engine.IsWord Then
             languageSettings = Engine.Word.Application.LanguageSettings
-            action = LorviLinActions.NativeButtonClickWord
+            action = LorviLinActions.WRDNativeButtons
         ElseIf Engine.IsPowerPoint Then
             languageSettings = Engine.PowerPoint.Application.LanguageSettings
-            action = LorviLinActions.NativeButtonClickPowerPoint
+            action = LorviLinActions.PPTNativeButtons
         Else
             ' Only Excel, Word and PowerPoint hosts are supported.
             Throw New NotSupportedException

@@ -236,7 +236,7 @@ Public Class PowerpointEngine
         End If
 
         Try
-            StatsTracker.TrackSingleAction(LorviLinActions.ArrangeMenuAction)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTArrange)
             Return ArrangeHostForm.ShowPane(customPanes)
         Catch ex As Exception
             HandleException(ex, "Arrange")
@@ -261,7 +261,7 @@ Public Class PowerpointEngine
                 Return
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.TableSorter)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTTableSorter)
             TableSorter.SortAscending(App.ActiveWindow.Selection)
 
         Catch ex As Exception
@@ -317,7 +317,7 @@ Public Class PowerpointEngine
             End If
 
             ThrowIfNotAnLorviLinTemplate(Messages.PowerPoint.InsertTableOfContentsNotSupported)
-            StatsTracker.TrackSingleAction(LorviLinActions.TocInsertTocSlide)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTInsertTableOfContent)
 
             TocInterface.InsertGlobalTocSlide()
 
@@ -363,7 +363,7 @@ Public Class PowerpointEngine
             End If
 
             ThrowIfNotAnLorviLinTemplate(Messages.PowerPoint.InsertSectionNotSupported)
-            StatsTracker.TrackSingleAction(LorviLinActions.TocInsertSection)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTInsertSection)
 
             TocInterface.InsertSection(insertLocation)
 
@@ -504,7 +504,7 @@ Public Class PowerpointEngine
             End If
 
             ThrowIfNotAnLorviLinTemplate(Messages.PowerPoint.OutlineNotSupported)
-            StatsTracker.TrackSingleAction(LorviLinActions.TocOutline)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTOutline)
             Return TocInterface.OpenOutline(panes)
 
         Catch ex As Exception
@@ -534,7 +534,7 @@ Public Class PowerpointEngine
             End If
 
             ThrowIfNotAnLorviLinTemplate(Messages.PowerPoint.RefreshNotSupported)
-            StatsTracker.TrackSingleAction(LorviLinActions.TocRefresh)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTUpdateTableOfContent)
 
             TocInterface.RefreshSlides()
 
@@ -566,7 +566,7 @@ Public Class PowerpointEngine
             If Not result.Value.CheckResult Then
                 Return
             End If
-            StatsTracker.TrackSingleAction(LorviLinActions.PowerpointUpdateLink)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTUpdate)
 
             Dim window As DocumentWindow = Application.ActiveWindow
             Dim selectedShapes As New PptSelectionWrapper(window.Selection)
@@ -601,7 +601,7 @@ Public Class PowerpointEngine
                 Return
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.SpreadHeight)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTSpreadHeight)
             AlignObjects.SpreadHeight()
         Catch ex As Exception
             HandleException(ex, "Spread Height")
@@ -623,7 +623,7 @@ Public Class PowerpointEngine
                 Return
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.SpreadWidth)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTSpreadWidth)
             AlignObjects.SpreadWidth()
         Catch ex As Exception
             HandleException(ex, "Spread Width")
@@ -708,7 +708,7 @@ Public Class PowerpointEngine
                 Return
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.PowerpointGoToSource)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTGoToSourceIfUnique)
 
             ' The user setting picks between two flows: TryDisplaySource with an issue handler
             ' resolved from Ninject, or the older display-or-launch-finder path.
@@ -770,7 +770,7 @@ Public Class PowerpointEngine
             If Not result.CheckResult Then
                 Return Nothing
             End If
-            StatsTracker.TrackSingleAction(LorviLinActions.ShapeLibrary)
+            StatsTracker.TrackSingleAction(LorviLinActions.LibShowPptLibrary)
 
             ' The action recorded when the pane loads depends on
             ' SharedResourceDictionary.WpfTaxWasPaid at the time of the call.
@@ -797,7 +797,7 @@ Public Class PowerpointEngine
                 Return
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.FacingPage)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTFacingAddFacingPage)
 
             Dim presentation As Presentation = Application.ActivePresentation
             Dim slides As Slides = presentation.Slides
@@ -915,7 +915,7 @@ Public Class PowerpointEngine
         If Not PowerPointEngineStateManager.StartEngine() Then Return
 
         Try
-            StatsTracker.TrackSingleAction(LorviLinActions.TableStylesManager)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTOpenTableStylesManager)
 
             Dim window = New TableStylesManagerWindow(tableStylesManagerWindowViewModel)
             window.SaferShowDialogWithOwner()
@@ -942,7 +942,7 @@ Public Class PowerpointEngine
         If Not PowerPointEngineStateManager.StartEngine() Then Return
 
         Try
-            StatsTracker.TrackSingleAction(LorviLinActions.PowerPointShapeStylesUserShapeStyleDelete)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTDeleteShapeStyleWindow)
 
             Dim window = New DeleteShapeStyleWindow(shapeStyleRepository)
             window.SaferShowDialogWithOwner()
@@ -1055,7 +1055,7 @@ Public Class PowerpointEngine
                 selectedShapes.Where(Function(s) s.IsTable).ForEach(Sub(t) tableStyle.ApplyTo(t))
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.TableStyleApply)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTApplyTableStylesDropdown)
 
         Catch ex As Exception
             HandleException(ex, "Apply Shape Style")
@@ -1138,7 +1138,7 @@ Public Class PowerpointEngine
                 Return
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.PrintVersion)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTFacingCreatePrintVersion)
             PrintInterface.GetPrintVersion(Application)
 
         Catch ex As Exception
@@ -1170,12 +1170,12 @@ Public Class PowerpointEngine
             ' Two stats are recorded: the generic action once the checks pass, and
             ' ChangeLanguageApply with the language metadata only after ChangeLanguage
             ' returns.
-            StatsTracker.TrackSingleAction(LorviLinActions.PowerpointChangeLanguage)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTChangeSpellChecking)
             Dim pres = Engine.PowerPoint.Application.ActivePresentation
             ToolsPpt.PresentationLanguage.ChangeLanguage(pres, result.SelectedShapes, result.SelectedSlides, lang)
 
             Dim LangMetadata = New LanguagesMetadata(lang)
-            StatsTracker.TrackSingleAction(LorviLinActions.ChangeLanguageApply, LangMetadata)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTLanguageSet, LangMetadata)
 
         Catch ex As Exception
             HandleException(ex, "Change Language")
@@ -1190,7 +1190,7 @@ Public Class PowerpointEngine
         If Not PowerPointEngineStateManager.StartEngine() Then Return
 
         Try
-            StatsTracker.TrackSingleAction(LorviLinActions.TemplateAdd)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTInsertTemplate)
             Dim templateListDefault As TemplateListDefault = TemplateList.GetInstance.GetTemplateListDefault()
             ' Stats are tracked before the creation attempt, so they are recorded even when no
             ' presentation can be created.
@@ -1223,7 +1223,7 @@ Public Class PowerpointEngine
             Else
                 ' Tracked before CreateNewPresentation runs, so a failed creation is still
                 ' counted.
-                StatsTracker.TrackSingleAction(LorviLinActions.TemplateAdd)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTInsertTemplate)
                 template.CreateNewPresentation()
             End If
 
@@ -1269,7 +1269,7 @@ Public Class PowerpointEngine
         If Not PowerPointEngineStateManager.StartEngine() Then Return Nothing
 
         Try
-            StatsTracker.TrackSingleAction(LorviLinActions.SmartPainterOpen)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTSmartPainter)
             Return SmartPainterHostForm.ShowPane(Application, TaskPanes)
         Catch ex As Exception
             HandleException(ex, "Smart painter")
@@ -1314,7 +1314,7 @@ Public Class PowerpointEngine
                                                          New AlwaysParagraphCompatible(), style)
             ' Stats are tracked only after ApplyWithBackup returns without throwing.
             inserter.ApplyWithBackup(result.SelectionRanges)
-            StatsTracker.TrackSingleAction(LorviLinActions.ParagraphStyleInsert)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTApplyParagraphStyle)
 
         Catch ex As Exception
             HandleException(ex, "Add Custom Bullet Points")
@@ -1585,7 +1585,7 @@ Public Class PowerpointEngine
 
             ThrowIfNotAnLorviLinTemplate(Messages.PowerPoint.CrossReferencesNotSupported)
 
-            StatsTracker.TrackSingleAction(LorviLinActions.CrossReferencesPopup)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTShowCrossReferencingPane)
             Return (CrossReferencingPaneHostForm.ShowPane(New PptApplication(Application), TaskPanes))
 
         Catch ex As Exception
@@ -1613,7 +1613,7 @@ Public Class PowerpointEngine
 
             ThrowIfNotAnLorviLinTemplate(Messages.PowerPoint.OutlineNotSupported)
 
-            StatsTracker.TrackSingleAction(LorviLinActions.TocOutline)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTOutline)
             Return NewOutlinePaneHostForm.ShowPane(New PptApplication(Application), TaskPanes)
 
         Catch ex As Exception
@@ -1856,7 +1856,7 @@ Public Class PowerpointEngine
                 Return Nothing
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.TombstoneAppliedPopup)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTShowTombstoneLibrary)
             Return (PowerpointToolbox.Tombstone.Pane.TombstonePaneHostForm.ShowTombstonePane(panes))
 
         Catch ex As Exception
@@ -1886,7 +1886,7 @@ Public Class PowerpointEngine
             ' selection ranges and applied to those same ranges.
             Dim styleApplier = ShapeStyleOperatorCreator.CreateMasterFormatApplierFrom(result.SelectionRanges)
             styleApplier.ApplyMasterFormatTo(result.SelectionRanges)
-            StatsTracker.TrackSingleAction(LorviLinActions.ApplyMasterFormatApply)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTApplyMasterFormat)
 
         Catch ex As Exception
             HandleException(ex, "Apply Master Format")

@@ -14,7 +14,7 @@ Public Class SearchFeatureProperties
         Me.Command = New Commands.ActionCommand(
                 Sub()
                     action.Invoke()
-                    StatsTracker.TrackSingleAction(LorviLinActions.SearchBarFeature,
+                    StatsTracker.TrackSingleAction(LorviLinActions.SearchBarInternalPOC,
                                                    New SingleMetadata($"featureName: {name}"))
                 End Sub, True, name)
         Me.RequirementsSequence = requirementsSequence

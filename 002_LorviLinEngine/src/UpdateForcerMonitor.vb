@@ -22,7 +22,7 @@ Public Class UpdateForcerMonitor
     End Sub
 
     Public Sub ForceUpdateByClosingOtherApps()
-        StatsTracker.TrackSingleAction(LorviLinActions.Force_Autoupdate)
+        StatsTracker.TrackSingleAction(LorviLinActions.ForceAutoUpdate)
         Dim vm = New WaitWindow.AsyncWaitWindowViewModel(Messages.Instance.AutoUpdate.ForceUpdate, "")
         Dim dispatcher = New ThreadDispatcher(Engine.Instance.MainThreadDispatcher)
         Dim asyncWindow = New WaitWindow.AsyncWaitWindow(vm,

@@ -12,6 +12,15 @@ namespace LorviLin.SQLiteWrapper
         Blob,
         IntegerID,
         TextID,
-        Integer
+        Integer,
+        Real,
+        Guid,
+        Long,
+        MultiValuesText,
+        DateTime,
+        IntegerOrText,
+        IntegerOrInfinity,
+        // The same type under the lower-case name some callers use.
+        text = Text
     }
 }

@@ -5,7 +5,6 @@ using System.Data;
 using System.Data.SQLite;
 using LorviLin.SQLiteWrapper.SQLConditions;
 using System.Text.RegularExpressions;
-using LorviLin.ColumnManagement;
 
 namespace LorviLin.SQLiteWrapper
 {

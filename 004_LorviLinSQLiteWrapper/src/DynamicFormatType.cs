@@ -2,6 +2,7 @@ namespace LorviLin.SQLiteWrapper
 {
     public enum DynamicFormatType
     {
-        Path
+        Path,
+        Image
     }
 }

@@ -1,6 +1,5 @@
 using System;
 using System.ComponentModel;
-using LorviLin.ColumnManagement;
 
 namespace LorviLin.SQLiteWrapper
 {
@@ -27,6 +26,22 @@ namespace LorviLin.SQLiteWrapper
                     return "BLOB";
                 case ColumnType.Integer:
                     return "INTEGER";
+                case ColumnType.Real:
+                    return "REAL";
+                case ColumnType.Guid:
+                    return "GUID";
+                case ColumnType.Long:
+                    return "LONG";
+                case ColumnType.MultiValuesText:
+                    return "MULTIVALUESTEXT";
+                case ColumnType.DateTime:
+                    return "DATETIME";
+                case ColumnType.IntegerOrText:
+                    // Integer affinity keeps text that is not a number as text, and the column
+                    // reads back as text.
+                    return "INTEGERORTEXT";
+                case ColumnType.IntegerOrInfinity:
+                    return "INTEGER";
                 case ColumnType.IntegerID:
                     // SQLite assigns this key itself, and AUTOINCREMENT keeps it from reusing the
                     // ids of deleted rows.
@@ -51,8 +66,10 @@ namespace LorviLin.SQLiteWrapper
             {
                 case DynamicFormatType.Path:
                     return "PATH";
+                case DynamicFormatType.Image:
+                    return "IMAGE";
                 default:
-                    // Path is the only format with a name; every other value throws.
+                    // An unnamed format throws.
                     throw new InvalidEnumArgumentException(value.ToString());
             }
         }

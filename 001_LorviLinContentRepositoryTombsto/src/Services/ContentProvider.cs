@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
-using Jalbera.LorviLin.SQLiteWrapper;
+using LorviLin.SQLiteWrapper;
 using Newtonsoft.Json.Linq;
 using LorviLin.Common;
 using LorviLin.ContentRepository.Tombstone.Connectors;

@@ -217,9 +217,9 @@ Namespace ImportExcel
       If TypeOf data Is LorviLinLink.LorviLinLinkPowerPointShape OrElse
          TypeOf data Is LorviLinLink.LorviLinLinkPowerPointText OrElse
          TypeOf data Is LorviLinLinkPowerPointTable Then
-        StatsTracker.TrackSingleAction(LorviLinActions.ChangeSource)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTFindTheSource)
       Else
-        StatsTracker.TrackSingleAction(LorviLinActions.EditPlaceHolder)
+        StatsTracker.TrackSingleAction(LorviLinActions.WRDFindTheSource)
       End If
 
 

@@ -249,20 +249,20 @@ Public MustInherit Class LorviLinRibbon
     Public Sub HelpButton_Click(control As IRibbonControl)
         ' Link and support handlers do nothing until the ribbon is activated.
         If Not IsRibbonActivated Then Return
-        StatsTracker.TrackSingleAction(LorviLinActions.RibbonHelpClicks)
+        StatsTracker.TrackSingleAction(LorviLinActions.Help)
         Process.Start(EndPoints.LorviLinSupportAddress)
     End Sub
 
     Public Sub WebinarsButton_Click(control As IRibbonControl)
         If Not IsRibbonActivated Then Return
-        StatsTracker.TrackSingleAction(LorviLinActions.RibbonWebinarClicks)
+        StatsTracker.TrackSingleAction(LorviLinActions.ClickWebinarPage)
         Process.Start(EndPoints.LorviLinWebinarsAddress)
     End Sub
 
     Public Sub TutorialsButton_Click(control As IRibbonControl)
         If Not IsRibbonActivated Then Return
         Process.Start(EndPoints.LorviLinTutorialsAddress)
-        StatsTracker.TrackSingleAction(LorviLinActions.RibbonTutorialsClicks)
+        StatsTracker.TrackSingleAction(LorviLinActions.DisplayVideoTutorialPage)
     End Sub
 
     Public Sub FeedbackButton_Click(control As IRibbonControl)
@@ -273,7 +273,7 @@ Public MustInherit Class LorviLinRibbon
     Public Sub UserGuidesButton_Click(control As IRibbonControl)
         If Not IsRibbonActivated Then Return
         Process.Start(EndPoints.LorviLinUserGuidesAddress)
-        StatsTracker.TrackSingleAction(LorviLinActions.RibbonUserGuidesClicks)
+        StatsTracker.TrackSingleAction(LorviLinActions.DisplayUserGuidesPage)
     End Sub
 
     Public Sub ContactSupportButton_Click(control As IRibbonControl)

@@ -65,7 +65,7 @@ Namespace PowerBi
         ''' </summary>
         Public Sub OpenImportWindow() Implements IPowerBiRibbon.OpenImportWindow
             HandleChromiumErrorFor(Sub()
-                                       StatsTracker.TrackSingleAction(LorviLinActions.OpenImportWindow, PowerBiRuntimeMetadata.GetValue())
+                                       StatsTracker.TrackSingleAction(LorviLinActions.PPTPowerBIClickRibbon, PowerBiRuntimeMetadata.GetValue())
                                        Log.Debug("Opening import window")
                                        _importWindow.Value.BringToFront()
                                    End Sub)
@@ -87,7 +87,7 @@ Namespace PowerBi
         Public Sub OpenUpdatePane() Implements IPowerBiRibbon.OpenUpdatePane
             Log.AdditionalInfo("Opening Update Pane Verbose")
             HandleChromiumErrorFor(Sub()
-                                       StatsTracker.TrackSingleAction(LorviLinActions.OpenImportWindow, PowerBiRuntimeMetadata.GetValue())
+                                       StatsTracker.TrackSingleAction(LorviLinActions.PPTPowerBIClickRibbon, PowerBiRuntimeMetadata.GetValue())
                                        ' The presentation is captured now, so the controller
                                        ' factory binds to the presentation that was active when
                                        ' the pane was opened.

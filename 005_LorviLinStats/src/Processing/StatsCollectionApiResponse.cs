@@ -5,7 +5,7 @@ using LorviLin.Common.Attributes;
 namespace LorviLin.Stats.Processing
 {
     [Serializable]
-    [SerializedIn("Exchanges with LorviLin endpoints", Method.Json, "")]
+    [SerializedIn("Exchanges with LorviLin endpoints", Method.JSON, "")]
     public class StatsCollectionApiResponse
     {
         public string Message;

@@ -3,9 +3,9 @@ namespace LorviLin.Stats.Tracking
     /// <summary>
     /// Each member's number is set explicitly, so the order of the lines here has no effect on the
     /// values. Moving a member never changes what it stands for, but changing its number does,
-    /// because the number identifies the action. The highest number in use is 460
-    /// (AnswerSurveyXLLinkManager). Many lower numbers are unused, such as 2, 4, 5, 11 and 20, so
-    /// check any new number against the whole list, not just the lines around where it is added.
+    /// because the number identifies the action. The highest number in use is 493
+    /// (ExcelLinkManagerSwitchBackSurveyClicked). Many lower numbers are unused, such as 2, 4, 5,
+    /// 11 and 20, so check any new number against the whole list, not just the lines around where it is added.
     /// </summary>
     public enum LorviLinActions
     {
@@ -24,6 +24,8 @@ namespace LorviLin.Stats.Tracking
         PPTInsertTemplate = 1,
         [ActiveUsage]
         PPTInsertInNewPresentation = 216,
+        [ActiveUsage]
+        slidesAccess = 476,
         [ActiveUsage]
         PPTReplacementSuggestionApproved = 291,
         [ActiveUsage]
@@ -91,6 +93,8 @@ namespace LorviLin.Stats.Tracking
         [ActiveUsage]
         PPTUpdateAll = 13,
         [ActiveUsage]
+        LaunchContentUpdater = 477,
+        [ActiveUsage]
         PPTFindTheSource = 14,
         [ActiveUsage]
         PPTArrange = 15,
@@ -137,11 +141,15 @@ namespace LorviLin.Stats.Tracking
         [ActiveUsage]
         PPTUpdateXLLinkManagerLinksUpdated = 388,
         [ActiveUsage]
+        InfoNoAccessToDestinationStory = 488,
+        [ActiveUsage]
         PPTXLLinkManagerRefreshed = 389,
         [ActiveUsage]
         PPTXLLinkManagerOptInPreview = 392,
         [ActiveUsage]
         PPTXLLinkManagerSwitchBackToUpdateAllPreview = 393,
+        [ActiveUsage]
+        ExcelLinkManagerSwitchBackSurveyClicked = 493,
         [ActiveUsage]
         PPTXLLinkManagerFilterValueSelection = 427,
         [ActiveUsage]
@@ -237,7 +245,11 @@ namespace LorviLin.Stats.Tracking
         [NonUsage]
         PPTLibLoadTime = 416,
         [NonUsage]
+        ShapeLibraryLoadSuccess = 478,
+        [NonUsage]
         PPTLibLoadTimeIncludingWPF = 419,
+        [NonUsage]
+        ShapeLibraryContinueWithoutImportTax = 479,
         [NonUsage]
         SearchBarInternalPOC = 437,
         [ActiveUsage]
@@ -261,6 +273,8 @@ namespace LorviLin.Stats.Tracking
         /// </summary>
         [NonUsage]
         PPTDeleteShapeStyleWindow = 112,
+        [NonUsage]
+        OpenFormatManagement = 463,
         [NonUsage]
         PPTOpenTableStylesManager = 307,
         [NonUsage]
@@ -298,6 +312,8 @@ namespace LorviLin.Stats.Tracking
         [ActiveUsage]
         PPTMoveTemplate = 377,
         [ActiveUsage]
+        MoveTemplateFromLink = 472,
+        [ActiveUsage]
         PPTClickLinkShareTemplate = 381,
         [ActiveUsage]
         PPTFacingAddFacingPage = 35,
@@ -312,7 +328,11 @@ namespace LorviLin.Stats.Tracking
         [ActiveUsage]
         PPTSlideConverterToOpenPresentation = 330,
         [ActiveUsage]
+        MigrateSlides = 474,
+        [ActiveUsage]
         PPTSlideConverterNumberConvertedSlides = 331,
+        [ActiveUsage]
+        SlideBanner_O_TOC_SLIDE_DELETED = 487,
         /// <summary>
         /// Showing a conversion tools tab is NonUsage, and applying a change on that tab is
         /// ActiveUsage: 332 pairs with 344, and 333 pairs with 334.
@@ -325,8 +345,12 @@ namespace LorviLin.Stats.Tracking
         PPTConversionToolsDisplayLayoutTab = 333,
         [ActiveUsage]
         PPTConversionToolsLayoutTabLayoutChange = 334,
+        [ActiveUsage]
+        Notification_ClickSeeLog = 486,
         [NonUsage]
         PPTSlideConverterOptionChange = 335,
+        [NonUsage]
+        LayoutSpecificMigrationOptionsSaved = 473,
         /// <summary>
         /// 385 is listed before 384. This has no effect because order carries no meaning here.
         /// </summary>
@@ -354,6 +378,8 @@ namespace LorviLin.Stats.Tracking
         PPTTemplateWizardSlideClones = 202,
         [ActiveUsage]
         PPTTemplateWizardSlidesFromLibrary = 203,
+        [ActiveUsage]
+        TemplateWizardCVPartner = 482,
         [ActiveUsage]
         PPTClickEditPOTXDynamicTemplate = 273,
         [ActiveUsage]
@@ -422,6 +448,8 @@ namespace LorviLin.Stats.Tracking
         [ActiveUsage]
         XLSBackgroundColorDropdown = 204,
         [ActiveUsage]
+        BackgroundColorNoFill = 464,
+        [ActiveUsage]
         XLSFontCycle = 211,
         [ActiveUsage]
         XLSChartFontButton = 222,
@@ -434,11 +462,15 @@ namespace LorviLin.Stats.Tracking
         [ActiveUsage]
         XLSChartBackgroundColorDropdown = 214,
         [ActiveUsage]
+        ChartNoFillBackground = 465,
+        [ActiveUsage]
         XLSCustomBorders = 46,
         [ActiveUsage]
         XLSChartCustomBorders = 220,
         [ActiveUsage]
         XLSCustomBordersDropdown = 215,
+        [ActiveUsage]
+        XlBorders = 466,
         [ActiveUsage]
         XLSChartCustomBordersDropdown = 221,
         [ActiveUsage]
@@ -482,6 +514,8 @@ namespace LorviLin.Stats.Tracking
         [ActiveUsage]
         XLSOpenAdvExportDialog = 235,
         [ActiveUsage]
+        EXCEL_ADVANCED_EXPORT_REQUEST = 470,
+        [ActiveUsage]
         XLSHighlightLinks = 225,
         [ActiveUsage]
         XLSGoToLastExport = 226,
@@ -491,6 +525,8 @@ namespace LorviLin.Stats.Tracking
         /// </summary>
         [NonUsage]
         XLSExportFailed = 249,
+        [NonUsage]
+        UnsuccessfulExcelInfoUpdate = 483,
         [ActiveUsage]
         XLSPPTSizingGuideDisplay = 251,
         [ActiveUsage]
@@ -601,6 +637,8 @@ namespace LorviLin.Stats.Tracking
         [NonUsage]
         AutoUpdateUnpackError = 259,
         [NonUsage]
+        AutoUpdateErrorMoveNewBin = 467,
+        [NonUsage]
         ForceAutoUpdate = 260,
         [NonUsage]
         AutoUpdateInvalidNumberOfFilesError = 279,
@@ -631,6 +669,8 @@ namespace LorviLin.Stats.Tracking
         [ActiveUsage]
         LibFilterUsingTags = 246,
         [ActiveUsage]
+        FilterDateApplied = 490,
+        [ActiveUsage]
         LibNotificationRead = 245,
         [ActiveUsage]
         LibMostUsedListClick = 250,
@@ -642,12 +682,18 @@ namespace LorviLin.Stats.Tracking
         LibMarkAllNotificationsAsRead = 263,
         [NonUsage]
         LibSlideLinkBroken = 274,
+        [NonUsage]
+        DeleteOrReplaceSourceSlide = 469,
         [ActiveUsage]
         LibReplaceContentSuggestion = 288,
         [ActiveUsage]
         LibNonEmptyMessageSuggestion = 298,
         [ActiveUsage]
+        InsertSection = 471,
+        [ActiveUsage]
         LibAddFavorites = 442,
+        [ActiveUsage]
+        BrowserContextualMenuActionAddToFavorites = 468,
         [ActiveUsage]
         LibRemoveFavorites = 443,
         /// <summary>
@@ -662,6 +708,10 @@ namespace LorviLin.Stats.Tracking
         PPT_LibClickonFavPane = 446,
         [ActiveUsage]
         LibInsertShape = 122,
+        [ActiveUsage]
+        PpSlideBackgroundApply = 485,
+        [ActiveUsage]
+        InsertContent = 484,
         [ActiveUsage]
         LibSlideInserted = 125,
         [ActiveUsage]
@@ -680,6 +730,8 @@ namespace LorviLin.Stats.Tracking
         LibDynamicTemplateInserted = 198,
         [ActiveUsage]
         LibUpdatedLinkedDeckInserted = 264,
+        [ActiveUsage]
+        LibrarySlideLinkUpdate = 475,
         /// <summary>
         /// DynamicLibraryInsertionCount is ActiveUsage, unlike the count entries 457 and 459, which
         /// are NonUsage.
@@ -718,7 +770,11 @@ namespace LorviLin.Stats.Tracking
         [ActiveUsage]
         LibRenameShape = 128,
         [ActiveUsage]
+        ShapeEdit = 492,
+        [ActiveUsage]
         LibRenameSlideDeck = 129,
+        [ActiveUsage]
+        EditSlideDeck = 491,
         [ActiveUsage]
         LibReplaceByShape = 130,
         [ActiveUsage]
@@ -754,15 +810,23 @@ namespace LorviLin.Stats.Tracking
         [ActiveUsage]
         LibSlidePublished = 135,
         [ActiveUsage]
+        DynamicContentCalledWhenPublishing = 489,
+        [ActiveUsage]
         LibAddShape = 136,
         [ActiveUsage]
         LibAddSlides = 137,
+        [ActiveUsage]
+        AddSlideAsNewItem = 462,
+        [ActiveUsage]
+        AddLinkedSlideIndividually = 461,
         [ActiveUsage]
         PPT_PublishLockSlide = 423,
         [ActiveUsage]
         PPT_PublishAdvancedSlideInd = 424,
         [ActiveUsage]
         PPT_PublishAdvancedDeck = 425,
+        [ActiveUsage]
+        Library_StoreSlide_AsDeck = 480,
         [ActiveUsage]
         LibPublishCurrentDocument = 166,
         [ActiveUsage]
@@ -809,6 +873,8 @@ namespace LorviLin.Stats.Tracking
         LibNotificationSend = 244,
         [ActiveUsage]
         LibSuggestionNotification = 300,
+        [ActiveUsage]
+        SmartSearched = 481,
         [ActiveUsage]
         LibItemInsertedWithTextSearchOn = 140,
         [ActiveUsage]

@@ -9,7 +9,7 @@ namespace LorviLin.Stats.Tracking
     /// the file name, which the finder matches by application prefix.
     /// </summary>
     [Serializable]
-    [SerializedIn("Exchanges with LorviLin endpoints", Method.Json, "")]
+    [SerializedIn("Exchanges with LorviLin endpoints", Method.JSON, "")]
     public class Session
     {
         public Guid SessionId;

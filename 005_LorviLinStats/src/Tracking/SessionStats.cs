@@ -10,7 +10,7 @@ namespace LorviLin.Stats.Tracking
     /// before upload.
     /// </summary>
     [Serializable]
-    [SerializedIn("Exchanges with LorviLin endpoints", Method.Json, "")]
+    [SerializedIn("Exchanges with LorviLin endpoints", Method.JSON, "")]
     public class SessionStats
     {
         public readonly Session Session;

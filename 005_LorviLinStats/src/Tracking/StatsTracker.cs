@@ -188,7 +188,7 @@ namespace LorviLin.Stats.Tracking
         /// </summary>
         private static bool ShouldNotWrite(LorviLinActions action)
         {
-            return action == LorviLinActions.Undefined
+            return action == LorviLinActions.NoTrack
                 || EnvironmentDetector.IsRunningFromTests
                 || _userInfo().UsageStatisticsDeactivated;
         }

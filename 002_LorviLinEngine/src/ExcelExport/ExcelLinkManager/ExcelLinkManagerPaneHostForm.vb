@@ -43,7 +43,7 @@ Namespace ExcelExport.ExcelLinkManager
             Dim pane As CustomTaskPane = TryGetPane(Panes, activeWindow)
             If pane Is Nothing Then
                 pane = InitializePane(activeWindow, excelLinkManagerPaneWatcher, excelLinkManagerBuilder)
-                StatsTracker.TrackSingleAction(LorviLinActions.OpenExcelLinkManagerPane)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTXLLinkManagerOpened)
             End If
 
             ' Applies to both new and reused panes. Showing a hidden pane raises VisibleChanged,

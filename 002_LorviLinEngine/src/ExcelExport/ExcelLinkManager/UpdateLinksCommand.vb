@@ -43,7 +43,7 @@ Namespace ExcelExport.ExcelLinkManager
                 Dim data As New SingleMetadata($"Links: {links.Count},
                                                     Ignore outdated: {If(_ignoreOutdatedDataIssuesOption.Value, "On", "Off")}
                                                     From: {If(viewType = 0, "Slides", "Sources")}")
-                StatsTracker.TrackSingleAction(LorviLinActions.ManageLinksClickUpdateSelected, data)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTUpdateXLLinkManagerUpdate, data)
             Finally
                 ' This block runs on success or exception, so the running flag is always cleared
                 ' and a failed update does not block later ones.

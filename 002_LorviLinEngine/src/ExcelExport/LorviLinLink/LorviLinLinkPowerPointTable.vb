@@ -60,7 +60,7 @@ Namespace ExcelExport.LorviLinLink
 
                 ' The cell count is taken after the update.
                 Dim metadata As New TableUpdateMetadata(timeTracker.ElapsedTime, "Table", (Shape.Table.Columns.Count * Shape.Table.Rows.Count))
-                StatsTracker.TrackSingleAction(LorviLinActions.UpdateTableFromExcel, metadata)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTItemUpdated, metadata)
             End Using
         End Sub
     End Class

@@ -544,14 +544,14 @@ Namespace ExcelToolbox.Formatting
         Friend Sub CreateThemeAndEdit()
             Dim templateFile As String = _themeCreationService.DefaultTemplatePath
             DuplicateThemeFromTemplateAndEdit(templateFile, "Default Theme")
-            StatsTracker.TrackSingleAction(LorviLinActions.ExcelNewTheme)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSNewThemeCreated)
         End Sub
 
         Friend Sub DuplicateThemeAndEdit(themeNameToDuplicate As String, newThemeName As String)
             Dim rawThemeFilePath As String = _library(themeNameToDuplicate).templateFile
             Dim themeFilePath As String = Path.Combine(FileSystem.ExcelTableStylesFolder(True), rawThemeFilePath)
             DuplicateThemeFromTemplateAndEdit(themeFilePath, newThemeName)
-            StatsTracker.TrackSingleAction(LorviLinActions.ExcelDuplicateTheme)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSThemeDuplicated)
         End Sub
 
         Private Sub DuplicateThemeFromTemplateAndEdit(themeFilePath As String, forcedThemeName As String)

@@ -68,11 +68,11 @@ Namespace ExcelToolbox.Operation
         Private Sub TrackOperation()
             Select Case _type
                 Case OperationType.ChangeSign
-                    StatsTracker.TrackSingleAction(LorviLinActions.ConversionChangeSign)
+                    StatsTracker.TrackSingleAction(LorviLinActions.XLSOperationChangeSign)
                 Case OperationType.Division
-                    StatsTracker.TrackSingleAction(LorviLinActions.ConversionDivide)
+                    StatsTracker.TrackSingleAction(LorviLinActions.XLSOperationDivision)
                 Case OperationType.Multiplication
-                    StatsTracker.TrackSingleAction(LorviLinActions.ConversionMultiplication)
+                    StatsTracker.TrackSingleAction(LorviLinActions.XLSOperationMultiplication)
                 Case Else
                     Throw New InvalidEnumArgumentException("OperationType")
             End Select

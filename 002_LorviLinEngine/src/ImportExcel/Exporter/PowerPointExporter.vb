@@ -368,13 +368,13 @@ Public Class PowerPointExporter
   Protected Overrides Sub TrackStats(options As ExportOptions, importSource As IImportSource)
     Dim metadata As Source.ExportMetadata = New Source.ExportMetadata(options)
     If options.ResizeBeforeExport Then
-      StatsTracker.TrackSingleAction(LorviLinActions.EXCEL_EXPORT_FORMATTING_RESIZE_IMAGE, metadata)
+      StatsTracker.TrackSingleAction(LorviLinActions.XLSExportAndResizePPT, metadata)
     End If
     If importSource.SourceInfo.ExportType = ExportTypes.RangeContent Then
-      StatsTracker.TrackSingleAction(LorviLinActions.EXCEL_EXPORT_PPT_TABLE, metadata)
+      StatsTracker.TrackSingleAction(LorviLinActions.XLSExportAsPPTTable, metadata)
     End If
 
-    StatsTracker.TrackSingleAction(LorviLinActions.EXCEL_EXPORT_PPT, metadata)
+    StatsTracker.TrackSingleAction(LorviLinActions.XLSExportPPT, metadata)
   End Sub
 End Class
 End Namespace

@@ -43,7 +43,7 @@ Namespace ImportExcel.HighlightLinks
                 Dim nbHighlightedLinks = _chartHighlighter.Show() + _rangeHighlighter.Show()
 
                 Dim metadata = New ExportIndicatorMetadata(nbHighlightedLinks)
-                StatsTracker.TrackSingleAction(LorviLinActions.ExcelIndicator_show, metadata)
+                StatsTracker.TrackSingleAction(LorviLinActions.XLSHighlightLinks, metadata)
             End Sub
 
             Public Function Hide() As Boolean Implements IExcelIndicator.Hide

@@ -78,7 +78,7 @@ Namespace ImportExcel.LorviLinLink
 
                 ' Add metadata
                 Dim metadata As New UpdateMetadata(tracker.ElapsedTime, "Shape")
-                StatsTracker.TrackSingleAction(LorviLinActions.UpdateShape, metadata)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTItemUpdated, metadata)
                 Return updatedShape
             End Using
         End Function

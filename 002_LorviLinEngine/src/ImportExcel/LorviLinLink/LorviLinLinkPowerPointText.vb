@@ -122,7 +122,7 @@ Public Class LorviLinLinkPowerPointText
             source.ReplaceHyperlinkText(ExportedData, DirectCast(source, CellSource).Text, StoredSourceInformation.PictureAppearance)
 
             Dim metadata As New UpdateMetadata(tracker.ElapsedTime, "Text")
-            StatsTracker.TrackSingleAction(LorviLinActions.UpdateFromLink, metadata)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTItemUpdated, metadata)
         End Using
     End Sub
 

@@ -66,7 +66,7 @@ Namespace ImportExcel.LorviLinLink
 #Region "Methods"
 
         Public Overrides Sub UpdateDataFromObject(source As ImportExcel.Source.IImportSource)
-            StatsTracker.TrackSingleAction(LorviLinActions.UpdateShapeImport)
+            StatsTracker.TrackSingleAction(LorviLinActions.WRDItemUpdated)
 
             Dim oExcelApp As Excel.Application = source.Wb.Application
             Dim oWord As IExportedWordShape = CType(ExportedData, IExportedWordShape)

@@ -51,7 +51,7 @@ Namespace ImportExcel.LorviLinLink
         ''' be a CellSource, or the cast below throws.
         ''' </summary>
         Public Overrides Sub UpdateDataFromObject(source As IImportSource)
-            StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.Update)
+            StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.WRDItemUpdated)
             Dim appExcel = source.Wb.Application
             Dim appWord = DirectCast(ExportedData, ExportedWordField).ResultField.Application
             ToolsWord.TryToStartCustomRecord(appWord, Messages.Instance.Word.UndoRecord.Update)

@@ -22,7 +22,7 @@ Namespace ImportExcel.SizingGuide
             Dim pictures As Excel.Pictures = _activeWorksheet.Pictures()
             ' The tuple holds (top, left), so Item2 is passed as left and Item1 as top.
             SizingGuideShapes.Draw(shapes, pictures, topLeft.Item2, topLeft.Item1, destinationShape.Width, destinationShape.Height)
-            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.SizingGuideUsed)
+            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.XLSPPTSizingGuideDisplay)
         End Sub
 
         Private Shared Function TryGetTopLeft(application As Excel.Application) As ValueTuple(Of Single, Single)

@@ -207,7 +207,7 @@ Public Class UpdateAllViewModel
             Return
         End If
 
-        StatsTracker.TrackSingleAction(LorviLinActions.SwitchToExcelLinkManager)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTXLLinkManagerOptInPreview)
         UserSettings.Instance.ExcelLinkManagerReplacesUpdateAll = True
         LorviLinRibbon.TryInvalidateRibbon()
         ' Closing and opening the other manager wait 500 ms after the ribbon invalidation.
@@ -407,10 +407,10 @@ Public Class UpdateAllViewModel
 
     Private Sub TrackOptions()
         If _includeAllOpenDocuments Then
-            StatsTracker.TrackSingleAction(LorviLinActions.UpdateAllAllDocuments)
+            StatsTracker.TrackSingleAction(LorviLinActions.UpdateAllWithIncludeOpenDocuments)
         End If
         If _ignoreOutDatedWarnings Then
-            StatsTracker.TrackSingleAction(LorviLinActions.UpdateAllIgnoreOutdatedSources)
+            StatsTracker.TrackSingleAction(LorviLinActions.UpdateAllWithIgnoreOutdatedData)
         End If
     End Sub
 

@@ -16,7 +16,7 @@ Namespace LibraryV2.Notifications
         End Sub
 
         Public Overrides ReadOnly Property IsVisibleForCurrentUser As Boolean = True
-        Public Overrides ReadOnly Property Statistic As LorviLinActions = LorviLinActions.ReplacementSuggested
+        Public Overrides ReadOnly Property Statistic As LorviLinActions = LorviLinActions.LibSuggestionNotification
         ''' <summary>
         ''' True here, so this is the only type of the three that is tracked as a pending
         ''' suggestion.

@@ -36,7 +36,7 @@ Namespace LibraryV2.SavedSearches
         Public Sub SaveSearch(savedSearch As SavedSearch)
             _repository.SaveSearch(savedSearch)
             ' Tracked only after the save returns, so a failing save records no stat.
-            StatsTracker.TrackSingleAction(LorviLinActions.SaveSearch)
+            StatsTracker.TrackSingleAction(LorviLinActions.DynamicLibrarySaveSearch)
         End Sub
 
         Public Function GetAllSavedSearches() As IEnumerable(Of SavedSearch)

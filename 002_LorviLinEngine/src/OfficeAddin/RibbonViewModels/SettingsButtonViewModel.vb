@@ -99,7 +99,7 @@ Public Class SettingsButtonViewModel
         Dim tab = SettingsTab.Shortcuts
         Dim settingsViewModel As SettingsViewModel = _settingsViewModelFactory.Create()
         Engine.Instance.DisplaySettings(settingsViewModel, tab)
-        StatsTracker.TrackSingleAction(LorviLinActions.See_Keyboard_Shortcut_Tab)
+        StatsTracker.TrackSingleAction(LorviLinActions.DisplayKeyboardShortcutsWindows)
     End Sub
 
     ''' <summary>

@@ -235,7 +235,7 @@ Public Class UpdatePaneController
             End Using
             ' Reached only when processing finished without an exception.
             If updaterPayload.EditingFilters Then
-                StatsTracker.TrackSingleAction(LorviLinActions.EditFilters, New EditFiltersStatsMetadata(updaterPayload.HasUnselectedVisuals))
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTEditPbiFilters, New EditFiltersStatsMetadata(updaterPayload.HasUnselectedVisuals))
             End If
             action.Resolve(Nothing)
         Catch ex As Exception

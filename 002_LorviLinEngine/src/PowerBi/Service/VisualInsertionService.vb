@@ -52,7 +52,7 @@ Namespace PowerBi.Service
       Dim refreshVisualSignal = New BrowserSignal("@update/SHOULD_REFRESH", Nothing)
       PowerBiRibbon.Instance.SendAddedImportToUpdatePane(refreshVisualSignal)
       ' A single insert counts as a batch of one.
-      StatsTracker.TrackSingleAction(LorviLinActions.PowerBITabSnippet, New ScreenshotStatsMetadata(watch.ElapsedMilliseconds, 1))
+      StatsTracker.TrackSingleAction(LorviLinActions.PPTImportPbiVisual, New ScreenshotStatsMetadata(watch.ElapsedMilliseconds, 1))
     End Function
   End Class
 End Namespace

@@ -73,7 +73,7 @@ Namespace PowerBi.Service
           Dim watch = Stopwatch.StartNew()
           Dim updatedVisual = Await UpdateVisual(visual)
           onVisualUpdate.Invoke(ScreenshotResult.WithSuccess(visual.GroupId, shapeId, updatedVisual))
-          StatsTracker.TrackSingleAction(LorviLinActions.PowerBITabAddInNewVisual, New ScreenshotStatsMetadata(watch.ElapsedMilliseconds, _listOfVisualsToUpdate.Count))
+          StatsTracker.TrackSingleAction(LorviLinActions.PPTUpdatePbiVisual, New ScreenshotStatsMetadata(watch.ElapsedMilliseconds, _listOfVisualsToUpdate.Count))
         Catch ex As Exception
           Log.[Error]("Failed to update visual", ex)
           ' The failure result carries the untouched payload so the caller can still identify the

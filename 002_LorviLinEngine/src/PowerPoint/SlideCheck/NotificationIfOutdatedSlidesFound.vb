@@ -31,7 +31,7 @@ Namespace PowerPoint.SlideCheck
 					' This runs only when the button is clicked. It records the click first, then
 					' starts the slide check.
 					Dim onButtonClick = Sub()
-											StatsTracker.TrackSingleAction(LorviLinActions.SlideCheckToasterNotificationBtnClicked)
+											StatsTracker.TrackSingleAction(LorviLinActions.PPTCheckPresentationFromToaster)
 											Engine.PowerPoint.SlideCheck()
 										End Sub    'Run Lorvilin slide check on click
 					Dim viewmodel As New ToasterWithButtonViewModel(title, message, buttonLabel, onButtonClick)
@@ -39,7 +39,7 @@ Namespace PowerPoint.SlideCheck
 					toasterDisplayer.Display(viewmodel, window)
 					' This is recorded only after Display returns, so a failure while displaying
 					' skips it.
-					StatsTracker.TrackSingleAction(LorviLinActions.SlideCheckOutdatedSlidesNotificationDisplayed)
+					StatsTracker.TrackSingleAction(LorviLinActions.PPTDisplayOutdatedSlidesOrDecksToaster)
 				End If
 			Catch ex As Exception
 				' Any failure goes to the engine's handler instead of reaching the caller.

@@ -323,7 +323,7 @@ Namespace PowerpointToolbox.TOCV3
             Dim titleSlideWrapper = presentationAsTocItem.GetTitleSlideWrapper(footerSourceShapeIds)
 
             If titleSlideWrapper Is Nothing Then
-                StatsTracker.TrackSingleAction(LorviLinActions.FooterUpdate_NoTitleSlideFound)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTFooterIssueDetectedSlideMissing)
                 HandleMissingFooterSources(suggestFootersRepair, Messages.PowerPoint.Toc.Footers.NoTitleSlideFound, "no title slide found")
                 Logging.Log.Info("Update footers : title slide found.", callingFunctionName:="GetFooterSourceShapes")
                 Return New Dictionary(Of String, Microsoft.Office.Interop.PowerPoint.Shape)
@@ -335,7 +335,7 @@ Namespace PowerpointToolbox.TOCV3
             Dim hasMissingElementInTitleSlide = footerSourceShapeIds.Any(Function(id) Not footerSourceShapes.ContainsKey(id) OrElse footerSourceShapes(id) Is Nothing)
 
             If hasMissingElementInTitleSlide Then
-                StatsTracker.TrackSingleAction(LorviLinActions.FooterUpdate_MissingShape)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTFooterIssueDetectedShapeMissing)
                 HandleMissingFooterSources(suggestFootersRepair, Messages.PowerPoint.Toc.Footers.ShapesNotFoundOnTitleSlide, "shapes are missing from title slide")
                 Return New Dictionary(Of String, Microsoft.Office.Interop.PowerPoint.Shape)
             End If

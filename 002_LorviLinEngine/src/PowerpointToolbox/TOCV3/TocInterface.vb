@@ -74,7 +74,7 @@ Public NotInheritable Class TocInterface
         cutTitle.Add(newSectionWindowViewModel.SectionName)
         ' More than one name means the dialog asked for extra sections beyond the main one.
         If cutTitle.Count > 1 Then
-            StatsTracker.TrackSingleAction(LorviLinActions.TOCCreateMultipleSections)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTTOCAddMultipleSections)
         End If
         Dim nbSectionsToInsert As Integer = cutTitle.Count - 1
         For i As Integer = 0 To nbSectionsToInsert
@@ -139,7 +139,7 @@ Public NotInheritable Class TocInterface
     End Sub
 
     Private Shared Sub TrackSubSectionInsertion(subSectionLevel As (subSectionName As String, subSectionLevel As Integer))
-        Dim subSectionAction As LorviLinActions = If(subSectionLevel.subSectionLevel >= 2, LorviLinActions.TOCNewSubSectionChildOfSubSection, LorviLinActions.TOCNewSubSectionInSection)
+        Dim subSectionAction As LorviLinActions = If(subSectionLevel.subSectionLevel >= 2, LorviLinActions.PPTInsert3rdLevelSection, LorviLinActions.PPTInsertSubSection)
         StatsTracker.TrackSingleAction(subSectionAction)
     End Sub
 

@@ -34,7 +34,7 @@ Namespace Settings.ViewModels
                 SystemState.Instance.IsPreviewMode = value
                 LorviLinRibbon.Ribbon?.Invalidate()
 
-                StatsTracker.TrackSingleAction(LorviLinActions.EnablePreviewMode, If(value, "on", "off"))
+                StatsTracker.TrackSingleAction(LorviLinActions.ActivatePreviewMode, If(value, "on", "off"))
             End Set
         End Property
 

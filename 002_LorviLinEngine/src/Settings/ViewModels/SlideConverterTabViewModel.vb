@@ -101,7 +101,7 @@ Namespace Settings.ViewModels
             Dim updatedOptionAndValue As (name As String, value As Boolean) = GetUpdatedOptions(UserSettings.Instance.SlideConverterOptions, slideConverterOptions)
             Dim slideConverterOptionChangeMetadata = New SlideConverterOptionChangeMetadata(updatedOptionAndValue.name, updatedOptionAndValue.value)
 
-            StatsTracker.TrackSingleAction(LorviLinActions.UserChangedSlideConverterOption, slideConverterOptionChangeMetadata)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTSlideConverterOptionChange, slideConverterOptionChangeMetadata)
         End Sub
 
         ''' <summary>

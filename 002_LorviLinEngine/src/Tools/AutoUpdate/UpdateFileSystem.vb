@@ -115,7 +115,7 @@ retry_move:
 
 				Log.Info("Successfully checked number of unzipped files")
 			Catch ex As Exception
-				StatsTracker.TrackSingleAction(LorviLinActions.NumberOfUnzippedFilesFailure)
+				StatsTracker.TrackSingleAction(LorviLinActions.AutoUpdateInvalidNumberOfFilesError)
 				Throw
 			End Try
 		End Sub

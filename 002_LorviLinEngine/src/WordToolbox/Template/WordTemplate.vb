@@ -58,7 +58,7 @@ Namespace WordToolbox.Template
                 If AutoFillOptionSet.TryLoad(TemplatePath, optionSet) Then
                     AutoFillUserForm.Launch(AutoDocPaneManager, optionSet, Application.Documents.Add(Template:=TemplatePath, NewTemplate:=Missing.Value, DocumentType:=Missing.Value, Visible:=True))
                 Else
-                    Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.WordCPVNewDocFromTemplate)
+                    Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.WRDInsertTemplate)
                     ' A missing template file creates nothing and shows no message.
                     If IO.File.Exists(TemplatePath) Then
                         With Application.Documents.Add(Template:=TemplatePath, NewTemplate:=False, DocumentType:=Microsoft.Office.Interop.Word.WdDocumentType.wdTypeDocument, Visible:=Missing.Value)

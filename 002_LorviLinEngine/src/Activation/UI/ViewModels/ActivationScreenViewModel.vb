@@ -375,7 +375,7 @@ Public Class ActivationScreenViewModel
 
         ' The success dialog is shown first, and only then is ShouldBeClosed set.
         If response.IsSuccess Then
-            StatsTracker.TrackSingleAction(LorviLinActions.SentActivationRequest)
+            StatsTracker.TrackSingleAction(LorviLinActions.SendRequestActivationLicense)
             ShowSuccessWindow()
             CloseWindow()
             Return

@@ -45,7 +45,7 @@ Public Class StackedWaterfallContextualMenuViewModel
 			If value = _StackPillars Then Exit Property
 			_StackPillars = value
 			NotifyPropertyChanged(NameOf(StackPillars))
-			StatsTracker.TrackSingleAction(LorviLinActions.UpdateStackPillars)
+			StatsTracker.TrackSingleAction(LorviLinActions.XLSStackWaterfallPillarsOption)
 			UpdateChartWithNewConsolidatePillarsValue(value)
 		End Set
 		Get
@@ -58,7 +58,7 @@ Public Class StackedWaterfallContextualMenuViewModel
 			If value = _StackVariations Then Exit Property
 			_StackVariations = value
 			NotifyPropertyChanged(NameOf(StackVariations))
-			StatsTracker.TrackSingleAction(LorviLinActions.UpdateStackVariations)
+			StatsTracker.TrackSingleAction(LorviLinActions.XLSStackWaterfallVariationsOption)
 			UpdateChartWithNewConsolidateVariationsValue(value)
 		End Set
 		Get

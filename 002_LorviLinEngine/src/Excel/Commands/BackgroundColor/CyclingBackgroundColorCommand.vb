@@ -59,7 +59,7 @@ Namespace Excel.Commands.BackgroundColor
             End If
             unprotectedRanges.ForEach(Sub(rng) nextFormatting.Apply(rng))
             _appliedFormatting = nextFormatting
-            StatsTracker.TrackSingleAction(LorviLinActions.CyclingBackgroundColor)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSBackgroundColor)
         End Sub
 
         Private Function CurrentStyleIsInCycle(referenceRange As Microsoft.Office.Interop.Excel.Range) As Boolean
@@ -80,7 +80,7 @@ Namespace Excel.Commands.BackgroundColor
                 _appliedFormatting = noFill
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.CyclingBackgroundColorForDataLabels)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSChartBackgroundColorButton)
         End Sub
 
         ''' <summary>

@@ -31,7 +31,7 @@ Namespace Excel.Commands.BackgroundColor
             For Each rng In unprotectedRanges
                 _backgroundFormatting.Apply(rng)
             Next
-            StatsTracker.TrackSingleAction(LorviLinActions.ApplySpecificBackgroundColor)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSBackgroundColorDropdown)
         End Sub
 
         ''' <summary>
@@ -39,7 +39,7 @@ Namespace Excel.Commands.BackgroundColor
         ''' </summary>
         Protected Overrides Sub ChartAction(selection As Object)
             _backgroundFormatting.Apply(selection)
-            StatsTracker.TrackSingleAction(LorviLinActions.ApplySpecificBackgroundColorOnDataLabel)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSChartBackgroundColorDropdown)
         End Sub
 
     End Class

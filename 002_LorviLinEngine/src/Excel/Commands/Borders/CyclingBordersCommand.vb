@@ -27,7 +27,7 @@ Namespace Excel.Commands.Borders
 
             _lastAppliedStyle = RangesFormatter.ApplyLineStyleFromList(range, borderStyles, userConfirmation, False)
 
-            StatsTracker.TrackSingleAction(LorviLinActions.CyclingBorders)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSCustomBorders)
 
         End Sub
 
@@ -35,7 +35,7 @@ Namespace Excel.Commands.Borders
 
             _lastAppliedStyle = Charts.ChartFormatter.ApplyBordersToChartPart(selection)
 
-            StatsTracker.TrackSingleAction(LorviLinActions.CyclingChartPartsBorders)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSChartCustomBorders)
 
         End Sub
 

@@ -19,14 +19,14 @@ Namespace Excel.Commands.Borders
             RangesFormatter.ApplyNoBorder(range)
             ' This is tracked under the same action as a specific border style. The no-border
             ' metadata is what marks a reset in the statistics.
-            StatsTracker.TrackSingleAction(LorviLinActions.BordersRange, CustomBordersMetaData.NoBorderMetadata)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSCustomBordersDropdown, CustomBordersMetaData.NoBorderMetadata)
         End Sub
 
 
         Protected Overrides Sub ChartAction(selection As Object)
 
             Charts.ChartFormatter.ApplyNoBorderToChartPart(selection)
-            StatsTracker.TrackSingleAction(LorviLinActions.ChartPartBorders, CustomBordersMetaData.NoBorderMetadata)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSChartCustomBordersDropdown, CustomBordersMetaData.NoBorderMetadata)
 
         End Sub
 

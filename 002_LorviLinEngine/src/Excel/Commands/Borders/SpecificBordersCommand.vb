@@ -24,14 +24,14 @@ Namespace Excel.Commands.Borders
         Protected Overrides Sub RangeAction(range As Microsoft.Office.Interop.Excel.Range, userConfirmation As RangeUndo.UserRangeConfirmation)
             RangesFormatter.ApplyBorders(range, _borderFormat)
 
-            StatsTracker.TrackSingleAction(LorviLinActions.BordersRange)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSCustomBordersDropdown)
         End Sub
 
 
         Protected Overrides Sub ChartAction(selection As Object)
 
             Charts.ChartFormatter.ApplyBordersToChartPart(selection, _borderFormat)
-            StatsTracker.TrackSingleAction(LorviLinActions.ChartPartBorders)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSChartCustomBordersDropdown)
 
         End Sub
 

@@ -22,7 +22,7 @@ Namespace Excel.Commands.Font
 
             _lastUsedFontFormat = RangesFormatter.ApplyFormattingItemFromList(range, itemsList, userConfirmation, False)
 
-            StatsTracker.TrackSingleAction(LorviLinActions.CyclingRangeFonts)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSFontCycle)
 
         End Sub
 
@@ -30,7 +30,7 @@ Namespace Excel.Commands.Font
 
             _lastUsedFontFormat = Charts.ChartFormatter.ApplyFontToChartPart(selection)
 
-            StatsTracker.TrackSingleAction(LorviLinActions.CyclingChartPartFonts)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSChartFontButton)
         End Sub
 
         Public Overrides Function GetCommandToRepeat() As IRepeatableLorviLinCommand

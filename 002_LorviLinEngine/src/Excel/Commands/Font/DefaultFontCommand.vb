@@ -17,13 +17,13 @@ Namespace Excel.Commands.Font
             RangesFormatter.ApplyDefaultFontToRange(range)
             ' This shares the FontRange action with SpecificFontCommand, so statistics do not tell
             ' a reset from a specific font.
-            StatsTracker.TrackSingleAction(LorviLinActions.FontRange)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSFontDropdown)
         End Sub
 
         Protected Overrides Sub ChartAction(selection As Object)
 
             Charts.ChartFormatter.ApplyDefaultFontToChartPart(selection)
-            StatsTracker.TrackSingleAction(LorviLinActions.FontChartPart)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSChartFontDropdown)
         End Sub
 
 

@@ -23,14 +23,14 @@ Namespace Excel.Commands.Font
 
         Protected Overrides Sub RangeAction(range As Microsoft.Office.Interop.Excel.Range, userConfirmation As RangeUndo.UserRangeConfirmation)
             RangesFormatter.ApplyFontToRange(range, _fontStyle)
-            StatsTracker.TrackSingleAction(LorviLinActions.FontRange)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSFontDropdown)
         End Sub
 
 
         Protected Overrides Sub ChartAction(selection As Object)
 
             Charts.ChartFormatter.ApplyFontToChartPart(selection, _fontStyle)
-            StatsTracker.TrackSingleAction(LorviLinActions.FontChartPart)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSChartFontDropdown)
 
         End Sub
 

@@ -120,12 +120,12 @@ Namespace Excel.ExplorerPane.ViewModels
 
         Private Sub TrackClickOnWorkbook()
             Dim metadata As ExplorerPaneMetadata = CreateMetadata()
-            StatsTracker.TrackSingleAction(LorviLinActions.CLICK_ON_EXPLORER_WORKBOOK_SHEET, metadata)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSExpWorkbookClick, metadata)
         End Sub
 
         Private Sub TrackClickOnWorkSheet()
             Dim metadata As ExplorerPaneMetadata = CreateMetadata()
-            StatsTracker.TrackSingleAction(LorviLinActions.CLICK_ON_EXPLORER_WORKSHEET, metadata)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSExpSheetClick, metadata)
         End Sub
 
         Private Function CreateMetadata() As ExplorerPaneMetadata

@@ -80,7 +80,7 @@ Partial Friend Class ThemeEditor
 
             _styleLibrary.UpdateTheme(_themeName, theme)
 
-            StatsTracker.TrackSingleAction(LorviLinActions.ExcelThemeSaved)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSThemeEdited)
 
             ' Marking the workbook saved after the library update keeps the close prompt from
             ' asking again.

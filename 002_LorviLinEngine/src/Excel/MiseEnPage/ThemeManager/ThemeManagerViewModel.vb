@@ -102,7 +102,7 @@ Namespace Excel.MiseEnPage.ThemeManager
 
             _isModified = True
 
-            StatsTracker.TrackSingleAction(LorviLinActions.LorviLinTheme_CustomTheme_ThemeRename)
+            StatsTracker.TrackSingleAction(LorviLinActions.XlsRenameTheme)
 
         End Sub
 
@@ -124,7 +124,7 @@ Namespace Excel.MiseEnPage.ThemeManager
 
             _isModified = True
 
-            StatsTracker.TrackSingleAction(LorviLinActions.LorviLinTheme_CustomTheme_ThemeDelete)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSDeleteTheme)
         End Sub
 
         Public Property DuplicateCommand As ICommand = New ActionCommand(Sub(o) Me.DuplicateTheme(o), True, "Theme Manager duplicate")
@@ -180,7 +180,7 @@ Namespace Excel.MiseEnPage.ThemeManager
 
             _isModified = True
 
-            StatsTracker.TrackSingleAction(LorviLinActions.LorviLinTheme_CustomTheme_ReorderTheme)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSMoveTheme)
         End Sub
 
 #End Region

@@ -134,7 +134,7 @@ Public Class FiltersViewModel
         If newFilters.Equals(_activeFilter) Then
             Return
         End If
-        Call StatsTracker.TrackSingleAction(LorviLinActions.ExcelLinkManagerFilterApply)
+        Call StatsTracker.TrackSingleAction(LorviLinActions.PPTXLLinkManagerFilterValueSelection)
         Dim lastEditFilterGroup As FilterGroupViewModel = FilterGroups.FirstOrDefault(Function(f) f.Name = ExcelCommonMessages.ExcelLinkManager.LastUpdate)
         If lastEditFilterGroup Is Nothing Then
             Return
@@ -145,7 +145,7 @@ Public Class FiltersViewModel
         If newLastEditFilter.SequenceEqual(_previousLastUpdateDateFilter) Then
             Return
         End If
-        Call StatsTracker.TrackSingleAction(LorviLinActions.ExcelLinkManagerFilterTimeFrameApply)
+        Call StatsTracker.TrackSingleAction(LorviLinActions.PPTXLLinkManagerLastUpdateFilterSelection)
     End Sub
     Private Sub RefreshContent()
         ' Clearing the search already reapplies visibility. It is applied again after the groups

@@ -31,7 +31,7 @@ Namespace ExcelExport.ExcelLinkManager.SwitchBackSurvey
         ''' window goes away.
         ''' </summary>
         Private Sub Submit()
-            StatsTracker.TrackSingleAction(LorviLinActions.SubmitSwitchBackSurvey, CollectMetadataValues)
+            StatsTracker.TrackSingleAction(LorviLinActions.AnswerSurveyXLLinkManager, CollectMetadataValues)
             WindowShouldBeClosed = True
         End Sub
 

@@ -18,7 +18,7 @@ Namespace ExcelToolbox.Charts.Waterfall
 		Inherits WaterfallBuilderBase
 		Public Overrides ReadOnly Property LorviLinAction As LorviLinActions
 			Get
-				Return LorviLinActions.OldStackedWaterfallCreation
+				Return LorviLinActions.XLSStackedWaterfall
 			End Get
 		End Property
 

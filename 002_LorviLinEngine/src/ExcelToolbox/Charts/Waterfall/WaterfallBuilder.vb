@@ -12,7 +12,7 @@ Class WaterfallBuilder
 
     Public Overrides ReadOnly Property LorviLinAction As Stats.Tracking.LorviLinActions
         Get
-            Return Stats.Tracking.LorviLinActions.CreateWaterfall
+            Return Stats.Tracking.LorviLinActions.XLSBridge
         End Get
     End Property
 

@@ -98,7 +98,7 @@ Namespace ExcelToolbox.Charts.Waterfall
                 Exit Sub
             End If
             ' Tracked only after the update reports success.
-            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.CustomChartsWaterfallUpdateSourceData)
+            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.XLSChangeWaterfallSourceData)
         End Sub
 
         Protected Shared Function ContentIsValid(sourceRange As Excel.Range, dataSubRange As Excel.Range) As Boolean

@@ -102,7 +102,7 @@ Partial Friend Class PrepareTab
         End If
 
         ' Counted on every click, even when the action list is empty.
-        StatsTracker.TrackSingleAction(LorviLinActions.ModelingExcel)
+        StatsTracker.TrackSingleAction(LorviLinActions.XLSPrepareLaunch)
         Engine.Excel.TryPrepare(actions)
 	End Sub
 

@@ -271,7 +271,7 @@ Namespace LibraryV2.Insert.Shapes
 
         Public Sub InsertOrRemoveFromMaster()
             For Each cachedShape In _cachedShapes
-                StatsTracker.TrackSingleAction(LorviLinActions.Insert_SlideLayoutItem, New CachedItemMetadata(cachedShape))
+                StatsTracker.TrackSingleAction(LorviLinActions.LibInsertOrRemoveShapeFromMaster, New CachedItemMetadata(cachedShape))
                 ' This is a toggle. If the item is on the master of the first active slide, it is
                 ' removed from every master; otherwise it is inserted.
                 If _masterShapesController.IsInMask(cachedShape) Then

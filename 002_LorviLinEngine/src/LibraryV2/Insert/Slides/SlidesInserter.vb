@@ -232,7 +232,7 @@ Namespace LibraryV2.Insert.Slides
             Dim slides As SlideRange = Await InsertWithAlertsAsync(insertLocation, cachedSlideDeck, errorMessage, presentation)
             Tagger.ManageTagsInInsertedSlides(slides, cachedSlideDeck.StoredItem, cachedSlideDeck.CachedStorageUnit.DistantPath.PathAsString)
             NinjectHelpers.NinjectKernel.Get(Of IInsertionsCounter)().IncrementCounter(cachedSlideDeck.StoredItem)
-            slides.ToList().SendStatsCountingDynamicLibraryItems(LorviLinActions.SlideLibrary_SlideInsert)
+            slides.ToList().SendStatsCountingDynamicLibraryItems(LorviLinActions.LibSlideInserted)
             Return slides
         End Function
 

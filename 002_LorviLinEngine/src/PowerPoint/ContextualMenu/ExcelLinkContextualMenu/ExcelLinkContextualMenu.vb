@@ -44,7 +44,7 @@ Public Class ExcelLinkContextualMenu
         ' Dispatched after the window is visible and placed, so listeners get a shown window.
         _eventDispatcher.Dispatch(New ExcelLinkContextualMenuDisplayed(_excelLinkContextualMenuWindow))
 
-        StatsTracker.TrackSingleAction(LorviLinActions.PptContextMenuLinkExcelPrompt)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTOpenXLLinkContextMenu)
     End Sub
 
     Private Sub SetWindowPosition(menuWindow As ExcelLinkContextualMenuWindow,

@@ -139,9 +139,9 @@ Public Class ExcelLinkContextualMenuFactory
 
             ' Exact type match: a subclass of CellSource would be tracked as the other action.
             If source.GetType() Is GetType(CellSource) Then
-                StatsTracker.TrackSingleAction(LorviLinActions.PptContextMenuLinkExcelValidateRange)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTCreateXLTextLinkContextMenu)
             Else
-                StatsTracker.TrackSingleAction(LorviLinActions.PptContextMenuLinkExcelValidate)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTCreateXLImageLinkContextMenu)
             End If
 
         Catch ex As MissingImportSourceException

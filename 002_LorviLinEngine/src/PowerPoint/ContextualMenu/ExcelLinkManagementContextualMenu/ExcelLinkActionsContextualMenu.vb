@@ -43,7 +43,7 @@ Namespace PowerPoint.ContextualMenu.ExcelLinkManagementContextualMenu
 
             menuWindow.Show()
 
-            StatsTracker.TrackSingleAction(LorviLinActions.ExcelLinkManagementContextualMenu)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTOpenActionsOnXLLinkContextMenu)
         End Sub
 
         Private Sub SetWindowPosition(window As ExcelLinkActionsContextualMenuWindow, shape As Shape)

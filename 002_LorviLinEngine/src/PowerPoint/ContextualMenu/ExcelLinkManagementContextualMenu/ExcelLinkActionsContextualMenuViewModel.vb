@@ -92,28 +92,28 @@ Namespace PowerPoint.ContextualMenu.ExcelLinkManagementContextualMenu
         Public Property UpdateCommand As ICommand = GetNonClosingActionCommand(AddressOf Update, "Excel Link Management Contextual Menu - Update")
 
         Private Sub Update()
-            StatsTracker.TrackSingleAction(LorviLinActions.ExcelLinkManagementContextualMenu_Update)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTUpdateXLLinkContextMenu)
             Engine.PowerPoint.TryToUpdateData()
         End Sub
 
         Public Property GoToSourceCommand As ICommand = GetNonClosingActionCommand(AddressOf GoToSource, "Excel Link Management Contextual Menu - Go to source")
 
         Private Sub GoToSource()
-            StatsTracker.TrackSingleAction(LorviLinActions.ExcelLinkManagementContextualMenu_GoToSource)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTGoToSourceXLLinkContextMenu)
             Engine.PowerPoint.TryGoToSourceIfUnique()
         End Sub
 
         Public Property LinkInformationCommand As ICommand = GetNonClosingActionCommand(AddressOf OpenLinkInfoWindow, "Excel Link Management Contextual Menu - Open link info window")
 
         Private Sub OpenLinkInfoWindow()
-            StatsTracker.TrackSingleAction(LorviLinActions.ExcelLinkManagementContextualMenu_LinkInformation)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTLinkInfoXLLinkContextMenu)
             Engine.PowerPoint.TryOpenExcelLinkInformationWindow()
         End Sub
 
         Public Property UpdateAllCommand As ICommand = GetNonClosingActionCommand(AddressOf UpdateAll, "Excel Link Management Contextual Menu - Open Update all window")
 
         Private Sub UpdateAll()
-            StatsTracker.TrackSingleAction(LorviLinActions.ExcelLinkManagementContextualMenu_UpdateAll)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTUpdateAllXLLinkContextMenu)
             Engine.PowerPoint.TryLaunchContentUpdater()
         End Sub
 

@@ -41,7 +41,7 @@ Namespace PowerPoint.ContextualMenu.TableStylesContextualMenu
             ' Placed after Show so that ActualWidth and ActualHeight hold the laid-out size rather
             ' than zero.
             SetWindowPosition(menuWindow, _selection.SaferShapes.Single())
-            StatsTracker.TrackSingleAction(LorviLinActions.TableStylesContextualMenuShown)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTOpenTableStylesPopup)
             ' The flag is saved right after the first automatic expand, so later menus open
             ' collapsed.
             If Not _systemState.UserHasAlreadySeenTableStylesContextMenu Then

@@ -70,9 +70,9 @@ Namespace PowerPoint.ContextualMenu.TableStylesContextualMenu
         ''' style applied.
         ''' </summary>
         Private Sub TrackStats()
-            StatsTracker.TrackSingleAction(LorviLinActions.TableStylesContextualMenuSelectorButtonClicked)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTApplyTableStylesPopup)
             If Not _isUsed Then
-                StatsTracker.TrackSingleAction(LorviLinActions.TableStylesContextualMenuStyleApplied)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTTableStylesPopupOpenedAndUsed)
                 _isUsed = True
             End If
         End Sub

@@ -77,7 +77,7 @@ Public Class LayoutsConversionViewModel
 
 	Public Sub OnActivation() Implements IActivable.OnActivation
 		' Tracked each time this method runs, so repeated activations are counted separately.
-		StatsTracker.TrackSingleAction(LorviLinActions.LayoutTool)
+		StatsTracker.TrackSingleAction(LorviLinActions.PPTConversionToolsDisplayLayoutTab)
 	End Sub
 End Class
 End Namespace

@@ -43,7 +43,7 @@ Namespace PowerPoint.ConversionTools.RecoloringTool
         ''' Runs on every activation, so repeated visits each count.
         ''' </summary>
         Public Sub OnActivation() Implements IActivable.OnActivation
-            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.OpenTab_RecoloringTool)
+            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.PPTConversionToolsDisplayColorsTab)
         End Sub
     End Class
 End Namespace

@@ -43,7 +43,7 @@ Public Class InsertViewModel
         _inserter.InsertInto(_crossReferenceHelper.GetSelection, crossReference)
         Dim metadata = New CrossReferenceMetadata(crossReference, _crossReferenceProvider.ReferencedObjectType)
 
-        StatsTracker.TrackSingleAction(LorviLinActions.InsertCrossReference, metadata)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTInsertCrossReference, metadata)
     End Sub
 
     Public ReadOnly Property IsInsertEnabled As Boolean

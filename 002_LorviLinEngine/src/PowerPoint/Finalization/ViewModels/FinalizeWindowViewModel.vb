@@ -124,7 +124,7 @@ Public Class FinalizeWindowViewModel
                 ' throws.
                 window.Hide()
                 Dim finalizeOptions = FinalizeCheckboxesViewModel.GetFinalizeOptions(PresentationFileFormat, SlidesSelectionMode)
-                StatsTracker.TrackSingleAction(LorviLinActions.PptFinalize, New FinalizeMetadata(finalizeOptions))
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTFinalizePresentation, New FinalizeMetadata(finalizeOptions))
                 ' An empty second name falls back to the first, so the factory always gets a name.
                 SecondFileNameWithoutExtension = If(String.IsNullOrEmpty(SecondFileNameWithoutExtension), FirstFileNameWithoutExtension, SecondFileNameWithoutExtension)
                 Dim finalizer As IFinalizer = New FinalizerFactory(Presentation, finalizeOptions, FirstFileNameWithoutExtension, SecondFileNameWithoutExtension, _folderPath, _pdfMerger, _application).Build(finalizeOptions.FileFormat, AddPdf.AddedPdfPaths)
@@ -149,8 +149,8 @@ Public Class FinalizeWindowViewModel
             Return
         End If
 
-        StatsTracker.TrackSingleAction(LorviLinActions.PptFinalizeMergePdfEnable)
-        StatsTracker.TrackRepeatedActions(LorviLinActions.PptFinalizeMergePdfWithValue, AddPdf.AddedPdfs.Count(), Nothing)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTFinalizeWithPDF)
+        StatsTracker.TrackRepeatedActions(LorviLinActions.PPTFinalizeNumberAddedPDF, AddPdf.AddedPdfs.Count(), Nothing)
     End Sub
 
 End Class

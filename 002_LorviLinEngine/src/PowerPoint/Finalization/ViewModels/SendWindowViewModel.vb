@@ -92,7 +92,7 @@ Public Class SendWindowViewModel : Inherits SendAndFinalizeWindowViewModelBase
         Dim outputPresentation As IFinalizedPresentation = finalizer.FinalizePresentation()
         outputPresentation.SendAsMail()
         TrackStats()
-        StatsTracker.TrackSingleAction(LorviLinActions.PptSend, New FinalizeMetadata(finalizeOptions))
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTSendMail, New FinalizeMetadata(finalizeOptions))
     End Sub
 
 
@@ -101,8 +101,8 @@ Public Class SendWindowViewModel : Inherits SendAndFinalizeWindowViewModelBase
             Return
         End If
 
-        StatsTracker.TrackSingleAction(LorviLinActions.PptSendMergePdfEnable)
-        StatsTracker.TrackRepeatedActions(LorviLinActions.PptSendMergePdfWithValue, AddPdf.AddedPdfs.Count(), Nothing)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTSendMailWithPDF)
+        StatsTracker.TrackRepeatedActions(LorviLinActions.PPTSendNumberAddedPDF, AddPdf.AddedPdfs.Count(), Nothing)
     End Sub
 
     ''' <summary>

@@ -40,7 +40,7 @@ Namespace PowerPoint.ShapeManipulation.CustomShapes
             End If
 
             ' Reached only if insertion succeeded, because every failure above throws first.
-            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.CustomShapeInsertion)
+            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.PPTInsertCustomShape)
         End Sub
 
         Private Sub InsertInto(slides As SlideRange, shapeStyle As IShapeStyle)

@@ -107,7 +107,7 @@ Namespace PowerPoint.ShapeManipulation.CustomShapes
                 _customShapesViewModels.Remove(customShapeViewModel)
                 _customShapesViewModels.Add(newCustomShapeViewModel)
 
-                StatsTracker.TrackSingleAction(LorviLinActions.RenameCustomShape)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTRenameCustomShape)
             End If
         End Sub
 
@@ -128,7 +128,7 @@ Namespace PowerPoint.ShapeManipulation.CustomShapes
                 _shapeStyleRepository.Delete(customShapeViewModel.ShapeStyle.Yield())
                 _customShapesViewModels.Remove(customShapeViewModel)
 
-                StatsTracker.TrackSingleAction(LorviLinActions.DeleteCustomShape)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTDeleteCustomShape)
             End If
         End Sub
     End Class

@@ -14,14 +14,14 @@ Namespace PowerPoint.ShapeManipulation.ShapeStyles
             Select Case styleApplier.[GetType]()
                 Case GetType(ShapeStyleApplier)
                     If isPreview Then
-                        StatsTracker.TrackSingleAction(LorviLinActions.ApplyFormatPreview)
+                        StatsTracker.TrackSingleAction(LorviLinActions.PPTPreviewApplyShapeStyle)
                     Else
-                        StatsTracker.TrackSingleAction(LorviLinActions.ApplyFormat)
+                        StatsTracker.TrackSingleAction(LorviLinActions.PPTApplyShapeStyle)
                     End If
                     Exit Select
                 Case GetType(TextRangeStyleApplier)
                     If Not isPreview Then
-                        StatsTracker.TrackSingleAction(LorviLinActions.ApplyTextStyle)
+                        StatsTracker.TrackSingleAction(LorviLinActions.PPTApplyTextStyle)
                     End If
                     Exit Select
             End Select
@@ -32,7 +32,7 @@ Namespace PowerPoint.ShapeManipulation.ShapeStyles
             ' Admins and integrators count as saving a format; any other user counts as opening
             ' format management.
             If OptionSystem.IsAdminOrIntegrator Then
-                StatsTracker.TrackSingleAction(LorviLinActions.SaveFormat)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTAddShapeStyleAdmin)
             Else
                 StatsTracker.TrackSingleAction(LorviLinActions.OpenFormatManagement)
             End If

@@ -226,7 +226,7 @@ Namespace PowerPoint.ShapeManipulation.SmartPainter
             ChangeReferenceShapeCommand = New ActionCommand(Sub()
                                                                 ResetReferenceAndUpdateWindow()
 
-                                                                StatsTracker.TrackSingleAction(LorviLinActions.resetSPainterRef)
+                                                                StatsTracker.TrackSingleAction(LorviLinActions.PPTSmartPainterChangeRefShape)
                                                             End Sub, True, "Change Reference Shape")
 
             _application = application
@@ -257,7 +257,7 @@ Namespace PowerPoint.ShapeManipulation.SmartPainter
                 _navigator.BringToView(ReferenceShape)
                 ReferenceShape.Select()
 
-                StatsTracker.TrackSingleAction(LorviLinActions.navRefSPainter)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTSmartPainterGoToRefShape)
             Catch ex As Exception
                 Log.Error("Error going to the reference shape of the SmartPainter", ex)
             End Try
@@ -269,7 +269,7 @@ Namespace PowerPoint.ShapeManipulation.SmartPainter
 
         Private Sub ResetProperties()
             SetAllPropertiesToDefaultValues()
-            StatsTracker.TrackSingleAction(LorviLinActions.resetSPainterProprety)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTSmartPainterReset)
         End Sub
 
         Public ReadOnly Property IsResetEnabled As Boolean
@@ -440,9 +440,9 @@ Namespace PowerPoint.ShapeManipulation.SmartPainter
 
             ' A single shape and a multi-shape selection are tracked as separate actions.
             If shapesFromSelection.Count = 1 Then
-                StatsTracker.TrackSingleAction(LorviLinActions.smartPainterApply)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTSmartPainterSingleApply)
             Else
-                StatsTracker.TrackSingleAction(LorviLinActions.smartPainterApplyMultiSelection)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTSmartPainterMultiApply)
             End If
         End Sub
 

@@ -71,7 +71,7 @@ Public Class TableStyleService
                 Exit Sub
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.ApplyTableStyle)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTTableStylesApplied)
 
             Exit Sub
         End If
@@ -86,7 +86,7 @@ Public Class TableStyleService
 
         supportedShapes.ForEach(Sub(t) tableStyle.ApplyTo(t))
 
-        StatsTracker.TrackSingleAction(LorviLinActions.ApplyTableStyle)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTTableStylesApplied)
     End Sub
 
 

@@ -167,7 +167,7 @@ Namespace PowerPoint.ShapeManipulation.TableStyles
         Private Shared Sub TrackStatWithMetadata(actionName As String)
             Dim thumbnailStatMetadata = New TableStylesManagerMetadata(actionName)
 
-            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.TableStylesManager, thumbnailStatMetadata)
+            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.PPTOpenTableStylesManager, thumbnailStatMetadata)
         End Sub
     End Class
 

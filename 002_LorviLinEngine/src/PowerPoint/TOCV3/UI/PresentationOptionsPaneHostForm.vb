@@ -38,7 +38,7 @@ Namespace PowerPoint.TOCV3.UI
 
                 ' Tracked only when a new pane is created, not when an existing one is shown
                 ' again.
-                LorviLin.Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.trackAddAgendaOpenEmptyPane)
+                LorviLin.Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.PPTPresentationOptionsOpenPane)
             End If
             SelectRequestedTab(pane, tabToSelect)
 

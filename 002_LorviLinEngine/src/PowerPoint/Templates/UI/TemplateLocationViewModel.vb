@@ -242,7 +242,7 @@ Public Class TemplateLocationViewModel
             Return
         End If
 
-        Call StatsTracker.TrackSingleAction(LorviLinActions.CreateDynamicTemplateFromPres)
+        Call StatsTracker.TrackSingleAction(LorviLinActions.PPTDynamicTemplateCreated)
         MarkModifiedAndRefreshView()
     End Sub
 
@@ -265,7 +265,7 @@ Public Class TemplateLocationViewModel
             Return
         End If
 
-        Call StatsTracker.TrackSingleAction(LorviLinActions.CreateStaticTemplateFromPres)
+        Call StatsTracker.TrackSingleAction(LorviLinActions.PPTStaticTemplateCreated)
         MarkModifiedAndRefreshView()
     End Sub
 

@@ -89,7 +89,7 @@ Namespace PowerpointToolbox.SlideCheck.Adapters
                 ' The adapter is repointed at the inserted shape, since the old one is deleted.
                 Shape = toDel.InsertAndReplace(Shape, comSlide.Shapes)
             ElseIf TypeOf cachedShape Is ICache(Of IStoredShape) Then
-                Dim toDel As New ShapesInserter(CType(cachedShape, ICache(Of IStoredShape)), LorviLinActions.None)
+                Dim toDel As New ShapesInserter(CType(cachedShape, ICache(Of IStoredShape)), LorviLinActions.NoTrack)
                 Shape = toDel.InsertAndReplace(Shape, comSlide.Shapes)
             Else
                 Throw New ArgumentException("Error: item to replace is neither a .lib shape nor an obsolete .uplib shape")

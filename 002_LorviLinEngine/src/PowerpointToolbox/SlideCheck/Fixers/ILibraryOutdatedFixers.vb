@@ -42,10 +42,10 @@ Namespace PowerpointToolbox.SlideCheck.Fixers
 
             ' A linked slide records two actions: this one and UpdateLibraryItem below.
             If _isLinkedSlide Then
-                StatsTracker.TrackSingleAction(LorviLinActions.UpdateLinkedSlide)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTFixOutdatedSlideWarning)
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.UpdateLibraryItem)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTFixOutdatedSlideDeckWarning)
 
             ' Tracking runs before the update, so a failed update is still counted.
             _slideToReplace.Presentation.UpdateLibrarySlide(_slideToReplace.Index, _cachedSlideDeck)
@@ -96,7 +96,7 @@ Namespace PowerpointToolbox.SlideCheck.Fixers
         Public Sub Fix() Implements IFixer.Fix
             ' Replacement runs before tracking, so a replacement that throws is not counted.
             _shapeLocation.Shape.ReplaceBy(_cachedShape)
-            StatsTracker.TrackSingleAction(LorviLinActions.UpdateLibraryShape)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTFixOutdatedShapeWarning)
         End Sub
 
         Public ReadOnly Property ImageSource As String Implements ILibraryOutdatedFixer.ImageSource

@@ -13,7 +13,7 @@ Friend Class LibraryItemTooltipFocuser
 
     Public Sub New(cachedItem As ICache(Of IStoredItem), attachedWindowPopupDisplayer As AttachedPopupWindowDisplayer)
         ' Built with no tracking action (None).
-        Me._itemViewModel = ItemViewModelFactory.CreateItemViewModel(cachedItem, Nothing, attachedWindowPopupDisplayer, Stats.Tracking.LorviLinActions.None)
+        Me._itemViewModel = ItemViewModelFactory.CreateItemViewModel(cachedItem, Nothing, attachedWindowPopupDisplayer, Stats.Tracking.LorviLinActions.NoTrack)
     End Sub
 
     Public Sub Hide() Implements IFocuser.Hide

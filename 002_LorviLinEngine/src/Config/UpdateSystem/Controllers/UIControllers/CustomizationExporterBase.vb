@@ -43,7 +43,7 @@ Namespace Config.UpdateSystem.Controllers.UIControllers
         ''' exception recorded by ExportAsync, and a null callback is skipped.
         ''' </summary>
         Friend Sub Export(priorActionCallback As Func(Of IStatusDisplay, Boolean), endCallback As Action(Of Boolean, OperationStatus, Exception))
-            StatsTracker.TrackSingleAction(LorviLinActions.PublishedCustomization)
+            StatsTracker.TrackSingleAction(LorviLinActions.CustomizationExport)
             _priorActionCallback = priorActionCallback
             Dim vm = New AsyncWaitWindowViewModel(Messages.Instance.CustomizationExchange.PublishMyChanges, Nothing)
             Dim action = New AsyncWaitWindowAction(AddressOf ExportAsync, vm, New ThreadDispatcher(Engine.Instance.MainThreadDispatcher))

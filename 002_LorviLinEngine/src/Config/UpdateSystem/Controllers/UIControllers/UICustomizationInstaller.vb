@@ -35,7 +35,7 @@ Namespace Config.UpdateSystem.Controllers.UIControllers
                 ' Start" was logged.
                 If OfficeProcesses.CountLorviLinAppsStartedFromCurrentInstall() > 1 Then Return InstallStatus.CloseOfficeApps
                 CustomizationLogger.Log("Install Start", customizationToInstall.UIName, customizationToInstall.User, customizationToInstall.ExportDate, extractFolder)
-                StatsTracker.TrackSingleAction(LorviLinActions.InstalledCustomization)
+                StatsTracker.TrackSingleAction(LorviLinActions.CustomizationInstall)
                 Log.Info("[ConfigUpdate] Installing new customization")
                 Dim vm = New AsyncWaitWindowViewModel(Messages.Instance.CustomizationExchange.InstallWait.Title, Nothing)
                 Dim installAsync = Async Function(sd As IStatusDisplay, td As IThreadDispatcher) As Task

@@ -70,7 +70,7 @@ Namespace Excel.Modeling.Clean.ViewModels
         Private Sub TryCleanDocument(window As Window)
             window.Hide()
 
-            StatsTracker.TrackSingleAction(LorviLinActions.CleanDocument)
+            StatsTracker.TrackSingleAction(LorviLinActions.XLSCleanLaunch)
             ' Actions is a lazy iterator, so user settings are read and the action objects are
             ' created only when TryClean enumerates them.
             Dim isSuccess As Boolean = Engine.Excel.TryClean(Me.Actions)

@@ -119,7 +119,7 @@ Friend Class ShapePresentationEditor
     Private Async Function AddShapeInPresentationAsync(
             cachedStorageUnit As ICachedStorageUnit, shape As PptShape) As Task(Of IPowerpointStoredShape)
         Log.Info("Started")
-        StatsTracker.TrackRepeatedActions(LorviLinActions.LibraryV2_ShapeInsertion, 1, Nothing)
+        StatsTracker.TrackRepeatedActions(LorviLinActions.LibShapePublished, 1, Nothing)
         Dim simpleStoredShape As IPowerpointStoredShape
         Using temporaryDocument = TemporaryPresentation.FromCopyOf(cachedStorageUnit.GetContentFile)
             Dim storedSlideAndShape = Await StoreShapeAsync(temporaryDocument.Presentation, shape)

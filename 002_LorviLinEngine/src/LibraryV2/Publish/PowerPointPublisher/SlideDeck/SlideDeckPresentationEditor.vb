@@ -79,12 +79,12 @@ Friend Class SlideDeckPresentationEditor
         Dim publisherFactory = New SlidePublisherFactory(
             Function(presentation, slideRange) New SlidesReplacer(presentation, slideRange, requirementsSequence,
                                                                   AddressOf InnerEditAsync, cachedDeck,
-                                                                  New LibraryV2.Insert.Slides.SlideTagger).WithStatsTracking(LorviLinActions.ReplaceSlide))
+                                                                  New LibraryV2.Insert.Slides.SlideTagger).WithStatsTracking(LorviLinActions.LibReplaceBySlides))
 
         Dim linkedPublisherFactory = New SlidePublisherFactory(
             Function(presentation, slideRange) New SlidesReplacer(presentation, slideRange, requirementsSequence,
                                                                   AddressOf InnerEditAsync, cachedDeck,
-                                                                  New LibraryV2.Insert.Slides.LinkedSlideTagger(cachedItem.StoredItem.Id)).WithStatsTracking(LorviLinActions.ReplaceSlide))
+                                                                  New LibraryV2.Insert.Slides.LinkedSlideTagger(cachedItem.StoredItem.Id)).WithStatsTracking(LorviLinActions.LibReplaceBySlides))
 
         Dim sourceSlideHelper = New SourceSlideHelper(NinjectHelpers.NinjectKernel.Get(Of ILocalCache))
 
@@ -267,7 +267,7 @@ Friend Class SlideDeckPresentationEditor
 
         Dim addResult = Await AddSlidesAsync(cachedStorageUnit, AddressOf AddAsDeckAsync, New LibraryV2.Insert.Slides.SlideTagger(), presentation, slideRange)
 
-        Stats.Tracking.StatsTracker.TrackRepeatedActions(LorviLinActions.AddAsDeck, addResult.Item2, Nothing)
+        Stats.Tracking.StatsTracker.TrackRepeatedActions(LorviLinActions.LibAddSlides, addResult.Item2, Nothing)
 
         Return addResult.Item1
     End Function
@@ -276,7 +276,7 @@ Friend Class SlideDeckPresentationEditor
 
         Dim addResult = Await AddSlidesAsync(cachedStorageUnit, AddressOf AddIndividuallyAsync, New LibraryV2.Insert.Slides.SlideTagger(), presentation, slideRange)
 
-        Stats.Tracking.StatsTracker.TrackRepeatedActions(LorviLinActions.AddAsDeck, addResult.Item2, Nothing)
+        Stats.Tracking.StatsTracker.TrackRepeatedActions(LorviLinActions.LibAddSlides, addResult.Item2, Nothing)
 
         Return addResult.Item1
     End Function

@@ -72,7 +72,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck
         End Function
 
         Protected Overridable Sub FireStatistic(numberOfSlides As Integer)
-            Stats.Tracking.StatsTracker.TrackRepeatedActions(Stats.Tracking.LorviLinActions.PublishSlide, numberOfSlides, Nothing)
+            Stats.Tracking.StatsTracker.TrackRepeatedActions(Stats.Tracking.LorviLinActions.LibSlidePublished, numberOfSlides, Nothing)
         End Sub
 
         Public Function IsOverrideUnNecessaryOrAuthorizedByUser() As Boolean Implements IPublisherWithParameters.IsOverrideUnNecessaryOrAuthorizedByUser

@@ -26,7 +26,7 @@ Namespace LibraryV2.Storage.Excel.SheetDeck
 
         Public Overrides ReadOnly Property TrackingActionForInsert As LorviLinActions
             Get
-                Return LorviLinActions.Selection_InsertSheet
+                Return LorviLinActions.LibSheetInserted
             End Get
         End Property
 

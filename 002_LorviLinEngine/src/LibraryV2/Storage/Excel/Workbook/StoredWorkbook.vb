@@ -56,7 +56,7 @@ Namespace LibraryV2.Storage.Excel.Workbook
 
         Public Overrides ReadOnly Property TrackingActionForInsert As LorviLinActions
             Get
-                Return LorviLinActions.InsertWorkbook
+                Return LorviLinActions.LibWorkbookInserted
             End Get
         End Property
 

@@ -26,7 +26,7 @@ Friend Class StoredDynamicTemplate
 
     Public Overrides ReadOnly Property TrackingActionForInsert As LorviLinActions
         Get
-            Return LorviLinActions.InsertDynamicTemplate
+            Return LorviLinActions.LibDynamicTemplateInserted
         End Get
     End Property
 End Class

@@ -46,7 +46,7 @@ Friend Class PowerpointStoredShape
         Public Overrides ReadOnly Property TrackingActionForInsert As LorviLinActions
             Get
                 ' Every stored shape is tracked as a text-shape insert, whatever its type.
-                Return LorviLinActions.InsertTextShape
+                Return LorviLinActions.LibInsertShape
             End Get
         End Property
     End Class

@@ -90,7 +90,7 @@ Public Class StoredSlideDeck
 
     Public Overrides ReadOnly Property TrackingActionForInsert As LorviLinActions
         Get
-            Return LorviLinActions.InsertSlideDeck
+            Return LorviLinActions.LibSlideInserted
         End Get
     End Property
 End Class

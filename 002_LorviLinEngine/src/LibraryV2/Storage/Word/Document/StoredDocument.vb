@@ -22,7 +22,7 @@ Namespace LibraryV2.Storage.Word.Document
         Public Overrides ReadOnly Property TrackingActionForInsert As LorviLinActions
             Get
                 ' Inserts of this item are tracked as InsertDocument.
-                Return LorviLinActions.InsertDocument
+                Return LorviLinActions.LibDocumentInserted
             End Get
         End Property
     End Class

@@ -24,7 +24,7 @@ Namespace LibraryV2.Storage.Word.Range
             Get
                 ' Inserts of this item are tracked as InsertRange, kept apart from whole-document
                 ' inserts.
-                Return LorviLinActions.InsertRange
+                Return LorviLinActions.LibTextInserted
             End Get
         End Property
     End Class

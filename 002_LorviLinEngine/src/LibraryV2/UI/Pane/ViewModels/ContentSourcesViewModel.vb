@@ -239,7 +239,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
             Dim contentSource = Me.ContentSources.OfType(Of ContentSourceViewModel)().FirstOrDefault(Function(cs) PathsAreEqual(cs.Url, contentSourceUrl))
 
             ' Tracked even when the source is gone and only the error dialog is shown.
-            StatsTracker.TrackSingleAction(LorviLinActions.ApplySavedSearch)
+            StatsTracker.TrackSingleAction(LorviLinActions.DynamicLibraryApplySavedSearch)
 
             If contentSource Is Nothing Then
                 Dim contentNoLongerAvailableError As New InformationViewModel(Messages.LibraryV2.SavedSearches.ContentNoLongerAvailable, Nothing, Messages.Common2.Ok, False, True, Nothing)

@@ -191,7 +191,7 @@ Public MustInherit Class ItemViewModel
 		If IsFavorite Then
 			LibraryV2PaneHostForm.DisplayFavoriteInsertedToaster()
 		End If
-		Dim mustInsertAction As LorviLinActions = If(IsFavorite, LorviLinActions.AddFavorite, LorviLinActions.RemoveFromFavorites)
+		Dim mustInsertAction As LorviLinActions = If(IsFavorite, LorviLinActions.LibAddFavorites, LorviLinActions.LibRemoveFavorites)
 		StatsTracker.TrackSingleAction(mustInsertAction)
 	End Sub
 

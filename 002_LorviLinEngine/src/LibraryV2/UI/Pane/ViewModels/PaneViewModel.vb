@@ -58,7 +58,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
                 ' Setting Nothing only clears the field. A non-null item is tracked, navigated to
                 ' and the popup closed.
                 If _searchBarPopupSelectedItem IsNot Nothing Then
-                    StatsTracker.TrackSingleAction(LorviLinActions.TreeItemClickedInMostSelectedItems)
+                    StatsTracker.TrackSingleAction(LorviLinActions.LibMostUsedListClick)
                     GoToSelectedItem(_searchBarPopupSelectedItem.DistantPath, _searchBarPopupSelectedItem.SubitemId)
                     HideMostSelectedItems()
                 End If
@@ -343,7 +343,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
             ' selected at opening.
             AddHandler linkedSlides.CurrentSubItemChanged, AddressOf RefreshSources
             RefreshSources()
-            StatsTracker.TrackSingleAction(LorviLinActions.ShowSources)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTViewSourceSlides)
         End Sub
 
         Private Sub CloseAllViews()
@@ -417,7 +417,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
             ' visible at once.
             ResultsViewModel.ExpandMultiple(dependentsViewModels.Select(Function(i) i.CachedItem.CachedStorageUnit.DistantPath))
             
-            StatsTracker.TrackSingleAction(LorviLinActions.ViewDependent)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTClickViewDependentSlides)
         End Sub
 
         Private Function GetSourceSlideAsDeck(sourceDeckId As String) As PowerpointSlideDeckItemViewModel

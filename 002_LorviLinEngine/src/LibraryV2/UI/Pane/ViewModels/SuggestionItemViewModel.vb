@@ -69,7 +69,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
         Private Async Function RejectSuggestionAsync() As Task
             ' The rejection is tracked only after the delete completes without throwing.
             Await DoDeleteAsync()
-            StatsTracker.TrackSingleAction(LorviLinActions.SuggestionItemRejected)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTReplacementSuggestionRejected)
         End Function
     End Class
 

@@ -26,13 +26,13 @@ Namespace LibraryV2.UI.Pane.ViewModels
         ''' even when the tag is already present.
         ''' </summary>
         Public Sub Add(tagName As String) Implements ITagsViewModel.Add
-            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.TagAdded)
+            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.LibTagCreated)
             Tags.Add(tagName)
         End Sub
 
         Public Sub Remove(tagName As String) Implements ITagsViewModel.Remove
             ' Tracked even when no tag with this name exists.
-            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.TagRemoved)
+            Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.LibTagDeleted)
             Tags.Remove(tagName)
         End Sub
 

@@ -75,7 +75,7 @@ Namespace Onboarding.ViewModel.Excel.General
         Private Shared Sub OpenSecondaryButtonEndpoint()
             Process.Start(OnboardingEndpoints.Instance.SmartFormatTutorialVideo)
             StatsTracker.TrackSingleAction(
-                LorviLinActions.LearnMore,
+                LorviLinActions.OnboardingLearnMoreButtonClicked,
                 New OnboardingLearnMoreMetadata("Smart Format", OfficeAppType.Excel))
         End Sub
 

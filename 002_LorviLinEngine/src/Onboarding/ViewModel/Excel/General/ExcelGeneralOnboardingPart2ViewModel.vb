@@ -74,7 +74,7 @@ Namespace Onboarding.ViewModel.Excel.General
         Private Shared Sub OpenSecondaryButtonEndpoint()
             Process.Start(OnboardingEndpoints.Instance.ExcelToPowerPointOrWordLinkBasicsTutorialVideo)
             StatsTracker.TrackSingleAction(
-                LorviLinActions.LearnMore,
+                LorviLinActions.OnboardingLearnMoreButtonClicked,
                 New OnboardingLearnMoreMetadata("Excel to PowerPoint/Word Link", OfficeAppType.Excel))
         End Sub
     End Class

@@ -65,7 +65,7 @@ Namespace Onboarding.ViewModel.Excel.General
         Private Shared Sub OpenSecondaryButtonEndpoint()
             Process.Start(OnboardingEndpoints.Instance.LibraryTutorialVideo)
             StatsTracker.TrackSingleAction(
-                LorviLinActions.LearnMore,
+                LorviLinActions.OnboardingLearnMoreButtonClicked,
                 New OnboardingLearnMoreMetadata("Library", OfficeAppType.Excel))
         End Sub
 

@@ -75,7 +75,7 @@ Namespace Onboarding.ViewModel.PowerPoint.General
             ' If Process.Start throws, the tracking call below is skipped, so only pages that
             ' opened are counted.
             System.Diagnostics.Process.Start(Common.Config.OnboardingEndpoints.Instance.LibraryTutorialVideo)
-            StatsTracker.TrackSingleAction(LorviLinActions.OpenOnboardingLearnMore, New OnboardingLearnMoreMetadata("Library", OfficeAppType.PowerPoint))
+            StatsTracker.TrackSingleAction(LorviLinActions.OnboardingLearnMoreButtonClicked, New OnboardingLearnMoreMetadata("Library", OfficeAppType.PowerPoint))
         End Sub
 
     End Class

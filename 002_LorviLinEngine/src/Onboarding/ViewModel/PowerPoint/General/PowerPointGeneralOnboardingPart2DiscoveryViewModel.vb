@@ -76,7 +76,7 @@ Namespace Onboarding.ViewModel.PowerPoint.General
             ' A failure in Process.Start ends the method before tracking, so failed opens are not
             ' counted. The tip itself stays open either way.
             System.Diagnostics.Process.Start(Common.Config.OnboardingEndpoints.Instance.SlideCheckTutorialVideo)
-            StatsTracker.TrackSingleAction(LorviLinActions.OpenOnboardingLearnMore, New OnboardingLearnMoreMetadata("Slide Check", OfficeAppType.PowerPoint))
+            StatsTracker.TrackSingleAction(LorviLinActions.OnboardingLearnMoreButtonClicked, New OnboardingLearnMoreMetadata("Slide Check", OfficeAppType.PowerPoint))
         End Sub
     End Class
 End Namespace

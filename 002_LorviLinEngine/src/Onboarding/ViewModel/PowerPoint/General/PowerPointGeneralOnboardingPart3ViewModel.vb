@@ -60,7 +60,7 @@ Namespace Onboarding.ViewModel.PowerPoint.General
             System.Diagnostics.Process.Start(Common.Config.OnboardingEndpoints.Instance.ExcelToPowerPointOrWordLinkBasicsTutorialVideo)
             ' The label names the linked feature rather than the Update button this tip
             ' highlights.
-            StatsTracker.TrackSingleAction(LorviLinActions.OpenOnboardingLearnMore, New OnboardingLearnMoreMetadata("Excel to PowerPoint/Word Link", OfficeAppType.PowerPoint))
+            StatsTracker.TrackSingleAction(LorviLinActions.OnboardingLearnMoreButtonClicked, New OnboardingLearnMoreMetadata("Excel to PowerPoint/Word Link", OfficeAppType.PowerPoint))
         End Sub
     End Class
 End Namespace

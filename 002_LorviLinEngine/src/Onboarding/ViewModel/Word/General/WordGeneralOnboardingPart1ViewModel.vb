@@ -80,7 +80,7 @@ Namespace Onboarding.ViewModel.Word.General
             ' If starting the process throws, the click is not tracked, because tracking comes
             ' after.
             Process.Start(OnboardingEndpoints.Instance.WordTutorialVideo)
-            StatsTracker.TrackSingleAction(LorviLinActions.UserClicksOnLearnMoreEndpoint, New OnboardingLearnMoreMetadata("Templates", OfficeAppType.Word))
+            StatsTracker.TrackSingleAction(LorviLinActions.OnboardingLearnMoreButtonClicked, New OnboardingLearnMoreMetadata("Templates", OfficeAppType.Word))
         End Sub
     End Class
 End Namespace

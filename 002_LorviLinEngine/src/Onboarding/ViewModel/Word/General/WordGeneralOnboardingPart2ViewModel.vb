@@ -60,7 +60,7 @@ Public Class WordGeneralOnboardingPart2ViewModel
         Process.Start(OnboardingEndpoints.Instance.ExcelToPowerPointOrWordLinkBasicsTutorialVideo)
         ' The fixed label and the Word app type are what distinguish this Learn More source in the
         ' tracked action.
-        StatsTracker.TrackSingleAction(LorviLinActions.OpenOnboardingLearnMoreEndpoint, New OnboardingLearnMoreMetadata("Excel to PowerPoint/Word Link", OfficeAppType.Word))
+        StatsTracker.TrackSingleAction(LorviLinActions.OnboardingLearnMoreButtonClicked, New OnboardingLearnMoreMetadata("Excel to PowerPoint/Word Link", OfficeAppType.Word))
     End Sub
 End Class
 End Namespace

@@ -43,7 +43,7 @@ Public Class WordGeneralOnboardingPart3ViewModel
     ''' </summary>
     Private Shared Sub OpenSecondaryButtonEndpoint()
         Process.Start(OnboardingEndpoints.Instance.WordTutorialVideo)
-        StatsTracker.TrackSingleAction(LorviLinActions.OpenOnboardingLearnMoreEndpoint, New OnboardingLearnMoreMetadata("Smart Check", OfficeAppType.Word))
+        StatsTracker.TrackSingleAction(LorviLinActions.OnboardingLearnMoreButtonClicked, New OnboardingLearnMoreMetadata("Smart Check", OfficeAppType.Word))
     End Sub
 End Class
 End Namespace

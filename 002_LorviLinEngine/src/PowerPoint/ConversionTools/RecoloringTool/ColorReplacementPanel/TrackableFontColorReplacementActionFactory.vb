@@ -60,7 +60,7 @@ Namespace PowerPoint.ConversionTools.RecoloringTool.ColorReplacementPanel
             ''' </summary>
             Public Sub Track() Implements ITrackableColorReplacementAction.Track
                 Dim metadata As RecoloringToolMetadata = RecoloringToolMetadata.ReplacedFonts(_remplacementCount)
-                StatsTracker.TrackSingleAction(LorviLinActions.ColorsTool_RecoloringTool, metadata)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTConversionToolsColorsTabApply, metadata)
             End Sub
         End Class
     End Class

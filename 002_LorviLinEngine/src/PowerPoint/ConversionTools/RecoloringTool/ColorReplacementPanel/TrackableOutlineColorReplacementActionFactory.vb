@@ -72,7 +72,7 @@ Namespace PowerPoint.ConversionTools.RecoloringTool.ColorReplacementPanel
             ''' </summary>
             Public Sub Track() Implements ITrackableColorReplacementAction.Track
                 Dim metadata As RecoloringToolMetadata = RecoloringToolMetadata.ReplacedOutlines(_remplacementCount)
-                StatsTracker.TrackSingleAction(LorviLinActions.ColorsTool_RecoloringTool, metadata)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTConversionToolsColorsTabApply, metadata)
             End Sub
         End Class
     End Class

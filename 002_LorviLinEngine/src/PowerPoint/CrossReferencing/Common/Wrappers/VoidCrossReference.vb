@@ -70,7 +70,7 @@ Namespace PowerPoint.CrossReferencing.Common.Wrappers
             ' Marks the link invalid with "#REF" and records this as a deleted void reference in
             ' the statistics.
             HyperlinkCreator.CreateInvalid(_hyperlink.TextRange, HyperlinkWrapper.InvalidReferenceMarker)
-            StatsTracker.TrackSingleAction(LorviLinActions.DeleteVoidCrossReference)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTVoidCrossReferenceMarkedAsInvalid)
         End Sub
 
         Public Sub Update(referenceableSlide As IReferenceableSlide) Implements ICrossReference.Update

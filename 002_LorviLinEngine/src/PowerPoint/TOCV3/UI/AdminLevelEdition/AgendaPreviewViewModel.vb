@@ -149,7 +149,7 @@ Namespace PowerPoint.TOCV3.UI.AdminLevelEdition
             Dim selectedIndex = CurrentPreviewIndex
             GeneratePreviewAsync(selectedIndex).FireAndForget(Nothing)
 
-            StatsTracker.TrackSingleAction(LorviLinActions.EditAgenda_AgendaOptionsTab_Refresh_Preview)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTPresentationOptionsRefreshPreview)
         End Sub
 
         Public Overrides Function GetPopupViewModel() As IAttachedPopupViewModel

@@ -84,21 +84,21 @@ Public Class AgendaDisplayOptionsTabViewModel
 
         ' Reminders alone pass the new value as their tracking condition and send no metadata; the
         ' other options use the defaults.
-        DisplayReminders = WithPropertyDisabling(New DisplayReminders(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.DISPLAY_REMINDERS, Function(b) b, False), tocController))
-        DisplayBreadcrumb = WithPropertyDisabling(New DisplayBreadcrumb(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.DISPLAY_BREADCRUMB), tocController))
+        DisplayReminders = WithPropertyDisabling(New DisplayReminders(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.PPTHideReminders, Function(b) b, False), tocController))
+        DisplayBreadcrumb = WithPropertyDisabling(New DisplayBreadcrumb(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.PPTToggleDisplayBreadcrumbs), tocController))
         ' Computed once here and shared by the section divider and hidden-slide pagination
         ' options; not recomputed while the tab is open.
         Dim paginationVisible As Boolean = Operations.UpdatePagination.ContainsOnlyStandardSlideNumberPlaceholder(presentationAsTocItem.Pres)
-        DisplaySectionDividers = WithPropertyDisabling(New DisplaySectionDividers(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.DISPLAY_SECTION_DIVIDER), tocController, paginationVisible))
-        DisplaySlideTitlesInSectionDividers = WithPropertyDisabling(New DisplaySlideTitlesInSectionDividers(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.SET_SECTION_DIVIDER_SLIDE_TITLE_VISIBILITY), tocController))
-        DisplaySubSectionTitlesInSectionDividers = WithPropertyDisabling(New DisplaySubSectionTitlesInSectionDividers(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.SET_SECTION_DIVIDER_SUB_SECTION_VISIBILITY), tocController))
-        DisplaySubSectionDividers = WithPropertyDisabling(New DisplaySubSectionDividers(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.DISPLAY_SUB_SECTION_DIVIDER), tocController))
-        DisplaySlideTitlesInSubSectionDividers = WithPropertyDisabling(New DisplaySlideTitlesInSubSectionDividers(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.SET_SUB_SECTION_DIVIDER_SLIDE_VISIBILITY), tocController))
+        DisplaySectionDividers = WithPropertyDisabling(New DisplaySectionDividers(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.PPTHideSectionDividersSlide), tocController, paginationVisible))
+        DisplaySlideTitlesInSectionDividers = WithPropertyDisabling(New DisplaySlideTitlesInSectionDividers(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.PPTToggleDisplayTitlesSectionDivider), tocController))
+        DisplaySubSectionTitlesInSectionDividers = WithPropertyDisabling(New DisplaySubSectionTitlesInSectionDividers(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.PPTToggleDisplaySubsectionTitles), tocController))
+        DisplaySubSectionDividers = WithPropertyDisabling(New DisplaySubSectionDividers(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.PPTSubSectionsHaveDividerChange), tocController))
+        DisplaySlideTitlesInSubSectionDividers = WithPropertyDisabling(New DisplaySlideTitlesInSubSectionDividers(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.PPTToggleDisplayTitlesSubDivider), tocController))
 
-        DisplaySubSectionTitlesInAgendaSlide = WithPropertyDisabling(New DisplaySubSectionsInAgendaSlide(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.SET_AGENDA_SLIDE_SUB_SECTION_VISIBILITY), tocController))
-        DisplaySlideTitlesInAgendaSlide = WithPropertyDisabling(New DisplaySlideTitlesInAgendaSlide(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.SET_SLIDE_TITLE_VISIBILITY_AGENDA_SLIDE), tocController))
+        DisplaySubSectionTitlesInAgendaSlide = WithPropertyDisabling(New DisplaySubSectionsInAgendaSlide(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.PPTTOCHasSubSectionTitlesChange), tocController))
+        DisplaySlideTitlesInAgendaSlide = WithPropertyDisabling(New DisplaySlideTitlesInAgendaSlide(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.PPTTOCHasSlideTitlesChange), tocController))
 
-        DoNotCountHiddenSlidesInPagination = WithPropertyDisabling(New DoNotCountHiddenSlidesInPagination(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.DO_NOES_NOT_COUNT_HIDDEN_SLIDES_IN_PAGINATION), tocController, paginationVisible))
+        DoNotCountHiddenSlidesInPagination = WithPropertyDisabling(New DoNotCountHiddenSlidesInPagination(CreateValueUpdateCommand(presentationAsTocItem, LorviLinActions.PPTToggleDoNotCountHiddenSlidesInPagination), tocController, paginationVisible))
     End Sub
 
     ''' <summary>

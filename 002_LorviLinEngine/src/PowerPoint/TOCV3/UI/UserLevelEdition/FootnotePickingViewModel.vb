@@ -60,7 +60,7 @@ Namespace PowerPoint.TOCV3.UI.UserLevelEdition
                 Dim footnotesOptions = FootnoteOptions.GetFootnoteOptions(activePresentation)
                 FootnoteModule.SetFootnotesShape(activePresentation, shape)
                 FootnoteOptions.EnableFootnotes(activePresentation)
-                StatsTracker.TrackSingleAction(LorviLinActions.FootnotePicking, New KeyValueMetadata(("Footnote picking", If(footnotesOptions.Multiline, "multiline", "singleline"))))
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTFootnoteSelectNewShape, New KeyValueMetadata(("Footnote picking", If(footnotesOptions.Multiline, "multiline", "singleline"))))
             Finally
                 System.Windows.Input.Mouse.OverrideCursor = Nothing
             End Try

@@ -42,13 +42,13 @@ Namespace PowerPoint.TemplateWizard.PresentationGeneration.SlideEdition
             ' parts with 3 and 2 clones send 5 with two metadata entries.
             If (_slideClonesTotalNumber > 0) Then
                 Dim templateWizardMetadata = New TemplateWizardMetadata(_insertedSlideClones)
-                StatsTracker.TrackRepeatedActions(LorviLinActions.InsertedSlidesClones, _slideClonesTotalNumber,
+                StatsTracker.TrackRepeatedActions(LorviLinActions.PPTTemplateWizardSlideClones, _slideClonesTotalNumber,
                                                   templateWizardMetadata)
             End If
 
             If _insertedSlidesFromLibrary.Any Then
                 Dim templateWizardMetadata = New TemplateWizardMetadata(_insertedSlidesFromLibrary)
-                StatsTracker.TrackRepeatedActions(LorviLinActions.InsertedSlidesFromLibrary,
+                StatsTracker.TrackRepeatedActions(LorviLinActions.PPTTemplateWizardSlidesFromLibrary,
                                                   _insertedSlidesFromLibrary.Count,
                                                   templateWizardMetadata)
             End If

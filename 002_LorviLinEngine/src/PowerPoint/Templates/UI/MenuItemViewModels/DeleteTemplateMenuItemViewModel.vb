@@ -41,7 +41,7 @@ Public Class DeleteTemplateMenuItemViewModel
                                          DeleteTemplate()
                                          ' Tracking runs after DeleteTemplate returns, so it is
                                          ' recorded even when the user cancels the confirmation.
-                                         StatsTracker.TrackSingleAction(LorviLinActions.TemplateManagerDelete)
+                                         StatsTracker.TrackSingleAction(LorviLinActions.PPTDeleteTemplate)
                                      End Sub, True, "Template Manager delete template")
         _Label = Messages.Instance.Common.Delete
         _Tooltip = Messages.PowerPoint.TemplateManager.DeleteTooltip

@@ -37,7 +37,7 @@ Public Class EditConfigurationJsonTemplateMenuItemViewModel
     Private Sub EditConfigurationFile()
         ' Tracking happens before the edit starts, so it is recorded even if resolving the folder
         ' or the editor throws.
-        StatsTracker.TrackSingleAction(LorviLinActions.TemplateManagerEditConfiguration)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTEditJSONDynTemplate)
         ' The folder is resolved from the template ID alone, while the editor is chosen from the
         ' whole template.
         Dim templateFolder = DynamicTemplateEditionHelper.GetTemplateFolder(_template.ID)

@@ -45,7 +45,7 @@ Namespace PowerPoint.Templates.UI.MenuItemViewModels
         ''' Both therefore happen even when no template matches and nothing opens.
         ''' </summary>
         Private Sub EditDynamicTemplate()
-            StatsTracker.TrackSingleAction(LorviLinActions.EDIT_DYNTMPL)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTClickEditPOTXDynamicTemplate)
             _closeWindowAction.Invoke()
             OpenDynamicTemplateForEdition()
         End Sub

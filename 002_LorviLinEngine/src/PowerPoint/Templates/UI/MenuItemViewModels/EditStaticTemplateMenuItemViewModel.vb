@@ -44,7 +44,7 @@ Namespace PowerPoint.Templates.UI.MenuItemViewModels
         Private Sub EditTemplate()
             _closeWindowAction.Invoke()
             OpenStaticTemplateForEdition()
-            StatsTracker.TrackSingleAction(LorviLinActions.EDIT_STATICTMPL)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTClickEditStaticTemplate)
 
             RaiseEvent CommandProcessed()
         End Sub

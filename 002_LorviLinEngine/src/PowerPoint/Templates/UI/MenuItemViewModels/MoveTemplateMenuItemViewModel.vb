@@ -55,7 +55,7 @@ Namespace PowerPoint.Templates.UI.MenuItemViewModels
                 Return
             End If
 
-            StatsTracker.TrackSingleAction(LorviLinActions.MOVE_TO_OTHER_LOCATION)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTMoveTemplate)
             RaiseEvent CommandProcessed()
         End Sub
     End Class

@@ -61,7 +61,7 @@ Namespace PowerPoint.Templates.UI.MenuItemViewModels
                 Return
             End If
             _templateRepository.Rename(_template.ID, newShortName, newDetails)
-            StatsTracker.TrackSingleAction(LorviLinActions.RENAME_TEMPLATE)
+            StatsTracker.TrackSingleAction(LorviLinActions.PPTTemplateRenamed)
             RaiseEvent CommandProcessed()
         End Sub
     End Class

@@ -32,7 +32,7 @@ Public Class RestoreTemplateMenuItemViewModel
     ''' </summary>
     Private Sub RestoreTemplate()
         _templateRepository.RestoreTemplate(_template.ID)
-        StatsTracker.TrackSingleAction(LorviLinActions.Templates_Restore)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTSingleTemplateRestored)
         RaiseEvent CommandProcessed()
     End Sub
 

@@ -28,7 +28,7 @@ Public Class SetTemplateAsDefaultMenuItemViewModel
     Private Sub SetTemplateAsDefault()
         ' Tracking runs before the repository call, so the action is recorded even if SetAsDefault
         ' throws. CommandProcessed is raised only after it succeeds.
-        StatsTracker.TrackSingleAction(LorviLinActions.Templates_SetAsFavorite)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTSetDefaultTemplate)
         _templateRepository.SetAsDefault(_template.ID)
         RaiseEvent CommandProcessed()
     End Sub

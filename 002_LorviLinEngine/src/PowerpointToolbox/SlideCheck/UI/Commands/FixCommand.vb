@@ -32,7 +32,7 @@ Namespace PowerpointToolbox.SlideCheck.UI.Commands
         Public Sub [Fix](ByVal userClickedOnSingleFix As Boolean)
             Try
                 _fixer.Fix()
-                StatsTracker.TrackSingleAction(LorviLinActions.FixApplied)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTFixWarning)
                 ' Set only when the fixer returned normally. It stays False after an invalid COM
                 ' object.
                 HasBeenApplied = True

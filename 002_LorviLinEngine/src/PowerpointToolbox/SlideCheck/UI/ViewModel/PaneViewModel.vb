@@ -121,8 +121,8 @@ Namespace PowerpointToolbox.SlideCheck.UI.ViewModel
 
             ' Only non-zero counts are tracked; a check with no outdated library items records
             ' nothing.
-            If countLibrarySlideV2OutdatedWarnings > 0 Then StatsTracker.TrackRepeatedActions(LorviLinActions.SlideCheck_LibrarySlideOutdated_OnSlideCheck, countLibrarySlideV2OutdatedWarnings, Nothing)
-            If countLibraryShapeOutdatedWarnings > 0 Then StatsTracker.TrackRepeatedActions(LorviLinActions.SlideCheck_LibraryShapeOutdated_OnSlideCheck, countLibraryShapeOutdatedWarnings, Nothing)
+            If countLibrarySlideV2OutdatedWarnings > 0 Then StatsTracker.TrackRepeatedActions(LorviLinActions.PPTDisplayOutdatedSlideWarning, countLibrarySlideV2OutdatedWarnings, Nothing)
+            If countLibraryShapeOutdatedWarnings > 0 Then StatsTracker.TrackRepeatedActions(LorviLinActions.PPTDisplayOutdatedShapeWarning, countLibraryShapeOutdatedWarnings, Nothing)
         End Sub
 
         Private Sub RefreshWarnings(warnings As List(Of IWarning(Of Locations.ILocation)), cancellationToken As CancellationToken)

@@ -100,16 +100,16 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck.ViewModels
         Private Function GetCorrespondingStat() As LorviLinActions
             ' A locked publish is recorded as AsLocked even if linking or deck is also set.
             If LockSlidesPushUpdates Then
-                Return LorviLinActions.Library_StoreSlide_AsLocked
+                Return LorviLinActions.PPT_PublishLockSlide
             ElseIf LinkDeckToSources Then
-                Return LorviLinActions.Library_StoreDeck_AsLinked
+                Return LorviLinActions.LibPublishSelectedSlidesAsLinkedDeck
             ElseIf Not PublishAsDeck AndAlso Not LinkDeckToSources AndAlso LockSlidesPushUpdates = False Then
-                Return LorviLinActions.Library_StoreSlide_AsSlides_NotLocked
+                Return LorviLinActions.PPT_PublishAdvancedSlideInd
             ElseIf PublishAsDeck AndAlso Not LinkDeckToSources AndAlso LockSlidesPushUpdates = False Then
-                Return LorviLinActions.Library_StoreSlide_AsDeck_NotLocked
+                Return LorviLinActions.PPT_PublishAdvancedDeck
             Else
                 LorviLin.Common.Logging.Log.Error("No corresponding stat found. Back to normal publish stats.")
-                Return If(PublishAsDeck, LorviLinActions.Library_StoreDeck_AsLinked, LorviLinActions.Library_StoreSlide_AsSlides)
+                Return If(PublishAsDeck, LorviLinActions.LibPublishSelectedSlidesAsLinkedDeck, LorviLinActions.LibPublishSelectedSlides)
             End If
         End Function
 

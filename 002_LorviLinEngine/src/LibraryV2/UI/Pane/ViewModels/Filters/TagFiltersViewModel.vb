@@ -132,7 +132,7 @@ Namespace LibraryV2.UI.Pane.ViewModels.Filters
                 RaiseEvent CheckedChanged()
                 ' Only checking a tag is tracked, not unchecking it.
                 If _isChecked Then
-                    StatsTracker.TrackSingleAction(LorviLinActions.NewLibFilterTagUsed)
+                    StatsTracker.TrackSingleAction(LorviLinActions.LibFilterUsingTags)
                 End If
             End Set
         End Property

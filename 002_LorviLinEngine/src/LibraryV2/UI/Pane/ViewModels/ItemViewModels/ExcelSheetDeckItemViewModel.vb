@@ -20,9 +20,9 @@ Friend Class ExcelSheetDeckItemViewModel
     Inherits DeckItemViewModel
 
     Protected Overrides ReadOnly Property TypeName As String = "sheet deck"
-    Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.ExcelSheetDeckRename
-    Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.ExcelSheetDeckDeleteFromLibrary
-    Protected Overrides ReadOnly Property EditActionType As LorviLinActions = LorviLinActions.ExcelSheetDeckEdit
+    Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.LibRenameSheetDeck
+    Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.LibDeleteSheetDeck
+    Protected Overrides ReadOnly Property EditActionType As LorviLinActions = LorviLinActions.LibEditSheetDeck
     ''' <summary>
     ''' Editing only requires an active workbook. The group and protected-sheet checks are turned
     ''' off explicitly.

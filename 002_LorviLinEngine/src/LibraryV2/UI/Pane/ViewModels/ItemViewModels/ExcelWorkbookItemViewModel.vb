@@ -22,11 +22,11 @@ Namespace LibraryV2.UI.Pane.ViewModels.ItemViewModels
 
 		Protected Overrides ReadOnly Property TypeName As String = "workbook"
 
-		Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.RenameCachedWorkbookTrigger
+		Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.LibRenameWorkbook
 
-		Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.DeleteCachedWorkbookTrigger
+		Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.LibDeleteWorkbook
 
-		Protected Overrides ReadOnly Property EditActionType As LorviLinActions = LorviLinActions.EditCachedWorkbook
+		Protected Overrides ReadOnly Property EditActionType As LorviLinActions = LorviLinActions.LibEditWorkbook
 
 		''' <summary>
 		''' Editing requires the active-workbook check but skips the worksheet group and protected

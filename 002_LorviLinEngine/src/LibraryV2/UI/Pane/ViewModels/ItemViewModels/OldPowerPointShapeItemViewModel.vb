@@ -22,8 +22,8 @@ Friend Class OldPowerPointShapeItemViewModel
     Inherits ItemViewModel
 
     Protected Overrides ReadOnly Property TypeName As String = "shape"
-    Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.ShapeDeleteFromLibrary
-    Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.ShapeRename
+    Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.LibDeleteShape
+    Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.LibRenameShape
     Protected Overrides ReadOnly Property EditActionType As LorviLinActions = LorviLinActions.ShapeEdit
     ''' <summary>
     ''' Editing adds a shape-or-text selection check to the PowerPoint check list.

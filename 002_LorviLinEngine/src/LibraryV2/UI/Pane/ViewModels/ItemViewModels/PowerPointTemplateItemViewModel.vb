@@ -21,8 +21,8 @@ Friend Class PowerPointTemplateItemViewModel
 
     Private ReadOnly _cachedItem As ICache(Of IStoredDynamicTemplate)
     Protected Overrides ReadOnly Property TypeName As String = "dynamic template deck"
-    Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.PpDynamicTemplateRename
-    Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.PpDynamicTemplateDeleteFromLibrary
+    Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.LibRenameDynamicTemplate
+    Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.LibDeleteDynamicTemplate
     Protected Overrides ReadOnly Property EditActionType As LorviLinActions = 0
     Protected Overrides ReadOnly Property EditChecks As IEngineCheckList = New PowerpointEngineCheckList(False, False)
 

@@ -52,8 +52,8 @@ Public Class PowerpointSlideDeckItemViewModel
     Private ReadOnly _suggestionsCacheHelper As New Lazy(Of SuggestionsCacheHelper)(AddressOf SuggestionsCacheHelper.Build)
 
     Protected Overrides ReadOnly Property TypeName As String = "slide deck"
-    Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.RenameSlideDeck
-    Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.DeleteSlideDeck
+    Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.LibRenameSlideDeck
+    Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.LibDeleteSlideDeck
     Protected Overrides ReadOnly Property EditActionType As LorviLinActions = LorviLinActions.EditSlideDeck
 
     Private ReadOnly Property LinkedSlidesCacheHelper As LinkedSlidesCacheHelper
@@ -100,7 +100,7 @@ Public Class PowerpointSlideDeckItemViewModel
                     Dim sourcePresentation = _cachedItem.SelectSlidesAsNewCachedSlideDeck(SelectedSubItemIndexes.ToArray)
                     Dim inserter = New SlidesInserter(sourcePresentation, _userInsertItemExtraStat)
                     inserter.Insert()
-                    StatsTracker.TrackSingleAction(LorviLinActions.InsertSlidesFromLibrary)
+                    StatsTracker.TrackSingleAction(LorviLinActions.PPT_LibInsertSlideFromDeck)
                 End Sub,
                 $"Partially insert {GetStoredItemFullNameAndId()}", Nothing).PrecededBy(AddressOf CloseContextMenu)
         End Get
@@ -158,7 +158,7 @@ Public Class PowerpointSlideDeckItemViewModel
         ' The suggestion is published even with an empty message, but the stat is counted only
         ' when a message was written.
         If Not String.IsNullOrEmpty(message) Then
-            StatsTracker.TrackSingleAction(LorviLinActions.PublishSuggestion)
+            StatsTracker.TrackSingleAction(LorviLinActions.LibNonEmptyMessageSuggestion)
         End If
     End Function
 
@@ -427,7 +427,7 @@ Public Class PowerpointSlideDeckItemViewModel
         Await InsertSlidesIntoNewPresentationAsync(True)
         Dim inserter = New CachedItemMetadata(_cachedItem)
         ' The stat is tracked only after insertion completes. An exception skips it.
-        StatsTracker.TrackSingleAction(LorviLinActions.InsertSlidesInNewPresFromLibrary, inserter)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTInsertInNewPresentation, inserter)
     End Function
 
     Public Async Function InsertSlidesIntoNewPresentationAsync(withWindow As Boolean) As Task(Of Presentation)
@@ -439,7 +439,7 @@ Public Class PowerpointSlideDeckItemViewModel
     End Function
 
     Private Async Function InsertAndFitAsync() As Task
-        StatsTracker.TrackSingleAction(LorviLinActions.InsertResizeSlidesFromLibrary)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPTLibInsertAndResizeSlideDeck)
         Dim app = Engine.PowerPoint.Application
         ' The destination is captured before the source is opened, because opening the source in a
         ' window can make it the active presentation.

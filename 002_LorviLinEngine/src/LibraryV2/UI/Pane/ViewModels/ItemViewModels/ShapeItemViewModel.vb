@@ -27,8 +27,8 @@ Friend Class ShapeItemViewModel
     ''' </summary>
     Private ReadOnly _userInsertItemExtraStat As LorviLinActions
     Protected Overrides ReadOnly Property TypeName As String = "shape"
-    Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.ShapeDeleteFromLibrary
-    Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.ShapeRename
+    Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.LibDeleteShape
+    Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.LibRenameShape
     Protected Overrides ReadOnly Property EditActionType As LorviLinActions = LorviLinActions.ShapeEdit
     Protected Overrides ReadOnly Property EditChecks As IEngineCheckList
         Get
@@ -52,7 +52,7 @@ Friend Class ShapeItemViewModel
                     inserter.Insert()
                     ' The insert is tracked only after Insert returns, so an insert that throws is
                     ' not counted.
-                    StatsTracker.TrackSingleAction(LorviLinActions.ShapeInsertToDocument, New CachedItemMetadata(CachedItem))
+                    StatsTracker.TrackSingleAction(LorviLinActions.LibInsertShape, New CachedItemMetadata(CachedItem))
                 End Sub,
                 $"Insert {TypeName}",
                 Nothing,

@@ -27,11 +27,11 @@ Namespace LibraryV2.UI.Pane.ViewModels.ItemViewModels
 
 		Protected Overrides ReadOnly Property TypeName As String = "document"
 
-		Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.RenameCachedDocumentTrigger
+		Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.LibRenameDocument
 
-		Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.DeleteCachedStorageUnitTrigger
+		Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.LibDeleteDocument
 
-		Protected Overrides ReadOnly Property EditActionType As LorviLinActions = LorviLinActions.EditCachedDocument
+		Protected Overrides ReadOnly Property EditActionType As LorviLinActions = LorviLinActions.LibEditDocument
 
 		''' <summary>
 		''' Edit and delete run with alerts turned off. No EditChecks override here, so the base

@@ -21,11 +21,11 @@ Namespace LibraryV2.UI.Pane.ViewModels.ItemViewModels
 
 		Protected Overrides ReadOnly Property TypeName As String = "text"
 
-		Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.RenameCachedDocumentTextTrigger
+		Protected Overrides ReadOnly Property RenameActionType As LorviLinActions = LorviLinActions.LibRenameRange
 
-		Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.DeleteCachedDocumentTextTrigger
+		Protected Overrides ReadOnly Property DeleteActionType As LorviLinActions = LorviLinActions.LibDeleteRange
 
-		Protected Overrides ReadOnly Property EditActionType As LorviLinActions = LorviLinActions.EditCachedDocumentText
+		Protected Overrides ReadOnly Property EditActionType As LorviLinActions = LorviLinActions.LibEditRange
 
 		''' <summary>
 		''' Editing is only allowed when the current selection is a non-empty range. No options

@@ -17,7 +17,7 @@ Public Class ExplorerCommandFactory
     End Function
 
     Private Shared Function CreateShowInExplorerCommand(path As StructuredPath, isFolder As Boolean) As ICommand
-        Dim action As LorviLinActions = If(isFolder, LorviLinActions.ShowFolderInExplorer, LorviLinActions.ShowFileInExplorer)
+        Dim action As LorviLinActions = If(isFolder, LorviLinActions.LibShowFolderInExplorer, LorviLinActions.LibShowFileInExplorer)
 
         ' The label is fixed when the command is built, from the path's string form at that
         ' moment.

@@ -76,7 +76,7 @@ Namespace LibraryV2.UI.Tree.ViewModel.PathEditing
                 Dim isFile = TypeOf _fileOrFolder Is IFile
                 ' Only reached after a successful move. Renames are not tracked here.
                 StatsTracker.TrackSingleAction(
-                    LorviLinActions.Library_MoveItem, New MoveMetadata(isFile))
+                    LorviLinActions.LibItemMoved, New MoveMetadata(isFile))
                 LastPublishAction.RecordNodeToBeSelectedAfterAction(newPath, _isNodeExpanded)
             Catch ex As ErrorMessageException
                 Throw

@@ -38,7 +38,7 @@ Namespace LibraryV2.UI.Tree.ViewModel.StorageUnit
         Public Async Function DoAddShapesAsync() As Task
             ' This is tracked before the editor runs, so an add that ends with no item still
             ' counts.
-            StatsTracker.TrackSingleAction(LorviLinActions.Library_PowerPointAddShape)
+            StatsTracker.TrackSingleAction(LorviLinActions.LibAddShape)
             Dim shapeEditor = New ShapePresentationEditor(CachedStorageUnit.Name, CachedStorageUnit.ParentFolderPath)
             Dim addedItem As IStoredItem = Await shapeEditor.AddAsync(CachedStorageUnit)
             ' AddAsync may return Nothing. In that case no item is recorded for selection.

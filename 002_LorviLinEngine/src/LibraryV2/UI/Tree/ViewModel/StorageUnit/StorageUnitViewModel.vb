@@ -92,7 +92,7 @@ Namespace LibraryV2.UI.Tree.ViewModel.StorageUnit
             Dim cachedItem = cachedItems.Single
             Dim inserter As New ItemsInserter(
                 New List(Of ICache(Of IStoredItem)) From {cachedItem},
-                LorviLinActions.None)
+                LorviLinActions.NoTrack)
             inserter.Insert()
         End Sub
 
@@ -174,11 +174,11 @@ Namespace LibraryV2.UI.Tree.ViewModel.StorageUnit
         End Sub
 
         Protected Overrides Function GetRenameLorviLinAction() As LorviLinActions
-            Return LorviLinActions.Library_RenameStorageUnit
+            Return LorviLinActions.LibRenameFile
         End Function
 
         Protected Overrides Function GetDeleteLorviLinAction() As LorviLinActions
-            Return LorviLinActions.Library_DeleteStorageUnit
+            Return LorviLinActions.LibDeleteFile
         End Function
 
         Protected Overrides Function CreateFileOrFolderEditing() As FileOrFolderPathEditing

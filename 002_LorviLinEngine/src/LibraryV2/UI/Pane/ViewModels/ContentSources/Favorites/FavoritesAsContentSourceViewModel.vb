@@ -30,7 +30,7 @@ Partial Public Class FavoritesAsContentSourceViewModel
     Protected Overrides Sub OnEnteringTab()
         ' Not awaited, so the statistic is recorded without waiting for the list to update.
         UpdatePaneBottomContentAsync().FireAndForget(Nothing)
-        StatsTracker.TrackSingleAction(LorviLinActions.PaneOpenFavorites)
+        StatsTracker.TrackSingleAction(LorviLinActions.PPT_LibClickonFavPane)
     End Sub
 
     Public ReadOnly Property RepositoryHasFavorites As Boolean

@@ -42,12 +42,12 @@ Namespace PowerPoint.TOCV3.UI.Options.ViewModels.UserLevel
                 ' as Breadcrumb. Disabling below does the reverse.
                 Dim breadcrumbLayout As Global.Microsoft.Office.Interop.PowerPoint.CustomLayout = agendaLayoutHelper.GetStorageLayout(PowerpointToolbox.TOCV3.TocTemplateShape.TemplateUseType.DisabledBreadcrumb, True)
                 PowerpointToolbox.TOCV3.TocLayoutHelper.ChangeType(breadcrumbLayout, PowerpointToolbox.TOCV3.TocTemplateShape.TemplateUseType.Breadcrumb)
-                LorviLin.Stats.Tracking.StatsTracker.TrackSingleAction(LorviLin.Stats.Tracking.LorviLinActions.Breadcrumb_Display)
+                LorviLin.Stats.Tracking.StatsTracker.TrackSingleAction(LorviLin.Stats.Tracking.LorviLinActions.PPTTOCEnableBreadcrumbs)
 
             Else
                 Dim breadcrumbLayout As Global.Microsoft.Office.Interop.PowerPoint.CustomLayout = agendaLayoutHelper.GetStorageLayout(PowerpointToolbox.TOCV3.TocTemplateShape.TemplateUseType.Breadcrumb, True)
                 PowerpointToolbox.TOCV3.TocLayoutHelper.ChangeType(breadcrumbLayout, PowerpointToolbox.TOCV3.TocTemplateShape.TemplateUseType.DisabledBreadcrumb)
-                LorviLin.Stats.Tracking.StatsTracker.TrackSingleAction(LorviLin.Stats.Tracking.LorviLinActions.Breadcrumb_NoDisplay)
+                LorviLin.Stats.Tracking.StatsTracker.TrackSingleAction(LorviLin.Stats.Tracking.LorviLinActions.PPTTOCHideBreadcrumbs)
             End If
 
             ' Breadcrumbs get their own update here instead of the full RefreshToc call the other
