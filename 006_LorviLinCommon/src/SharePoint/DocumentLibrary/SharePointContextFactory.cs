@@ -151,13 +151,13 @@ namespace LorviLin.Common.SharePoint.DocumentLibrary
                 return new SharePointContextWrapper(
                     createField: createField, 
                     createList: createList,
-                    customListName: "lorvilin", 
-                    authenticationProvider: new SharePointAuthenticationProvider(
+                    libraryFieldName: "lorvilin", 
+                    accessAuthenticationProvider: new SharePointAuthenticationProvider(
                         appConfig: _appConfig,
                         delayUserInteractionAuth: false),
-                    siteUrl: siteUrl,
-                    libraryName: libraryName,
-                    isOnPremises: pathType == PathType.SharePointOnPremises || pathType==PathType.AzureBlob);
+                    siteCollection: siteUrl,
+                    listTitle: libraryName,
+                    shouldUseDefaultNetworkCredentialsForAuthentication: pathType == PathType.SharePointOnPremises || pathType==PathType.AzureBlob);
             }
             catch (System.Exception ex)
             {

@@ -188,7 +188,7 @@ namespace LorviLin.Common.SharePoint.DocumentLibrary
         {
             // The folder must be a SharePointFolderWrapper; any other implementation throws
             // InvalidCastException.
-            return FileRef.RelativePathFrom(((SharePointFolderWrapper)folder).FolderRef);
+            return (UrlLikePath)FileRef.RelativePathFrom(((SharePointFolderWrapper)folder).FolderRef);
         }
     }
 }

@@ -1,0 +1,7 @@
+namespace LorviLin.Common.SharePoint.DocumentLibrary
+{
+    public interface ISharePointService
+    {
+        SharePointContextFactory SharePointContextFactory { get; }
+    }
+}
