@@ -21,7 +21,12 @@ namespace Microsoft.SharePoint.Client
         public bool Exists => System.IO.File.Exists(LocalPath);
         public DateTime TimeCreated => System.IO.File.GetCreationTimeUtc(LocalPath);
         public DateTime TimeLastModified => System.IO.File.GetLastWriteTimeUtc(LocalPath);
-        public ListItem ListItemAllFields => new ListItem(Context, ServerRelativeUrl, FileSystemObjectType.File);
+        private ListItem _listItem;
+
+        /// <summary>
+        /// The same item at each access, as the server object is, until the file moves.
+        /// </summary>
+        public ListItem ListItemAllFields => _listItem ?? (_listItem = new ListItem(Context, ServerRelativeUrl, FileSystemObjectType.File));
 
         internal override void CheckExists()
         {
@@ -54,6 +59,7 @@ namespace Microsoft.SharePoint.Client
             System.IO.File.Move(LocalPath, targetPath);
             LocalStore.MoveFields(Context.Host, ServerRelativeUrl, target);
             ServerRelativeUrl = target;
+            _listItem = null;
         }
 
         public void DeleteObject()

@@ -1,4 +1,5 @@
-// Stand-in for SharpBits.Base (not served): a download job. Resume downloads each file over HTTP into a
+// Stand-in for SharpBits.Base (not served): a download job. Resume downloads each file over HTTP (or copies
+// it from a file share) into a
 // temporary file beside its local name; Complete moves it there, Cancel deletes it.
 using System;
 using System.Collections.Generic;
@@ -99,6 +100,13 @@ namespace SharpBits.Base
                 {
                     foreach (var file in _files)
                     {
+                        if (!Uri.TryCreate(file.RemoteName, UriKind.Absolute, out var remote) || remote.IsFile || remote.IsUnc)
+                        {
+                            File.Copy(file.RemoteName, file.TemporaryName, true);
+                            Progress.BytesTotal += (ulong)new FileInfo(file.RemoteName).Length;
+                            Progress.BytesTransferred = Progress.BytesTotal;
+                            continue;
+                        }
                         using (var response = await client.GetAsync(file.RemoteName, HttpCompletionOption.ResponseHeadersRead))
                         {
                             response.EnsureSuccessStatusCode();
@@ -131,7 +139,7 @@ namespace SharpBits.Base
             {
                 ErrorCount++;
                 Error = new BitsError(e.Message, _files.FirstOrDefault());
-                State = e is HttpRequestException ? JobState.Error : JobState.TransientError;
+                State = e is HttpRequestException || e is FileNotFoundException ? JobState.Error : JobState.TransientError;
                 Touch();
             }
         }

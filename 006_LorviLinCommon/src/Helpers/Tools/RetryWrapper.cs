@@ -4,6 +4,7 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
 using System.Threading;
+using LorviLin.Common.Extensions;
 using LorviLin.Common.Logging;
 
 namespace LorviLin.Common.Helpers.Tools
@@ -188,6 +189,10 @@ namespace LorviLin.Common.Helpers.Tools
         /// <param name="exception">the exception</param>
         protected virtual void RethrowWithSpecificException(Exception exception)
         {
+            if (!(exception is TEx) || (_hresult.HasValue && exception.HResult != _hresult.Value))
+            {
+                throw exception.Capture();
+            }
             LogAttempt(MaxNumberOfTries);
         }
 

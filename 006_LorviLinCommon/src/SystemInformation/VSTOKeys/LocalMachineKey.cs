@@ -8,9 +8,8 @@ public class LocalMachineKey : RegistryKey
     public LocalMachineKey(RegistryView view, string subPath, bool is64BitOperatingSystem)
         : base(Registry.LocalMachine, subPath)
     {
-        using Microsoft.Win32.RegistryKey temporaryBaseKey =
-            Microsoft.Win32.RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, view);
-        BaseKey = temporaryBaseKey;
+        // Kept open: SetLoadBehavior opens the subkey from it later.
+        BaseKey = Microsoft.Win32.RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, view);
         FullPath = GetFullPathForMachineKey(view, SubPath, is64BitOperatingSystem);
     }
 
