@@ -14,7 +14,7 @@ Public Class LinkCleaner
             link.DestroyLink()
         Next
 
-        StatsTracker.TrackSingleAction(LorviLinActions.PPTBreakXLLinks, New PPTBreakXLLinksMetadata(importList.Count))
+        StatsTracker.TrackSingleAction(LorviLinActions.PptBreakXLLinks, New PPTBreakXLLinksMetadata(importList.Count))
     End Sub
 End Class
 End Namespace

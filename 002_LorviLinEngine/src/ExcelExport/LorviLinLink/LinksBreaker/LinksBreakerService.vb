@@ -32,7 +32,7 @@ Namespace ExcelExport.LorviLinLink.LinksBreaker
         ''' </summary>
         Public Sub BreakLinks(links As List(Of LorviLinLinkBase)) Implements ILinksBreakerService.BreakLinks
             links.ForEach(Sub(link) link.DestroyLink())
-            StatsTracker.TrackSingleAction(LorviLinActions.PPTBreakXLLinks, New PPTBreakXLLinksMetadata(links.Count))
+            StatsTracker.TrackSingleAction(LorviLinActions.PptBreakXlLinks, New PPTBreakXLLinksMetadata(links.Count))
             ShowConfirmationToaster(links.Count)
             RaiseEvent LinksBroken(links)
         End Sub
