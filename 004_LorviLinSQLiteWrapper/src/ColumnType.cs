@@ -19,8 +19,6 @@ namespace LorviLin.SQLiteWrapper
         MultiValuesText,
         DateTime,
         IntegerOrText,
-        IntegerOrInfinity,
-        // The same type under the lower-case name some callers use.
-        text = Text
+        IntegerOrInfinity
     }
 }
