@@ -774,7 +774,7 @@ Public Class PowerpointEngine
 
             ' The action recorded when the pane loads depends on
             ' SharedResourceDictionary.WpfTaxWasPaid at the time of the call.
-            Dim loadAction As LorviLinActions = If(SharedResourceDictionary.WpfTaxWasPaid, LorviLinActions.ShapeLibraryLoadSuccess, LorviLinActions.ShapeLibraryContinueWithoutImportTax)
+            Dim loadAction As LorviLinActions = If(SharedResourceDictionary.WpfTaxWasPaid, LorviLinActions.PPTLibLoadTime, LorviLinActions.PPTLibLoadTimeIncludingWPF)
             Return LibraryV2PaneHostForm.ShowPane(New PptApplication(Application), TaskPanes, settingsViewModelFactory, loadAction)
         Catch ex As Exception
             HandleException(ex, "Shape Library")

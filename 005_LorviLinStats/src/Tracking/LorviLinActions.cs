@@ -245,11 +245,7 @@ namespace LorviLin.Stats.Tracking
         [NonUsage]
         PPTLibLoadTime = 416,
         [NonUsage]
-        ShapeLibraryLoadSuccess = 478,
-        [NonUsage]
         PPTLibLoadTimeIncludingWPF = 419,
-        [NonUsage]
-        ShapeLibraryContinueWithoutImportTax = 479,
         [NonUsage]
         SearchBarInternalPOC = 437,
         [ActiveUsage]
@@ -273,8 +269,6 @@ namespace LorviLin.Stats.Tracking
         /// </summary>
         [NonUsage]
         PPTDeleteShapeStyleWindow = 112,
-        [NonUsage]
-        OpenFormatManagement = 463,
         [NonUsage]
         PPTOpenTableStylesManager = 307,
         [NonUsage]

@@ -34,7 +34,7 @@ Namespace PowerPoint.ShapeManipulation.ShapeStyles
             If OptionSystem.IsAdminOrIntegrator Then
                 StatsTracker.TrackSingleAction(LorviLinActions.PPTAddShapeStyleAdmin)
             Else
-                StatsTracker.TrackSingleAction(LorviLinActions.OpenFormatManagement)
+                StatsTracker.TrackSingleAction(LorviLinActions.PPTAddShapeStyleUser)
             End If
         End Sub
     End Class
