@@ -36,6 +36,9 @@ namespace LorviLin.Common.Attributes
         public SerializedInAttribute(Method method)
         {
         }
+        public SerializedInAttribute(string location)
+        {
+        }
     }
 
     /// <summary>

@@ -11,5 +11,10 @@ namespace LorviLin.Common.Attributes
         AdHoc = 3,
         Csv = 4,
         UI = 5,
+        Get = 6,
+        SQLite = 7,
+        ExcelAddin = 8,
+        Write = 9,
+        Serialize = 10,
     }
 }
