@@ -11,12 +11,12 @@ namespace LorviLin.Common
     {
         public static Icon GetLorviLinOfficeIcon()
         {
-            return Resources.LorviLinOfficeIcon;
+            return Properties.Resources.LorviLinOfficeIcon;
         }
 
         public static Icon GetIconIfExistsOrNothing(string name)
         {
-            return (Icon) Resources.ResourceManager.GetObject(name);
+            return (Icon) Properties.Resources.ResourceManager.GetObject(name);
         }
 
         public static IEnumerable<T> GetFieldsOfTypeRecursively<T>(object obj) where T : class
