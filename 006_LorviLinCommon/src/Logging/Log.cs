@@ -41,6 +41,37 @@ namespace LorviLin.Common.Logging
         }
 
         /// <summary>
+        /// Logging starts at the first use: a daily rolling file at ApplicationConfig.LogFile, and the
+        /// in-memory appender the debug pane reads. Old files are pruned then. If the log folder cannot be
+        /// used, nothing is logged.
+        /// </summary>
+        static Log()
+        {
+            try
+            {
+                var layout = new log4net.Layout.PatternLayout(Pattern);
+                layout.ActivateOptions();
+                var fileAppender = new RollingFileAppender
+                {
+                    File = ApplicationConfig.LogFile,
+                    AppendToFile = true,
+                    RollingStyle = RollingFileAppender.RollingMode.Date,
+                    Layout = layout
+                };
+                fileAppender.ActivateOptions();
+                var memoryAppender = new MemoryAppender { Name = "MemoryAppender", Layout = layout };
+                memoryAppender.ActivateOptions();
+                log4net.Config.BasicConfigurator.Configure(LogManager.GetRepository(typeof(Log).Assembly), fileAppender, memoryAppender);
+                _myLog = LogManager.GetLogger(typeof(Log).Assembly, "LorviLin");
+                TryToDeleteOldLogFiles();
+            }
+            catch (Exception)
+            {
+                _myLog = null;
+            }
+        }
+
+        /// <summary>
         /// This method attempts to delete all log files except the six most recent ones.
         /// </summary>
         private static void TryToDeleteOldLogFiles()
