@@ -20,16 +20,17 @@ namespace LorviLin.Tests.Stats
 {
     /// <summary>The statistics endpoint listens on the local address, which tests share one at a time.</summary>
     [Collection("Local endpoint")]
-    public class StatsTests
+    public class StatsTests : IDisposable
     {
         private readonly UserInfo _user = new UserInfo { OSUser = "stats" + Guid.NewGuid().ToString("N"), Mail = "user@example.org", CodeClient = "CLIENT" };
 
-        public StatsTests()
-        {
-            // The test plays PowerPoint's part: the session takes its application from the Office host.
-            typeof(OfficeAppTypeFinder).GetField("_appType", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static)
-                .SetValue(null, (OfficeAppType?)OfficeAppType.PowerPoint);
-        }
+        private static readonly System.Reflection.FieldInfo HostType =
+            typeof(OfficeAppTypeFinder).GetField("_appType", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static);
+
+        // The test plays PowerPoint's part: the session takes its application from the Office host.
+        public StatsTests() => HostType.SetValue(null, (OfficeAppType?)OfficeAppType.PowerPoint);
+
+        public void Dispose() => HostType.SetValue(null, null);
 
         private string[] SessionFiles() => Directory.GetFiles(FileSystem.Stats, $"PowerPoint_{_user.OSUser}_*.json");
 
