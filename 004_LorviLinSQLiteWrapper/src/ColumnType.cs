@@ -12,6 +12,13 @@ namespace LorviLin.SQLiteWrapper
         Blob,
         IntegerID,
         TextID,
-        Integer
+        Integer,
+        Real,
+        Guid,
+        Long,
+        MultiValuesText,
+        DateTime,
+        IntegerOrText,
+        IntegerOrInfinity
     }
 }
