@@ -16,12 +16,12 @@ Friend Class PowerpointStoredShape
     Public Sub New()
     End Sub
 
-    Public Sub New(shapeID As Integer, slideID As Integer, name As String, text As String, creator As String, lastModificationDate As Date, thumbnailFileNameWithoutExtension As String, thumbnail() As Byte, tags As Tags)
+    Public Sub New(shapeID As Integer, slideID As Integer, name As String, text As String, creator As String, lastModificationDate As Date, thumbnailFileNameWithoutExtension As String, thumbnail() As Byte, tags As StoredContent.Tags)
         ' Assigns a new GUID id; the creator becomes the last editor.
         Me.New(shapeID, slideID, System.Guid.NewGuid.ToString, name, text, creator, lastModificationDate, thumbnailFileNameWithoutExtension, thumbnail, tags)
     End Sub
 
-    Public Sub New(shapeID As Integer, slideID As Integer, id As String, name As String, text As String, lastEditor As String, lastModificationDate As Date, thumbnailFileNameWithoutExtension As String, thumbnail() As Byte, tags As Tags)
+    Public Sub New(shapeID As Integer, slideID As Integer, id As String, name As String, text As String, lastEditor As String, lastModificationDate As Date, thumbnailFileNameWithoutExtension As String, thumbnail() As Byte, tags As StoredContent.Tags)
         MyBase.New(id, name, text, lastEditor, lastModificationDate, thumbnailFileNameWithoutExtension, thumbnail, tags)
         Me.ShapeID = shapeID
         Me.SlideID = slideID

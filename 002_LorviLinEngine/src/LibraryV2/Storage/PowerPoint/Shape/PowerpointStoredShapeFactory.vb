@@ -30,7 +30,7 @@ Friend Class PowerpointStoredShapeFactory
         ' name. Tags start empty.
         Return New PowerpointStoredShape(shape.Id, slide.SlideID, id, shape.Name, GetSearchableContent(shape),
                                          creator, lastModificationDate, System.Guid.NewGuid.ToString, ThumbnailCreator.CreateThumbnail(shape),
-                                         new Tags(New Tag() {}))
+                                         new StoredContent.Tags(New Tag() {}))
     End Function
 
     Private Shared Function GetSearchableContent(shape As Microsoft.Office.Interop.PowerPoint.Shape) As String

@@ -17,7 +17,7 @@ Friend Class StoredSlide
     ''' LinkedSlideInformation is not set here and stays Nothing until assigned, so the slide counts
     ''' as unlinked.
     ''' </summary>
-    Public Sub New(slideID As Integer, isLocked As Boolean, id As String, name As String, text As String, lastEditor As String, lastModificationDate As Date, thumbnailFileNameWithoutExtension As String, thumbnail As Byte(), tags As Tags)
+    Public Sub New(slideID As Integer, isLocked As Boolean, id As String, name As String, text As String, lastEditor As String, lastModificationDate As Date, thumbnailFileNameWithoutExtension As String, thumbnail As Byte(), tags As StoredContent.Tags)
         MyBase.New(id, name, text, lastEditor, lastModificationDate, thumbnailFileNameWithoutExtension, thumbnail, tags)
         Me.SlideID = slideID
         Me.IsLocked = isLocked
