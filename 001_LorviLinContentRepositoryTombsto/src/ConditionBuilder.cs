@@ -116,7 +116,7 @@ namespace LorviLin.ContentRepository.Tombstone
 				return new List<TextCondition>();
 
 			return _columnModels.Where(column =>
-										column.Type == ColumnType.text &&
+										column.Type == ColumnType.Text &&
 										column.IsFilterField &&
 										column.Field != "Database")
 								.Select(column => new TextCondition(column.Field, searchString))

@@ -27,7 +27,7 @@ namespace LorviLin.ContentRepository.Tombstone
         /// </summary>
         internal static readonly Dictionary<string, string> ContentTableDefaultColumnNameTypes = new Dictionary<string, string>
         {
-            {"ID", ColumnType.Integer.ToSQLString()},
+            {"ID", ColumnType.IntegerID.ToSQLString()},
             {NameColumnName, ColumnType.Text.ToSQLString()},
             {DateColumnName, ColumnType.DateTime.ToSQLString()},
             {"Shape", ColumnType.Blob.ToSQLString()},
@@ -56,20 +56,20 @@ namespace LorviLin.ContentRepository.Tombstone
         /// These two models are shared by DefaultSchema and the creation/modification date
         /// migration, so both use the same definitions.
         /// </summary>
-        internal static readonly ColumnModel CreationDateColumnModel = new ColumnModel("CreationDate", readOnly: true, hidden: false, index: 0, friendlyName: "", type: ColumnType.DateTime, isConstrained: false, isEditableField: true);
-        internal static readonly ColumnModel LastModificationDateColumnModel = new ColumnModel("LastModificationDate", readOnly: true, hidden: false, index: 0, friendlyName: "", type: ColumnType.DateTime, isConstrained: false, isEditableField: true);
+        internal static readonly ColumnModel CreationDateColumnModel = new ColumnModel("CreationDate", isFilterField: true, isEditableField: false, orderIndex: 0, friendlyNameEn: "", type: ColumnType.DateTime, isConstrained: false, isRequired: true);
+        internal static readonly ColumnModel LastModificationDateColumnModel = new ColumnModel("LastModificationDate", isFilterField: true, isEditableField: false, orderIndex: 0, friendlyNameEn: "", type: ColumnType.DateTime, isConstrained: false, isRequired: true);
 
         /// <summary>
-        /// "Nom" and "Date" are read-only and hidden, with order indexes 1 and 2. Every other
+        /// "Nom" and "Date" are the editable filter fields, with order indexes 1 and 2. Every other
         /// default column has index 0.
         /// </summary>
         internal static readonly List<ColumnModel> DefaultSchema = new List<ColumnModel>
         {
-            new ColumnModel(name:"ID", readOnly: false, hidden: false, index: 0, friendlyName: "ID", type: ColumnType.Integer, isConstrained: false, isEditableField: true),
-            new ColumnModel(name: NameColumnName, readOnly: true, hidden: true, index: 1, friendlyName: NameColumnName, type: ColumnType.Text, isConstrained: false, isEditableField: true),
-            new ColumnModel(name: DateColumnName, readOnly: true, hidden: true, index: 2, friendlyName: DateColumnName, type: ColumnType.DateTime, isConstrained: false, isEditableField: true),
-            new ColumnModel(name:"Shape", readOnly: false, hidden: false, index: 0, friendlyName: "Shape", type: ColumnType.Blob, isConstrained: false, isEditableField: true),
-            new ColumnModel(name:"ShapePreview", readOnly: false, hidden: false, index: 0, friendlyName: "ShapePreview", type: ColumnType.Blob, isConstrained: false, isEditableField: true),
+            new ColumnModel(field:"ID", isFilterField: false, isEditableField: false, orderIndex: 0, friendlyNameEn: "ID", type: ColumnType.Integer, isConstrained: false, isRequired: true),
+            new ColumnModel(field: NameColumnName, isFilterField: true, isEditableField: true, orderIndex: 1, friendlyNameEn: NameColumnName, type: ColumnType.Text, isConstrained: false, isRequired: true),
+            new ColumnModel(field: DateColumnName, isFilterField: true, isEditableField: true, orderIndex: 2, friendlyNameEn: DateColumnName, type: ColumnType.DateTime, isConstrained: false, isRequired: true),
+            new ColumnModel(field:"Shape", isFilterField: false, isEditableField: false, orderIndex: 0, friendlyNameEn: "Shape", type: ColumnType.Blob, isConstrained: false, isRequired: true),
+            new ColumnModel(field:"ShapePreview", isFilterField: false, isEditableField: false, orderIndex: 0, friendlyNameEn: "ShapePreview", type: ColumnType.Blob, isConstrained: false, isRequired: true),
             CreationDateColumnModel,
             LastModificationDateColumnModel,
         };

@@ -13,7 +13,7 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors
     [Legacy]
     internal class SearchResult<TPreview> : ISearchResult
     {
-        public SearchResult(string id, DateTime lastModificationDate, TPreview preview, Dictionary<string, object> metadata)
+        public SearchResult(string id, DateTime lastModificationDate, TPreview preview = default, Dictionary<string, object> metadata = null)
         {
             this.Id = id;
             this.LastModificationDate = lastModificationDate;

@@ -2,7 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Threading.Tasks;
-using Jalbera.LorviLin.SQLiteWrapper;
+using LorviLin.SQLiteWrapper;
 using Newtonsoft.Json.Linq;
 using LorviLin.Common;
 using LorviLin.ContentRepository.Tombstone.Connectors;
@@ -10,7 +10,6 @@ using LorviLin.ContentRepository.FilteringModel;
 using LorviLin.ContentRepository.Tombstone.PossibleValues;
 using LorviLin.ContentRepository.Tombstone.TombstoneModel;
 using LorviLin.Common.Enums;
-using LorviLin.ContentRepository.Tombstone.Connectors.Implementations.SQLiteLocal.LocalRepositories.SQlite;
 using LorviLin.ContentRepository.Tombstone.Features;
 using LorviLin.Common.PathAndNameValidation;
 
@@ -209,7 +208,7 @@ namespace LorviLin.ContentRepository.Tombstone.Services
         {
             // Not filterable, so it never appears among the schema-driven filters. Its single
             // possible value is the source URI.
-            Field nameField = new Field("Database", "Database", FieldType.ConstrainedText, isEditable: true, isFilterable: false, isWritable: true, _connector.SourceUri);
+            Field nameField = new Field("Database", "Database", FieldType.ConstrainedText, true, false, true, _connector.SourceUri);
             nameField.FieldNames[_connector.SourceUri] = nameField.Name;
             return new Filter(nameField, new ConstrainedTextPossibleValues(new List<string>() { _connector.SourceUri }));
         }

@@ -131,7 +131,7 @@ namespace LorviLin.ContentRepository.Tombstone.Services
             // been called, or this dereferences null.
             var apiToken = _oAuthConfig.ApplicationId;
             // Pitchly data is cached per table under the roaming customization folder.
-            var webProviderDirectory = Path.Combine(FileSystem.PowerPointCustomization(roaming: true), "DynamicLibraries", "Pitchly", table);
+            var webProviderDirectory = Path.Combine(FileSystem.PowerPointCustomization(fullPath: true), "DynamicLibraries", "Pitchly", table);
             var templateHelper = new LocalContentTemplateHelper(Path.Combine(webProviderDirectory, "Templates"));
             var webProvider = new PitchlyWebProvider(workspace, table, apiToken);
             var fieldFactory = new FieldFactory(table);

@@ -6,7 +6,6 @@ using System.Threading.Tasks;
 using LorviLin.Common;
 using LorviLin.Common.Extensions;
 using LorviLin.Common.FileOrFolder;
-using LorviLin.ContentRepository.Tombstone.Connectors.Implementations.SQLiteLocal.LocalRepositories.SQlite;
 using LorviLin.Common.Helpers;
 using LorviLin.Common.Language;
 using LorviLin.ContentRepository.DatabaseSynchronization;
@@ -39,7 +38,7 @@ namespace LorviLin.ContentRepository.Tombstone.Services
 
             // This is a pseudo-field whose only possible value is the folder name. It mirrors the
             // filter a connector-based provider builds from its URI.
-            Field nameField = new Field("Database", "Database", FieldType.ConstrainedText, isEditable: true, isFilterable: false, isWritable: true, value: _databaseName);
+            Field nameField = new Field("Database", "Database", FieldType.ConstrainedText, true, false, true, _databaseName);
             nameField.FieldNames[_databaseName] = nameField.Name;
             _serviceNameFilter = new Filter(nameField, new ConstrainedTextPossibleValues(new List<string>() { _databaseName }));
         }

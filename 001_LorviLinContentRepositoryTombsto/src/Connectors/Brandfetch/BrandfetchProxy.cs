@@ -11,7 +11,6 @@ using System.Windows.Forms;
 using LorviLin.Common.Config;
 using LorviLin.Common.Helpers;
 using LorviLin.Common.Network;
-using LorviLin.ContentRepository.Exceptions;
 using LorviLin.ContentRepository.Tombstone.Connectors.Brandfetch.DTOs;
 using LorviLin.SQLiteWrapper;
 

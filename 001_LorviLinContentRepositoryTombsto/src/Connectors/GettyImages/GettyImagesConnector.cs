@@ -8,7 +8,6 @@ using Newtonsoft.Json;
 using LorviLin.Common.Authentication;
 using LorviLin.Common.Enums;
 using LorviLin.Common.Logging;
-using LorviLin.Common.Model;
 using LorviLin.Common.Network;
 using LorviLin.Common.Network.WebRequest;
 using LorviLin.Common.PathAndNameValidation;
@@ -116,7 +115,7 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors.GettyImages
         {
             // Image fields have no listable values. Other fields receive GetSubscriptionsAsync as
             // a delegate, so subscriptions are fetched only if needed.
-            if (field.Type == FieldType.Image)
+            if (field.Type == FieldType.ImagePath)
             {
                 return new object[0];
             }

@@ -52,7 +52,7 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors.LorviLinApi
                 return;
             }
 
-            _msalAuthenticator = new AzureAuthenticationMsal(ContentApiTokenFileName, config.Tenant, config.ApplicationId, config.RedirectUri);
+            _msalAuthenticator = new AzureAuthenticationMsal(ContentApiTokenFileName, config.Tenant, config.ApplicationId, config.RedirectUri, "");
             _scope = $"api://{config.ApplicationId}/read";
         }
 

@@ -33,7 +33,7 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors.Pitchly
         public PitchlyField GetField(string fieldId)
         {
             // FieldExists treats a null result here as "no such field".
-            return OrderedFields.SaferGetValueOrDefault(fieldId);
+            return OrderedFields.SaferGetValueOrDefault(fieldId, null);
         }
 
         public List<PitchlyField> GetAllFields()

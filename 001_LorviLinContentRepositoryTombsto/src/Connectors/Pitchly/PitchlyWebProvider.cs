@@ -282,8 +282,8 @@ query ($tableId: ID!, $filter: JSON, $first: Int, $after: String, $sort: JSON, $
         /// </summary>
         private async Task<PitchlyRow> GetFieldSortedFirstNonEmptyValueAsync(PitchlyField field, bool ascending)
         {
-            var conditionDTO = new ConditionGroupDTO(ConditionDTOFactory.CreateNotNullFilterForField(field));
-            var filterDTO = new PitchlyFilterDTO(conditionDTO);
+            var conditionDTO = new ConditionGroupDTO(ConditionDTOFactory.CreateNotNullFilterForField(field), "and");
+            var filterDTO = new PitchlyFilterDTO(conditionDTO.Yield(), "and");
 
             var variables = new (string name, object value)[]
             {

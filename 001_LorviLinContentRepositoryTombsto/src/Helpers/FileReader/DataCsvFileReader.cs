@@ -73,7 +73,7 @@ namespace LorviLin.ContentRepository.Tombstone.Helpers.FileReader
       csv.Read();
       csv.ReadHeader();
       string[] actualColumnNames = csv.Context.HeaderRecord;
-      List<string> expectedColumnNames = await GetExpectedColumnNamesAsync();
+      IEnumerable<string> expectedColumnNames = await GetExpectedColumnNamesAsync();
       IEnumerable<string> missingColumns = expectedColumnNames.Where((c) => !actualColumnNames.Contains(c, System.StringComparer.OrdinalIgnoreCase));
 
       foreach (string missingColumn in missingColumns)

@@ -73,7 +73,7 @@ namespace LorviLin.ContentRepository.Tombstone.Helpers.FileReader
             var id = row.GetStringValue(IdColumn);
             DateTime lastModificationDate = row.GetDateTimeValue(LastmodificationdateColumn);
             Dictionary<string, object> metadata = await GetMetadataAsync(row);
-            return new SearchResult<byte[]>(id, lastModificationDate, aggregate: null, metadata: metadata);
+            return new SearchResult<byte[]>(id, lastModificationDate, preview: null, metadata: metadata);
         }
 
         private async Task<Dictionary<string, object>> GetMetadataAsync(IRowWrapper row)

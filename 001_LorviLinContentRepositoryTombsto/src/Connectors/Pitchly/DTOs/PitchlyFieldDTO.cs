@@ -4,7 +4,6 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors.Pitchly.DTOs
 
     using Newtonsoft.Json;
 
-    using ContentRepository.Tombstone.Connectors.Pitchly.Model;
 
     using Common.Attributes;
     using Common.Serialization;

@@ -3,7 +3,6 @@ using System.Data;
 using System.Windows.Forms;
 using LorviLin.Common.Attributes;
 using LorviLin.ContentRepository.FilteringModel;
-using LorviLin.ContentRepository.Tombstone.Model;
 using LorviLin.SQLiteWrapper;
 
 namespace LorviLin.ContentRepository.DataBaseModel
@@ -69,7 +68,7 @@ namespace LorviLin.ContentRepository.DataBaseModel
                        : null;
         }
 
-        public ColumnModel(string field, bool isFilterField, bool isEditableField, int orderIndex, string friendlyNameEn, ColumnType type, bool isConstrained, bool isRequired, DynamicFormatType? dynamicFormat)
+        public ColumnModel(string field, bool isFilterField, bool isEditableField, int orderIndex, string friendlyNameEn, ColumnType type, bool isConstrained, bool isRequired, DynamicFormatType? dynamicFormat = null)
         {
             Field = field;
             IsFilterField = isFilterField;

@@ -7,7 +7,6 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors.Pitchly.DTOs.Filters
 
     using FilteringModel;
 
-    using LorviLin.ContentRepository.Tombstone.Connectors.Pitchly.Model;
 
     using Common;
     using Common.Extensions;

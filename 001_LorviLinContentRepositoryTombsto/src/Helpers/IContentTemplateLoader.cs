@@ -1,0 +1,9 @@
+using LorviLin.ContentRepository.Tombstone.TombstoneModel;
+
+namespace LorviLin.ContentRepository.Tombstone.Helpers
+{
+    public interface IContentTemplateLoader
+    {
+        IContentTemplate GetContentTemplate();
+    }
+}

@@ -1,0 +1,7 @@
+namespace LorviLin.ContentRepository.Tombstone.Helpers
+{
+    public interface IContentTemplateSaver
+    {
+        void Save(bool onlyShapeDataFile);
+    }
+}
