@@ -208,7 +208,7 @@ namespace LorviLin.ContentRepository.Tombstone.Services
         {
             // Not filterable, so it never appears among the schema-driven filters. Its single
             // possible value is the source URI.
-            Field nameField = new Field("Database", "Database", FieldType.ConstrainedText, true, false, true, _connector.SourceUri);
+            Field nameField = new Field("Database", "Database", FieldType.ConstrainedText, isRequired: true, isEditable: true, isFilterable: false, _connector.SourceUri);
             nameField.FieldNames[_connector.SourceUri] = nameField.Name;
             return new Filter(nameField, new ConstrainedTextPossibleValues(new List<string>() { _connector.SourceUri }));
         }

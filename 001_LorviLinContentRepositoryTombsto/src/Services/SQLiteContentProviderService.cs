@@ -38,7 +38,7 @@ namespace LorviLin.ContentRepository.Tombstone.Services
 
             // This is a pseudo-field whose only possible value is the folder name. It mirrors the
             // filter a connector-based provider builds from its URI.
-            Field nameField = new Field("Database", "Database", FieldType.ConstrainedText, true, false, true, _databaseName);
+            Field nameField = new Field("Database", "Database", FieldType.ConstrainedText, isRequired: true, isEditable: true, isFilterable: false, database: _databaseName);
             nameField.FieldNames[_databaseName] = nameField.Name;
             _serviceNameFilter = new Filter(nameField, new ConstrainedTextPossibleValues(new List<string>() { _databaseName }));
         }

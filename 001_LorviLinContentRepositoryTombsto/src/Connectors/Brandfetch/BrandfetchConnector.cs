@@ -50,7 +50,7 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors.Brandfetch
         {
             // The single id field is editable but not displayable. Each result fills it with a new
             // Guid.
-            return Task.FromResult(new List<Field>{ new Field(Id, Id, FieldType.Text, false, false, true, string.Empty)});
+            return Task.FromResult(new List<Field>{ new Field(Id, Id, FieldType.Text, isRequired: false, isEditable: true, isFilterable: false, string.Empty)});
         }
 
         public Task<List<IContentTemplate>> GetTemplatesAsync()
