@@ -132,8 +132,9 @@ namespace LorviLin.ContentRepository.DataBaseModel
         }
 
         /// <summary>
-        /// Inverse of ToSQLString. It also accepts Guid, Long and MultiValuesText, which
-        /// FieldTypeToColumnType never produces. Any unknown text throws ArgumentException.
+        /// Inverse of ToSQLString. It also accepts Guid, Long, MultiValuesText and the types of the
+        /// default columns, which FieldTypeToColumnType never produces. Any unknown text throws
+        /// ArgumentException.
         /// </summary>
         private ColumnType ColumnTypeDescriptionToColumnType(string columnTypeDescription)
         {
@@ -166,6 +167,18 @@ namespace LorviLin.ContentRepository.DataBaseModel
             if (columnTypeDescription == ColumnType.MultiValuesText.ToSQLString())
             {
                 return ColumnType.MultiValuesText;
+            }
+            if (columnTypeDescription == ColumnType.DateTime.ToSQLString())
+            {
+                return ColumnType.DateTime;
+            }
+            if (columnTypeDescription == ColumnType.Integer.ToSQLString())
+            {
+                return ColumnType.Integer;
+            }
+            if (columnTypeDescription == ColumnType.Blob.ToSQLString())
+            {
+                return ColumnType.Blob;
             }
             throw new System.ArgumentException("unknown Column Type");
         }
