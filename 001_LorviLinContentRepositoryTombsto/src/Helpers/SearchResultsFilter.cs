@@ -147,15 +147,15 @@ namespace LorviLin.ContentRepository.Tombstone.Helpers
 
                     // Both bounds are inclusive; for example, min 2 and max 5 keep 2 and 5. A null
                     // value never matches.
-                    return sr => TryEvaluateCondition(sr.Metadata, filter, value => value >= min && value <= max);
+                    return sr => TryEvaluateCondition<double>(sr.Metadata, filter, value => value >= min && value <= max);
                 case FieldType.Date:
                     (DateTime dateMin, DateTime dateMax) = filter.FilteredValues.AsDateInterval();
 
-                    return sr => TryEvaluateCondition(sr.Metadata, filter, value => value >= dateMin && value <= dateMax);
+                    return sr => TryEvaluateCondition<DateTime>(sr.Metadata, filter, value => value >= dateMin && value <= dateMax);
                 case FieldType.Boolean:
                     List<bool> boolValues = filter.FilteredValues.AsBooleanValueList();
 
-                    return sr => TryEvaluateCondition(sr.Metadata, filter, value => boolValues.Contains(value));
+                    return sr => TryEvaluateCondition<bool>(sr.Metadata, filter, value => boolValues.Contains(value));
                 case FieldType.Id:
                     throw new ContentProviderException($"{FieldType.Id} should not be used as a filter");
                 case FieldType.Text:

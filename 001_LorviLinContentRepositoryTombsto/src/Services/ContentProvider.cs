@@ -146,7 +146,7 @@ namespace LorviLin.ContentRepository.Tombstone.Services
             // Drops the field's own filter and any "Database" filter, so possible values reflect
             // only the other constraints. If activeFilters is null, null is passed on.
             var otherActiveFilters = activeFilters?
-                .Where(filter => !Comparers.DefaultFieldComparer.Equals(filter.Field, field) && filter.Field.Name != "Database")
+                .Where(filter => !FilteringModel.Comparers.DefaultFieldComparer.Equals(filter.Field, field) && filter.Field.Name != "Database")
                 .ToList();
 
             var possibleValues = await _connector.GetPossibleValuesAsync(field, otherActiveFilters);

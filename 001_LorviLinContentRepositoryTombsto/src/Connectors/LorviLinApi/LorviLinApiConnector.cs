@@ -187,7 +187,7 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors.LorviLinApi
                 return;
 
             // A token is obtained before every request rather than cached on this instance.
-            var jwtString = await _msalAuthenticator.GetMultiTenantAuthenticationTokenAsync(new[] { _scope }, tk => tk != null);
+            var jwtString = await _msalAuthenticator.GetMultiTenantAuthenticationTokenAsync(new[] { _scope }, tk => tk != null, null, TokenOptions.CanInteract);
             client.DefaultRequestHeaders.Authorization = new AuthenticationHeaderValue("bearer", jwtString);
         }
 

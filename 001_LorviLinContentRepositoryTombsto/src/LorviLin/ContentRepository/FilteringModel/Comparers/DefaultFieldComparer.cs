@@ -5,7 +5,7 @@ namespace LorviLin.ContentRepository.FilteringModel.Comparers
     /// <summary>
     /// Fields of different databases are the same field when their display name and type match.
     /// </summary>
-    public class DefaultFieldComparer : IEqualityComparer<IFieldID>
+    public class DefaultFieldComparer : IEqualityComparer<IField>
     {
         public static readonly DefaultFieldComparer Instance = new DefaultFieldComparer();
 
@@ -19,8 +19,8 @@ namespace LorviLin.ContentRepository.FilteringModel.Comparers
             return x.FriendlyName == y.FriendlyName && x.Type == y.Type;
         }
 
-        bool IEqualityComparer<IFieldID>.Equals(IFieldID x, IFieldID y) => Equals(x, y);
+        bool IEqualityComparer<IField>.Equals(IField x, IField y) => Equals(x, y);
 
-        int IEqualityComparer<IFieldID>.GetHashCode(IFieldID field) => (field.FriendlyName?.GetHashCode() ?? 0) ^ field.Type.GetHashCode();
+        int IEqualityComparer<IField>.GetHashCode(IField field) => (field.FriendlyName?.GetHashCode() ?? 0) ^ field.Type.GetHashCode();
     }
 }

@@ -13,6 +13,6 @@ namespace LorviLin.ContentRepository.FilteringModel.Comparers
 
         bool IEqualityComparer<IFilter>.Equals(IFilter x, IFilter y) => Equals(x, y);
 
-        int IEqualityComparer<IFilter>.GetHashCode(IFilter filter) => ((IEqualityComparer<IFieldID>)DefaultFieldComparer.Instance).GetHashCode(filter.Field);
+        int IEqualityComparer<IFilter>.GetHashCode(IFilter filter) => ((IEqualityComparer<IField>)DefaultFieldComparer.Instance).GetHashCode(filter.Field);
     }
 }
