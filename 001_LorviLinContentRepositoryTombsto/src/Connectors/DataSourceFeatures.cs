@@ -15,6 +15,9 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors
         SaveSearch = 8,
         EditTemplate = 16,
         StoreSelection = 32,
-        RequiresSequentialImagesDownload = 64
+        RequiresSequentialImagesDownload = 64,
+        CanResize = 128,
+        // The name the engine's pane uses for StoreSelection.
+        Store = StoreSelection
     }
 }
