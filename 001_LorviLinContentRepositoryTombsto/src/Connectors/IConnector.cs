@@ -1,5 +1,6 @@
 using System.Collections.Generic;
 using System.Threading.Tasks;
+using LorviLin.Common.Enums;
 using LorviLin.Common.PathAndNameValidation;
 using LorviLin.ContentRepository.FilteringModel;
 using LorviLin.ContentRepository.Tombstone.TombstoneModel;

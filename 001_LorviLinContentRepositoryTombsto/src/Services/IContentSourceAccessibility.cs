@@ -1,5 +1,5 @@
 using System.Threading.Tasks;
-using LorviLin.ContentRepository.Tombstone.Connectors;
+using LorviLin.Common.Enums;
 
 namespace LorviLin.ContentRepository.Tombstone.Services
 {

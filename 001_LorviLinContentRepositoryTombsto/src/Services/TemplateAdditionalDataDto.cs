@@ -7,7 +7,7 @@ namespace LorviLin.ContentRepository.Tombstone.Services {
     /// renaming one breaks existing data.
     /// </summary>
     [Serializable]
-    [SerializedIn("ContentTemplateLoaderBase", Method.Json, "")]
+    [SerializedIn("ContentTemplateLoaderBase", Method.JSON, "")]
     public class TemplateAdditionalDataDto
     {
         public int RecommendedNumberOfItemsPerSlide { get; set; }

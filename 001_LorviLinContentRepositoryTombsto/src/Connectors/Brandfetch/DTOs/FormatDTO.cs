@@ -8,7 +8,7 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors.Brandfetch.DTOs
     /// One file form of a logo: its source address and format.
     /// </summary>
     [Serializable]
-    [SerializedIn("BrandfetchProxy", Method.Json, "")]
+    [SerializedIn("BrandfetchProxy", Method.JSON, "")]
     public class FormatDTO
     {
         public string src { get; set; }

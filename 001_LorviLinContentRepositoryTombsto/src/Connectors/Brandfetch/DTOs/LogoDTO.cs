@@ -9,7 +9,7 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors.Brandfetch.DTOs
     /// One logo. tags decides whether BrandfetchProxy filters it out, and formats lists its files.
     /// </summary>
     [Serializable]
-    [SerializedIn("BrandfetchProxy", Method.Json, "")]
+    [SerializedIn("BrandfetchProxy", Method.JSON, "")]
     public class LogoDTO
     {
         public List<FormatDTO> formats { get; set; }

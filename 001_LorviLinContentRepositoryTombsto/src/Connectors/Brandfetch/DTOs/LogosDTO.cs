@@ -9,7 +9,7 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors.Brandfetch.DTOs
     /// Body of the brands endpoint. Only the logos list is read.
     /// </summary>
     [Serializable]
-    [SerializedIn("BrandfetchProxy", Method.Json, "")]
+    [SerializedIn("BrandfetchProxy", Method.JSON, "")]
     public class LogosDTO
     {
         public List<LogoDTO> logos { get; set; }

@@ -8,7 +8,7 @@ namespace LorviLin.ContentRepository.Tombstone.Connectors.Brandfetch.DTOs
     /// suggestions.
     /// </summary>
     [Serializable]
-    [SerializedIn("BrandfetchProxy", Method.Json, "")]
+    [SerializedIn("BrandfetchProxy", Method.JSON, "")]
     public class SearchDTO
     {
         public string name;
