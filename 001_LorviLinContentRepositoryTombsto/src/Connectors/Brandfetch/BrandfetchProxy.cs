@@ -9,6 +9,7 @@ using System.Runtime.Remoting.Messaging;
 using System.Threading.Tasks;
 using System.Windows.Forms;
 using LorviLin.Common.Config;
+using LorviLin.Common.Extensions;
 using LorviLin.Common.Helpers;
 using LorviLin.Common.Network;
 using LorviLin.ContentRepository.Tombstone.Connectors.Brandfetch.DTOs;
