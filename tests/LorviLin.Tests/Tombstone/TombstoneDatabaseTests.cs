@@ -6,6 +6,7 @@ using System.Threading.Tasks;
 using LorviLin.ContentRepository;
 using LorviLin.ContentRepository.FilteringModel;
 using LorviLin.ContentRepository.Tombstone;
+using LorviLin.ContentRepository.Tombstone.PossibleValues;
 using LorviLin.ContentRepository.Tombstone.Services;
 using LorviLin.ContentRepository.Tombstone.TombstoneModel;
 using Xunit;
@@ -101,6 +102,30 @@ namespace LorviLin.Tests.Tombstone
             var withoutSector = Tombstone(null, "Delta", null, 5, DateTime.Today, false);
             await Assert.ThrowsAsync<MissingRequiredFieldsException>(() => _service.InsertOrUpdateTombstonesAsync(new List<InsertOrUpdateTombstone> { withoutSector }));
             Assert.Equal(3, await _service.SearchAndFilterGetResultCountAsync(null, null));
+        }
+
+        [Fact]
+        public async Task ServesTwoDatabasesAsOne()
+        {
+            var localFolder = TombstoneTestDatabases.NewFolder();
+            TombstoneTestDatabases.Create(Path.Combine(localFolder, "Deals"), 1);
+            TombstoneTestDatabases.Create(Path.Combine(localFolder, "Mandates"), 1);
+            var service = ServiceProvider.GetTombstoneService(new[] { new TestTombstoneDatabase("Deals", localFolder), new TestTombstoneDatabase("Mandates", localFolder) });
+            service.AddNewField("Sector", FieldType.ConstrainedText, false, null);
+            await service.InsertOrUpdateTombstonesAsync(new List<InsertOrUpdateTombstone>
+            {
+                new InsertOrUpdateTombstone(null, "Deals", new Dictionary<string, object> { { "Nom", "Alpha" }, { "Date", DateTime.Today }, { "Sector", "Bank" } }, Shape, Shape),
+                new InsertOrUpdateTombstone(null, "Mandates", new Dictionary<string, object> { { "Nom", "Omega" }, { "Date", DateTime.Today }, { "Sector", "Retail" } }, Shape, Shape),
+            });
+
+            var filters = await service.GetOrderedFiltersAsync(null);
+            var sector = filters.Single(f => f.Field.Name == "Sector");
+            Assert.Equal(new[] { "Deals", "Mandates" }, sector.Field.Databases.OrderBy(d => d));
+            Assert.Equal(new[] { "Bank", "Retail" }, ((ConstrainedTextPossibleValues)sector.PossibleValues).Values.OrderBy(v => v));
+
+            var database = filters.Single(f => f.Field.Name == "Database");
+            database.FilteredValues = new FilteredValues(new List<string> { "Mandates" });
+            Assert.Equal(new[] { "Omega" }, (await service.SearchAndFilterGetPreviewsAsync(new List<IFilter> { database }, null)).Select(t => t.Metadata["Nom"]));
         }
 
         [Fact]
