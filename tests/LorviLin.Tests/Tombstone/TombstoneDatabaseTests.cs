@@ -3,6 +3,10 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Threading.Tasks;
+using System.Windows.Forms;
+using LorviLin.Common;
+using LorviLin.Common.FileOrFolder;
+using LorviLin.Common.Helpers;
 using LorviLin.ContentRepository;
 using LorviLin.ContentRepository.FilteringModel;
 using LorviLin.ContentRepository.Tombstone;
@@ -126,6 +130,26 @@ namespace LorviLin.Tests.Tombstone
             var database = filters.Single(f => f.Field.Name == "Database");
             database.FilteredValues = new FilteredValues(new List<string> { "Mandates" });
             Assert.Equal(new[] { "Omega" }, (await service.SearchAndFilterGetPreviewsAsync(new List<IFilter> { database }, null)).Select(t => t.Metadata["Nom"]));
+        }
+
+        [Fact]
+        public void ExportsTheDatabaseToItsLibraryAsTheNextVersion()
+        {
+            var library = Path.Combine(TombstoneTestDatabases.NewFolder(), "Deals");
+            TombstoneTestDatabases.Create(library, 3);
+
+            _service.ExportDatabase("Deals", new LocalFolder(library), new StructuredPath[0], new Uncancellable());
+
+            Assert.Equal(new[] { "3.sqlite", "4.sqlite" }, Directory.GetFiles(library).Select(Path.GetFileName).OrderBy(f => f));
+        }
+
+        private class Uncancellable : ICancellable
+        {
+            public void DisableCancel()
+            {
+            }
+
+            public IWin32Window Window => null;
         }
 
         [Fact]
