@@ -17,6 +17,9 @@ namespace LorviLin.ContentRepository.FilteringModel
         public IMergeable PossibleValues { get; }
         public IFilteredValues FilteredValues { get; set; }
         public bool GetNullValues { get; set; }
-        public bool IsDynamic => false;
+        /// <summary>
+        /// A field with a dynamic format: its values are paths to the images shown.
+        /// </summary>
+        public bool IsDynamic => Field.Type == FieldType.ImagePath;
     }
 }
