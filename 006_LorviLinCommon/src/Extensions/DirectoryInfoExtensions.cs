@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using LorviLin.Common.FileIO;
 using LorviLin.Common.Helpers;
 
@@ -32,6 +33,16 @@ namespace LorviLin.Common.Extensions
             {
                 subDirectory.CopyTo(new DirectoryInfo(Path.Combine(destination.FullName, subDirectory.Name)));
             }
+        }
+
+        public static void TrySaferDeleteFolderAndContent(this DirectoryInfo directory)
+        {
+            FileDeleter.TrySaferDeleteFolderAndContent(directory);
+        }
+
+        public static bool IsEmpty(this DirectoryInfo directory)
+        {
+            return !directory.EnumerateFileSystemInfos().Any();
         }
 
         public static bool IsSubFolderOf(this DirectoryInfo directory, DirectoryInfo otherDirectory)

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Collections.ObjectModel;
 using System.Linq;
 using System.Threading.Tasks;
 
@@ -35,6 +36,50 @@ namespace LorviLin.Common.Extensions
         public static IOrderedEnumerable<T> ThenBy<T, TKey>(this IOrderedEnumerable<T> items, Func<T, TKey> keySelector, bool ascending)
         {
             return ascending ? items.ThenBy(keySelector) : items.ThenByDescending(keySelector);
+        }
+    
+
+        public static ObservableCollection<T> ToObservableCollection<T>(this IEnumerable<T> items)
+        {
+            return new ObservableCollection<T>(items);
+        }
+
+        /// <summary>
+        /// The items by key, each key with its items in their order.
+        /// </summary>
+        public static Dictionary<TKey, List<T>> ToDictionaryGroup<T, TKey>(this IEnumerable<T> items, Func<T, TKey> keySelector)
+        {
+            return items.GroupBy(keySelector).ToDictionary(group => group.Key, group => group.ToList());
+        }
+
+        /// <summary>
+        /// A list of the items; none when there is no sequence.
+        /// </summary>
+        public static List<T> ToSaferList<T>(this IEnumerable<T> items)
+        {
+            return items?.ToList() ?? new List<T>();
+        }
+
+        /// <summary>
+        /// A dictionary of the items where a repeated key keeps its last value; empty when there is no sequence.
+        /// </summary>
+        public static Dictionary<TKey, TValue> ToSaferDictionary<T, TKey, TValue>(this IEnumerable<T> items, Func<T, TKey> keySelector, Func<T, TValue> valueSelector)
+        {
+            var dictionary = new Dictionary<TKey, TValue>();
+            foreach (var item in items ?? Enumerable.Empty<T>())
+            {
+                dictionary[keySelector(item)] = valueSelector(item);
+            }
+            return dictionary;
+        }
+
+        /// <summary>
+        /// The first item of each key, in their order.
+        /// </summary>
+        public static IEnumerable<T> DistinctBy<T, TKey>(this IEnumerable<T> items, Func<T, TKey> keySelector)
+        {
+            var seen = new HashSet<TKey>();
+            return items.Where(item => seen.Add(keySelector(item)));
         }
     }
 }

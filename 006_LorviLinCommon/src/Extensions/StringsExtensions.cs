@@ -16,6 +16,42 @@ namespace LorviLin.Common.Extensions
         }
 
         /// <summary>
+        /// Whether either text contains the other.
+        /// </summary>
+        public static bool ContainsOrIsContainedWithStringComparison(this string text, string other, StringComparison comparison)
+        {
+            return text.ContainsWithStringComparison(other, comparison) || other.ContainsWithStringComparison(text, comparison);
+        }
+
+        /// <summary>
+        /// Without the spaces, tabs and line breaks at either end.
+        /// </summary>
+        public static string TrimSpacesAndNewLines(this string text)
+        {
+            return text?.Trim(' ', '\t', '\r', '\n', '\v', '\u00A0');
+        }
+
+        /// <summary>
+        /// The first two words of the text, cut to maxLength characters.
+        /// </summary>
+        public static string GetFirstTwoWordsOrLess(this string text, int maxLength)
+        {
+            var words = text.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).Take(2);
+            var result = string.Join(" ", words);
+            return result.Length > maxLength ? result.Substring(0, maxLength) : result;
+        }
+
+        /// <summary>
+        /// The last two words of the text, keeping its last maxLength characters.
+        /// </summary>
+        public static string GetLastTwoWordsOrLess(this string text, int maxLength)
+        {
+            var words = text.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries).AsEnumerable().Reverse().Take(2).Reverse();
+            var result = string.Join(" ", words);
+            return result.Length > maxLength ? result.Substring(result.Length - maxLength) : result;
+        }
+
+        /// <summary>
         /// The text for searching and sorting: lower case, without accents, trimmed ("Éléphant " gives "elephant").
         /// </summary>
         public static string GetNormalizedString(this string text)

@@ -1,6 +1,7 @@
 using System;
 using System.Linq;
 using System.Threading.Tasks;
+using System.Windows.Threading;
 using LorviLin.Common.Logging;
 
 namespace LorviLin.Common.Extensions
@@ -41,6 +42,32 @@ namespace LorviLin.Common.Extensions
                 await finished;
                 remaining.Remove(finished);
             }
+        }
+    
+
+        public static void FireAndForget(this DispatcherOperation operation, Action<Exception> onError = null)
+        {
+            operation.Task.FireAndForget(onError);
+        }
+
+        /// <summary>
+        /// For an async method run by the dispatcher: the failure of the method itself is reported.
+        /// </summary>
+        public static void FireAndForget(this DispatcherOperation<Task> operation, Action<Exception> onError = null)
+        {
+            operation.Task.Unwrap().FireAndForget(onError);
+        }
+
+        /// <summary>
+        /// The task's result, or TimeoutException when it takes longer than the timeout (the task goes on).
+        /// </summary>
+        public static async Task<T> TimeoutAfterAsync<T>(this Task<T> task, TimeSpan timeout)
+        {
+            if (await Task.WhenAny(task, Task.Delay(timeout)) != task)
+            {
+                throw new TimeoutException($"The operation did not end within {timeout}.");
+            }
+            return await task;
         }
     }
 }
