@@ -10,7 +10,6 @@ using LorviLin.ContentRepository.FilteringModel;
 using LorviLin.ContentRepository.Tombstone.PossibleValues;
 using LorviLin.ContentRepository.Tombstone.TombstoneModel;
 using LorviLin.Common.Enums;
-using LorviLin.ContentRepository.Tombstone.Connectors.Implementations.SQLiteLocal.LocalRepositories.SQlite;
 using LorviLin.ContentRepository.Tombstone.Features;
 using LorviLin.Common.PathAndNameValidation;
 
@@ -147,7 +146,7 @@ namespace LorviLin.ContentRepository.Tombstone.Services
             // Drops the field's own filter and any "Database" filter, so possible values reflect
             // only the other constraints. If activeFilters is null, null is passed on.
             var otherActiveFilters = activeFilters?
-                .Where(filter => !Comparers.DefaultFieldComparer.Equals(filter.Field, field) && filter.Field.Name != "Database")
+                .Where(filter => !FilteringModel.Comparers.DefaultFieldComparer.Equals(filter.Field, field) && filter.Field.Name != "Database")
                 .ToList();
 
             var possibleValues = await _connector.GetPossibleValuesAsync(field, otherActiveFilters);
@@ -209,7 +208,7 @@ namespace LorviLin.ContentRepository.Tombstone.Services
         {
             // Not filterable, so it never appears among the schema-driven filters. Its single
             // possible value is the source URI.
-            Field nameField = new Field("Database", "Database", FieldType.ConstrainedText, isEditable: true, isFilterable: false, isWritable: true, _connector.SourceUri);
+            Field nameField = new Field("Database", "Database", FieldType.ConstrainedText, isRequired: true, isEditable: true, isFilterable: false, _connector.SourceUri);
             nameField.FieldNames[_connector.SourceUri] = nameField.Name;
             return new Filter(nameField, new ConstrainedTextPossibleValues(new List<string>() { _connector.SourceUri }));
         }
