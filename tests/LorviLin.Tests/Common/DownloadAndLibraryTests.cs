@@ -37,13 +37,18 @@ namespace LorviLin.Tests.Common
             }
         }
 
-        private static HttpListener ServeOnce(byte[] content, out string url)
+        internal static string FreeLocalUrl()
         {
             var listener = new TcpListener(IPAddress.Loopback, 0);
             listener.Start();
             var port = ((IPEndPoint)listener.LocalEndpoint).Port;
             listener.Stop();
-            url = $"http://localhost:{port}/";
+            return $"http://localhost:{port}/";
+        }
+
+        private static HttpListener ServeOnce(byte[] content, out string url)
+        {
+            url = FreeLocalUrl();
             var http = new HttpListener();
             http.Prefixes.Add(url);
             http.Start();
