@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using System.Runtime.CompilerServices;
 using CommandLine;
 using Support.Reactivation;
 using LorviLin.Common.Network.WebRequest;
@@ -30,9 +31,16 @@ namespace Support
             {
                 // TLS 1.2 is enabled only on the window path, not in console mode.
                 Tls12Support.EnableTls12Support();
-                var app = new UI.App();
-                app.Run();
+                RunWindow();
             }
+        }
+
+        // A method of its own, so that the console mode loads no WPF assembly (Mono has none).
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        static void RunWindow()
+        {
+            var app = new UI.App();
+            app.Run();
         }
     }
 }

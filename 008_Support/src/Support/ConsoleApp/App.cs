@@ -6,7 +6,6 @@ using LorviLin.Common.AzureSync;
 using LorviLin.Common.Helpers;
 using LorviLin.Common.Processes;
 using LorviLin.Common.SystemInformation.VSTOKeys;
-using LorviLin.Engine.Config.AccountSettings;
 
 namespace Support.ConsoleApp
 {

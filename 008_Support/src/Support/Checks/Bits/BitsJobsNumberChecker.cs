@@ -3,6 +3,7 @@ using System.Linq;
 using System.Windows;
 using Support.UI.ViewModels;
 using LorviLin.Common;
+using Processes = LorviLin.Common.Processes;
 using SharpBits.Base;
 
 namespace Support.Checks.Bits
