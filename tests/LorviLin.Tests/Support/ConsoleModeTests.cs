@@ -17,7 +17,7 @@ namespace LorviLin.Tests.SupportTool
                 support.SetLoadBehavior("Users", UserExcelAddIn, 2);
                 support.SetLoadBehavior("LocalMachine", MachineWordAddIn, 0);
 
-                Assert.DoesNotContain("Support Application Started", support.Run("", "-h"));
+                Assert.Equal("", support.Run("", "-h"));
 
                 Assert.Equal(3, support.GetLoadBehavior("Users", UserExcelAddIn));
                 Assert.Equal(3, support.GetLoadBehavior("LocalMachine", MachineWordAddIn));
