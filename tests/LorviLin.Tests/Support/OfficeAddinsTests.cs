@@ -1,0 +1,23 @@
+using Xunit;
+
+namespace LorviLin.Tests.SupportTool
+{
+    // "Investigate add-in conflicts" lists the Office add-ins of the users and of the machine, by
+    // application, with how Office loads each.
+    public class OfficeAddinsTests
+    {
+        [Fact]
+        public void TheAddInsOfUsersAndMachineAreListedByApplication()
+        {
+            using (var registry = new MachineRegistry())
+            {
+                registry.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Excel\Addins\Other.Excel", "FriendlyName", "Other");
+                registry.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Excel\Addins\Other.Excel", "LoadBehavior", 3);
+                registry.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Word\Addins\Jalbera.LorviLin.Word", "FriendlyName", "LorviLin");
+                registry.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Word\Addins\Jalbera.LorviLin.Word", "LoadBehavior", 2);
+
+                Assert.Equal(new[] { "Excel Other Loaded_LoadAtStartup", "Word LorviLin Unloaded_LoadAtStartup" }, registry.InDomain.OfficeAddins());
+            }
+        }
+    }
+}
