@@ -17,7 +17,7 @@ namespace LorviLin.Tests.SupportTool
                 support.SetLoadBehavior("Users", UserExcelAddIn, 2);
                 support.SetLoadBehavior("LocalMachine", MachineWordAddIn, 0);
 
-                Assert.Equal("", support.Run("", "-h"));
+                Assert.Equal("", support.Run("-h"));
 
                 Assert.Equal(3, support.GetLoadBehavior("Users", UserExcelAddIn));
                 Assert.Equal(3, support.GetLoadBehavior("LocalMachine", MachineWordAddIn));
@@ -32,12 +32,12 @@ namespace LorviLin.Tests.SupportTool
             {
                 support.SetLoadBehavior("LocalMachine", MachineWordAddIn, 2);
 
-                var output = support.Run("", "-r", "--silent");
+                var output = support.Run("-r", "--silent");
                 Assert.Contains("The following keys were fixed", output);
                 Assert.Contains("jalbera.lorvilin.word", output.ToLowerInvariant());
                 Assert.Equal(3, support.GetLoadBehavior("LocalMachine", MachineWordAddIn));
 
-                Assert.Contains("No key was fixed", support.Run("", "-r", "--silent"));
+                Assert.Contains("No key was fixed", support.Run("-r", "--silent"));
             }
         }
     }

@@ -12,11 +12,8 @@ namespace LorviLin.Tests.SupportTool
     {
         public readonly string Root = Path.Combine(Path.GetTempPath(), "support-" + Guid.NewGuid().ToString("N"));
 
-        // What the last run wrote to its error stream.
-        public string Error { get; private set; }
-
         // Returns what the run wrote to its output.
-        public string Run(string input, params string[] args)
+        public string Run(params string[] args)
         {
             // CodeBase: the test run may load a shadow copy that stands alone.
             var exe = new Uri(typeof(global::Support.Checks.CheckBase).Assembly.CodeBase).LocalPath;
@@ -25,7 +22,6 @@ namespace LorviLin.Tests.SupportTool
                 UseShellExecute = false,
                 RedirectStandardInput = true,
                 RedirectStandardOutput = true,
-                RedirectStandardError = true,
                 WorkingDirectory = Root,
             };
             Directory.CreateDirectory(Path.Combine(Root, "home"));
@@ -33,12 +29,9 @@ namespace LorviLin.Tests.SupportTool
             info.EnvironmentVariables["MONO_REGISTRY_PATH"] = Path.Combine(Root, "machine");
             using (var process = Process.Start(info))
             {
-                process.StandardInput.Write(input);
                 process.StandardInput.Close();
-                var error = process.StandardError.ReadToEndAsync();
                 var output = process.StandardOutput.ReadToEnd();
                 process.WaitForExit();
-                Error = error.Result;
                 return output;
             }
         }
