@@ -1,9 +1,10 @@
+using System.IO;
 using Xunit;
 
 namespace LorviLin.Tests.SupportTool
 {
     // Support.exe's start: "-h" resets the add-in's keys silently, "-r" (console mode) resets them
-    // and lists them. Office disables an add-in by lowering LoadBehavior; 3 loads it at startup.
+    // and lists them, "-i" installs the reactivation service. Office disables an add-in by lowering LoadBehavior; 3 loads it at startup.
     public class ConsoleModeTests
     {
         const string UserExcelAddIn = @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Excel\Addins\Jalbera.LorviLin.Excel";
@@ -38,6 +39,18 @@ namespace LorviLin.Tests.SupportTool
                 Assert.Equal(3, support.GetLoadBehavior("LocalMachine", MachineWordAddIn));
 
                 Assert.Contains("No key was fixed", support.Run("-r", "--silent"));
+            }
+        }
+
+        // "-i" installs DalmeLor.exe from LorviLinService, beside the install folder.
+        [Fact]
+        public void DashIReportsAnInstallWithoutItsService()
+        {
+            using (var support = new SupportProcess())
+            {
+                support.SetManifest(Directory.CreateDirectory(Path.Combine(support.Root, "LorviLin", "Binaries")).FullName);
+
+                Assert.Contains("Install reactivation Service terminated with result: ServiceExeNotFound", support.Run("-i", "--silent"));
             }
         }
     }

@@ -49,6 +49,15 @@ namespace LorviLin.Tests.SupportTool
                 "<values>\n<value name=\"LoadBehavior\"\ntype=\"int\">" + value + "</value>\n</values>");
         }
 
+        // The add-in's manifest, for the user: it says where LorviLin is installed.
+        public void SetManifest(string binariesFolder)
+        {
+            var key = Path.Combine(Root, "home", ".mono", "registry", "CurrentUser", "software", "microsoft", "office", "excel", "addins", "jalbera.lorvilin.excel");
+            Directory.CreateDirectory(key);
+            File.WriteAllText(Path.Combine(key, "values.xml"),
+                "<values>\n<value name=\"Manifest\"\ntype=\"string\">" + binariesFolder + "/Jalbera.LorviLin.Excel.vsto|vstolocal</value>\n</values>");
+        }
+
         public int GetLoadBehavior(string hive, string path)
         {
             var values = File.ReadAllText(Path.Combine(KeyFolder(hive, path), "values.xml"));
