@@ -16,7 +16,7 @@ namespace LorviLin.Tests.SupportTool
     public class ChecksTests : IDisposable
     {
         const string LocalMachine = "HKEY_LOCAL_MACHINE";
-        readonly MachineRegistry _registry = new MachineRegistry();
+        readonly IsolatedDomain _registry = new IsolatedDomain();
 
         [Fact]
         public void LorviLinIsInstalledOnceInAFolderItCanWrite()

@@ -4,8 +4,6 @@ using System.IO;
 using System.Net.Sockets;
 using System.Text;
 using System.Threading;
-using LorviLin.Common.AzureSync;
-using LorviLin.Common.Config;
 using Microsoft.WindowsAzure.Storage;
 using Microsoft.WindowsAzure.Storage.Auth;
 using Microsoft.WindowsAzure.Storage.Blob;
@@ -26,54 +24,39 @@ namespace LorviLin.Tests.SupportTool
         [Fact(Skip = "waits for the Local target of Azure blob storage in 006 (BlobContainerWrapperBase, EndPoints)")]
         public void ASynchronizationUploadsUpdatesAndDeletesWhatChangedLocally()
         {
-            var folder = Path.Combine(Path.GetTempPath(), "library-" + Guid.NewGuid().ToString("N"));
-            var previousTarget = EndPoints.TargetEnvironment;
-            EndPoints.TargetEnvironment = TargetEnvironment.Local;
             var azurite = StartAzurite();
-            try
+            using (var domain = new IsolatedDomain())
             {
-                // Files are downloaded without the key: the container is public for reading.
-                var container = new CloudStorageAccount(new StorageCredentials(Account, Key), new Uri(BlobService), null, null, null)
-                    .CreateCloudBlobClient().GetContainerReference(Library);
-                container.Create(BlobContainerPublicAccessType.Blob);
-                foreach (var name in new[] { "kept.txt", "Slides/changed.txt", "removed.txt" })
-                    container.GetBlockBlobReference(name).UploadText("first " + name);
-                Connected().GenerateDistantIndex();
+                try
+                {
+                    var folder = Path.Combine(domain.Folder, "Library");
+                    // Files are downloaded without the key: the container is public for reading.
+                    var container = new CloudStorageAccount(new StorageCredentials(Account, Key), new Uri(BlobService), null, null, null)
+                        .CreateCloudBlobClient().GetContainerReference(Library);
+                    container.Create(BlobContainerPublicAccessType.Blob);
+                    foreach (var name in new[] { "kept.txt", "Slides/changed.txt", "removed.txt" })
+                        container.GetBlockBlobReference(name).UploadText("first " + name);
+                    domain.InDomain.GenerateDistantIndex(Account, Library, Key);
 
-                Synchronize(folder);
-                Assert.Equal("first Slides/changed.txt", File.ReadAllText(Path.Combine(folder, "Slides", "changed.txt")));
+                    domain.InDomain.Synchronize(Account, Library, Key, folder);
+                    Assert.Equal("first Slides/changed.txt", File.ReadAllText(Path.Combine(folder, "Slides", "changed.txt")));
 
-                Thread.Sleep(1000);
-                File.WriteAllText(Path.Combine(folder, "Slides", "changed.txt"), "second");
-                File.WriteAllText(Path.Combine(folder, "added.txt"), "added");
-                File.Delete(Path.Combine(folder, "removed.txt"));
-                Synchronize(folder);
+                    Thread.Sleep(1000);
+                    File.WriteAllText(Path.Combine(folder, "Slides", "changed.txt"), "second");
+                    File.WriteAllText(Path.Combine(folder, "added.txt"), "added");
+                    File.Delete(Path.Combine(folder, "removed.txt"));
+                    domain.InDomain.Synchronize(Account, Library, Key, folder);
 
-                Assert.Equal("first kept.txt", container.GetBlockBlobReference("kept.txt").DownloadText());
-                Assert.Equal("second", container.GetBlockBlobReference("Slides/changed.txt").DownloadText());
-                Assert.Equal("added", container.GetBlockBlobReference("added.txt").DownloadText());
-                Assert.False(container.GetBlockBlobReference("removed.txt").Exists());
+                    Assert.Equal("first kept.txt", container.GetBlockBlobReference("kept.txt").DownloadText());
+                    Assert.Equal("second", container.GetBlockBlobReference("Slides/changed.txt").DownloadText());
+                    Assert.Equal("added", container.GetBlockBlobReference("added.txt").DownloadText());
+                    Assert.False(container.GetBlockBlobReference("removed.txt").Exists());
+                }
+                finally
+                {
+                    azurite.Kill();
+                }
             }
-            finally
-            {
-                azurite.Kill();
-                EndPoints.TargetEnvironment = previousTarget;
-                if (Directory.Exists(folder))
-                    Directory.Delete(folder, true);
-            }
-        }
-
-        // As the console mode joins them: the container connected with the key, and the local folder.
-        static void Synchronize(string folder)
-        {
-            new Synchronizer(Connected(), new DirectoryInfo(folder)).Synchronize();
-        }
-
-        static IndexedBlobContainerWrapper Connected()
-        {
-            var container = new IndexedBlobContainerWrapper(Account, Library);
-            Assert.True(container.Connect(Key));
-            return container;
         }
 
         static Process StartAzurite()

@@ -9,7 +9,7 @@ namespace LorviLin.Tests.SupportTool
         [Fact]
         public void TheAddInsOfUsersAndMachineAreListedByApplication()
         {
-            using (var registry = new MachineRegistry())
+            using (var registry = new IsolatedDomain())
             {
                 registry.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Excel\Addins\Other.Excel", "FriendlyName", "Other");
                 registry.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Excel\Addins\Other.Excel", "LoadBehavior", 3);

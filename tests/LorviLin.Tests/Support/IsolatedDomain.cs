@@ -2,25 +2,28 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Reflection;
+using LorviLin.Common.AzureSync;
+using LorviLin.Common.Config;
 using Microsoft.Win32;
 using Support.Checks;
 using Support.UI.ViewModels;
 
 namespace LorviLin.Tests.SupportTool
 {
-    // A registry of the test's own. Mono keeps where the registry lies in statics of each
-    // application domain, read when the domain first touches the registry: the code under test runs
-    // in a domain of its own, through InDomain, which points those statics at the test's folder.
-    internal sealed class MachineRegistry : IDisposable
+    // The code under test runs in an application domain of its own, through InDomain: the settings
+    // it is given there stay there, and so does the registry. Mono keeps where the registry lies in
+    // statics of each domain, read when the domain first touches the registry; InDomain points
+    // them at the test's folder.
+    internal sealed class IsolatedDomain : IDisposable
     {
         public readonly string Folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "support-" + Guid.NewGuid().ToString("N"))).FullName;
-        public readonly InRegistryDomain InDomain;
+        public readonly InIsolatedDomain InDomain;
         readonly AppDomain _domain;
 
-        public MachineRegistry()
+        public IsolatedDomain()
         {
             _domain = AppDomain.CreateDomain(Folder, null, AppDomain.CurrentDomain.SetupInformation);
-            InDomain = (InRegistryDomain)_domain.CreateInstanceAndUnwrap(typeof(InRegistryDomain).Assembly.FullName, typeof(InRegistryDomain).FullName);
+            InDomain = (InIsolatedDomain)_domain.CreateInstanceAndUnwrap(typeof(InIsolatedDomain).Assembly.FullName, typeof(InIsolatedDomain).FullName);
             InDomain.KeepRegistryIn(Path.Combine(Folder, "registry"));
         }
 
@@ -31,7 +34,7 @@ namespace LorviLin.Tests.SupportTool
         }
     }
 
-    public sealed class InRegistryDomain : MarshalByRefObject
+    public sealed class InIsolatedDomain : MarshalByRefObject
     {
         // HKEY_CURRENT_USER in folder/user, HKEY_LOCAL_MACHINE and HKEY_USERS in folder/machine.
         public void KeepRegistryIn(string folder)
@@ -50,6 +53,28 @@ namespace LorviLin.Tests.SupportTool
         public CheckResult Check(Type check)
         {
             return ((CheckBase)Activator.CreateInstance(check, new object[] { null })).Check();
+        }
+
+        // The console mode's synchronization (-s -d -l -k), against the storage emulator that the
+        // Local target points at.
+        public void Synchronize(string storageName, string distantLibraryName, string key, string localLibrary)
+        {
+            EndPoints.TargetEnvironment = TargetEnvironment.Local;
+            new Synchronizer(Connected(storageName, distantLibraryName, key), new DirectoryInfo(localLibrary)).Synchronize();
+        }
+
+        public void GenerateDistantIndex(string storageName, string distantLibraryName, string key)
+        {
+            EndPoints.TargetEnvironment = TargetEnvironment.Local;
+            Connected(storageName, distantLibraryName, key).GenerateDistantIndex();
+        }
+
+        static IndexedBlobContainerWrapper Connected(string storageName, string distantLibraryName, string key)
+        {
+            var container = new IndexedBlobContainerWrapper(storageName, distantLibraryName);
+            if (!container.Connect(key))
+                throw new InvalidOperationException("Not connected to " + container.ContainerPath);
+            return container;
         }
 
         // "Investigate add-in conflicts": the add-ins of each Office application.
