@@ -16,47 +16,47 @@ namespace LorviLin.Tests.SupportTool
     public class ChecksTests : IDisposable
     {
         const string LocalMachine = "HKEY_LOCAL_MACHINE";
-        readonly IsolatedDomain _registry = new IsolatedDomain();
+        readonly IsolatedDomain _domain = new IsolatedDomain();
 
         [Fact]
         public void LorviLinIsInstalledOnceInAFolderItCanWrite()
         {
-            Assert.Equal(CheckResult.HasIssue, _registry.InDomain.Check(typeof(LorviLinInstallChecker)));
-            Assert.Equal(CheckResult.HasIssue, _registry.InDomain.Check(typeof(InstallFolderPermissionsChecker)));
+            Assert.Equal(CheckResult.HasIssue, _domain.InDomain.Check(typeof(LorviLinInstallChecker)));
+            Assert.Equal(CheckResult.HasIssue, _domain.InDomain.Check(typeof(InstallFolderPermissionsChecker)));
 
-            var binaries = Directory.CreateDirectory(Path.Combine(_registry.Folder, "LorviLin", "Binaries")).FullName;
-            _registry.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\Office\Excel\Addins\Jalbera.LorviLin.Excel", "Manifest", binaries + "/Jalbera.LorviLin.Excel.vsto|vstolocal");
+            var binaries = Directory.CreateDirectory(Path.Combine(_domain.Folder, "LorviLin", "Binaries")).FullName;
+            _domain.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\Office\Excel\Addins\Jalbera.LorviLin.Excel", "Manifest", binaries + "/Jalbera.LorviLin.Excel.vsto|vstolocal");
 
-            Assert.Equal(CheckResult.NoIssue, _registry.InDomain.Check(typeof(LorviLinInstallChecker)));
-            Assert.Equal(CheckResult.NoIssue, _registry.InDomain.Check(typeof(InstallFolderPermissionsChecker)));
+            Assert.Equal(CheckResult.NoIssue, _domain.InDomain.Check(typeof(LorviLinInstallChecker)));
+            Assert.Equal(CheckResult.NoIssue, _domain.InDomain.Check(typeof(InstallFolderPermissionsChecker)));
         }
 
         [Fact]
         public void PrerequisitesAreDotNet45AndVsto10()
         {
-            Assert.Equal(CheckResult.HasIssue, _registry.InDomain.Check(typeof(PrerequisitesChecker)));
+            Assert.Equal(CheckResult.HasIssue, _domain.InDomain.Check(typeof(PrerequisitesChecker)));
 
-            _registry.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full", "Release", 528040);
-            _registry.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\VSTO Runtime Setup\v4R", "Version", "10.0.60910");
-            _registry.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\VSTO Runtime Setup\v4R", "VSTORFeature_CLR40", 1);
+            _domain.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\NET Framework Setup\NDP\v4\Full", "Release", 528040);
+            _domain.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\VSTO Runtime Setup\v4R", "Version", "10.0.60910");
+            _domain.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\VSTO Runtime Setup\v4R", "VSTORFeature_CLR40", 1);
 
-            Assert.Equal(CheckResult.NoIssue, _registry.InDomain.Check(typeof(PrerequisitesChecker)));
+            Assert.Equal(CheckResult.NoIssue, _domain.InDomain.Check(typeof(PrerequisitesChecker)));
         }
 
         // Office's version is the file version of its EXCEL.EXE, found through its install root.
         [Fact]
         public void OfficeMustBeRecentEnoughForLorviLin()
         {
-            _registry.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\Office\16.0\Excel\InstallRoot", "Path", Excel("11.0.8173.0"));
-            Assert.Equal(CheckResult.HasIssue, _registry.InDomain.Check(typeof(OfficeChecker)));
+            _domain.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\Office\16.0\Excel\InstallRoot", "Path", Excel("11.0.8173.0"));
+            Assert.Equal(CheckResult.HasIssue, _domain.InDomain.Check(typeof(OfficeChecker)));
 
-            _registry.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\Office\16.0\Excel\InstallRoot", "Path", Excel("16.0.4266.1001"));
-            Assert.Equal(CheckResult.NoIssue, _registry.InDomain.Check(typeof(OfficeChecker)));
+            _domain.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\Office\16.0\Excel\InstallRoot", "Path", Excel("16.0.4266.1001"));
+            Assert.Equal(CheckResult.NoIssue, _domain.InDomain.Check(typeof(OfficeChecker)));
         }
 
         string Excel(string fileVersion)
         {
-            var folder = Directory.CreateDirectory(Path.Combine(_registry.Folder, fileVersion)).FullName + "/";
+            var folder = Directory.CreateDirectory(Path.Combine(_domain.Folder, fileVersion)).FullName + "/";
             var built = new CSharpCodeProvider().CompileAssemblyFromSource(new CompilerParameters { OutputAssembly = folder + "EXCEL.EXE" },
                 "[assembly: System.Reflection.AssemblyFileVersion(\"" + fileVersion + "\")]");
             Assert.False(built.Errors.HasErrors);
@@ -65,7 +65,7 @@ namespace LorviLin.Tests.SupportTool
 
         public void Dispose()
         {
-            _registry.Dispose();
+            _domain.Dispose();
         }
     }
 }

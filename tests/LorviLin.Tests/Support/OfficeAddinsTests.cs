@@ -9,14 +9,14 @@ namespace LorviLin.Tests.SupportTool
         [Fact]
         public void TheAddInsOfUsersAndMachineAreListedByApplication()
         {
-            using (var registry = new IsolatedDomain())
+            using (var domain = new IsolatedDomain())
             {
-                registry.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Excel\Addins\Other.Excel", "FriendlyName", "Other");
-                registry.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Excel\Addins\Other.Excel", "LoadBehavior", 3);
-                registry.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Word\Addins\Jalbera.LorviLin.Word", "FriendlyName", "LorviLin");
-                registry.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Word\Addins\Jalbera.LorviLin.Word", "LoadBehavior", 2);
+                domain.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Excel\Addins\Other.Excel", "FriendlyName", "Other");
+                domain.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Excel\Addins\Other.Excel", "LoadBehavior", 3);
+                domain.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Word\Addins\Jalbera.LorviLin.Word", "FriendlyName", "LorviLin");
+                domain.InDomain.SetValue("HKEY_USERS", @"S-1-5-21-1001\SOFTWARE\Microsoft\Office\Word\Addins\Jalbera.LorviLin.Word", "LoadBehavior", 2);
 
-                Assert.Equal(new[] { "Excel Other Loaded_LoadAtStartup", "Word LorviLin Unloaded_LoadAtStartup" }, registry.InDomain.OfficeAddins());
+                Assert.Equal(new[] { "Excel Other Loaded_LoadAtStartup", "Word LorviLin Unloaded_LoadAtStartup" }, domain.InDomain.OfficeAddins());
             }
         }
     }
