@@ -18,18 +18,17 @@ namespace LorviLin.Tests.SupportTool
     {
         public readonly string Folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "support-" + Guid.NewGuid().ToString("N"))).FullName;
         public readonly InIsolatedDomain InDomain;
-        readonly AppDomain _domain;
 
         public IsolatedDomain()
         {
-            _domain = AppDomain.CreateDomain(Folder, null, AppDomain.CurrentDomain.SetupInformation);
-            InDomain = (InIsolatedDomain)_domain.CreateInstanceAndUnwrap(typeof(InIsolatedDomain).Assembly.FullName, typeof(InIsolatedDomain).FullName);
+            var domain = AppDomain.CreateDomain(Folder, null, AppDomain.CurrentDomain.SetupInformation);
+            InDomain = (InIsolatedDomain)domain.CreateInstanceAndUnwrap(typeof(InIsolatedDomain).Assembly.FullName, typeof(InIsolatedDomain).FullName);
             InDomain.KeepRegistryIn(Path.Combine(Folder, "registry"));
         }
 
+        // The domain is left to the end of the run: unloading domains can crash Mono's test host.
         public void Dispose()
         {
-            AppDomain.Unload(_domain);
             Directory.Delete(Folder, true);
         }
     }
