@@ -1,4 +1,6 @@
+using System;
 using System.Collections.Generic;
+using LorviLin.Common.Config;
 using System.IO;
 using Microsoft.WindowsAzure.Storage;
 using Microsoft.WindowsAzure.Storage.Auth;
@@ -19,10 +21,10 @@ namespace LorviLin.Common.AzureBlobStorage
         protected CloudBlobContainer CloudBlobContainer { get; private set; }
 
         /// <summary>
-        /// Public endpoint of the container: the storage name is the host prefix and the library
-        /// name is the path.
+        /// Public endpoint of the container: the storage account's address and the library name as
+        /// the path.
         /// </summary>
-        public string ContainerPath => "https://" + StorageName + ".blob.core.windows.net/" + DistantLibraryName;
+        public string ContainerPath => EndPoints.BlobStorageAddress(StorageName) + "/" + DistantLibraryName;
 
         protected bool IsConnected => CloudBlobContainer != null;
 
@@ -34,8 +36,7 @@ namespace LorviLin.Common.AzureBlobStorage
 
         protected void Connect(StorageCredentials credentials)
         {
-            // A null endpoint suffix selects the default public cloud endpoint; HTTPS is forced.
-            var account = new CloudStorageAccount(credentials, StorageName, null, useHttps: true);
+            var account = new CloudStorageAccount(credentials, new Uri(EndPoints.BlobStorageAddress(StorageName)), null, null, null);
             var blobClient = account.CreateCloudBlobClient();
             // Only builds a reference and sends no request, so a wrong name or token shows up on
             // first use.

@@ -43,6 +43,12 @@ namespace LorviLin.Common.Config
         public static string ChromiumUpdateEndPoint(string encryptedRequest) => GetDomain(ApiDomain.UpdateApi) + $"/chromium?request={Escape(encryptedRequest)}";
         public static string AllVersionsEndPoint() => GetDomain(ApiDomain.UpdateApi) + "/versions";
 
+        /// <summary>
+        /// Azure blob storage of a storage account: the Local target is the storage emulator on this machine.
+        /// </summary>
+        public static string BlobStorageAddress(string storageName) =>
+            TargetEnvironment == TargetEnvironment.Local ? "http://localhost:10000/" + storageName : "https://" + storageName + ".blob.core.windows.net";
+
         public static string StatisticsSaveAddress => GetDomain(ApiDomain.Statistics) + "/statistics/save";
 
         public static string PortalPublicApiDomain => GetDomain(ApiDomain.PublicApi);

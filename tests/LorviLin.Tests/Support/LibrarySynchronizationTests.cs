@@ -21,7 +21,7 @@ namespace LorviLin.Tests.SupportTool
         const string BlobService = "http://localhost:10000/" + Account;
         static readonly string Key = Convert.ToBase64String(Encoding.ASCII.GetBytes(Guid.NewGuid().ToString("N")));
 
-        [Fact(Skip = "waits for the Local target of Azure blob storage in 006 (BlobContainerWrapperBase, EndPoints)")]
+        [Fact]
         public void ASynchronizationUploadsUpdatesAndDeletesWhatChangedLocally()
         {
             var azurite = StartAzurite();
