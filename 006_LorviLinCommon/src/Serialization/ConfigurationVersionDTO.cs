@@ -7,7 +7,12 @@ namespace LorviLin.Common.Serialization
     /// that can read the file (by default the version that wrote it). JsonVersionningHelper checks it
     /// before the file is read.
     /// </summary>
-    public abstract class ConfigurationVersionDTO
+    public interface IConfigurationVersion
+    {
+        string MinimumLorviLinVersion { get; set; }
+    }
+
+    public abstract class ConfigurationVersionDTO : IConfigurationVersion
     {
         public string MinimumLorviLinVersion { get; set; } = VersionHelper.GetCurrentVersion().ToString();
     }

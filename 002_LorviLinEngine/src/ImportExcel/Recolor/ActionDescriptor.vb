@@ -27,7 +27,7 @@ Public Class ActionDescriptor
 
     Private Sub InitializeStrings(Language As SupportedLanguages)
         Select Case Language
-            Case SupportedLanguages.FrFR
+            Case SupportedLanguages.French
                 Borders = "les bordures"
                 Fills = "les fonds"
                 Fonts = "les polices"
@@ -53,7 +53,7 @@ Public Class ActionDescriptor
     Public Sub New(culture As Globalization.CultureInfo)
         ' Only an exact match with the French language string selects French; every other culture
         ' gets English.
-        Dim lang = If(culture.ToString = SupportedLanguages.FrFR.ToLanguageString, SupportedLanguages.FrFR, SupportedLanguages.EnUS)
+        Dim lang = If(culture.ToString = SupportedLanguages.French.ToLanguageString, SupportedLanguages.French, SupportedLanguages.English)
         InitializeStrings(lang)
     End Sub
 
