@@ -228,7 +228,7 @@ Namespace ExcelToolbox.Charts
       ''' Nothing if the top row is blank or if the header rows hold a number.
       ''' </summary>
       Public Shared Function FindChartTitleRange(chartRange As Range, Optional secondRowIsLabels As Boolean = True) As Range
-         Dim app = Excel.Application
+         Dim app = Engine.Excel.Application
          ' With secondRowIsLabels, both of the first two rows are checked for numbers. Otherwise
          ' only the first row is checked.
          Dim nbRows = If(secondRowIsLabels, 2, 1)

@@ -194,7 +194,7 @@ Public Class PowerPointExporter
       If Not source.ResizeBeforeExport(destActiveShapeSnapshot.Width, destActiveShapeSnapshot.Height) Then
         InformationWindow.DisplayWarningWindow(Messages.Instance.ExcelWordPptLink.TableIsToobigPpt,
                                                Messages.Instance.ExcelWordPptLink.UnableToExportTable)
-        ExcelIndicatorHandler(Of SizingGuideFactory).ShowIndicator(Excel.Application.ActiveSheet)
+        ExcelIndicatorHandler(Of SizingGuideFactory).ShowIndicator(Engine.Excel.Application.ActiveSheet)
         Log.Info("PPT PerformExport: resizing, cancel export because of ResizeBeforeExport")
         Return
       End If

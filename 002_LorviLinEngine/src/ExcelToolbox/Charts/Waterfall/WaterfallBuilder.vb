@@ -53,7 +53,7 @@ Class WaterfallBuilder
     End Function
 
     Private Shared Function CanAddHiddenSheet() As Boolean
-        Dim wb = Excel.Application.ActiveWorkbook
+        Dim wb = Engine.Excel.Application.ActiveWorkbook
         ' Structure protection only blocks the action when no helper sheet exists yet, because
         ' only then would a sheet need to be added.
         If WaterfallSheetExists(wb) = False AndAlso wb.ProtectStructure Then

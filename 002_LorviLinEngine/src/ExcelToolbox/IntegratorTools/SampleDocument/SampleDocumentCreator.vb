@@ -44,7 +44,7 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
             StyleLibrary.GetInstance(True).ActiveStyle = style
 
             Dim workbook As MsExcel.Workbook
-            workbook = Excel.Application.Workbooks.Open(path)
+            workbook = Engine.Excel.Application.Workbooks.Open(path)
             ' Activated so the Select calls and the selection-based waterfall builder act on this
             ' workbook.
             workbook.Activate()

@@ -113,7 +113,7 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
             ' French default, so only that template is checked here. Another language's template
             ' is first looked up when generating.
             ThrowIfModelFileDoesNotExist()
-            _workbook = Excel.Application.ActiveWorkbook
+            _workbook = Engine.Excel.Application.ActiveWorkbook
             _inputsValidation = New InputsValidation
 
             ' Set through the field so construction raises no change notification. A workbook
@@ -179,7 +179,7 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
 
         Private Shared Sub CloseWorkbook(fileName As String)
             ' Matched by file name only. When no open workbook has that name, nothing is closed.
-            Excel.Application.Workbooks.GetByName(fileName)?.Close()
+            Engine.Excel.Application.Workbooks.GetByName(fileName)?.Close()
         End Sub
 
         Private Function GetTemplatePath() As String

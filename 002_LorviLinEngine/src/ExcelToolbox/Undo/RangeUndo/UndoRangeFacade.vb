@@ -62,8 +62,8 @@ Namespace ExcelToolbox.Undo.RangeUndo
 			Dim names = _workbook.Names
 			Dim nameRefRange = names.Item(RangeName)
 			Dim nameRefSelectedRange = names.Item(SelectedRangeName)
-			Dim rangeToSave = Excel.Application(nameRefRange.RefersTo)
-			Dim selectedRangeToSave = Excel.Application(nameRefSelectedRange.RefersTo)
+			Dim rangeToSave = Engine.Excel.Application.Range(nameRefRange.RefersTo)
+			Dim selectedRangeToSave = Engine.Excel.Application.Range(nameRefSelectedRange.RefersTo)
 			_undoRange.Restore(rangeToSave, selectedRangeToSave)
 		End Sub
 	End Class

@@ -16,6 +16,18 @@ Public Enum UserRangeConfirmation
     ''' Speccial for macro too large
     ''' </summary>
     IfOverflowException
+    ''' <summary>
+    ''' Ask the user, yes or no, before saving a large range
+    ''' </summary>
+    YesNo
+    ''' <summary>
+    ''' Ask the user before saving a large range, warning that it may take long
+    ''' </summary>
+    YesNoCheck
+    ''' <summary>
+    ''' The user already accepted that the formatting of a large range may be lost
+    ''' </summary>
+    UserConfirmedFormatLossWarning
 
 End Enum
 End Namespace

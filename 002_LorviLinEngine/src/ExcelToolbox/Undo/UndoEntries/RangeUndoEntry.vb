@@ -11,7 +11,7 @@ Namespace ExcelToolbox.Undo.UndoEntries
 		''' no range is given.
 		''' </summary>
 		Private _userConfirmedRangeSize As Boolean?
-		Private ReadOnly _undoFacade As New UndoRangeFacade(Excel.Application.ActiveWorkbook)
+		Private ReadOnly _undoFacade As New UndoRangeFacade(Engine.Excel.Application.ActiveWorkbook)
 		Public ReadOnly Property UserConfirmedRangeSize As Boolean
 			Get
 				Return (If(_userConfirmedRangeSize, False))
@@ -53,12 +53,12 @@ Namespace ExcelToolbox.Undo.UndoEntries
 
 		Private Function Save(range As Range, warnUserIfSelectionTooLarge As Boolean, entireRows As Boolean, onlyFormat As Boolean) As Boolean
 			If range Is Nothing Then
-				Dim window As Window = Excel.Application.ActiveWindow
+				Dim window As Window = Engine.Excel.Application.ActiveWindow
 				If window.GetSelectedSheetsCount > 1 Then
 					' Range allowed only in one sheet
 					Return False
 				End If
-				range = Excel.Application.Selection
+				range = Engine.Excel.Application.Selection
 			End If
 			_userConfirmedRangeSize = UndoRangeFacade.CheckNumberOfCells(range, warnUserIfSelectionTooLarge)
 			If Not _userConfirmedRangeSize.Value Then

@@ -74,7 +74,7 @@ Public Class AdvancedExportWindowViewModel
 
   Public Sub New()
     AdvancedExportCommand = New ActionCommand(AddressOf TryAdvanceExportDocument, True, "Advanced export")
-    Dim excelSelectionType = ToolsExcel.ApplicationState.GetSelectionType(Excel.Application)
+    Dim excelSelectionType = ToolsExcel.ApplicationState.GetSelectionType(Engine.Excel.Application)
     ' Read once when the dialog opens. A later change of Excel selection is not reflected.
     _IsChartSelected = excelSelectionType = ToolsExcel.ApplicationState.ExcelSelectionType.SelTypeChartContent
     Destination = UserSettings.Instance.AdvancedExportSettings.Destination
