@@ -30,6 +30,10 @@ Namespace ExcelExport.ExcelLinkManager
         ''' <summary>
         ''' Nothing to release.
         ''' </summary>
+        Public Function TryInitializeAsync() As Task Implements IPageViewModel.TryInitializeAsync
+            Return Task.CompletedTask
+        End Function
+
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class

@@ -24,8 +24,8 @@ Namespace ExcelToolbox.Formatting
         ''' </summary>
         Public ColorRGB As Integer
         Public Weight As Single
-        Public DashLineType As Office.Core.MsoLineDashStyle
-        Public Visibility As Office.Core.MsoTriState
+        Public DashLineType As Microsoft.Office.Core.MsoLineDashStyle
+        Public Visibility As Microsoft.Office.Core.MsoTriState
 
 #End Region
 
@@ -38,7 +38,7 @@ Namespace ExcelToolbox.Formatting
             Visibility = lineFormat.Visible
         End Sub
 
-        Public Sub New(ByVal colorRGB As Integer, ByVal weight As Single, ByVal dashLineType As Office.Core.MsoLineDashStyle, ByVal visibility As Office.Core.MsoTriState)
+        Public Sub New(ByVal colorRGB As Integer, ByVal weight As Single, ByVal dashLineType As Microsoft.Office.Core.MsoLineDashStyle, ByVal visibility As Microsoft.Office.Core.MsoTriState)
             Me.ColorRGB = colorRGB
             Me.Weight = weight
             Me.DashLineType = dashLineType
@@ -62,7 +62,7 @@ Namespace ExcelToolbox.Formatting
 
                 ' Visibility is read back as Excel set it. A hidden line keeps its previous color,
                 ' dash style and weight.
-                If lineFormat.Visible <> Office.Core.MsoTriState.msoTrue Then Return
+                If lineFormat.Visible <> Microsoft.Office.Core.MsoTriState.msoTrue Then Return
 
                 lineFormat.ForeColor.RGB = ColorRGB
                 lineFormat.DashStyle = DashLineType
@@ -115,11 +115,11 @@ Namespace ExcelToolbox.Formatting
         Friend Sub New(ByVal tickLabels As Microsoft.Office.Interop.Excel.TickLabels)
             Font = New RngFont(tickLabels.Font)
             Background = tickLabels.Format.Fill.ForeColor.RGB
-            Dim visibility As Office.Core.MsoTriState = tickLabels.Format.Fill.Visible
+            Dim visibility As Microsoft.Office.Core.MsoTriState = tickLabels.Format.Fill.Visible
 
             ' A black (RGB 0) background is treated as no fill, so a black label fill is captured
             ' as hidden.
-            If Background = 0 Then visibility = Office.Core.MsoTriState.msoFalse
+            If Background = 0 Then visibility = Microsoft.Office.Core.MsoTriState.msoFalse
 
             ' Border and LineVisibility are left Nothing by this constructor.
             FillVisibility = New ShapeVisibility(visibility, Microsoft.Office.Interop.Excel.XlPattern.xlPatternNone)
@@ -168,7 +168,7 @@ Namespace ExcelToolbox.Formatting
             Font.ApplyFormatToChartFont(labelFont)
             labelFormat.Fill.Visible = FillVisibility.Visible
             ' The color is written only if Excel reports the fill as visible after the assignment.
-            If labelFormat.Fill.Visible = Office.Core.MsoTriState.msoTrue Then labelFormat.Fill.ForeColor.RGB = Background
+            If labelFormat.Fill.Visible = Microsoft.Office.Core.MsoTriState.msoTrue Then labelFormat.Fill.ForeColor.RGB = Background
 
         End Sub
 
@@ -204,7 +204,7 @@ Namespace ExcelToolbox.Formatting
                 _colorIndex = value
             End Set
         End Property
-        Public FillVisibility As Office.Core.MsoTriState
+        Public FillVisibility As Microsoft.Office.Core.MsoTriState
         Public InteriorPattern As Integer
         Public ErrorBarBorder As RngBorderItem
 

@@ -3,6 +3,9 @@ Imports LorviLin.Engine.Tools.LorviLinTheme.Windows.WaitWindow
 Namespace ExcelToolbox.Modeling.Prepare
 Public Interface IPrepareAction
 
+    ReadOnly Property CheckRange As Boolean
+    ReadOnly Property Description As String
+
     ''' <summary>
     ''' status is optional and defaults to Nothing.
     ''' </summary>
