@@ -51,17 +51,17 @@ Public Module ChartTypeMarker
     ''' Only these five types have markers; any other type throws rather than returning a name that
     ''' could match nothing.
     ''' </summary>
-    Private Function GetMarkerName(chartType As LorviLin.Engine.Charting.ChartType) As String
+    Private Function GetMarkerName(chartType As LorviLin.Engine.ExcelToolbox.Charts.Charting.ChartType) As String
         Select Case chartType
-            Case LorviLin.Engine.Charting.ChartType.Bridge
+            Case LorviLin.Engine.ExcelToolbox.Charts.Charting.ChartType.Bridge
                 Return ChartTypeMarker.Bridge
-            Case LorviLin.Engine.Charting.ChartType.Marimekko
+            Case LorviLin.Engine.ExcelToolbox.Charts.Charting.ChartType.Marimekko
                 Return ChartTypeMarker.Marimekko
-            Case LorviLin.Engine.Charting.ChartType.Scurve
+            Case LorviLin.Engine.ExcelToolbox.Charts.Charting.ChartType.Scurve
                 Return ChartTypeMarker.Scurve
-            Case LorviLin.Engine.Charting.ChartType.OldStackedWaterfall
+            Case LorviLin.Engine.ExcelToolbox.Charts.Charting.ChartType.OldStackedWaterfall
                 Return ChartTypeMarker.OldStackedWaterfall
-            Case LorviLin.Engine.Charting.ChartType.StackedWaterfall
+            Case LorviLin.Engine.ExcelToolbox.Charts.Charting.ChartType.StackedWaterfall
                 Return ChartTypeMarker.StackedWaterfall
             Case Else
                 Throw New ComponentModel.InvalidEnumArgumentException("chartType")
