@@ -32,7 +32,7 @@ Namespace Excel.ExplorerPane.ViewModels
         Public Event Clicked As ISheetViewModel.ClickedEventHandler Implements ISheetViewModel.Clicked
         Public Event SheetFromAnotherWorkbookSelected As ISheetViewModel.SheetFromAnotherWorkbookSelectedEventHandler Implements ISheetViewModel.SheetFromAnotherWorkbookSelected
 
-        Public Property IsExpanded As Boolean
+        Public Property IsExpanded As Boolean Implements ITreeViewItemViewModel.IsExpanded
 
         Public ReadOnly Property Name As String Implements ISheetViewModel.Name
             Get
@@ -40,7 +40,7 @@ Namespace Excel.ExplorerPane.ViewModels
             End Get
         End Property
 
-        Public Property IsSelected As Boolean
+        Public Property IsSelected As Boolean Implements ITreeViewItemViewModel.IsSelected
             Get
                 Return _isSelected
             End Get
@@ -89,7 +89,7 @@ Namespace Excel.ExplorerPane.ViewModels
                                                              End Sub, System.Windows.Threading.DispatcherPriority.ApplicationIdle).FireAndForget(Nothing)
         End Sub
 
-        Public Property IsVisible As Boolean
+        Public Property IsVisible As Boolean Implements ITreeViewItemViewModel.IsVisible
             Get
                 Return _isVisible
             End Get

@@ -1,4 +1,5 @@
 Imports LorviLin.Common
+Imports DocumentFormat.OpenXml
 Imports DocumentFormat.OpenXml.Packaging
 Imports DocumentFormat.OpenXml.Spreadsheet
 Imports LorviLin.Common.Attributes
