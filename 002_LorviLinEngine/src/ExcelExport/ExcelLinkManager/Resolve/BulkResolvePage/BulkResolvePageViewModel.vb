@@ -185,7 +185,7 @@ Namespace ExcelExport.ExcelLinkManager.Resolve.BulkResolvePage
             Dim potentialSources = _potentialSourceExtractor.Invoke(Links.Select(Function(linkViewModel) linkViewModel.Link.LorviLinLink).OfType(Of LorviLinLink.LorviLinLinkBase).ToList)
             ' Pairs each link with potentialSources(i) by position, so the extractor's result must
             ' hold one entry per link, in the order of Links.
-            Dim linkWithImportInfo = Links.SelectMany(Function(linkViewModel, i) UpdateAll.SourceInfo.CreateImportSourceToSourceInfo(potentialSources(i), _timeExtractor.Invoke(linkViewModel.Link.LorviLinLink)).
+            Dim linkWithImportInfo = Links.SelectMany(Function(linkViewModel, i) ImportExcel.UpdateAll.SourceInfo.CreateImportSourceToSourceInfo(potentialSources(i), _timeExtractor.Invoke(linkViewModel.Link.LorviLinLink)).
                                                       Select(Function(importSourceWithSourceInfo) (linkViewModel.Link, importSourceWithSourceInfo.Key, importSourceWithSourceInfo.Value))).ToList
 
             Dim groups = GetSourceInfosValidForAllLinks(linkWithImportInfo)
@@ -195,7 +195,7 @@ Namespace ExcelExport.ExcelLinkManager.Resolve.BulkResolvePage
             Return potentialSourceViewModels
         End Function
 
-        Private Shared Function GetSourceInfosValidForAllLinks(linkWithImportInfo As List(Of (link As LinkWithAssociatedSlide, importSource As Source.IImportSource, sourceInfo As UpdateAll.SourceInfo))) As IEnumerable(Of IGrouping(Of UpdateAll.SourceInfo, (link As LinkWithAssociatedSlide, importSource As Source.IImportSource, sourceInfo As UpdateAll.SourceInfo)))
+        Private Shared Function GetSourceInfosValidForAllLinks(linkWithImportInfo As List(Of (link As LinkWithAssociatedSlide, importSource As ImportExcel.Source.IImportSource, sourceInfo As ImportExcel.UpdateAll.SourceInfo))) As IEnumerable(Of IGrouping(Of ImportExcel.UpdateAll.SourceInfo, (link As LinkWithAssociatedSlide, importSource As ImportExcel.Source.IImportSource, sourceInfo As ImportExcel.UpdateAll.SourceInfo)))
             ' Counts distinct links rather than tuples, because one link usually contributes
             ' several candidate tuples.
             Dim totalNumberOfLinks = linkWithImportInfo.Select(Function(linkImportSource) linkImportSource.link).Distinct.Count
@@ -264,7 +264,7 @@ Namespace ExcelExport.ExcelLinkManager.Resolve.BulkResolvePage
         ''' Detaches from the repository events; otherwise the repository keeps this page alive and
         ''' keeps dispatching updates to it.
         ''' </summary>
-        Public Sub Dispose()
+        Public Sub Dispose() Implements IDisposable.Dispose
             RemoveHandlers()
         End Sub
 
