@@ -21,8 +21,8 @@ Public Class AddEditActionViewModel
             Return New RecolorAction() With
             {
                 .ElementType = SelectedTarget.Type,
-                .SourceColor = If(noColor, Nothing, From.RGB),
-                .DestColor = If(SelectedTo.[Option] = ToEnum.DoNothing, Nothing, color)
+                .SourceColor = If(noColor, Nothing, New RGBColor?(From.RGB)),
+                .DestColor = If(SelectedTo.[Option] = ToEnum.DoNothing, Nothing, New RGBColor?(color))
             }
         End Get
     End Property
