@@ -1,3 +1,4 @@
+Imports System.ComponentModel
 Imports LorviLin.Common.Collections
 Imports LorviLin.Engine.ExcelExport.ExcelLinkManager.Repository
 

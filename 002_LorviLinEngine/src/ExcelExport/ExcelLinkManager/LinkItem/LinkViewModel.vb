@@ -155,7 +155,7 @@ Namespace ExcelExport.ExcelLinkManager.LinkItem
 
         Public Property IsExpanded As Boolean Implements ITreeNode(Of ICollectionView).IsExpanded
 
-        Public ReadOnly Property ParentNode As ITreeNode(Of ICollectionView) Implements ITreeNode(Of ICollectionView).Parent
+        Public ReadOnly Property ParentNode As ITreeNode(Of ICollectionView) Implements ITreeNode(Of ICollectionView).ParentNode
 
         Public ReadOnly Property Children As ICollectionView = New ListCollectionView(New List(Of ITreeNode(Of ICollectionView))()) Implements ITreeNode(Of ICollectionView).Children
 
