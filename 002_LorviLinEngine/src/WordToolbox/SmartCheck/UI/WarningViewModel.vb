@@ -110,7 +110,7 @@ Public Class WarningViewModel
         ' Guard makes Fix a no-op once the status is NoError, so the button and the Enter key
         ' cannot apply a fix twice.
         If Me.IsFixButtonEnabled Then
-            Word.TryToFixWarning(Warning, fixParameters)
+            Engine.Word.TryToFixWarning(Warning, fixParameters)
             ' Raised after TryToFixWarning so bindings re-read the updated text, icon and status.
             OnPropertyChanged("MainText")
             OnPropertyChanged("SecondaryText")

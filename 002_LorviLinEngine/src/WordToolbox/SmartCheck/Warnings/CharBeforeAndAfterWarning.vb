@@ -6,6 +6,9 @@ Namespace WordToolbox.SmartCheck.Warnings
 Partial Friend Class CharBeforeAndAfterWarning
     Inherits FixableTextWarningBase
 
+    Private ReadOnly _expectedPrecedingChar As PossibleSurroundingCharacter
+    Private ReadOnly _expectedFollowingChar As PossibleSurroundingCharacter
+
     Friend Sub New(check As PunctuationChecker, rng As WordRangeWrapper, precedingChar As PossibleSurroundingCharacter, followingChar As PossibleSurroundingCharacter)
         MyBase.New(DirectCast(check, IChecker), rng)
         _expectedPrecedingChar = precedingChar
@@ -36,11 +39,11 @@ Partial Friend Class CharBeforeAndAfterWarning
                     If precedingChar <> " "c Then
                         correctedText += precedingChar
                     End If
-                    If precedingChar <> ConstCharacters.NON_BREAKING_SPACE Then
-                        correctedText += ConstCharacters.NON_BREAKING_SPACE
+                    If precedingChar <> ConstCharacters.NonBreakingSpace Then
+                        correctedText += ConstCharacters.NonBreakingSpace
                     End If
                 Case PossibleSurroundingCharacter.StandardSpace
-                    If precedingChar <> ConstCharacters.NON_BREAKING_SPACE Then
+                    If precedingChar <> ConstCharacters.NonBreakingSpace Then
                         correctedText += precedingChar
                     End If
                     If precedingChar <> " "c Then
@@ -48,7 +51,7 @@ Partial Friend Class CharBeforeAndAfterWarning
                     End If
                 ' Both kinds of space are dropped; any other character is kept as is.
                 Case PossibleSurroundingCharacter.NotASpace
-                    If precedingChar <> " "c AndAlso precedingChar <> ConstCharacters.NON_BREAKING_SPACE Then
+                    If precedingChar <> " "c AndAlso precedingChar <> ConstCharacters.NonBreakingSpace Then
                         correctedText += precedingChar
                     End If
             End Select
@@ -57,8 +60,8 @@ Partial Friend Class CharBeforeAndAfterWarning
             ' x", and ":" + NBSP gives ": ".
             Select Case _expectedFollowingChar
                 Case PossibleSurroundingCharacter.NonBreakingSpace
-                    If followingChar <> ConstCharacters.NON_BREAKING_SPACE Then
-                        correctedText += ConstCharacters.NON_BREAKING_SPACE
+                    If followingChar <> ConstCharacters.NonBreakingSpace Then
+                        correctedText += ConstCharacters.NonBreakingSpace
                     End If
                     If followingChar <> " "c Then
                         correctedText += followingChar
@@ -67,11 +70,11 @@ Partial Friend Class CharBeforeAndAfterWarning
                     If followingChar <> " "c Then
                         correctedText += " "
                     End If
-                    If followingChar <> ConstCharacters.NON_BREAKING_SPACE Then
+                    If followingChar <> ConstCharacters.NonBreakingSpace Then
                         correctedText += followingChar
                     End If
                 Case PossibleSurroundingCharacter.NotASpace
-                    If followingChar <> " "c AndAlso followingChar <> ConstCharacters.NON_BREAKING_SPACE Then
+                    If followingChar <> " "c AndAlso followingChar <> ConstCharacters.NonBreakingSpace Then
                         correctedText += followingChar
                     End If
             End Select

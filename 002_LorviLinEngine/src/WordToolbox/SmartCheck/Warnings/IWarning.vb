@@ -13,5 +13,13 @@ Public Interface IWarning
   ''' </summary>
   Sub Focus()
 
+  ReadOnly Property Name As String
+  ReadOnly Property Description As String
+  ReadOnly Property CurrentTextWithContext As String
+  ReadOnly Property CorrectTextWithContext As String
+  ReadOnly Property Status As CheckResult
+  Property FixParameter As Object
+  Sub Fix(fixParameters As Object)
+
 End Interface
 End Namespace

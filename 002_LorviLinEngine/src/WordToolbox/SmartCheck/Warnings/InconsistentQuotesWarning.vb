@@ -45,9 +45,9 @@ Friend Class InconsistentQuotesWarning
 
             Case "«"c, "»"c
                 If ConstCharacters.IsAnExtendedOpeningQuotationMark(replacedChar) Then
-                    Return $"«{ConstCharacters.NON_BREAKING_SPACE}"
+                    Return $"«{ConstCharacters.NonBreakingSpace}"
                 ElseIf ConstCharacters.IsAnExtendedClosingQuotationMark(replacedChar) Then
-                    Return $"{ConstCharacters.NON_BREAKING_SPACE}»"
+                    Return $"{ConstCharacters.NonBreakingSpace}»"
                 Else
                     Throw New NotSupportedException
                 End If

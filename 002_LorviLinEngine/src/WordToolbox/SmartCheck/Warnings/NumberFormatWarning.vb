@@ -8,6 +8,8 @@ Namespace WordToolbox.SmartCheck.Warnings
 Partial Friend Class NumberFormatWarning
     Inherits FixableTextWarningBase
 
+    Private ReadOnly _numberFormat As NumberFormatInfo
+
     Public Sub New(ByVal check As IChecker, ByVal rng As WordRangeWrapper, ByVal lang As SupportedLanguages)
         MyBase.New(check, rng)
 
@@ -17,11 +19,11 @@ Partial Friend Class NumberFormatWarning
             Case SupportedLanguages.French
                 _numberFormat = New NumberFormatInfo() With {
                     .NumberDecimalSeparator = ConstCharacters.COMMA,
-                    .NumberGroupSeparator = ConstCharacters.NON_BREAKING_SPACE
+                    .NumberGroupSeparator = ConstCharacters.NonBreakingSpace
                 }
             Case SupportedLanguages.English
                 _numberFormat = New NumberFormatInfo() With {
-                    .NumberDecimalSeparator = ConstCharacters.DOT,
+                    .NumberDecimalSeparator = ConstCharacters.FullStop,
                     .NumberGroupSeparator = ConstCharacters.COMMA
                 }
             Case Else
@@ -59,7 +61,7 @@ Partial Friend Class NumberFormatWarning
                 integerPart = number.Substring(0, wrongDecimalSeparatorIndex)
                 decimalPart = number.Substring(wrongDecimalSeparatorIndex + 1)
                 decimalPart = decimalPart.Replace(" ", "")
-                decimalPart = decimalPart.Replace(ConstCharacters.NON_BREAKING_SPACE, "")
+                decimalPart = decimalPart.Replace(ConstCharacters.NonBreakingSpace, "")
             Else
                 integerPart = number
             End If
@@ -68,9 +70,9 @@ Partial Friend Class NumberFormatWarning
             ' For example, "1.234.567" becomes "1,234,567" in English and "1 234 567" with NBSPs
             ' in French.
             integerPart = integerPart.Replace(ConstCharacters.COMMA, "")
-            integerPart = integerPart.Replace(ConstCharacters.DOT, "")
+            integerPart = integerPart.Replace(ConstCharacters.FullStop, "")
             integerPart = integerPart.Replace(" ", "")
-            integerPart = integerPart.Replace(ConstCharacters.NON_BREAKING_SPACE, "")
+            integerPart = integerPart.Replace(ConstCharacters.NonBreakingSpace, "")
 
             Dim integerPartCorrectlyPresented As String
             Try

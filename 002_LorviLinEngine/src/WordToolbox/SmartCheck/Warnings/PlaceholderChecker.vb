@@ -30,7 +30,7 @@ Namespace WordToolbox.SmartCheck.Warnings
         Friend Overrides Function Parse(rng As WordRangeWrapper) As List(Of IWarning)
             ' Word wildcard counts such as {2,} must use the locale's list separator, which can be
             ' a comma or a semicolon.
-            Dim listSeparator As String = Application(Microsoft.Office.Interop.Word.WdInternationalIndex.wdListSeparator).ToString
+            Dim listSeparator As String = Engine.Word.Application.International(Microsoft.Office.Interop.Word.WdInternationalIndex.wdListSeparator).ToString
             ' Matches whole words of two or more x, y or z letters in either case, for example
             ' "XX" or "xyz".
             Return (From match In rng.FindAll("<[xyzXYZ]{2" & listSeparator & "}>", True) Where isError(match) = CheckResult.ErrorDetected Select New PlaceholderWarning(Me, match)).Cast(Of IWarning).ToList

@@ -73,10 +73,10 @@ Namespace WordToolbox.SmartCheck.Warnings
                     If ch = ConstCharacters.NonBreakingSpace Then Return CheckResult.NoError
                 Case PossibleSurroundingCharacter.NotASpace
                     ' For a no space, it has to be a non-space character (nbsp are OK here)
-                    If ch <> ConstCharacters.NormalSpace AndAlso ch <> ConstCharacters.NonBreakingSpace Then Return CheckResult.NoError
+                    If ch <> ConstCharacters.StandardSpace AndAlso ch <> ConstCharacters.NonBreakingSpace Then Return CheckResult.NoError
                 Case PossibleSurroundingCharacter.StandardSpace
                     ' For a standard space, it can be a standard space or a Non breaking one
-                    If ch = ConstCharacters.NormalSpace OrElse ch = ConstCharacters.NonBreakingSpace Then Return CheckResult.NoError
+                    If ch = ConstCharacters.StandardSpace OrElse ch = ConstCharacters.NonBreakingSpace Then Return CheckResult.NoError
             End Select
 
             Return CheckResult.ErrorDetected

@@ -5,6 +5,8 @@ Namespace WordToolbox.SmartCheck.Warnings
 Partial Friend Class QuotesLanguageWarning
     Inherits FixableTextWarningBase
 
+    Private ReadOnly _lang As SupportedLanguages
+
     Public Sub New(ByVal check As IChecker, ByVal rng As WordRangeWrapper, ByVal lang As SupportedLanguages)
         MyBase.New(check, rng)
         _lang = lang
@@ -71,16 +73,16 @@ Partial Friend Class QuotesLanguageWarning
                 fixTextStart = $"«"
                 ' An existing NBSP after the quote is kept and no second one is added. A plain
                 ' space is skipped through offset 2 and replaced by the NBSP.
-                If RangeWrapper.Text.Chars(1) <> ConstCharacters.NON_BREAKING_SPACE Then
-                    fixTextStart &= ConstCharacters.NON_BREAKING_SPACE
+                If RangeWrapper.Text.Chars(1) <> ConstCharacters.NonBreakingSpace Then
+                    fixTextStart &= ConstCharacters.NonBreakingSpace
                 End If
                 If RangeWrapper.Text.Chars(1) = " "c Then offsetStart = 2
                 offsetEnd = 1
                 fixTextEnd = $"»"
                 ' The closing side mirrors the opening one: an NBSP is put before "»" unless one
                 ' is already there, and a plain space is skipped.
-                If RangeWrapper.Text.Chars(RangeWrapper.Text.Length - 2) <> ConstCharacters.NON_BREAKING_SPACE Then
-                    fixTextEnd = ConstCharacters.NON_BREAKING_SPACE & fixTextEnd
+                If RangeWrapper.Text.Chars(RangeWrapper.Text.Length - 2) <> ConstCharacters.NonBreakingSpace Then
+                    fixTextEnd = ConstCharacters.NonBreakingSpace & fixTextEnd
                 End If
                 If RangeWrapper.Text.Chars(RangeWrapper.Text.Length - 2) = " "c Then offsetEnd = 2
 
@@ -89,11 +91,11 @@ Partial Friend Class QuotesLanguageWarning
                 fixTextStart = ChrW(&H201C)
                 ' In English any space or NBSP just inside the quotes is removed, e.g. a quoted "
                 ' abc " gives “abc”.
-                If RangeWrapper.Text.Chars(1) = ConstCharacters.NON_BREAKING_SPACE OrElse
+                If RangeWrapper.Text.Chars(1) = ConstCharacters.NonBreakingSpace OrElse
                    RangeWrapper.Text.Chars(1) = " "c Then offsetStart = 2
                 offsetEnd = 1
                 fixTextEnd = ChrW(&H201D)
-                If RangeWrapper.Text.Chars(RangeWrapper.Text.Length - 2) = ConstCharacters.NON_BREAKING_SPACE OrElse
+                If RangeWrapper.Text.Chars(RangeWrapper.Text.Length - 2) = ConstCharacters.NonBreakingSpace OrElse
                    RangeWrapper.Text.Chars(RangeWrapper.Text.Length - 2) = " "c Then offsetEnd = 2
             Case Else
                 Throw New InvalidEnumArgumentException(NameOf(_lang))

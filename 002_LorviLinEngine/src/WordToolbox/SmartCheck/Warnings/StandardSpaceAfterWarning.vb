@@ -27,7 +27,7 @@ Friend Class StandardSpaceAfterWarning
             ' The selector is fixed, so only the StandardSpace case is taken.
             Select Case PossibleSurroundingCharacter.StandardSpace
                 Case PossibleSurroundingCharacter.NonBreakingSpace
-                    correctedText += ConstCharacters.NON_BREAKING_SPACE
+                    correctedText += ConstCharacters.NonBreakingSpace
                     If followingChar <> " "c Then
                         correctedText += followingChar
                     End If
@@ -35,7 +35,7 @@ Friend Class StandardSpaceAfterWarning
                     ' For example, ",x" gives ", x", and "," + NBSP gives ", ", because the NBSP
                     ' is replaced by the space.
                     correctedText += " "
-                    If followingChar <> ConstCharacters.NON_BREAKING_SPACE Then
+                    If followingChar <> ConstCharacters.NonBreakingSpace Then
                         correctedText += followingChar
                     End If
             End Select

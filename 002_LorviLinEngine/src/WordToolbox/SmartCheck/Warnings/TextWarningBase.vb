@@ -29,7 +29,7 @@ Namespace WordToolbox.SmartCheck.Warnings
         ''' <summary>
         ''' Set by the InconsistencyWarning constructor.
         ''' </summary>
-        Friend Property FixParameter As Object
+        Friend Property FixParameter As Object Implements IWarning.FixParameter
 
         ''' <summary>
         ''' Constructor
@@ -67,7 +67,7 @@ Namespace WordToolbox.SmartCheck.Warnings
         ''' <summary>
         ''' warning name
         ''' </summary>
-        Friend Overridable ReadOnly Property Name As String
+        Friend Overridable ReadOnly Property Name As String Implements IWarning.Name
             Get
                 ' Read from the checker on each access, so it follows the current message
                 ' language.
@@ -78,7 +78,7 @@ Namespace WordToolbox.SmartCheck.Warnings
         ''' <summary>
         ''' warning description
         ''' </summary>
-        Friend ReadOnly Property Description As String
+        Friend ReadOnly Property Description As String Implements IWarning.Description
             Get
                 Return Checker.GetDescription()
             End Get
@@ -92,7 +92,7 @@ Namespace WordToolbox.SmartCheck.Warnings
         ''' <summary>
         ''' Text of the warning, with its context
         ''' </summary>
-        Friend ReadOnly Property CurrentTextWithContext As String
+        Friend ReadOnly Property CurrentTextWithContext As String Implements IWarning.CurrentTextWithContext
             Get
                 Return _currentTextWithContext
             End Get
@@ -101,18 +101,18 @@ Namespace WordToolbox.SmartCheck.Warnings
         ''' <summary>
         ''' Corrected text with its context
         ''' </summary>
-        Friend MustOverride ReadOnly Property CorrectTextWithContext As String
+        Friend MustOverride ReadOnly Property CorrectTextWithContext As String Implements IWarning.CorrectTextWithContext
 
         ''' <summary>
         ''' Status
         ''' </summary>
-        Friend MustOverride ReadOnly Property Status As CheckResult
+        Friend MustOverride ReadOnly Property Status As CheckResult Implements IWarning.Status
 
         ''' <summary>
         ''' Fix action
         ''' </summary>
         ''' <param name="fixParameters">parameters for the fixing action</param>
-        Friend MustOverride Sub Fix(fixParameters As Object)
+        Friend MustOverride Sub Fix(fixParameters As Object) Implements IWarning.Fix
 
         ''' <summary>
         ''' Create a view model for the current warning
