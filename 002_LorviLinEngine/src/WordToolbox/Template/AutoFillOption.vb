@@ -49,12 +49,12 @@ Namespace WordToolbox.Template
 			Set
 				_type = Value
 				Select Case _type
-					Case AutoFillOptionType.Choice
+					Case AutoFillOptionType.Text
 						AllowEdition = True
 						AllowChoice = False
 						AllowMultipleChoices = False
 
-					Case AutoFillOptionType.Multichoice, AutoFillOptionType.Bool
+					Case AutoFillOptionType.SingleChoice, AutoFillOptionType.Bool
 						AllowEdition = False
 						AllowChoice = True
 						AllowMultipleChoices = False

@@ -403,7 +403,7 @@ Namespace WordToolbox.Template
             End If
 
             'test existence of regen bookmarks in the doc itself
-            Dim bookmarks As Collections.Generic.List(Of Microsoft.Office.Interop.Word.Bookmark) = BookmarkManager.FilterBookmarks(doc.Bookmarks)
+            Dim bookmarks As List(Of Microsoft.Office.Interop.Word.Bookmark) = BookmarkManager.FilterBookmarks(doc.Bookmarks)
             If Not bookmarks.Any() Then
                 Return False
             End If

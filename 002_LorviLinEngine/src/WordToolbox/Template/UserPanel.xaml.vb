@@ -215,7 +215,7 @@ Public Class UserPanel : Implements INotifyPropertyChanged
         Dim waitForm = SetupWaitForm()
 
         Try
-            Word.Application.ScreenUpdating = False
+            Engine.Word.Application.ScreenUpdating = False
             waitForm.ShowM(1000)
             waitForm.SetProgress(0)
             RefreshDocument(waitForm)
@@ -225,7 +225,7 @@ Public Class UserPanel : Implements INotifyPropertyChanged
         Finally
             ' This runs in Finally so Word never stays with screen updating off, even when an
             ' update throws.
-            Word.Application.ScreenUpdating = True
+            Engine.Word.Application.ScreenUpdating = True
             waitForm.Terminate()
 
             ' Regeneration from the template runs only after the wait form is closed and screen

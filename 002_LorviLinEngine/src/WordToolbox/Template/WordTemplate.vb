@@ -56,12 +56,12 @@ Namespace WordToolbox.Template
                 ' the autofill form. The file is not checked for existence here and no stats are
                 ' tracked.
                 If AutoFillOptionSet.TryLoad(TemplatePath, optionSet) Then
-                    AutoFillUserForm.Launch(AutoDocPaneManager, optionSet, Application.Documents.Add(Template:=TemplatePath, NewTemplate:=Missing.Value, DocumentType:=Missing.Value, Visible:=True))
+                    AutoFillUserForm.Launch(AutoDocPaneManager, optionSet, Engine.Word.Application.Documents.Add(Template:=TemplatePath, NewTemplate:=Missing.Value, DocumentType:=Missing.Value, Visible:=True))
                 Else
                     Stats.Tracking.StatsTracker.TrackSingleAction(Stats.Tracking.LorviLinActions.WordCPVNewDocFromTemplate)
                     ' A missing template file creates nothing and shows no message.
                     If IO.File.Exists(TemplatePath) Then
-                        With Application.Documents.Add(Template:=TemplatePath, NewTemplate:=False, DocumentType:=Microsoft.Office.Interop.Word.WdDocumentType.wdTypeDocument, Visible:=Missing.Value)
+                        With Engine.Word.Application.Documents.Add(Template:=TemplatePath, NewTemplate:=False, DocumentType:=Microsoft.Office.Interop.Word.WdDocumentType.wdTypeDocument, Visible:=Missing.Value)
                             Try
                                 ' A failure to set the author is ignored, and the document already
                                 ' created is kept.
@@ -121,18 +121,18 @@ Namespace WordToolbox.Template
                             ' The thread culture is switched to Word's UI language while the
                             ' thumbnail is made, and restored in Finally.
                             Dim oldCultInfo As Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
-                            Dim newCulInfo As Globalization.CultureInfo = New Globalization.CultureInfo(Word.Application.LanguageSettings(Microsoft.Office.Core.MsoAppLanguageID.msoLanguageIDUI))
+                            Dim newCulInfo As Globalization.CultureInfo = New Globalization.CultureInfo(Engine.Word.Application.LanguageSettings(Microsoft.Office.Core.MsoAppLanguageID.msoLanguageIDUI))
                             System.Threading.Thread.CurrentThread.CurrentCulture = newCulInfo
-                            Word.Application.ScreenUpdating = False
+                            Engine.Word.Application.ScreenUpdating = False
                             Dim LibIsActive As Boolean = False, theDoc As Microsoft.Office.Interop.Word.Document = Nothing
                             Try
                                 ' A template that is already the active document is reused and
                                 ' left open; only a document opened here is closed.
-                                If Word.Application.ActiveDocumentOrNothing IsNot Nothing AndAlso Word.Application.ActiveDocument.FullName = TemplatePath Then
+                                If Engine.Word.Application.ActiveDocumentOrNothing IsNot Nothing AndAlso Engine.Word.Application.ActiveDocument.FullName = TemplatePath Then
                                     LibIsActive = True
-                                    theDoc = Word.Application.ActiveDocument
+                                    theDoc = Engine.Word.Application.ActiveDocument
                                 End If
-                                If Not LibIsActive Then theDoc = Word.Application.Documents.Open(FileName:=TemplatePath, ReadOnly:=False, Visible:=True, Revert:=False)
+                                If Not LibIsActive Then theDoc = Engine.Word.Application.Documents.Open(FileName:=TemplatePath, ReadOnly:=False, Visible:=True, Revert:=False)
                                 _thumbNailIm = ThumbnailCreation.ThumbnailAndScreenShotCreator.CreateThumbnailFromDocInLibv1(theDoc)
                                 ' Saved next to the template so later calls load the PNG instead
                                 ' of opening Word. If saving fails, the built image is still
@@ -148,7 +148,7 @@ Namespace WordToolbox.Template
                                     theDoc.Close(Microsoft.Office.Interop.Word.WdSaveOptions.wdDoNotSaveChanges)
                                 End If
                                 System.Threading.Thread.CurrentThread.CurrentCulture = oldCultInfo
-                                Word.Application.ScreenUpdating = True
+                                Engine.Word.Application.ScreenUpdating = True
                             End Try
                         End If
                     End If

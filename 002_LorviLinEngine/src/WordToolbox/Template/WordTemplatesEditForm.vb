@@ -126,7 +126,7 @@ Partial Public Class WordTemplatesEditForm
       ' Any failure reaching Word counts as no active document. Add and Replace then stay disabled
       ' instead of the refresh throwing.
       Try
-         Dim ActiveDoc As Document = Word.Application.ActiveDocumentOrNothing()
+         Dim ActiveDoc As Document = Engine.Word.Application.ActiveDocumentOrNothing()
          If ActiveDoc IsNot Nothing Then
             activeDocFound = True
          End If
@@ -161,7 +161,7 @@ Partial Public Class WordTemplatesEditForm
          Using nameInputForm As New NameInputForm(Messages.Instance.Word.Template.AddWindowName, "")
             nameInputForm.ShowDialogForLorviLin()
             If nameInputForm.DialogResult = DialogResult.OK Then
-               Dim activeDoc As Document = Word.Application.ActiveDocumentOrNothing()
+               Dim activeDoc As Document = Engine.Word.Application.ActiveDocumentOrNothing()
 
                If Not CheckThatDocumentIsValidForTemplate(activeDoc) Then
                   Exit Sub
@@ -170,7 +170,7 @@ Partial Public Class WordTemplatesEditForm
                WordTemplateList.GetInstance().AddTemplate(activeDoc, nameInputForm.TextValue, Nothing)
 
                'If the window was visible close it 
-               Dim activeWindow As Window = Word.Application.ActiveWindow
+               Dim activeWindow As Window = Engine.Word.Application.ActiveWindow
 
                ' A visible user pane in the active window is toggled off after the document
                ' becomes a template.
@@ -237,7 +237,7 @@ Partial Public Class WordTemplatesEditForm
    Private Sub ButtonReplace_Click(sender As Object, e As EventArgs) Handles ButtonReplace.Click
       Try
 
-         Dim activeDoc As Document = Word.Application.ActiveDocumentOrNothing()
+         Dim activeDoc As Document = Engine.Word.Application.ActiveDocumentOrNothing()
 
          ' The document is checked before the confirmation, so the user is never asked to confirm
          ' something that cannot be done.
