@@ -24,7 +24,7 @@ Namespace Word.ContextualMenu.Event
       _excelClipboardReader = excelClipboardReader
     End Sub
 
-    Public Sub Bind()
+    Public Sub Bind() Implements IEventProcessor.Initialize
       _eventDispatcher.Subscribe(Of LastPastedInlineElementSelected)(Me)
       _eventDispatcher.Subscribe(Of InlineElementPasted)(Me)
       _eventDispatcher.Subscribe(Of TextSelected)(Me)

@@ -35,7 +35,7 @@ Public Class InlineShapePastedEventSource
     ''' Nothing is tracked until this runs, because subscriptions start here rather than in the
     ''' constructor.
     ''' </summary>
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IEventSource.Initialize, IEventProcessor.Initialize
         _eventDispatcher.Subscribe(Of BeforePaste)(Me)
         _eventDispatcher.Subscribe(Of SelectionChanged)(Me)
         ' Any clipboard change clears the last pasted shape, so selecting it no longer raises

@@ -13,6 +13,10 @@ Public Class SelectionChangedEventSource
         _eventDispatcher = eventDispatcher
     End Sub
 
+    Public Sub Initialize() Implements IEventSource.Initialize
+        AddHandler _application.WindowSelectionChange, AddressOf RaiseSelectionChanged
+    End Sub
+
     ''' <summary>
     ''' Passes the Word Selection unchanged inside a new SelectionChanged event to the dispatcher's
     ''' subscribers.

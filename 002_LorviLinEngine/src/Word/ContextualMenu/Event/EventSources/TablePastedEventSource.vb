@@ -29,7 +29,7 @@ Namespace Word.ContextualMenu.Event.EventSources
       _notifyClipboardChanged = notifyClipboardChanged
     End Sub
 
-    Public Sub Initialize() Implements IEventSource.Initialize
+    Public Sub Initialize() Implements IEventSource.Initialize, IEventProcessor.Initialize
       _eventDispatcher.Subscribe(Of BeforePaste)(Me)
       _eventDispatcher.Subscribe(Of SelectionChanged)(Me)
 

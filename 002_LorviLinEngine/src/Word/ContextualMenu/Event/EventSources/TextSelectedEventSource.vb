@@ -15,7 +15,7 @@ Namespace Word.ContextualMenu.Event.EventSources
       _eventDispatcher = eventDispatcher
     End Sub
 
-    Public Sub Initialize() Implements IEventSource.Initialize
+    Public Sub Initialize() Implements IEventSource.Initialize, IEventProcessor.Initialize
       _eventDispatcher.Subscribe(Of SelectionChanged)(Me)
     End Sub
 
