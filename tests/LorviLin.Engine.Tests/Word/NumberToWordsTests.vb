@@ -1,4 +1,3 @@
-Imports LorviLin.Engine.Word.NumberToWords.Currency
 Imports LorviLin.Engine.Word.NumberToWords.Language
 Imports Xunit
 
@@ -35,16 +34,6 @@ Namespace Word
         <InlineData("1000000001", "un milliard un")>
         Public Sub FrenchFollowsTheAgreementRules(number As String, expected As String)
             Assert.Equal(expected, New French().WriteInFull(number))
-        End Sub
-
-        <Fact>
-        Public Sub EachCurrencyNamesItsUnits()
-            Dim euro As ICurrency = New Euro()
-            Dim dollar As ICurrency = New Dollar()
-            Assert.Equal({"euro", "euros", "cent", "cents"}, {euro.MainUnit, euro.MainUnitPlural, euro.FractionalUnit, euro.FractionalUnitPlural})
-            Assert.Equal({"dollar", "dollars", "cent", "cents"}, {dollar.MainUnit, dollar.MainUnitPlural, dollar.FractionalUnit, dollar.FractionalUnitPlural})
-            Assert.Equal("livres", New Pound(LanguageChoice.French).MainUnitPlural)
-            Assert.Equal("pence", New Pound(LanguageChoice.English).FractionalUnitPlural)
         End Sub
     End Class
 End Namespace

@@ -30,10 +30,25 @@ Namespace WordToolbox.SmartCheck.UI
         End Property
 
         ''' <summary>
-        ''' Runs every enabled checker on every range of the document and replaces the tree with
-        ''' the warnings found, grouped by category in the order the checkers run.
+        ''' Replaces the tree with the warnings found, grouped by category in the order the
+        ''' checkers run.
         ''' </summary>
-        Friend Function ComputeWarnings() As List(Of IWarning)
+        Friend Sub ComputeWarnings()
+            Children.Clear()
+            For Each group In FindWarnings().OfType(Of TextWarningBase).GroupBy(Function(w) w.Category)
+                Dim category As New CategoryViewModel(Me, group.Key, group.First().Description)
+                For Each warning In group
+                    category.Children.Add(warning.CreateViewModel(category))
+                Next
+                Children.Add(category)
+            Next
+            SettingsViewModel.OnPropertyChanged(NameOf(SettingsViewModel.IsFixButtonEnabled))
+        End Sub
+
+        ''' <summary>
+        ''' Runs every enabled checker on every range of the document.
+        ''' </summary>
+        Friend Function FindWarnings() As List(Of IWarning)
             Dim found As New List(Of IWarning)
             _doc.PrepareDocForComputations()
             Try
@@ -46,16 +61,6 @@ Namespace WordToolbox.SmartCheck.UI
             Finally
                 _doc.RestoreDocAfterComputations()
             End Try
-
-            Children.Clear()
-            For Each group In found.OfType(Of TextWarningBase).GroupBy(Function(w) w.Category)
-                Dim category As New CategoryViewModel(Me, group.Key, group.First().Description)
-                For Each warning In group
-                    category.Children.Add(warning.CreateViewModel(category))
-                Next
-                Children.Add(category)
-            Next
-            SettingsViewModel.OnPropertyChanged(NameOf(SettingsViewModel.IsFixButtonEnabled))
             Return found
         End Function
 
