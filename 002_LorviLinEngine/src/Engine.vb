@@ -54,7 +54,19 @@ Public MustInherit Class Engine
     Public MustOverride ReadOnly Property FriendlyName As String Implements IEngine.FriendlyName
     Public MustOverride ReadOnly Property CommandBars As Microsoft.Office.Core.CommandBars Implements IEngine.CommandBars
     Public MustOverride ReadOnly Property ActiveWindow As Object Implements IEngine.ActiveWindow
-    Public Property IsRunning As Boolean
+    Public Property IsRunning As Boolean Implements IEngine.IsRunning
+
+    Private Function MainWindowHandle() As Integer Implements IEngine.GetMainWindowHandle
+        Return GetMainWindowHandle()
+    End Function
+
+    ''' <summary>
+    ''' The host's main window; by default the main window of this process, which is the Office
+    ''' application hosting the add-in. An engine that knows its application's window overrides it.
+    ''' </summary>
+    Protected Overridable Function GetMainWindowHandle() As Integer
+        Return System.Diagnostics.Process.GetCurrentProcess().MainWindowHandle.ToInt32()
+    End Function
 
     Public Property ExportUpdateOngoing As Boolean Implements IEngine.ExportUpdateOngoing
         Get

@@ -34,6 +34,16 @@ Public Interface IEngine
     ReadOnly Property ActiveWindow As Object
 
     ''' <summary>
+    ''' True between RaiseEngineStarted and RaiseEngineStopped, while an action runs.
+    ''' </summary>
+    ReadOnly Property IsRunning As Boolean
+
+    ''' <summary>
+    ''' The handle of the host application's main window, the owner of the add-in's windows.
+    ''' </summary>
+    Function GetMainWindowHandle() As Integer
+
+    ''' <summary>
     ''' Gets the presentation's command bars
     ''' </summary>
     ''' <value>The presentation's command bars instance.</value>
