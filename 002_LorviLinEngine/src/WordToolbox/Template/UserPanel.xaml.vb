@@ -17,7 +17,7 @@ Public Class UserPanel : Implements INotifyPropertyChanged
     Private ReadOnly _previewer As DocumentPreviewer
     Private _treeView As AutoFillTreeListView
 
-    Private ReadOnly autoDocPaneManager As Engine.Tools.UI.WordPanePerWindowWrapper(Of AutoFillUserForm)
+    Private ReadOnly autoDocPaneManager As Tools.UI.WordPanePerWindowWrapper(Of AutoFillUserForm)
 
 #Region "Bindings elements"
     ''' <summary>
@@ -158,9 +158,9 @@ Public Class UserPanel : Implements INotifyPropertyChanged
         End Try
     End Sub
 
-    Private Function SetupWaitForm() As Engine.Tools.UI.WaitForm
+    Private Function SetupWaitForm() As Tools.UI.WaitForm
 
-        Dim waitForm = Engine.Tools.UI.WaitForm.GetInstance(True, True)
+        Dim waitForm = Tools.UI.WaitForm.GetInstance(True, True)
         waitForm.SetTitle("AutoDoc")
         waitForm.SetLabel(Messages.Instance.Word.Template.AutoDoc.UpdatingOptions)
 
@@ -188,7 +188,7 @@ Public Class UserPanel : Implements INotifyPropertyChanged
         End Get
     End Property
 
-    Private Sub RefreshDocument(waitForm As Engine.Tools.UI.WaitForm)
+    Private Sub RefreshDocument(waitForm As Tools.UI.WaitForm)
         For f = 0 To fillerBuffer.Count - 1
             ' `/` is floating-point division. With 4 queued fillers, progress runs 25, 50, 75 and
             ' then 100.
