@@ -19,9 +19,9 @@ Public Class Options
 
     Shared Sub New()
         If LangManager.IsInFrench Then
-            Lang = SupportedLanguages.FR_FR
+            Lang = SupportedLanguages.French
         Else
-            Lang = SupportedLanguages.EN_US
+            Lang = SupportedLanguages.English
         End If
 
     End Sub

@@ -23,8 +23,8 @@ Namespace WordToolbox.SmartCheck.UI
         ''' </summary>
         Shared Sub New()
             AvailableLanguages = New Dictionary(Of SupportedLanguages, String) From {
-                    {SupportedLanguages.en, Messages.Instance.SmartCheck.UI.Language.English},
-                    {SupportedLanguages.fr, Messages.Instance.SmartCheck.UI.Language.French}
+                    {SupportedLanguages.English, Messages.Instance.SmartCheck.UI.Language.English},
+                    {SupportedLanguages.French, Messages.Instance.SmartCheck.UI.Language.French}
                     }
         End Sub
 

@@ -23,9 +23,9 @@ Namespace WordToolbox.SmartCheck.Warnings
                 ' Any language other than French or English throws instead of returning a partial
                 ' text.
                 Select Case Options.Lang
-                    Case Common.Language.SupportedLanguages.Fr
+                    Case Common.Language.SupportedLanguages.French
                         Return Common.Language.Messages.Instance.SmartCheck.WarningDescription.ClosingQuotationMark & Common.Language.Messages.Instance.SmartCheck.WarningDescription.PrecededByNonBreakingSpaceAndFollowedBySpacePl
-                    Case Common.Language.SupportedLanguages.En
+                    Case Common.Language.SupportedLanguages.English
                         Return Common.Language.Messages.Instance.SmartCheck.WarningDescription.ClosingQuotationMark & Common.Language.Messages.Instance.SmartCheck.WarningDescription.NotPrecededBySpaceAndFollowedBySpacePl
                     Case Else
                         Throw New ComponentModel.InvalidEnumArgumentException("Lang")
@@ -40,9 +40,9 @@ Namespace WordToolbox.SmartCheck.Warnings
         Protected Overrides ReadOnly Property PunctuationSign As Char
             Get
                 Select Case Options.Lang
-                    Case Common.Language.SupportedLanguages.Fr
+                    Case Common.Language.SupportedLanguages.French
                         Return "»"c
-                    Case Common.Language.SupportedLanguages.En
+                    Case Common.Language.SupportedLanguages.English
                         Return ChrW(&H201D)
                     Case Else
                         Throw New ComponentModel.InvalidEnumArgumentException("Lang")

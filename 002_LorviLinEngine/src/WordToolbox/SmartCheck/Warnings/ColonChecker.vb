@@ -32,11 +32,11 @@ Namespace WordToolbox.SmartCheck.Warnings
         Public Shared ReadOnly Property Description As String
             Get
                 Select Case Options.Lang
-                    Case Common.Language.SupportedLanguages.Fr
+                    Case Common.Language.SupportedLanguages.French
                         ' French expects "Note : texte", with a non-breaking space before the
                         ' colon; English expects "Note: text".
                         Return Common.Language.Messages.Instance.SmartCheck.WarningDescription.Colon & Common.Language.Messages.Instance.SmartCheck.WarningDescription.PrecededByNonBreakingSpaceAndFollowedBySpacePl
-                    Case Common.Language.SupportedLanguages.En
+                    Case Common.Language.SupportedLanguages.English
                         Return Common.Language.Messages.Instance.SmartCheck.WarningDescription.Colon & Common.Language.Messages.Instance.SmartCheck.WarningDescription.NotPrecededBySpaceAndFollowedBySpacePl
                     Case Else
                         Throw New ComponentModel.InvalidEnumArgumentException("Lang")

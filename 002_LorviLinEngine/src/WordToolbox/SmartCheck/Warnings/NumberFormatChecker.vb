@@ -27,7 +27,7 @@ Namespace WordToolbox.SmartCheck.Warnings
             Get
                 ' Only French has its own example; every other language gets the English one.
                 Select Case Options.Lang
-                    Case Common.Language.SupportedLanguages.Fr
+                    Case Common.Language.SupportedLanguages.French
                         Return Common.Language.Messages.Instance.SmartCheck.WarningDescription.NumberFormat & "1 234 567,89"
                 End Select
                 Return Common.Language.Messages.Instance.SmartCheck.WarningDescription.NumberFormat & "1,234,567.89"
@@ -38,12 +38,12 @@ Namespace WordToolbox.SmartCheck.Warnings
             Dim nonBreakingSpaceOrSpaceRegex = ""
             Dim comaOrDotRegex = ""
             Select Case Options.Lang
-                Case Common.Language.SupportedLanguages.Fr
+                Case Common.Language.SupportedLanguages.French
                     ' IgnorePatternWhitespace keeps the space inside a character class. French
                     ' groups may therefore be separated by a space or a non-breaking space.
                     nonBreakingSpaceOrSpaceRegex = "[\u00a0 ]"
                     comaOrDotRegex = ","
-                Case Common.Language.SupportedLanguages.En
+                Case Common.Language.SupportedLanguages.English
                     nonBreakingSpaceOrSpaceRegex = ","
                     comaOrDotRegex = "\."
             End Select

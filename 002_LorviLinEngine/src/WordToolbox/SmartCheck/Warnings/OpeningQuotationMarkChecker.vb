@@ -16,9 +16,9 @@ Namespace WordToolbox.SmartCheck.Warnings
         ''' </summary>
         Friend Overrides Function GetDescription() As String
             Select Case Options.Lang
-                Case Common.Language.SupportedLanguages.Fr
+                Case Common.Language.SupportedLanguages.French
                     Return Common.Language.Messages.Instance.SmartCheck.WarningDescription.OpeningQuotationMark & Common.Language.Messages.Instance.SmartCheck.WarningDescription.FollowedByNonBreakingSpacePl
-                Case Common.Language.SupportedLanguages.En
+                Case Common.Language.SupportedLanguages.English
                     Return Common.Language.Messages.Instance.SmartCheck.WarningDescription.OpeningQuotationMark & Common.Language.Messages.Instance.SmartCheck.WarningDescription.NotFollowedBySpacePl
                 Case Else
                     Throw New ComponentModel.InvalidEnumArgumentException("Lang")
@@ -31,9 +31,9 @@ Namespace WordToolbox.SmartCheck.Warnings
         Protected Overrides ReadOnly Property PunctuationSign As Char
             Get
                 Select Case Options.Lang
-                    Case Common.Language.SupportedLanguages.Fr
+                    Case Common.Language.SupportedLanguages.French
                         Return "«"c
-                    Case Common.Language.SupportedLanguages.En
+                    Case Common.Language.SupportedLanguages.English
                         Return ChrW(&H201C)
                     Case Else
                         Throw New ComponentModel.InvalidEnumArgumentException("Lang")
@@ -57,9 +57,9 @@ Namespace WordToolbox.SmartCheck.Warnings
         Protected Overrides ReadOnly Property ExpectedFollowingCharacter As PossibleSurroundingCharacter?
             Get
                 Select Case Options.Lang
-                    Case Common.Language.SupportedLanguages.Fr
+                    Case Common.Language.SupportedLanguages.French
                         Return PossibleSurroundingCharacter.NonBreakingSpace
-                    Case Common.Language.SupportedLanguages.En
+                    Case Common.Language.SupportedLanguages.English
                         Return PossibleSurroundingCharacter.NotASpace
                     Case Else
                         Throw New ComponentModel.InvalidEnumArgumentException("Lang")

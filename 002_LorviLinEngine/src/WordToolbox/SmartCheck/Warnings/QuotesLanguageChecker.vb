@@ -33,9 +33,9 @@ Namespace WordToolbox.SmartCheck.Warnings
             Get
                 ' Unlike the quote characters, the description reads Options.Lang on each access.
                 Select Case Options.Lang
-                    Case Common.Language.SupportedLanguages.fr
+                    Case Common.Language.SupportedLanguages.French
                         Return Common.Language.Messages.Instance.SmartCheck.WarningDescription.QuotesLanguageFr
-                    Case Common.Language.SupportedLanguages.en
+                    Case Common.Language.SupportedLanguages.English
                         Return Common.Language.Messages.Instance.SmartCheck.WarningDescription.QuotesLanguageEn
                     Case Else
                         Throw New InvalidEnumArgumentException(NameOf(Options.Lang))
@@ -50,11 +50,11 @@ Namespace WordToolbox.SmartCheck.Warnings
             ' French flags U+201C and U+201D, English flags « and ». Any other language throws
             ' InvalidEnumArgumentException.
             Select Case Options.Lang
-                Case Common.Language.SupportedLanguages.fr
+                Case Common.Language.SupportedLanguages.French
                     _wrongOpeningQuoteChar = ChrW(&H201C)
                     _wrongClosingQuoteChar = ChrW(&H201D)
 
-                Case Common.Language.SupportedLanguages.en
+                Case Common.Language.SupportedLanguages.English
                     _wrongOpeningQuoteChar = "«"c
                     _wrongClosingQuoteChar = "»"c
 

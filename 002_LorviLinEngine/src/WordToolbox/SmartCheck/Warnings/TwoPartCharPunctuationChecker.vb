@@ -14,9 +14,9 @@ Namespace WordToolbox.SmartCheck.Warnings
         Protected Shared ReadOnly Property LanguageDependentPartDescription As String
             Get
                 Select Case Options.Lang
-                    Case SupportedLanguages.fr
+                    Case SupportedLanguages.French
                         Return Messages.Instance.SmartCheck.WarningDescription.PrecededByNonBreakingSpaceAndFollowedBySpace
-                    Case SupportedLanguages.en
+                    Case SupportedLanguages.English
                         Return Messages.Instance.SmartCheck.WarningDescription.NotPrecededBySpaceAndFollowedBySpace
                     Case Else
                         Throw New InvalidEnumArgumentException(NameOf(Options.Lang))
@@ -30,9 +30,9 @@ Namespace WordToolbox.SmartCheck.Warnings
                 ' In English even a non-breaking space before the sign fails, because NotASpace
                 ' rejects both kinds of space. In French only a non-breaking space passes.
                 Select Case Options.Lang
-                    Case SupportedLanguages.fr
+                    Case SupportedLanguages.French
                         Return PossibleSurroundingCharacter.NonBreakingSpace
-                    Case SupportedLanguages.en
+                    Case SupportedLanguages.English
                         Return PossibleSurroundingCharacter.NotASpace
                     Case Else
                         Throw New InvalidEnumArgumentException(NameOf(Options.Lang))
