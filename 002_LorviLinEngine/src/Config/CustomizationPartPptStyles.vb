@@ -10,7 +10,7 @@ Namespace Config
 <SerializedIn("Content of .LorviLin files (legacy)", Method.XmlSerializer, "")>
 <SerializedIn("Content of .LorviLin files (4.2.3.0 onwards)", Method.ZipArchive, "")>
 Public Class CustomizationPartPptStyles
-    Inherits CustomizationPart
+    Inherits UpdateSystem.CustomizationPart
 
 #Region "Constructors"
 

@@ -5,8 +5,8 @@ Namespace OfficeAddin
     Public Interface ILorviLinAddIn
 
         ReadOnly Property CustomTaskPanes As Microsoft.Office.Tools.CustomTaskPaneCollection
-        ReadOnly Property LorviLinAddInHelper As LorviLinAddInHelper
-        ReadOnly Property LorviLinAsyncUpdater As LorviLinAsyncUpdater
+        ReadOnly Property LorviLinAddInHelper As LorviLinAddIn.LorviLinAddInHelper
+        ReadOnly Property LorviLinAsyncUpdater As LorviLinAddIn.LorviLinAsyncUpdater
 
         ReadOnly Property OAuth2ServiceFactory As OAuth2ServiceFactory
 

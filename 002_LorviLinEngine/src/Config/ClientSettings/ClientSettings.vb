@@ -24,7 +24,7 @@ Namespace Config.ClientSettings
 		''' Initialised here so the list is empty, not Nothing, when the file has no entries.
 		''' </summary>
 		<Browsable(False)>
-		Public Property DefaultLibraryLocations As List(Of LibraryV2.LibraryRoots.LibraryRoot) = New List(Of LibraryV2.LibraryRoots.LibraryRoot)
+		Public Property DefaultLibraryLocations As List(Of LibraryV2.LibraryRoots.LibraryRootSettings) = New List(Of LibraryV2.LibraryRoots.LibraryRootSettings)
 
 	End Class
 

@@ -67,7 +67,7 @@ Namespace Config.LocalSettings
         Private _translatorSettings As New TranslatorSettings
         Private _deactivateRibbonEnabling As Boolean = False
         Private _useLocalFilesAsButtonImages As Boolean = False
-        Private _slideConverterOptions As New SlideConverterOptions()
+        Private _slideConverterOptions As New PowerPoint.SlideConverter.SlideConverterOptions()
         Private _excelLinkManagerReplacesUpdateAll As Boolean = False
         Private _getRepositoryPathFromServer As Boolean = True
         Private _getLibrariesFromServer As Boolean = True
@@ -834,11 +834,11 @@ Namespace Config.LocalSettings
 
 #End Region
 
-        Public Property SlideConverterOptions As SlideConverterOptions
+        Public Property SlideConverterOptions As PowerPoint.SlideConverter.SlideConverterOptions
             Get
                 Return _slideConverterOptions
             End Get
-            Set(value As SlideConverterOptions)
+            Set(value As PowerPoint.SlideConverter.SlideConverterOptions)
                 _slideConverterOptions = value
                 Save()
             End Set

@@ -41,6 +41,10 @@ Public Class TemplatesAndStylesOutdatedEventProcessor
         _eventDispatcher.Subscribe(Of TEvent)(Me)
     End Sub
 
+    ''' <summary>Nothing to prepare: Bind subscribes the processor to the events it handles.</summary>
+    Public Sub Initialize() Implements IEventProcessor.Initialize
+    End Sub
+
     Public Sub Process(e As IEvent) Implements IEventProcessor.Process
         DisplayToasterIfNeeded()
     End Sub

@@ -100,13 +100,13 @@ Public Class EffectiveSettings
         End Set
     End Property
 
-    Public Property UpdateChannel As WebUpdate.UpdateChannel Implements IEffectiveSettings.UpdateChannel
+    Public Property UpdateChannel As UpdateChannel Implements IEffectiveSettings.UpdateChannel
         Get
             ' Assumes at least one source sets the channel. If none does, reading throws
             ' InvalidOperationException.
             Return [Get](Function(settings As ISettings) settings.UpdateCanal).Value
         End Get
-        Set(value As WebUpdate.UpdateChannel)
+        Set(value As UpdateChannel)
             ' For value-type settings the stored override is never Nothing after a set, so it
             ' always wins over lower sources. Going back to the account value needs
             ' ResetUserSetting, not another assignment.

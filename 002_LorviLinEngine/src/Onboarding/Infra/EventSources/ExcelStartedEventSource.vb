@@ -49,5 +49,23 @@ Namespace Onboarding.Infra.EventSources
             ' resumed from Task.Delay.
             _threadDispatcher.Dispatch(AddressOf DispatchEvent)
         End Function
-    End Class
+    
+        ''' <summary>
+        ''' Dispatches at once when a workbook is already open, otherwise on the first workbook
+        ''' created or opened (after the delay, so Excel has finished showing it).
+        ''' </summary>
+        Public Sub Initialize() Implements IEventSource.Initialize
+            If _application.Workbooks.Count > 0 Then
+                DispatchEvent()
+                Return
+            End If
+            AddHandler _application.NewWorkbook, AddressOf OnNewWorkbookOpenDispatchEvent
+            AddHandler _application.WorkbookOpen, AddressOf OnWorkbookPresentDispatchEvent
+        End Sub
+
+        Private Sub RemoveHandlers()
+            RemoveHandler _application.NewWorkbook, AddressOf OnNewWorkbookOpenDispatchEvent
+            RemoveHandler _application.WorkbookOpen, AddressOf OnWorkbookPresentDispatchEvent
+        End Sub
+End Class
 End Namespace

@@ -27,5 +27,15 @@ Namespace Onboarding.Infra.EventSources
             _eventDispatcher.Dispatch(New PowerPointStarted())
             Me.RemoveHandlers()
         End Sub
-    End Class
+    
+        Public Sub Initialize() Implements IEventSource.Initialize
+            AddHandler _application.AfterNewPresentation, AddressOf DispatchEvent
+            AddHandler _application.PresentationOpen, AddressOf DispatchEvent
+        End Sub
+
+        Friend Sub RemoveHandlers()
+            RemoveHandler _application.AfterNewPresentation, AddressOf DispatchEvent
+            RemoveHandler _application.PresentationOpen, AddressOf DispatchEvent
+        End Sub
+End Class
 End Namespace

@@ -24,5 +24,22 @@ Namespace Onboarding.Infra.EventSources
             _eventDispatcher = eventDispatcher
         End Sub
 
-    End Class
+    
+        Public Sub Initialize() Implements IEventSource.Initialize
+            AddHandler _application.WindowSelectionChange, AddressOf OnSelectionChange
+        End Sub
+
+        ''' <summary>Dispatches TableSelected when the selection is a single table.</summary>
+        Private Sub OnSelectionChange(selection As MsPowerPoint.Selection)
+            Try
+                If selection.Type = MsPowerPoint.PpSelectionType.ppSelectionShapes AndAlso
+                   selection.ShapeRange.Count = 1 AndAlso
+                   selection.ShapeRange.HasTable = Microsoft.Office.Core.MsoTriState.msoTrue Then
+                    _eventDispatcher.Dispatch(New TableSelected())
+                End If
+            Catch ex As Exception
+                ' A selection that cannot be read (a closing window) is not a table.
+            End Try
+        End Sub
+End Class
 End Namespace

@@ -26,5 +26,21 @@ Namespace Onboarding.Infra.EventSources
             _eventDispatcher.Dispatch(New WordStarted())
             Me.RemoveHandlers()
         End Sub
-    End Class
+    
+        ''' <summary>Checks once at once (Word may start with its document), then on each document opened or created.</summary>
+        Public Sub Initialize() Implements IEventSource.Initialize
+            AddHandler _application.DocumentOpen, AddressOf OnDocument
+            AddHandler _application.NewDocument, AddressOf OnDocument
+            DispatchEvent()
+        End Sub
+
+        Private Sub OnDocument(document As MsWord.Document)
+            DispatchEvent()
+        End Sub
+
+        Friend Sub RemoveHandlers()
+            RemoveHandler _application.DocumentOpen, AddressOf OnDocument
+            RemoveHandler _application.NewDocument, AddressOf OnDocument
+        End Sub
+End Class
 End Namespace

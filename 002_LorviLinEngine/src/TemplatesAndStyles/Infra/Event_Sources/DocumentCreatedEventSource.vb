@@ -26,5 +26,9 @@ Public Class DocumentCreatedEventSource
     Private Sub Dispatch(doc As Document)
         _eventDispatcher.Dispatch(New DocumentCreated())
     End Sub
+
+    Public Sub Initialize() Implements IEventSource.Initialize
+        AddHandler _application.NewDocument, AddressOf Dispatch
+    End Sub
 End Class
 End Namespace

@@ -26,5 +26,9 @@ Public Class PresentationCreatedEventSource
     Private Sub Dispatch(pres As Presentation)
         _eventDispatcher.Dispatch(New PresentationCreated())
     End Sub
+
+    Public Sub Initialize() Implements IEventSource.Initialize
+        AddHandler _application.AfterNewPresentation, AddressOf Dispatch
+    End Sub
 End Class
 End Namespace

@@ -26,5 +26,9 @@ Public Class WorkbookCreatedEventSource
     Private Sub Dispatch(wb As Workbook)
         _eventDispatcher.Dispatch(New WorkbookCreated())
     End Sub
+
+    Public Sub Initialize() Implements IEventSource.Initialize
+        AddHandler _application.NewWorkbook, AddressOf Dispatch
+    End Sub
 End Class
 End Namespace

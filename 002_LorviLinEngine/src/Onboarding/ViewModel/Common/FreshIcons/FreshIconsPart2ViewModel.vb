@@ -35,15 +35,15 @@ Namespace Onboarding.ViewModel.Common.FreshIcons
 
         Public Overrides Property ElementToHighlight As IHighlightableElement
 
-        Public ReadOnly Property StepCount As Integer = 3
+        Public ReadOnly Property StepCount As Integer = 3 Implements IFreshIconsOnboardingViewModel.StepCount
 
         ''' <summary>
         ''' This is the second of three screens, matching the SecondScreen title and subtitle texts.
         ''' </summary>
-        Public ReadOnly Property StepIndex As Integer = 2
+        Public ReadOnly Property StepIndex As Integer = 2 Implements IFreshIconsOnboardingViewModel.StepIndex
 
 
-        Public ReadOnly Property ButtonCommand As ICommand = AdvanceOnboardingCommand
+        Public ReadOnly Property ButtonCommand As ICommand = AdvanceOnboardingCommand Implements IFreshIconsOnboardingViewModel.ButtonCommand
 
         Private Sub AdvanceOnboarding()
             ' Closes this screen and then dispatches FreshIconsPart2Completed for whoever handles
@@ -52,6 +52,6 @@ Namespace Onboarding.ViewModel.Common.FreshIcons
             _eventDispatcher.Dispatch(New FreshIconsPart2Completed)
         End Sub
 
-        Public ReadOnly Property ButtonText As String = Messages.Common2.Next
+        Public ReadOnly Property ButtonText As String = Messages.Common2.Next Implements IFreshIconsOnboardingViewModel.ButtonText
     End Class
 End Namespace

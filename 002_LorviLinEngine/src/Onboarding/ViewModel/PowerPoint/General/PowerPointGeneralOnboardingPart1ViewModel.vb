@@ -31,8 +31,8 @@ Namespace Onboarding.ViewModel.PowerPoint.General
         ''' Set once by the constructor. AdvanceOnboarding uses it to announce that this step is
         ''' done.
         ''' </summary>
-        Private ReadOnly _eventDispatcher As Common.Event.IEventDispatcher
-        Sub New(eventDispatcher As Common.Event.IEventDispatcher)
+        Private ReadOnly _eventDispatcher As Global.LorviLin.Common.Event.IEventDispatcher
+        Sub New(eventDispatcher As Global.LorviLin.Common.Event.IEventDispatcher)
             _eventDispatcher = eventDispatcher
         End Sub
 
@@ -40,13 +40,13 @@ Namespace Onboarding.ViewModel.PowerPoint.General
         ''' These initializers run once per instance, so the localized texts are read when the tip
         ''' is created and do not follow later changes to the messages.
         ''' </summary>
-        Public Overrides ReadOnly Property Title As String = Common.Language.Messages.Instance.Onboarding.PowerPointLibraryTitle
-        Public Overrides ReadOnly Property SubTitle As String = Common.Language.Messages.Instance.Onboarding.PowerPointLibrarySubtitle
+        Public Overrides ReadOnly Property Title As String = Global.LorviLin.Common.Language.Messages.Instance.Onboarding.PowerPointLibraryTitle
+        Public Overrides ReadOnly Property SubTitle As String = Global.LorviLin.Common.Language.Messages.Instance.Onboarding.PowerPointLibrarySubtitle
         ''' <summary>
         ''' The button is found by its displayed name, its group name from the localized messages
         ''' and the push-button role, so these strings must match the ribbon captions.
         ''' </summary>
-        Public Overrides Property ElementToHighlight As IHighlightableElement = New Tools.WindowsAPI.Accessibility.RibbonElement(Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.LibraryButtonName, Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.ContentGroupName, System.Windows.Forms.AccessibleRole.PushButton)
+        Public Overrides Property ElementToHighlight As IHighlightableElement = New Tools.WindowsAPI.Accessibility.RibbonElement(Global.LorviLin.Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.LibraryButtonName, Global.LorviLin.Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.ContentGroupName, System.Windows.Forms.AccessibleRole.PushButton)
         ''' <summary>
         ''' Steps run from 1 to 3 across Part1, Part2 and Part3. Adding or removing a part means
         ''' changing StepCount in all three.
@@ -54,15 +54,15 @@ Namespace Onboarding.ViewModel.PowerPoint.General
         Public ReadOnly Property StepCount As Integer = 3 Implements IPowerPointGeneralOnboardingViewModel.StepCount
         Public ReadOnly Property StepIndex As Integer = 1 Implements IPowerPointGeneralOnboardingViewModel.StepIndex
         Public ReadOnly Property ButtonCommand As System.Windows.Input.ICommand = New ActionCommand(AddressOf AdvanceOnboarding, True, "Powerpoint General Onboarding - Advance Onboarding") Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.ButtonCommand
-        Public ReadOnly Property ButtonText As String = Common.Language.Messages.Common2.Next Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.ButtonText
+        Public ReadOnly Property ButtonText As String = Global.LorviLin.Common.Language.Messages.Common2.Next Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.ButtonText
         Public ReadOnly Property SecondaryButtonCommand As System.Windows.Input.ICommand = New ActionCommand(AddressOf OpenSecondaryButtonEndpoint, True, "PowerPoint General Onboarding - Open Library Endpoint") Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.SecondaryButtonCommand
-        Public ReadOnly Property SecondaryButtonText As String = Common.Language.Messages.Instance.Onboarding.LearnMore Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.SecondaryButtonText
+        Public ReadOnly Property SecondaryButtonText As String = Global.LorviLin.Common.Language.Messages.Instance.Onboarding.LearnMore Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.SecondaryButtonText
         ''' <summary>
         ''' The file name brings its own leading backslash, so OnboardingVideosPath is joined
         ''' without adding a separator. New Uri throws during construction if the result is not an
         ''' absolute path.
         ''' </summary>
-        Public ReadOnly Property VideoAddress As Uri = New Uri($"{Common.Config.FileSystem.OnboardingVideosPath}{"\Ppt Lib.mp4"}") Implements Interfaces.IInAppMessageWithVideoViewModel.VideoAddress
+        Public ReadOnly Property VideoAddress As Uri = New Uri($"{Global.LorviLin.Common.Config.FileSystem.OnboardingVideosPath}{"\Ppt Lib.mp4"}") Implements Interfaces.IInAppMessageWithVideoViewModel.VideoAddress
 
         Private Sub AdvanceOnboarding()
             ' The flag is set before dispatching, so the tip is already marked for closing when
@@ -74,7 +74,7 @@ Namespace Onboarding.ViewModel.PowerPoint.General
         Private Shared Sub OpenSecondaryButtonEndpoint()
             ' If Process.Start throws, the tracking call below is skipped, so only pages that
             ' opened are counted.
-            System.Diagnostics.Process.Start(Common.Config.OnboardingEndpoints.Instance.LibraryTutorialVideo)
+            System.Diagnostics.Process.Start(Global.LorviLin.Common.Config.OnboardingEndpoints.Instance.LibraryTutorialVideo)
             StatsTracker.TrackSingleAction(LorviLinActions.OnboardingLearnMoreButtonClicked, New OnboardingLearnMoreMetadata("Library", OfficeAppType.PowerPoint))
         End Sub
 

@@ -30,8 +30,8 @@ Namespace Onboarding.ViewModel.PowerPoint.General
         ''' <summary>
         ''' AdvanceOnboarding needs this to dispatch PowerPointGeneralOnboardingPart2Completed.
         ''' </summary>
-        Private ReadOnly _eventDispatcher As Common.Event.IEventDispatcher
-        Sub New(eventDispatcher As Common.Event.IEventDispatcher)
+        Private ReadOnly _eventDispatcher As Global.LorviLin.Common.Event.IEventDispatcher
+        Sub New(eventDispatcher As Global.LorviLin.Common.Event.IEventDispatcher)
             _eventDispatcher = eventDispatcher
         End Sub
 
@@ -39,13 +39,13 @@ Namespace Onboarding.ViewModel.PowerPoint.General
         ''' Read once when the instance is built, so later changes to the messages are not
         ''' reflected.
         ''' </summary>
-        Public Overrides ReadOnly Property Title As String = Common.Language.Messages.Instance.Onboarding.SlideCheckTitle
-        Public Overrides ReadOnly Property SubTitle As String = Common.Language.Messages.Instance.Onboarding.SlideCheckSubtitle
+        Public Overrides ReadOnly Property Title As String = Global.LorviLin.Common.Language.Messages.Instance.Onboarding.SlideCheckTitle
+        Public Overrides ReadOnly Property SubTitle As String = Global.LorviLin.Common.Language.Messages.Instance.Onboarding.SlideCheckSubtitle
         ''' <summary>
         ''' This uses the same ContentGroupName as Part1, so both tips point into one ribbon group
         ''' and differ only by button name.
         ''' </summary>
-        Public Overrides Property ElementToHighlight As IHighlightableElement = New Tools.WindowsAPI.Accessibility.RibbonElement(Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.SlideCheckButtonName, Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.ContentGroupName, System.Windows.Forms.AccessibleRole.PushButton)
+        Public Overrides Property ElementToHighlight As IHighlightableElement = New Tools.WindowsAPI.Accessibility.RibbonElement(Global.LorviLin.Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.SlideCheckButtonName, Global.LorviLin.Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.ContentGroupName, System.Windows.Forms.AccessibleRole.PushButton)
         Public ReadOnly Property StepCount As Integer = 3 Implements IPowerPointGeneralOnboardingViewModel.StepCount
         ''' <summary>
         ''' This is the middle of three steps. StepCount must stay equal to the value in Part1 and
@@ -56,14 +56,14 @@ Namespace Onboarding.ViewModel.PowerPoint.General
         ''' The descriptive text is identical to that of Part1's advance command.
         ''' </summary>
         Public ReadOnly Property ButtonCommand As System.Windows.Input.ICommand = New ActionCommand(AddressOf AdvanceOnboarding, True, "Powerpoint General Onboarding - Advance Onboarding") Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.ButtonCommand
-        Public ReadOnly Property ButtonText As String = Common.Language.Messages.Common2.Next Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.ButtonText
+        Public ReadOnly Property ButtonText As String = Global.LorviLin.Common.Language.Messages.Common2.Next Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.ButtonText
         Public ReadOnly Property SecondaryButtonCommand As System.Windows.Input.ICommand = New ActionCommand(AddressOf OpenSecondaryButtonEndpoint, True, "PowerPoint General Onboarding - Open Slide Check Endpoint") Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.SecondaryButtonCommand
-        Public ReadOnly Property SecondaryButtonText As String = Common.Language.Messages.Instance.Onboarding.LearnMore Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.SecondaryButtonText
+        Public ReadOnly Property SecondaryButtonText As String = Global.LorviLin.Common.Language.Messages.Instance.Onboarding.LearnMore Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.SecondaryButtonText
         ''' <summary>
         ''' OnboardingVideosPath is joined with "\Ppt slidecheck.mp4" without adding a separator.
         ''' New Uri throws during construction if the combined text is not an absolute path.
         ''' </summary>
-        Public ReadOnly Property VideoAddress As Uri = New Uri($"{Common.Config.FileSystem.OnboardingVideosPath}{"\Ppt slidecheck.mp4"}") Implements Interfaces.IInAppMessageWithVideoViewModel.VideoAddress
+        Public ReadOnly Property VideoAddress As Uri = New Uri($"{Global.LorviLin.Common.Config.FileSystem.OnboardingVideosPath}{"\Ppt slidecheck.mp4"}") Implements Interfaces.IInAppMessageWithVideoViewModel.VideoAddress
 
         Private Sub AdvanceOnboarding()
             ' Closing is flagged before the event is dispatched, so handlers of
@@ -75,7 +75,7 @@ Namespace Onboarding.ViewModel.PowerPoint.General
         Private Shared Sub OpenSecondaryButtonEndpoint()
             ' A failure in Process.Start ends the method before tracking, so failed opens are not
             ' counted. The tip itself stays open either way.
-            System.Diagnostics.Process.Start(Common.Config.OnboardingEndpoints.Instance.SlideCheckTutorialVideo)
+            System.Diagnostics.Process.Start(Global.LorviLin.Common.Config.OnboardingEndpoints.Instance.SlideCheckTutorialVideo)
             StatsTracker.TrackSingleAction(LorviLinActions.OnboardingLearnMoreButtonClicked, New OnboardingLearnMoreMetadata("Slide Check", OfficeAppType.PowerPoint))
         End Sub
     End Class

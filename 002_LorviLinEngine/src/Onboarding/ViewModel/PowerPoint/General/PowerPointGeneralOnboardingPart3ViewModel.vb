@@ -31,9 +31,9 @@ Namespace Onboarding.ViewModel.PowerPoint.General
         ''' This is the last step of the three-part tour. It has no event dispatcher, so finishing
         ''' it raises no completion event.
         ''' </summary>
-        Public Overrides ReadOnly Property Title As String = Common.Language.Messages.Instance.Onboarding.UpdateTitle
-        Public Overrides ReadOnly Property SubTitle As String = Common.Language.Messages.Instance.Onboarding.UpdateSubtitle
-        Public Overrides Property ElementToHighlight As IHighlightableElement = New Tools.WindowsAPI.Accessibility.RibbonElement(Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.UpdateButtonName, Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.ExcelDataGroupName, System.Windows.Forms.AccessibleRole.PushButton)
+        Public Overrides ReadOnly Property Title As String = Global.LorviLin.Common.Language.Messages.Instance.Onboarding.UpdateTitle
+        Public Overrides ReadOnly Property SubTitle As String = Global.LorviLin.Common.Language.Messages.Instance.Onboarding.UpdateSubtitle
+        Public Overrides Property ElementToHighlight As IHighlightableElement = New Tools.WindowsAPI.Accessibility.RibbonElement(Global.LorviLin.Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.UpdateButtonName, Global.LorviLin.Common.Language.Messages.Instance.Onboarding.PowerPointRibbon.ExcelDataGroupName, System.Windows.Forms.AccessibleRole.PushButton)
         Public ReadOnly Property StepCount As Integer = 3 Implements IPowerPointGeneralOnboardingViewModel.StepCount
         ''' <summary>
         ''' StepIndex equals StepCount, which marks the final step.
@@ -44,20 +44,20 @@ Namespace Onboarding.ViewModel.PowerPoint.General
         ''' construction is the one kept.
         ''' </summary>
         Public ReadOnly Property ButtonCommand As System.Windows.Input.ICommand = CloseCommand Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.ButtonCommand
-        Public ReadOnly Property ButtonText As String = Common.Language.Messages.Instance.Onboarding.GotIt Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.ButtonText
+        Public ReadOnly Property ButtonText As String = Global.LorviLin.Common.Language.Messages.Instance.Onboarding.GotIt Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.ButtonText
         Public ReadOnly Property SecondaryButtonCommand As System.Windows.Input.ICommand = New ActionCommand(AddressOf OpenSecondaryButtonEndpoint, True, "PowerPoint General Onboarding - Open Export Basics Endpoint") Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.SecondaryButtonCommand
-        Public ReadOnly Property SecondaryButtonText As String = Common.Language.Messages.Instance.Onboarding.LearnMore Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.SecondaryButtonText
+        Public ReadOnly Property SecondaryButtonText As String = Global.LorviLin.Common.Language.Messages.Instance.Onboarding.LearnMore Implements Interfaces.IInAppMessageWithSecondaryButtonViewModel.SecondaryButtonText
         ''' <summary>
         ''' This is joined the same way as in the other parts: OnboardingVideosPath without a
         ''' trailing separator, plus "\Ppt Link.mp4". An invalid result makes New Uri throw while
         ''' the view model is constructed.
         ''' </summary>
-        Public ReadOnly Property VideoAddress As Uri = New Uri($"{Common.Config.FileSystem.OnboardingVideosPath}{"\Ppt Link.mp4"}") Implements Interfaces.IInAppMessageWithVideoViewModel.VideoAddress
+        Public ReadOnly Property VideoAddress As Uri = New Uri($"{Global.LorviLin.Common.Config.FileSystem.OnboardingVideosPath}{"\Ppt Link.mp4"}") Implements Interfaces.IInAppMessageWithVideoViewModel.VideoAddress
 
         Private Shared Sub OpenSecondaryButtonEndpoint()
             ' This method is Shared, so it touches no state of the tip and leaves the tip open.
             ' Tracking runs only if Process.Start returns without throwing.
-            System.Diagnostics.Process.Start(Common.Config.OnboardingEndpoints.Instance.ExcelToPowerPointOrWordLinkBasicsTutorialVideo)
+            System.Diagnostics.Process.Start(Global.LorviLin.Common.Config.OnboardingEndpoints.Instance.ExcelToPowerPointOrWordLinkBasicsTutorialVideo)
             ' The label names the linked feature rather than the Update button this tip
             ' highlights.
             StatsTracker.TrackSingleAction(LorviLinActions.OnboardingLearnMoreButtonClicked, New OnboardingLearnMoreMetadata("Excel to PowerPoint/Word Link", OfficeAppType.PowerPoint))

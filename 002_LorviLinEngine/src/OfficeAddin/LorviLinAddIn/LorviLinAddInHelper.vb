@@ -1,0 +1,32 @@
+Imports LorviLin.Engine.Tools.ShortCuts
+
+Namespace OfficeAddin.LorviLinAddIn
+    ''' <summary>
+    ''' What the ribbon asks of the add-in's shortcuts: the keytip of the LorviLin tab and the
+    ''' shortcut of a button, shown in its tooltip. Both read the current application's shortcuts
+    ''' from the repository the add-in sets at start-up.
+    ''' </summary>
+    Public Class LorviLinAddInHelper
+        ''' <summary>The keytip used until the shortcuts are loaded, the same as ShortCuts' default.</summary>
+        Public Const DefaultLorviLinTabKeytip As String = "U"
+
+        ''' <summary>Set by the add-in once its shortcuts are initialized.</summary>
+        Public Shared Property ShortCutsRepository As ShortCutsRepository
+
+        Public Shared Function GetLorviLinTabKeytip() As String
+            Dim keytip = ShortCutsRepository?.CurrentApplicationShortCuts?.LorviLinTabKeytip
+            Return If(String.IsNullOrEmpty(keytip), DefaultLorviLinTabKeytip, keytip)
+        End Function
+
+        ''' <summary>
+        ''' The key combination of the active, set shortcut named after the button (for example
+        ''' "Ctrl+Shift+V"), or Nothing when the button has none.
+        ''' </summary>
+        Public Shared Function GetShortCutKeyFromButtonName(buttonName As String) As String
+            Dim shortCuts = ShortCutsRepository?.CurrentApplicationShortCuts?.ShortCutsList
+            If shortCuts Is Nothing OrElse String.IsNullOrEmpty(buttonName) Then Return Nothing
+            Dim shortCut = shortCuts.FirstOrDefault(Function(item) item.ActiveAndSet AndAlso String.Equals(item.Name, buttonName, StringComparison.OrdinalIgnoreCase))
+            Return shortCut?.KeyWithModifiers
+        End Function
+    End Class
+End Namespace
