@@ -20,6 +20,7 @@ Public Class CustomizationPartPptStyles
     ''' </summary>
     <Obsolete("For XML Serialization Only", True)>
     Public Sub New()
+        MyBase.New()
     End Sub
 
     ''' <summary>

@@ -247,7 +247,7 @@ Namespace Config.LocalSettings
                     customizationHasChangedSinceLastLoad:=False,
                     isLorviLinFirstLoad:=False,
                     lorviLinRibbonIconsHaveChangedSinceLastLoad:=False,
-                    lorviLinHasEvolvedSinceLastLoad:=False
+                    lorvilinLinkHasEvolvedSinceLastLoad:=False
                 )
                 Return
             End If
@@ -331,7 +331,7 @@ Namespace Config.LocalSettings
                 customizationHasChangedSinceLastLoad:=customizationHasChanged,
                 isLorviLinFirstLoad:=isFirstLoad,
                 lorviLinRibbonIconsHaveChangedSinceLastLoad:=uiChanged,
-                lorviLinHasEvolvedSinceLastLoad:=lorvilinHasEvolved)
+                lorvilinLinkHasEvolvedSinceLastLoad:=lorvilinHasEvolved)
         End Function
 
         ''' <summary>

@@ -19,8 +19,8 @@ Namespace Onboarding.ViewModel.PowerPoint
         Inherits OnboardingViewModelBase
         Implements IInAppMessageWithButtonViewModel
 
-        Public Overrides ReadOnly Property Title As String = Common.Language.Messages.PowerPoint.Toc.EditAgenda.CustomizeAgendaAssistantWindow.Title
-        Public Overrides ReadOnly Property SubTitle As String = Common.Language.Messages.PowerPoint.Toc.EditAgenda.CustomizeAgendaAssistantWindow.Text
+        Public Overrides ReadOnly Property Title As String = Global.LorviLin.Common.Language.Messages.PowerPoint.Toc.EditAgenda.CustomizeAgendaAssistantWindow.Title
+        Public Overrides ReadOnly Property SubTitle As String = Global.LorviLin.Common.Language.Messages.PowerPoint.Toc.EditAgenda.CustomizeAgendaAssistantWindow.Text
         ''' <summary>
         ''' This is the same button tag as the footnote customization tip, but in the "TocGroup"
         ''' group, so each tip targets the button in its own ribbon group.
@@ -30,7 +30,7 @@ Namespace Onboarding.ViewModel.PowerPoint
         ''' Built once at construction and bound to this instance's OpenPresentationOptionsPane.
         ''' </summary>
         Public ReadOnly Property ButtonCommand As System.Windows.Input.ICommand = New ActionCommand(AddressOf OpenPresentationOptionsPane, True, "Agenda Customization Onboarding - Open Presentation Options Pane") Implements IInAppMessageWithButtonViewModel.ButtonCommand
-        Public ReadOnly Property ButtonText As String = Common.Language.Messages.PowerPoint.Toc.EditAgenda.CustomizeAgendaAssistantWindow.GoToOptions Implements IInAppMessageWithButtonViewModel.ButtonText
+        Public ReadOnly Property ButtonText As String = Global.LorviLin.Common.Language.Messages.PowerPoint.Toc.EditAgenda.CustomizeAgendaAssistantWindow.GoToOptions Implements IInAppMessageWithButtonViewModel.ButtonText
 
         Private Sub OpenPresentationOptionsPane()
             ' Nothing names no tab, unlike the footnote tip, which passes the tab title. The tip

@@ -21,8 +21,8 @@ Namespace Onboarding.ViewModel.PowerPoint.Footnotes
         Private Const RibbonGroupId As String = "TocGroupWithFootnotes"
         Private Const RibbonTag As String = "PresentationOptionsButton"
 
-        Public Overrides ReadOnly Property Title As String = Common.Language.Messages.Instance.Footnote.OnBoarding.Customize.Title
-        Public Overrides ReadOnly Property SubTitle As String = Common.Language.Messages.Instance.Footnote.OnBoarding.Customize.Description
+        Public Overrides ReadOnly Property Title As String = Global.LorviLin.Common.Language.Messages.Instance.Footnote.OnBoarding.Customize.Title
+        Public Overrides ReadOnly Property SubTitle As String = Global.LorviLin.Common.Language.Messages.Instance.Footnote.OnBoarding.Customize.Description
         Public Overrides Property ElementToHighlight As IHighlightableElement = CType(RibbonElement.FromResourceIds(RibbonTag, RibbonGroupId, System.Windows.Forms.AccessibleRole.PushButton), IHighlightableElement)
 
         ''' <summary>
@@ -40,14 +40,14 @@ Namespace Onboarding.ViewModel.PowerPoint.Footnotes
         ''' </summary>
         Public ReadOnly Property ButtonText As String Implements IInAppMessageWithButtonViewModel.ButtonText
             Get
-                Return Common.Language.Messages.Instance.Footnote.OnBoarding.Customize.Action
+                Return Global.LorviLin.Common.Language.Messages.Instance.Footnote.OnBoarding.Customize.Action
             End Get
         End Property
 
         Private Sub OpenFootnoteTabInAgendaOptionsPane()
             ' The footnote tab title is passed so the pane opens on that tab. The tip closes only
             ' after this call returns, and it stays open if the call throws.
-            LorviLin.Engine.PowerPoint.OpenPresentationOptionsPane(Common.Language.Messages.Instance.Footnote.Tab.Title)
+            LorviLin.Engine.PowerPoint.OpenPresentationOptionsPane(Global.LorviLin.Common.Language.Messages.Instance.Footnote.Tab.Title)
             CloseCommand.Execute(Nothing)
         End Sub
     End Class

@@ -18,8 +18,8 @@ Namespace Onboarding.ViewModel.PowerPoint.Footnotes
         Private Const RibbonGroupId As String = "TocGroupWithFootnotes"
         Private Const RibbonTag As String = "RefreshTocButton"
 
-        Public Overrides ReadOnly Property Title As String = Common.Language.Messages.Instance.Footnote.OnBoarding.Refresh.Title
-        Public Overrides ReadOnly Property SubTitle As String = Common.Language.Messages.Instance.Footnote.OnBoarding.Refresh.Description
+        Public Overrides ReadOnly Property Title As String = Global.LorviLin.Common.Language.Messages.Instance.Footnote.OnBoarding.Refresh.Title
+        Public Overrides ReadOnly Property SubTitle As String = Global.LorviLin.Common.Language.Messages.Instance.Footnote.OnBoarding.Refresh.Description
         ''' <summary>
         ''' The lookup uses the Grouping role rather than PushButton, so only an element with that
         ''' role matches.
