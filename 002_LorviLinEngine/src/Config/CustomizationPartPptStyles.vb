@@ -10,7 +10,7 @@ Namespace Config
 <SerializedIn("Content of .LorviLin files (legacy)", Method.XmlSerializer, "")>
 <SerializedIn("Content of .LorviLin files (4.2.3.0 onwards)", Method.ZipArchive, "")>
 Public Class CustomizationPartPptStyles
-    Inherits CustomizationPart
+    Inherits UpdateSystem.CustomizationPart
 
 #Region "Constructors"
 
@@ -20,6 +20,7 @@ Public Class CustomizationPartPptStyles
     ''' </summary>
     <Obsolete("For XML Serialization Only", True)>
     Public Sub New()
+        MyBase.New()
     End Sub
 
     ''' <summary>
