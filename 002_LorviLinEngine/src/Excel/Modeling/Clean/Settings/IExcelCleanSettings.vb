@@ -1,5 +1,8 @@
 Namespace Excel.Modeling.Clean.Settings
-    ''' <summary>How the clean works through a workbook: how many worksheets it crops before it reopens the file.</summary>
+    ''' <summary>
+    ''' The settings the Excel clean reads: how many worksheets one pass of the crop action handles.
+    ''' The user settings implement it; ExcelCleanSettingsDTO carries a copy to the clean process.
+    ''' </summary>
     Public Interface IExcelCleanSettings
         Property ExcelCleanWorksheetBatchSize As Integer
     End Interface
