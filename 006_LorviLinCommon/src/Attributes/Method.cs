@@ -73,5 +73,9 @@ namespace LorviLin.Common.Attributes
         ZipArchive = 65,
         bin = 66,
         objects = 67,
+        NOT = 68,
+        Post = 69,
+        Text = 70,
+        RouteName = 71,
     }
 }
