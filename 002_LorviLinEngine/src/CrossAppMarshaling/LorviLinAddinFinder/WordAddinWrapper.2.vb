@@ -3,15 +3,10 @@ Imports Microsoft.Office.Interop.Word
 Namespace CrossAppMarshaling.LorviLinAddinFinder
 ''' <summary>
 ''' Excel-side proxy that forwards IWordMethods calls to the Word add-in's WordMethods through
-''' ExposedMethods.
+''' ExposedMethods. The class, its base and its constructor are declared in WordAddinWrapper.vb;
+''' this part adds the IWordMethods members.
 ''' </summary>
-Public Class WordAddinWrapper
-    Inherits AddinWrapper(Of WordMethods)
-    Implements IWordMethods
-
-    Public Sub New(addin As Object)
-        MyBase.New(addin)
-    End Sub
+Partial Public Class WordAddinWrapper
 
     Public Sub ExposedPasteInWordAndResize(selection As Selection, source As Object, desiredWidth As Single, destShape As Object, pictureAppearance As XlPictureAppearance) Implements IWordMethods.ExposedPasteInWordAndResize
         ExposedMethods.ExposedPasteInWordAndResize(selection, source, desiredWidth, destShape, pictureAppearance)

@@ -9,7 +9,7 @@ Namespace CrossAppMarshaling.LorviLinAddinFinder
 	''' Offers methods called to communicate with LorviLin Word Addin
 	''' </summary>
 	''' <remarks>Needed for cross presentation tasks, for instance updates when "Save As" command is changing document ID</remarks>
-	Public Class WordAddinWrapper
+	Partial Public Class WordAddinWrapper
 		Inherits AddinWrapper(Of WordMethods)
 		Implements IWordMethods
 
@@ -18,8 +18,8 @@ Namespace CrossAppMarshaling.LorviLinAddinFinder
 		''' </summary>
 		''' <param name="addin">the Addin object, of which the exposed methods will be called from other applications</param>
 		Public Sub New(addin As Object)
-			' This class is compiled only when MAC_OFFICE is not defined. It adds no members
-			' beyond what the base class gives.
+			' This part is compiled only when MAC_OFFICE is not defined; WordAddinWrapper.2.vb
+			' holds the IWordMethods members.
 			MyBase.New(addin)
 		End Sub
 
