@@ -51,10 +51,10 @@ Namespace Tools.Extensions
         ''' </summary>
         <DebuggerNonUserCode>
         <Runtime.CompilerServices.Extension()>
-        Public Function TryGetActiveSheet(application As Application) As Worksheet
+        Public Function TryGetActiveSheet(application As Application) As MsExcel.Worksheet
             Try
                 ' A chart sheet or no open workbook makes this throw, which yields Nothing.
-                Return CType(application.ActiveSheet, Worksheet)
+                Return CType(application.ActiveSheet, MsExcel.Worksheet)
             Catch
                 Return Nothing
             End Try
@@ -68,7 +68,7 @@ Namespace Tools.Extensions
         End Function
 
         <Runtime.CompilerServices.Extension()>
-        Public Function GetSelectedCharts(application As Application) As IEnumerable(Of Chart)
+        Public Function GetSelectedCharts(application As Application) As IEnumerable(Of MsExcel.Chart)
             Dim shapes = application.TryGetShapeRange().ToList()
             ' With no shapes selected, an activated chart or chart sheet is returned on its own.
             If Not shapes.Any() AndAlso application.ActiveChart IsNot Nothing Then

@@ -54,10 +54,10 @@ Namespace Tools.Extensions
 
         '''<summary>Null if active sheet is a chart.</summary>
         <Extension()>
-        Friend Function TryGetActiveWorksheet(workbook As Workbook) As Worksheet
+        Friend Function TryGetActiveWorksheet(workbook As Workbook) As MsExcel.Worksheet
             Try
                 ' A chart sheet, no active sheet, or an exception all give Nothing.
-                Dim ws = TryCast(workbook.ActiveSheet, Worksheet)
+                Dim ws = TryCast(workbook.ActiveSheet, MsExcel.Worksheet)
                 Return ws
             Catch ex As Exception
                 Return Nothing
@@ -80,20 +80,20 @@ Namespace Tools.Extensions
         End Function
 
         <Extension>
-        Public Function GetSheetByName(workbook As Workbook, name As String) As Worksheet
+        Public Function GetSheetByName(workbook As Workbook, name As String) As MsExcel.Worksheet
             ' Returns Nothing when no worksheet has exactly this name. Chart sheets are never
             ' matched.
             Return workbook.WorksheetsList().FirstOrDefault(Function(sheet) sheet.Name = name)
         End Function
 
         <Extension>
-        Friend Function WorksheetsList(workbook As Workbook) As List(Of Worksheet)
+        Friend Function WorksheetsList(workbook As Workbook) As List(Of MsExcel.Worksheet)
 
-            Dim result As New List(Of Worksheet)
+            Dim result As New List(Of MsExcel.Worksheet)
             Dim wbSheets = workbook.Worksheets
             ' Worksheets excludes chart sheets, so the cast holds for every item.
             For Each sheet In wbSheets
-                result.Add(CType(sheet, Worksheet))
+                result.Add(CType(sheet, MsExcel.Worksheet))
             Next
             Return result
         End Function
@@ -510,7 +510,7 @@ Namespace Tools.Extensions
             ' Long keeps the running sum across sheets from overflowing Integer.
             Dim totalCells As Long = 0
 
-            For Each sheet As Worksheet In workbook.Worksheets
+            For Each sheet As MsExcel.Worksheet In workbook.Worksheets
                 Try
                     Dim usedRange = sheet.UsedRange
 

@@ -8,7 +8,7 @@ Namespace Tools.Extensions
         ''' Indicates whether the fill is patterned.
         ''' </summary>
         <System.Runtime.CompilerServices.Extension()>
-        Public Function HasPatternBackground(fillFormat As FillFormat) As Boolean
+        Public Function HasPatternBackground(fillFormat As MsPowerPoint.FillFormat) As Boolean
             ' Only patterned fills count; solid, gradient, textured and picture fills return
             ' False.
             Return fillFormat.Type = MsoFillType.msoFillPatterned
@@ -18,7 +18,7 @@ Namespace Tools.Extensions
         ''' Indicates whether the fill is a gradient.
         ''' </summary>
         <System.Runtime.CompilerServices.Extension()>
-        Public Function HasGradientBackground(fillFormat As FillFormat) As Boolean
+        Public Function HasGradientBackground(fillFormat As MsPowerPoint.FillFormat) As Boolean
             ' Any gradient fill counts, whatever its stops, angle or preset.
             Return fillFormat.Type = MsoFillType.msoFillGradient
         End Function

@@ -5,5 +5,9 @@ Public Interface ILicensingSystem
     ''' </summary>
     Function ActivateLorviLin(licenseCode As String, Optional saveOnlyIfValid As Boolean = False) As Boolean
     Sub DeactivateLorviLin()
+    ''' <summary>
+    ''' True only when a licence is stored and its status is Valid.
+    ''' </summary>
+    Default ReadOnly Property IsActivatedWithValidLicense(forceLoadFromRegistry As Boolean) As Boolean
 End Interface
 End Namespace

@@ -16,6 +16,12 @@ Namespace Tools.Licensing
             End Get
         End Property
 
+        Default Public ReadOnly Property IsActivatedWithValidLicense(forceLoadFromRegistry As Boolean) As Boolean Implements ILicensingSystem.IsActivatedWithValidLicense
+            Get
+                Return HasValidLicense(forceLoadFromRegistry)
+            End Get
+        End Property
+
         Public Sub New(licenseStore As ILicenseStore)
             If licenseStore Is Nothing Then
                 Throw New ArgumentNullException("licenseStore")

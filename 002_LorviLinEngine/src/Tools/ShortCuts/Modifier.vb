@@ -13,5 +13,6 @@ Public Enum Modifier
   ''' </summary>
   Shift
   Alt
+  None
 End Enum
 End Namespace

@@ -13,11 +13,11 @@ Namespace Tools.OfficeWrapper.OfficeApplication
         Public Shared Function GetCurrentApplication() As IOfficeApplication
             Select Case OfficeAppTypeFinder.CurrentAppType
                 Case OfficeAppType.Excel
-                    Return New ExcelApplication(Excel.Application)
+                    Return New ExcelApplication(Engine.Excel.Application)
                 Case OfficeAppType.PowerPoint
-                    Return New PptApplication(PowerPoint.Application)
+                    Return New PptApplication(Engine.PowerPoint.Application)
                 Case OfficeAppType.Word
-                    Return New WordApplication(Word.Application)
+                    Return New WordApplication(Engine.Word.Application)
                 Case Else
                     Throw New ArgumentException("Unknown application type")
             End Select
