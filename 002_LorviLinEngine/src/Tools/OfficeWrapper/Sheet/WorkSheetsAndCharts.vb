@@ -16,7 +16,7 @@ Namespace Tools.OfficeWrapper.Sheet
 
         Private Shared Function GetList(sheets As Microsoft.Office.Interop.Excel.Sheets) As List(Of ISheet)
             Dim resultList As New List(Of ISheet)
-            For Each sheet In sheets
+            For Each sheet As Object In sheets
                 resultList.Add(SheetWrapper.Wrap(sheet))
             Next
             Return resultList
