@@ -1,5 +1,4 @@
 Imports LorviLin.Common.Attributes
-Imports Newtonsoft.Json
 
 Namespace Config.UpdateSystem
     ''' <summary>
@@ -24,24 +23,5 @@ Namespace Config.UpdateSystem
         Public ReadOnly Property LorviLinVersion As String
         Public ReadOnly Property ExportDate As Date
         Public ReadOnly Property ContainsCustomizationParts As Boolean
-    End Class
-
-    ''' <summary>
-    ''' Writes SharePointCustomizationInformation to the JSON of the file's field and reads it back.
-    ''' </summary>
-    Public NotInheritable Class SharePointCustomizationInformationSerializer
-        Private Sub New()
-        End Sub
-
-        Public Shared Function Serialize(information As SharePointCustomizationInformation) As String
-            Return JsonConvert.SerializeObject(information)
-        End Function
-
-        ''' <summary>Throws a JsonException when the text is not such JSON.</summary>
-        Public Shared Function Deserialize(json As String) As SharePointCustomizationInformation
-            Dim information = JsonConvert.DeserializeObject(Of SharePointCustomizationInformation)(json)
-            If information Is Nothing Then Throw New JsonSerializationException("Empty customization information")
-            Return information
-        End Function
     End Class
 End Namespace

@@ -81,7 +81,7 @@ Namespace Settings.ViewModels
 
             ' PrintTabViewModel reads the active presentation when it is built, so the print tab
             ' is offered only in PowerPoint with at least one window open.
-            _IsPrintTabVisible = IsPowerPoint AndAlso PowerPoint.Application.Windows.Count <> 0
+            _IsPrintTabVisible = IsPowerPoint AndAlso Engine.PowerPoint.Application.Windows.Count <> 0
             ' The AI tab is shown to integrators, or in preview mode when UserIsFromPyramid holds.
             _IsAiPaneTabVisible = FeatureManager.GetInstance().IsIntegrator() OrElse (SystemState.Instance.IsPreviewMode AndAlso FeatureManager.UserIsFromPyramid())
 
@@ -351,7 +351,7 @@ Namespace Settings.ViewModels
         End Property
 
         Public Sub New()
-            Dim activePresentation = PowerPoint.Application.ActivePresentation
+            Dim activePresentation = Engine.PowerPoint.Application.ActivePresentation
             _printSettings = New PrintSettings(activePresentation)
         End Sub
 
