@@ -22,7 +22,7 @@ Namespace PowerPoint.CrossReferencing.ViewModels.Outline.Nodes
     Public Class SlideViewModel
         Inherits CrossReferenceNodeViewModel
 
-        Public Sub New(item As TOCV3.ITocItem, parent As NodeViewModel, outlineInfo As OutlineInfo)
+        Public Sub New(item As PowerpointToolbox.TOCV3.ITocItem, parent As NodeViewModel, outlineInfo As OutlineInfo)
             MyBase.New(item, parent, outlineInfo)
         End Sub
     End Class
@@ -31,7 +31,7 @@ Namespace PowerPoint.CrossReferencing.ViewModels.Outline.Nodes
     Public Class SectionViewModel
         Inherits CrossReferenceNodeViewModel
 
-        Public Sub New(item As TOCV3.ITocItem, parent As NodeViewModel, outlineInfo As OutlineInfo)
+        Public Sub New(item As PowerpointToolbox.TOCV3.ITocItem, parent As NodeViewModel, outlineInfo As OutlineInfo)
             MyBase.New(item, parent, outlineInfo)
         End Sub
     End Class
@@ -40,7 +40,7 @@ Namespace PowerPoint.CrossReferencing.ViewModels.Outline.Nodes
     Public Class SubsectionViewModel
         Inherits CrossReferenceNodeViewModel
 
-        Public Sub New(item As TOCV3.ITocItem, parent As NodeViewModel, outlineInfo As OutlineInfo)
+        Public Sub New(item As PowerpointToolbox.TOCV3.ITocItem, parent As NodeViewModel, outlineInfo As OutlineInfo)
             MyBase.New(item, parent, outlineInfo)
         End Sub
     End Class
@@ -48,7 +48,7 @@ Namespace PowerPoint.CrossReferencing.ViewModels.Outline.Nodes
     Public Class TocSlideViewModel
         Inherits CrossReferenceNodeViewModel
 
-        Public Sub New(item As TOCV3.ITocItem, parent As NodeViewModel, outlineInfo As OutlineInfo)
+        Public Sub New(item As PowerpointToolbox.TOCV3.ITocItem, parent As NodeViewModel, outlineInfo As OutlineInfo)
             MyBase.New(item, parent, outlineInfo)
         End Sub
     End Class

@@ -7,5 +7,6 @@ Namespace PowerPoint.ConversionTools.RecoloringTool.ColorReplacementPanel.ColorP
         Function UpdateAsync() As Task
 
         Delegate Sub UpdatedEventHandler()
+        Event Updated As UpdatedEventHandler
     End Interface
 End Namespace
