@@ -11,7 +11,11 @@ Namespace LibraryV2.LibraryRoots
     ''' addressed by StructuredPath.
     ''' </summary>
     Public Interface ILibraryRoot
+        Property FriendlyName As String
+        ReadOnly Property UnexpandedPath As String
+        ReadOnly Property Path As StructuredPath
         Property IsDefaultLibrary() As Boolean
+        Property IsSuggestionsLibrary As Boolean
         ReadOnly Property Accessibility() As ILibraryAccessibility
         ReadOnly Property LibraryType() As PathType
 

@@ -4,6 +4,7 @@ Imports LorviLin.Engine.LibraryV2.UI.Tree.ViewModel
 
 Namespace LibraryV2.Search
     Public Interface ISearchResults
+        ReadOnly Property SearchResults As List(Of ISearchResult)
         ReadOnly Property DummyStorageUnitResults As List(Of ICachedStorageUnit)
         Function IsSearchResult(node As ITreeNode) As Boolean
         Function IsSearchResult(cache As ICache(Of IStoredItem)) As Boolean

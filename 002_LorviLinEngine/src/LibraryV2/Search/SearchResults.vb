@@ -14,7 +14,7 @@ Namespace LibraryV2.Search
 Friend Class SearchResults
     Implements ISearchResults
 
-    Public ReadOnly Property SearchResults As List(Of ISearchResult)
+    Public ReadOnly Property SearchResults As List(Of ISearchResult) Implements ISearchResults.SearchResults
 
     Private ReadOnly Property DummyStorageUnitResults As List(Of ICachedStorageUnit) Implements ISearchResults.DummyStorageUnitResults
 

@@ -9,5 +9,6 @@ Namespace LibraryV2.Publish.Publisher
 		''' Upload takes an IArchiveFiller that writes the content into a zip archive.
 		''' </summary>
 		Sub Upload(archiveFiller As IArchiveFiller)
+		Function IsOverrideUnNecessaryOrAuthorizedByUser() As Boolean
 	End Interface
 End Namespace

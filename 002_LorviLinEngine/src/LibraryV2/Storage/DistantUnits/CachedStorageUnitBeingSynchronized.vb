@@ -19,31 +19,31 @@ Namespace LibraryV2.Storage.DistantUnits
         Public ReadOnly Property DistantPath As StructuredPath Implements ICachedStorageUnit.DistantPath
 
         ''' <inheritdoc/>
-        Public Property ModificationDate As Date
+        Public Property ModificationDate As Date Implements ICachedStorageUnit.ModificationDate
 
         ''' <inheritdoc/>
         Public ReadOnly Property IsDummy As Boolean = False Implements ICachedStorageUnit.IsDummy
 
         ''' <inheritdoc/>
-        Public Property Id As Guid
+        Public Property Id As Guid Implements ICachedStorageUnit.Id
 
         ''' <inheritdoc/>
-        Public Property NameWithoutExtension As String
+        Public Property NameWithoutExtension As String Implements ICachedStorageUnit.NameWithoutExtension
 
         ''' <inheritdoc/>
-        Public Property LocalFolder As DirectoryInfo
+        Public Property LocalFolder As DirectoryInfo Implements ICachedStorageUnit.LocalFolder
 
         ''' <inheritdoc/>
-        Public Property ParentFolderPath As StructuredPath
+        Public Property ParentFolderPath As StructuredPath Implements ICachedStorageUnit.ParentFolderPath
 
         ''' <inheritdoc/>
-        Public Property CachedItems As IEnumerable(Of ICache(Of StoredContent.IStoredItem))
+        Public Property CachedItems As IEnumerable(Of ICache(Of StoredContent.IStoredItem)) Implements ICachedStorageUnit.CachedItems
 
         ''' <inheritdoc/>
-        Public Property LastEditor As String
+        Public Property LastEditor As String Implements ICachedStorageUnit.LastEditor
 
         ''' <inheritdoc/>
-        Public Property IsHidden As Boolean
+        Public Property IsHidden As Boolean Implements ICachedStorageUnit.IsHidden
 
         ''' <inheritdoc/>
         Public Property LibraryRoot As ILibraryRoot Implements ICachedStorageUnit.LibraryRoot

@@ -35,6 +35,6 @@ Friend MustInherit Class DistantStorageUnit
 
     Public ReadOnly Property DistantPath As StructuredPath Implements IStorageUnit.DistantPath
     Public ReadOnly Property IsDummy As Boolean Implements IStorageUnit.IsDummy
-    Public ReadOnly Property ModificationDate As date
+    Public ReadOnly Property ModificationDate As date Implements IDistantStorageUnit.ModificationDate
 End Class
 End Namespace

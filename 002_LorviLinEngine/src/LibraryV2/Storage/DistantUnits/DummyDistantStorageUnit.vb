@@ -37,7 +37,7 @@ Namespace LibraryV2.Storage.DistantUnits
         Public ReadOnly Property Name As String Implements IDistantStorageUnit.Name
 
         ''' <value>Dummy storage unit modification date</value>
-        Public ReadOnly Property ModificationDate As DateTime
+        Public ReadOnly Property ModificationDate As DateTime Implements IDistantStorageUnit.ModificationDate
 
         ''' <summary>
         ''' Tells unit is dummy

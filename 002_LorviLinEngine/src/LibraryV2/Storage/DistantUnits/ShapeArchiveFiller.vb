@@ -11,7 +11,7 @@ Namespace LibraryV2.Storage.DistantUnits
         Protected Overrides Sub AddContentToArchive(archive As ZipArchive)
             ' One entry per shape, named by DataFileName. Names must not clash with Content.json,
             ' thumbnails or each other.
-            For Each shape In Me.Content.Shapes
+            For Each shape As Shape.IStoredShape In Me.Content.Shapes
                 AddDocumentToArchive(archive, shape.DataFileName, shape.ShapeData)
             Next
         End Sub

@@ -1,3 +1,4 @@
+Imports LorviLin.Common.Helpers
 Imports LorviLin.Engine.LibraryV2.LibraryRoots
 Imports LorviLin.Engine.LibraryV2.Storage.StoredContent
 
@@ -6,6 +7,14 @@ Namespace LibraryV2.Storage.LocalCache
 		Inherits IStorageUnit
 
 		Property LibraryRoot() As ILibraryRoot
+		ReadOnly Property ModificationDate As Date
+		ReadOnly Property IsHidden As Boolean
+		ReadOnly Property Id As Guid
+		ReadOnly Property NameWithoutExtension As String
+		ReadOnly Property LocalFolder As IO.DirectoryInfo
+		ReadOnly Property ParentFolderPath As StructuredPath
+		ReadOnly Property CachedItems As IEnumerable(Of ICache(Of IStoredItem))
+		ReadOnly Property LastEditor As String
 
 		Sub Update(newModificationDate As Date)
 		Function GetContentFile() As IO.FileInfo

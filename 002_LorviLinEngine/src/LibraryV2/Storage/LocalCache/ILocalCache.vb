@@ -13,6 +13,7 @@ Namespace LibraryV2.Storage.LocalCache
     ''' </summary>
     Public Interface ILocalCache
         Inherits IDisposable
+        ReadOnly Property Content As AsyncObservableCollection(Of ICachedStorageUnit)
 
         ReadOnly Property IsLocked As Boolean
 

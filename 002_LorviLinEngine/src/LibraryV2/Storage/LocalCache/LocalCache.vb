@@ -28,7 +28,7 @@ Namespace LibraryV2.Storage.LocalCache
             End Get
         End Property
 
-        Public Property Content As AsyncObservableCollection(Of ICachedStorageUnit)
+        Public Property Content As AsyncObservableCollection(Of ICachedStorageUnit) Implements ILocalCache.Content
 
         Public Property Tags As HashSet(Of Tag) Implements ILocalCache.Tags
 
@@ -135,7 +135,7 @@ Namespace LibraryV2.Storage.LocalCache
         Public Sub UpdateTags() Implements ILocalCache.UpdateTags
             ' Rebuilt from scratch from every stored item. The HashSet collapses tags shared
             ' between items.
-            Tags = Content.SelectMany(Function(csu) csu.CachedItems.SelectMany(Function(i) i.StoredItem.Tags)).ToHashSet
+            Tags = Content.SelectMany(Function(csu) csu.CachedItems.SelectMany(Function(i) i.StoredItem.Tags.Tags)).ToHashSet
         End Sub
 
         Public Function GetLibraryRootsContent(libraryRoots As IEnumerable(Of ILibraryRoot)) As IEnumerable(Of ICachedStorageUnit) Implements ILocalCache.GetLibraryRootsContent

@@ -23,6 +23,9 @@ Namespace LibraryV2.Storage.StoredContent
 
         ReadOnly Property HasThumbnail As Boolean
         Property Tags As Tags
+        Property Text As String
+        Property LastEditor As String
+        Property LastModificationDate As Date
 
         ''' <summary>
         ''' JsonIgnore keeps this value out of the cache JSON, so it is never restored from disk.

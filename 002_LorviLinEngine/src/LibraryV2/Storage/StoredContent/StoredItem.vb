@@ -60,11 +60,11 @@ Namespace LibraryV2.Storage.StoredContent
             End Set
         End Property
 
-        Public Overridable Property Text As String
+        Public Overridable Property Text As String Implements IStoredItem.Text
 
-        Public Property LastEditor As String
+        Public Property LastEditor As String Implements IStoredItem.LastEditor
 
-        Public Property LastModificationDate As Date
+        Public Property LastModificationDate As Date Implements IStoredItem.LastModificationDate
 
         Public Property ThumbnailFileNameWithoutExtension As String
 

@@ -1,0 +1,12 @@
+Imports LorviLin.Common.SharePoint.DocumentLibrary
+
+Namespace LibraryV2.LibraryRoots
+    ''' <summary>
+    ''' Builds the library root a settings entry or a cached unit names.
+    ''' </summary>
+    Public Class LibraryRootFactory
+        Public Shared Function Build(friendlyName As String, unexpandedPath As String, libraryType As PathType) As ILibraryRoot
+            Return New LibraryRoot(friendlyName, unexpandedPath, libraryType)
+        End Function
+    End Class
+End Namespace
