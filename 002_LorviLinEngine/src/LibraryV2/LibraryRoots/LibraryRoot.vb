@@ -16,10 +16,6 @@ Namespace LibraryV2.LibraryRoots
     Public Class LibraryRoot
         Implements ILibraryRoot
 
-        ''' <summary>
-        ''' The archive extensions the publishers write (their ArchiveExtension constants).
-        ''' </summary>
-        Public Shared ReadOnly StorageUnitExtensions As String() = {".pptlib", ".pptsugglib", ".xllib", ".wdlib", ".lib", ".jsonlib"}
 
         Public Property FriendlyName As String Implements ILibraryRoot.FriendlyName
         Public ReadOnly Property UnexpandedPath As String Implements ILibraryRoot.UnexpandedPath
@@ -46,7 +42,7 @@ Namespace LibraryV2.LibraryRoots
         Public Function GetDistantStorageUnits() As IEnumerable(Of IDistantStorageUnit) Implements ILibraryRoot.GetDistantStorageUnits
             If Not Folder.Exists Then Return Enumerable.Empty(Of IDistantStorageUnit)
             Return Folder.EnumerateFiles("*", SearchOption.AllDirectories).
-                Where(Function(file) StorageUnitExtensions.Contains(file.Extension, StringComparer.OrdinalIgnoreCase)).
+                Where(Function(file) PublisherFileExtensions.All.Contains(file.Extension, StringComparer.OrdinalIgnoreCase)).
                 Select(Function(file) DirectCast(New FileSystemStorageUnit(file), IDistantStorageUnit)).ToList()
         End Function
 
