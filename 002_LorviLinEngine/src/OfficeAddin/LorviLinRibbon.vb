@@ -171,7 +171,7 @@ Public MustInherit Class LorviLinRibbon
 
         ' Before Office 2016, galleries with showLabel="false" have that attribute removed, so
         ' their labels are shown.
-        If Not LorviLinAddIn.IsOfficeVersionEqualOrAbove(OfficeVersions.Office2016) Then
+        If Not LorviLinAddIn.IsOfficeVersionEqualOrAbove(OfficeVersions.v2016) Then
             For Each item As XElement In galleriesWithInvisibleLabel
                 item.Attribute("showLabel").Remove()
             Next
@@ -681,7 +681,7 @@ Public MustInherit Class LorviLinRibbon
     End Function
 
     Public Function IsOfficeVersion2016OrAbove(control As IRibbonControl) As Boolean
-        Return LorviLinAddIn.IsOfficeVersionEqualOrAbove(OfficeVersions.Office2016)
+        Return LorviLinAddIn.IsOfficeVersionEqualOrAbove(OfficeVersions.v2016)
     End Function
 
     Public Function DisplayCustomizationGroup(control As IRibbonControl) As Boolean

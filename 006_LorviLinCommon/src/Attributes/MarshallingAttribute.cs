@@ -39,6 +39,10 @@ namespace LorviLin.Common.Attributes
         public SerializedInAttribute(string location)
         {
         }
+        public SerializedInAttribute() { }
+        public string ID { get; set; }
+        public Method Method { get; set; }
+        public string Details { get; set; }
     }
 
     /// <summary>

@@ -10,7 +10,7 @@ namespace LorviLin.Common.Extensions
         public static TValue GetValueOrDefault<TKey, TValue>(
             this IDictionary<TKey, TValue> dictionary,
             TKey key,
-            TValue defaultValue)
+            TValue defaultValue = default)
         {
             return dictionary.TryGetValue(key, out TValue value) ? value : defaultValue;
         }

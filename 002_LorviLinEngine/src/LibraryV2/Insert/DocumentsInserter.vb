@@ -60,10 +60,10 @@ Friend Class DocumentsInserter: Implements IItemsInserter
 			    documents.Add(file.FullName, False, Microsoft.Office.Interop.Word.WdDocumentType.wdTypeDocument,
 			                  Missing.Value)
 
-		' This applies only when the major version equals OfficeVersions.Excel2010 and the view is
+		' This applies only when the major version equals OfficeVersions.v2010 and the view is
 		' Normal. All other views are left unchanged.
 		If OfficeVersionHelper.GetMajorVersionNumber() =
-		   OfficeVersions.Excel2010 AndAlso document.ActiveWindow.View.Type =
+		   OfficeVersions.v2010 AndAlso document.ActiveWindow.View.Type =
 		   Microsoft.Office.Interop.Word.WdViewType.wdNormalView Then
 			document.ActiveWindow.View.Type = Microsoft.Office.Interop.Word.WdViewType.wdPrintView
 		End If

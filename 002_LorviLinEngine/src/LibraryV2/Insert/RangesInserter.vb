@@ -59,7 +59,7 @@ Partial Friend Class RangesInserter: Implements IItemsInserter
 
 			' A retry happens only on 2013 or later and only in the main text story. Every other
 			' failure ends the insert with a message.
-			If OfficeVersionHelper.GetMajorVersionNumber() < Enums.OfficeVersions.Excel2013 Then
+			If OfficeVersionHelper.GetMajorVersionNumber() < Enums.OfficeVersions.v2013 Then
 				Log.[Error](
 					"Office version < 2013, so it's not the bug with a shape in line with text  => not trying to paste again.")
 				Throw New ErrorMessageException(

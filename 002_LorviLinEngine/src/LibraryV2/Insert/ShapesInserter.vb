@@ -102,7 +102,7 @@ Friend Class ShapesInserter
         Dim majorVersion = Tools.OfficeVersionHelper.GetMajorVersionNumber()
         ' The value passed to PasteInSlides is True only when the item is a table and the Office
         ' major version is at or below the Excel2010 value; other shapes always get False.
-        Dim forceSuperPasteShape As Boolean = majorVersion <= Common.Enums.OfficeVersions.Excel2010
+        Dim forceSuperPasteShape As Boolean = majorVersion <= Common.Enums.OfficeVersions.v2010
         Dim isTargetAppropriateForTables = cachedShape.StoredItem.Type = ShapeSerializer.SupportedTypes.Table
 
         ' Emptying the selection before a table paste keeps the new table from landing inside a

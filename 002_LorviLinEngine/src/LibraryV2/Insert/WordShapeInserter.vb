@@ -48,7 +48,7 @@ Class WordShapeInserter
 
         ' Only an exact match with the Word2010 value takes the inline-then-convert path; every
         ' other version pastes with a floating wrap setting.
-        If OfficeVersionHelper.GetMajorVersionNumber = Common.Enums.OfficeVersions.Word2010 Then
+        If OfficeVersionHelper.GetMajorVersionNumber = Common.Enums.OfficeVersions.v2010 Then
             PasteAsFreeFloatingShapeInWord2010(containingRange)
         Else
             PasteAsFreeFloatingShape(containingRange)

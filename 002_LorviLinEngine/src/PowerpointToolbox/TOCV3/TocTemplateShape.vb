@@ -341,7 +341,7 @@ Public Class TocTemplateShape
             End With
         Catch ex As Exception
             ' Failures are logged only on Office major version 15.
-            If OfficeVersionHelper.GetMajorVersionNumber() = OfficeVersions._15 Then
+            If OfficeVersionHelper.GetMajorVersionNumber() = OfficeVersions.v2013 Then
                 'no log for 14 because sometimes exception is expected for this version
 
 

@@ -33,7 +33,7 @@ Public Module ExcelWindowExtensions
     Public Function BackwardCompatibleHwnd(window As Microsoft.Office.Interop.Excel.Window) As Int32
         ' On Office 2010 this returns 0 without reading Hwnd. Callers must treat 0 as no usable
         ' handle.
-        If OfficeVersionHelper.GetMajorVersionNumber = OfficeVersions.Office2010 Then
+        If OfficeVersionHelper.GetMajorVersionNumber = OfficeVersions.v2010 Then
             Return 0
         End If
 

@@ -130,7 +130,7 @@ Friend Class FirstTimeAutomaticActivation
 
         ' Compares the underlying enum values, so version order depends on how OfficeVersions is
         ' numbered.
-        If officeVersion < OfficeVersions.Office2016 Then
+        If officeVersion < OfficeVersions.v2016 Then
             LogInfo("Office version is anterior to 2016, not trying to retrieve Azure AD email from Office")
             Return ""
         End If

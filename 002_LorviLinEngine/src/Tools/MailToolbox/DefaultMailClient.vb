@@ -74,7 +74,7 @@ Public Class DefaultMailClient
 
 	Friend Shared Function IsNewOutlook() As Boolean?
 		Try
-			Dim officeVersionString As String = RegistryKeyHelper.GetVersionString(OfficeVersions.Office16)
+			Dim officeVersionString As String = RegistryKeyHelper.GetVersionString(OfficeVersions.v2016)
 			' Path.Combine is used only to join segments with backslashes, e.g.
 			' HKEY_CURRENT_USER\SOFTWARE\Microsoft\Office\{version}\Outlook\Preferences.
 			Dim outlookPreferencesKey As String = System.IO.Path.Combine(System.IO.Path.Combine("HKEY_CURRENT_USER", String.Format(OutlookRegistryKeys, officeVersionString)), OutlookPreferencesRegistryKey)

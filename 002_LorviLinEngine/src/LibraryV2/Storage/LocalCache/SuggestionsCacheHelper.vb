@@ -62,7 +62,7 @@ Namespace LibraryV2.Storage.LocalCache
 
             ' Accessibility comes from the root of the unit that holds the target item, not from
             ' the suggestions root.
-            Return containingCache.LibraryRoot.Accessibility.GetAccessibility() = Common.Enums.AccessibilityType.Admin
+            Return containingCache.LibraryRoot.Accessibility.GetAccessibility() = Common.Enums.AccessibilityType.AccessibleForAdmin
         End Function
 
         Public Function CountSuggestions(originalItemId As String) As Integer

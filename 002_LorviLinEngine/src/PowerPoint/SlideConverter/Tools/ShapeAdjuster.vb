@@ -169,7 +169,7 @@ Namespace PowerPoint.SlideConverter.Tools
                 If shapeAfterPaste.LockAspectRatio Then
                     ' Only on Office 2010, the height is then recomputed from the pasted width to
                     ' restore the source proportions.
-                    If OfficeVersionHelper.GetMajorVersionNumber() = Common.Enums.OfficeVersions.Office2010 Then
+                    If OfficeVersionHelper.GetMajorVersionNumber() = Common.Enums.OfficeVersions.v2010 Then
                         RestoreSourceRatio(shapeBeforePaste, shapeAfterPaste)
                     End If
                     Exit Sub

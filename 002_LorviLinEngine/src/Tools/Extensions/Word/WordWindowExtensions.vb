@@ -12,7 +12,7 @@ Namespace Tools.Extensions.Word
         Public Function BackwardCompatibleHwnd(window As Microsoft.Office.Interop.Word.Window) As Integer
             Try
                 ' On this version, 0 is returned without touching the window.
-                If OfficeVersionHelper.GetMajorVersionNumber = Common.Enums.OfficeVersions.Office2010 Then
+                If OfficeVersionHelper.GetMajorVersionNumber = Common.Enums.OfficeVersions.v2010 Then
                     Return 0
                 End If
                 Dim application As Object = window

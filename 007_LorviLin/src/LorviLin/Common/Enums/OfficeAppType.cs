@@ -23,6 +23,12 @@ namespace LorviLin.Common.Enums
         /// <summary>
         /// Word
         /// </summary>
-        Word
+        Word,
+
+        All,
+
+        Outlook,
+
+        PowerBiDesktop
     }
 }

@@ -231,7 +231,7 @@ Friend Class SlideDeckPresentationEditor
         End If
 
         ' No prompt is shown on this version; links are always broken here.
-        If OfficeVersionHelper.GetMajorVersionNumber = Enums.OfficeVersions.Office2010 Then
+        If OfficeVersionHelper.GetMajorVersionNumber = Enums.OfficeVersions.v2010 Then
             BreakOleLinks(slides)
             Return True
         End If

@@ -117,7 +117,7 @@ Public Class PowerpointSlideDeckItemViewModel
             ' Resizing on insert is offered only in preview mode and not on Office 2010. Otherwise
             ' the command is Nothing.
             Return If(
-                SystemState.Instance.IsPreviewMode AndAlso OfficeVersionHelper.GetMajorVersionNumber <> OfficeVersions.Office2010,
+                SystemState.Instance.IsPreviewMode AndAlso OfficeVersionHelper.GetMajorVersionNumber <> OfficeVersions.v2010,
                 New EngineAsyncActionOnMainThreadCommand(AddressOf InsertAndFitAsync, $"Insert into a new presentation {GetStoredItemFullNameAndId()}").PrecededBy(AddressOf ClosePopupAndContextMenu),
                 Nothing)
         End Get
