@@ -1,3 +1,4 @@
+Imports NoSlideSelectedException = LorviLin.Engine.PowerBi.Exceptions.NoSlideSelectedException
 Imports LorviLin.Engine.PowerBiV2.Exceptions
 Imports Microsoft.Office.Interop.PowerPoint
 

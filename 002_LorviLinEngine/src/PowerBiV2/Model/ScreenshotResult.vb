@@ -1,3 +1,4 @@
+Imports VisualStateChanges = LorviLin.Engine.PowerBi.Model.VisualStateChanges
 Imports LorviLin.Common.Attributes
 
 Namespace PowerBiV2.Model

@@ -1,3 +1,4 @@
+Imports TokenRequestParams = LorviLin.Engine.PowerBi.Model.TokenRequestParams
 Imports LorviLin.Common
 Imports LorviLin.Common.Authentication
 Imports LorviLin.Common.Enums

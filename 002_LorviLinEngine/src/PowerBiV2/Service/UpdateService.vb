@@ -1,3 +1,4 @@
+Imports VisualStateChanges = LorviLin.Engine.PowerBi.Model.VisualStateChanges
 Imports System.Threading
 Imports LorviLin.Common.Enums
 Imports LorviLin.Common.Logging

@@ -1,4 +1,5 @@
-Imports LorviLin.Engine.PowerBiV2.Model.PowerBiRest
+Imports Report = LorviLin.Engine.PowerBi.Model.Report
+Imports Workspace = LorviLin.Engine.PowerBi.Model.Workspace
 
 Namespace PowerBiV2.Service.Interface
     ''' <summary>

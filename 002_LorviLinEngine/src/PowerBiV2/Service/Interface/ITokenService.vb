@@ -1,3 +1,4 @@
+Imports TokenRequestParams = LorviLin.Engine.PowerBi.Model.TokenRequestParams
 Imports LorviLin.Engine.PowerBiV2.Model
 Imports LorviLin.Common.Enums
 

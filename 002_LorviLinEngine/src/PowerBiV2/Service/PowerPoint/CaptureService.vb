@@ -1,3 +1,6 @@
+Imports ReadonlyPresentationException = LorviLin.Engine.PowerBi.Exceptions.ReadonlyPresentationException
+Imports MissingPresentationException = LorviLin.Engine.PowerBi.Exceptions.MissingPresentationException
+Imports NoSlideSelectedException = LorviLin.Engine.PowerBi.Exceptions.NoSlideSelectedException
 Imports System.Drawing
 Imports LorviLin.Common.Logging
 Imports LorviLin.Engine.PowerBiV2.Exceptions

@@ -1,3 +1,4 @@
+Imports UnavailablePresentationException = LorviLin.Engine.PowerBi.Exceptions.UnavailablePresentationException
 Imports System.Drawing
 Imports LorviLin.Engine.PowerBiV2.Service.Interface
 Imports Slide = Microsoft.Office.Interop.PowerPoint.Slide

@@ -1,3 +1,4 @@
+Imports ShapeNotFoundException = LorviLin.Engine.PowerBi.Exceptions.ShapeNotFoundException
 Imports System.Drawing
 Imports System.Drawing.Imaging
 Imports Newtonsoft.Json.Linq
