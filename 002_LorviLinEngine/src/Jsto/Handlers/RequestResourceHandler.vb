@@ -11,7 +11,7 @@ Namespace Jsto.Handlers
         ''' </summary>
         Private _responseData As Byte()
         Private _bytesRead As Integer
-        Private ReadOnly _manager As Resources.ResourceManager
+        Private ReadOnly _manager As System.Resources.ResourceManager
         Private ReadOnly _urlsToMatchWithIndex As String()
 
         Public Sub New()

@@ -2,6 +2,7 @@ Imports System.Linq
 Imports LorviLin.Common.FileIO
 Imports LorviLin.Common.Helpers
 Imports LorviLin.Common.Logging
+Imports LorviLin.Common.Network.WebRequest
 Imports LorviLin.Engine.PowerBi.Model
 Imports Office = Microsoft.Office.Interop.PowerPoint
 Imports Newtonsoft.Json

@@ -10,7 +10,7 @@ Namespace PowerBiV2.Service
     Friend Class PowerBiTagParser
         Implements IPowerBiTagParser
 
-        Public Function TryParseTag(tag As String) As (Status As IPowerBiTagParser.Status, PowerBiTag As PowerBiTag) Implements IPowerBiTagParser.TryParseTag
+        Public Function TryParseTag(tag As String) As (Status As IPowerBiTagParser.Status, value As PowerBiTag) Implements IPowerBiTagParser.TryParseTag
             Try
                 ' Only the shared base fields are read first, so the version can be checked before
                 ' choosing the full shape.

@@ -2,6 +2,7 @@ Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Interop.PowerPoint
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 Imports LorviLin.Engine.PowerBi.Exceptions
+Imports InvalidSelectionException = LorviLin.Engine.PowerBi.Exceptions.InvalidSelectionException
 Imports LorviLin.Engine.PowerPoint.CrossReferencing.Insertion
 Imports LorviLin.Engine.Tools.Extensions
 Imports LorviLin.Common.Logging
