@@ -20,7 +20,7 @@ Namespace PowerpointToolbox
         ''' shapes selected nothing changes and no message is shown.
         ''' </summary>
         Friend Shared Sub SpreadHeight()
-            Dim pptApp As Application = PowerPoint.Application
+            Dim pptApp As Application = Engine.PowerPoint.Application
 
             If pptApp.ActiveWindow.Selection.Type = PpSelectionType.ppSelectionShapes Then
 
@@ -44,7 +44,7 @@ Namespace PowerpointToolbox
         ''' Same as SpreadHeight but for width; the first selected shape sets the value.
         ''' </summary>
         Friend Shared Sub SpreadWidth()
-            Dim PowerPointApp As Application = PowerPoint.Application
+            Dim PowerPointApp As Application = Engine.PowerPoint.Application
 
             If PowerPointApp.ActiveWindow.Selection.Type = PpSelectionType.ppSelectionShapes Then
 

@@ -33,7 +33,7 @@ Namespace PowerpointToolbox.Print
             Finally
                 waitForm.Terminate()
                 ' Gives focus back to the PowerPoint window once the wait form is gone.
-                NativeAPI.TrySetForeGroundWindow(CType(PowerPoint.Application.HWND, IntPtr))
+                NativeAPI.TrySetForeGroundWindow(CType(Engine.PowerPoint.Application.HWND, IntPtr))
             End Try
         End Sub
 

@@ -186,7 +186,7 @@ Namespace PowerpointToolbox.Print
         End Sub
 
         Private Sub GetDesignAndLayoutFromTheirNames(designName As String, layoutName As String, ByRef design As Design, ByRef layout As CustomLayout)
-            Dim app As Application = PowerPoint.Application
+            Dim app As Application = Engine.PowerPoint.Application
             Dim oPresentation As Presentation = app.ActivePresentation
             Dim designs As Designs = oPresentation.Designs
 

@@ -57,7 +57,7 @@ Namespace PowerpointToolbox.SlideCheck
         End Sub
 
         Public Function CheckPresentation() As List(Of IWarning(Of ILocation))
-            Dim presentation = PowerPoint.Application.ActivePresentation
+            Dim presentation = Engine.PowerPoint.Application.ActivePresentation
             Return RunAllChecks(presentation)
         End Function
 

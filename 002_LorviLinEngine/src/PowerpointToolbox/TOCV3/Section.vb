@@ -5,6 +5,7 @@ Namespace PowerpointToolbox.TOCV3
     ''' </summary>
     Public Class Section
         Inherits TocItem
+        Implements ITocItem
 
         Protected OUID As Integer ' Reference Id
         ''' <summary>
@@ -17,7 +18,7 @@ Namespace PowerpointToolbox.TOCV3
         Public SectionNumber As Integer
         Public SectionNumberString As String
 
-        Public Overrides ReadOnly Property ITocItem_SectionNumber As Integer
+        Private ReadOnly Property ITocItem_SectionNumber As Integer Implements ITocItem.SectionNumber
             Get
                 ' Unnumbered sections report 0 here, whatever their stored SectionNumber is.
                 Return If(IsNumbered, SectionNumber, 0)

@@ -46,7 +46,7 @@ Namespace PowerpointToolbox.Templates
         ''' opened or edited again.
         ''' </summary>
         Public Shared Function DisplayErrorWindowIfPotxIsOpen(potxPath As String, Optional details As String = Nothing) As Boolean
-            If PowerPoint.Application.Presentations.IsOpen(potxPath) Then
+            If Engine.PowerPoint.Application.Presentations.IsOpen(potxPath) Then
                 Dim title = Messages.PowerPoint.TemplateManager.TemplateAlreadyBeingEdited
                 DisplayErrorWindow(title, details)
                 Return True

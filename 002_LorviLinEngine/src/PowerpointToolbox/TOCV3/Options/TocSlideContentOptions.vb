@@ -1,6 +1,6 @@
 Imports System.ComponentModel
 Imports System.Xml.Serialization
-Imports LorviLin.Engine.PowerpointToolbox.UsedLayouts
+Imports LorviLin.Engine.PowerpointToolbox.TOCV3.Options.UsedLayouts
 
 Namespace PowerpointToolbox.TOCV3.Options
 

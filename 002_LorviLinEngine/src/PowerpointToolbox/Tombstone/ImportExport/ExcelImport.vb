@@ -20,7 +20,7 @@ Namespace PowerpointToolbox.Tombstone.ImportExport
         Private Shared ReadOnly TechnicalFields As String() = {IDColumnName, CreationDate, LastModificationDate}
 
         Private Shared Function GetFileOrNothing() As String
-            With PowerPoint.Application
+            With Engine.PowerPoint.Application
                 With .FileDialog(Microsoft.Office.Core.MsoFileDialogType.msoFileDialogOpen)
                     .Filters.Clear()
                     .Filters.Add("Excel", "*.xlsx, *.xlsm")

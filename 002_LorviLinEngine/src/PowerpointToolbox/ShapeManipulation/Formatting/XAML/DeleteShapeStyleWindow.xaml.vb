@@ -9,7 +9,7 @@ Namespace PowerpointToolbox.ShapeManipulation.Formatting.XAML
         Public Sub New(ByVal shapeStyleRepository As IShapeStyleRepository)
             InitializeComponent()
             ' PowerPoint's window becomes the owner so that CenterOwner in the XAML centers on it.
-            Me.SetOwner(New System.IntPtr(PowerPoint.Application.HWND))
+            Me.SetOwner(New System.IntPtr(Engine.PowerPoint.Application.HWND))
 
             _deleteWindowViewModel = New DeleteWindowViewModel(shapeStyleRepository)
 

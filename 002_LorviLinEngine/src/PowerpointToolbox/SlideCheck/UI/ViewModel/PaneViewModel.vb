@@ -140,7 +140,7 @@ Namespace PowerpointToolbox.SlideCheck.UI.ViewModel
             ' CheckersRepository during synchronization. The actual check creates its own
             ' processor with the pane's token.
             Dim processor = New SlideCheckProcessor(CancellationToken.None)
-            If SlideCheckProcessor.PresentationContainsLibraryItems(New PresentationAdapter(PowerPoint.Application.ActivePresentation)) Then
+            If SlideCheckProcessor.PresentationContainsLibraryItems(New PresentationAdapter(Engine.PowerPoint.Application.ActivePresentation)) Then
                 SlideCheckProcessor.ForceSynchronization(processor.CheckersRepository)
             End If
 

@@ -52,6 +52,13 @@ Namespace PowerpointToolbox.SlideCheck.Warnings.FontStyleWarnings
 
         Public ReadOnly Property Context As String Implements IWarning(Of ITextLocation).Context
 
+        ' Warnings on the same font are grouped into one.
+        Public ReadOnly Property NameForGrouping As String Implements IGroupableWarning.NameForGrouping
+            Get
+                Return Me.Context
+            End Get
+        End Property
+
         Public ReadOnly Property ExtendedContext As String Implements IWarning(Of ITextLocation).ExtendedContext
 
         Public ReadOnly Property Type As String = Language.Messages.PowerPoint.SlideCheck.WarningType.NonCompliantFont Implements IWarning(Of ITextLocation).Type

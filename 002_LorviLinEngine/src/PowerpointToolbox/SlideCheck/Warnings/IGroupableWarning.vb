@@ -1,0 +1,15 @@
+Imports LorviLin.Engine.PowerpointToolbox.SlideCheck.Locations
+
+Namespace PowerpointToolbox.SlideCheck.Warnings
+
+    ''' <summary>
+    ''' A text warning that the font style check merges with others of the same NameForGrouping
+    ''' into one GroupedWarning per slide.
+    ''' </summary>
+    Public Interface IGroupableWarning
+        Inherits IWarning(Of ITextLocation)
+
+        ReadOnly Property NameForGrouping As String
+    End Interface
+
+End Namespace
