@@ -14,5 +14,10 @@ namespace LorviLin.Common.Exceptions
         public MessageException(string message, Exception innerException) : base(message, innerException)
         {
         }
+
+        /// <summary>
+        /// What the user is shown, as it crosses from one application to another.
+        /// </summary>
+        public MessageProperties MessageProperties => new MessageProperties { Message = Message };
     }
 }

@@ -23,6 +23,11 @@ namespace LorviLin.Common.Enums
         /// <summary>
         /// Word
         /// </summary>
-        Word
+        Word,
+
+        /// <summary>
+        /// Outlook
+        /// </summary>
+        Outlook
     }
 }

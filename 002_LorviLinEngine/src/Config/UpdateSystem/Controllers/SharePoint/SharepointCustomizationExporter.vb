@@ -25,7 +25,7 @@ Namespace Config.UpdateSystem.Controllers.SharePoint
             Dim pathStr = EffectiveSettings.EffectiveSettings.Instance.RepositoryPath
             Dim pathType = EffectiveSettings.EffectiveSettings.Instance.CustomizationPathType
             
-            If pathType = PathType.Auto Then
+            If pathType = PathType.Automatic Then
                 pathType = Common.Helpers.PathHelper.ResolvePathType(pathStr)
             End If
             

@@ -24,7 +24,7 @@ Namespace Config.UpdateSystem.Controllers.SharePoint
             Dim pathType = EffectiveSettings.EffectiveSettings.Instance.CustomizationPathType
             
             ' Auto is replaced by the type inferred from the path string.
-            If pathType = PathType.Auto Then
+            If pathType = PathType.Automatic Then
                 pathType = PathHelper.ResolvePathType(pathStr)
             End If
             

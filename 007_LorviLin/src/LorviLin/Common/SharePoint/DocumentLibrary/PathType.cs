@@ -11,6 +11,11 @@ namespace LorviLin.Common.SharePoint.DocumentLibrary
     public enum PathType
     {
         /// <summary>
+        /// Not set: the type is resolved from the path
+        /// </summary>
+        Unknown = 0,
+
+        /// <summary>
         /// Type of the location on disk, SharePoint or Azure Blob
         /// </summary>
         Automatic = 1,
@@ -34,5 +39,25 @@ namespace LorviLin.Common.SharePoint.DocumentLibrary
         /// Azure Blob Storage
         /// </summary>
         AzureBlob,
+
+        /// <summary>
+        /// The online documents storage
+        /// </summary>
+        OnlineDocuments,
+
+        /// <summary>
+        /// A URL
+        /// </summary>
+        Url,
+
+        /// <summary>
+        /// A path the user set
+        /// </summary>
+        Custom,
+
+        /// <summary>
+        /// A path relative to its library root
+        /// </summary>
+        Relative,
     }
 }
