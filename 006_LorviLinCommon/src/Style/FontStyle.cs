@@ -27,6 +27,11 @@ namespace LorviLin.Common.Style
         public bool IsItalic { get; }
         public int Underline { get; }
 
+        /// <summary>
+        /// False for the font of a range mixing fonts, which Office reports without a name or size.
+        /// </summary>
+        public bool IsValid => !string.IsNullOrEmpty(Name) && Size > 0;
+
         public string GetShortFontDescription()
         {
             var parts = new List<string> { Name, Size.ToString("0.#") };

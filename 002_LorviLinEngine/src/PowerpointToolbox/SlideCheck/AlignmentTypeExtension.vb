@@ -10,6 +10,7 @@ Namespace PowerpointToolbox.SlideCheck
 ''' </summary>
 Friend Module AlignmentTypeExtension
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function Name(alignmentType As AlignmentType) As String
         Select Case alignmentType
             Case AlignmentType.Top
@@ -33,6 +34,7 @@ Friend Module AlignmentTypeExtension
     ''' Top pairs with Bottom and Left with Right, so applying Opposite twice gives back the
     ''' original side.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function Opposite(alignmentType As AlignmentType) As AlignmentType
         Select Case alignmentType
             Case AlignmentType.Top
@@ -52,6 +54,7 @@ Friend Module AlignmentTypeExtension
         End Select
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function PositionGetter(alignmentType As AlignmentType) As Func(Of IShapeFromSlide, Single)
         Select Case alignmentType
             Case AlignmentType.Top
@@ -75,6 +78,7 @@ Friend Module AlignmentTypeExtension
     ''' Each setter writes the same Geometry property its matching getter reads, so a value read for
     ''' a side can be written back for that side.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function PositionSetter(alignmentType As AlignmentType) As Action(Of IShapeFromSlide, Single)
         Select Case alignmentType
             Case AlignmentType.Top
@@ -98,6 +102,7 @@ Friend Module AlignmentTypeExtension
     ''' Top and Bottom both map to Height, and Left and Right both map to Width. A side and its
     ''' opposite therefore share one size accessor.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function SizeGetter(alignmentType As AlignmentType) As Func(Of IShapeFromSlide, Single)
         Select Case alignmentType
             Case AlignmentType.Top, AlignmentType.Bottom
@@ -111,6 +116,7 @@ Friend Module AlignmentTypeExtension
         End Select
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function SizeSetter(alignmentType As AlignmentType) As Action(Of IShapeFromSlide, Single)
         Select Case alignmentType
             Case AlignmentType.Top, AlignmentType.Bottom

@@ -7,5 +7,7 @@ Namespace PowerpointToolbox.SlideCheck.Adapters
         ''' </summary>
         Sub ClearHighlight()
 
+        Property Font As LorviLin.Common.Style.FontStyle
+
     End Interface
 End Namespace

@@ -28,6 +28,7 @@ Public Interface IShapeAdapter
     ReadOnly Property HasVisibleFill As Boolean
     ReadOnly Property HasVisibleBorder As Boolean
     ReadOnly Property IsTableShape As Boolean
+    Function GetFontsUsedInShape() As IEnumerable(Of LorviLin.Common.Style.FontStyle)
     ''' <summary>
     ''' Sub-shapes come back as IShapeAdapter, so they carry no Slide property.
     ''' </summary>

@@ -3,6 +3,7 @@ Imports LorviLin.Engine.PowerpointToolbox.SlideCheck.Checkers
 
 Namespace PowerpointToolbox.SlideCheck.Adapters
 Public Interface ITextRangeAdapter
+    ReadOnly Property Text As String
     ReadOnly Property Runs As IList(Of IRunAdapter)
     ReadOnly Property Start As Integer
     ''' <summary>

@@ -44,7 +44,7 @@ Namespace PowerpointToolbox.SlideCheck.Adapters
         ''' Not cached: the master is read again on every call. Returns an empty sequence when the
         ''' master has no main placeholder.
         ''' </summary>
-        Public Function GetFontsUsedInMainPlaceholder() As IEnumerable(Of LorviLin.Common.Style.FontStyle)
+        Public Function GetFontsUsedInMainPlaceholder() As IEnumerable(Of LorviLin.Common.Style.FontStyle) Implements IMasterAdapter.GetFontsUsedInMainPlaceholder
             Dim masterPlaceholder = PowerpointToolbox.ShapeManipulation.Formatting.MasterFormat.GetMasterMainPlaceHolderOrNothing(_master)
             If masterPlaceholder Is Nothing Then Return Enumerable.Empty(Of LorviLin.Common.Style.FontStyle)()
             Return New ShapeAdapter(masterPlaceholder, _presentation).GetFontsUsedInShape()

@@ -9,6 +9,15 @@ Namespace PowerpointToolbox.SlideCheck.Adapters
         ''' Clearing formatting also removes every other font setting. The font style is captured
         ''' first and re-applied afterwards, so that only the highlight is lost.
         ''' </summary>
+        Private Property IRunAdapter_Font As Common.Style.FontStyle Implements IRunAdapter.Font
+            Get
+                Return Font
+            End Get
+            Set(value As Common.Style.FontStyle)
+                Font = value
+            End Set
+        End Property
+
         Public Sub ClearHighlight() Implements IRunAdapter.ClearHighlight
             Dim fs = Styles.Serializable.FontStyle.From(Me.TextRange.Font, New Creators.ColorStyleCreator)
 

@@ -225,7 +225,7 @@ Namespace PowerpointToolbox.SlideCheck.Adapters
             Return New List(Of IShapeAdapter)
         End Function
 
-        Public Function GetFontsUsedInShape() As IEnumerable(Of FontStyle)
+        Public Function GetFontsUsedInShape() As IEnumerable(Of FontStyle) Implements IShapeAdapter.GetFontsUsedInShape
             If TextRange Is Nothing Then
                 Return New List(Of FontStyle)()
             Else

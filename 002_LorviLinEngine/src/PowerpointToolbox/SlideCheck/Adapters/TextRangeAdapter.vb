@@ -28,7 +28,7 @@ Namespace PowerpointToolbox.SlideCheck.Adapters
         Private _textIsLoaded As Boolean
         Private _text As String
 
-        Protected ReadOnly Property Text As String
+        Public ReadOnly Property Text As String Implements ITextRangeAdapter.Text
             Get
                 If Not _textIsLoaded Then
                     _textIsLoaded = True
@@ -88,6 +88,8 @@ Namespace PowerpointToolbox.SlideCheck.Adapters
                 Return _alignment.Value
             End Get
         End Property
+
+        Private _font As LorviLin.Common.Style.FontStyle
 
         Public Property Font As LorviLin.Common.Style.FontStyle
             Get

@@ -50,7 +50,7 @@ Namespace PowerpointToolbox.SlideCheck.Checkers
             Dim singleDelegate = alignmentType.PositionGetter()
             ' The grouping step receives the shapes in ascending order of the chosen edge.
             Dim sortedShapes = shapes.OrderBy(singleDelegate).ToList()
-            Dim groups = sortedShapes.GetAlmostAlignedShapesByGroup(singleDelegate)
+            Dim groups = ShapeAlignment.MisAlignmentDetector.GetAlmostAlignedShapesByGroup(sortedShapes, singleDelegate)
             Return CreateWarningsFromGroups(validPlaceholders, slideLocation, alignmentType, groups)
         End Function
         Private Shared Function CreateWarningsFromGroups(

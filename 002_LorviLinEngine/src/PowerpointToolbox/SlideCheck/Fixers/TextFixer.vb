@@ -40,7 +40,7 @@ Public MustInherit Class TextFixer : Implements IFixer
         ' Locations starting after removedAt move back one, locations spanning it shrink by one,
         ' and locations ending before it are unchanged. For example, start 8 with a removal at 5
         ' gives start 7.
-        For Each location In locations.OfType(Of ITextLocation)
+        For Each location As ITextLocation In locations.OfType(Of ITextLocation)
             If location.StartIndexInShapeText0Based > removedAt Then
                 location.StartIndexInShapeText0Based -= 1
             ElseIf location.StartIndexInShapeText0Based <= removedAt AndAlso location.LastCharIndex >= removedAt Then
@@ -52,7 +52,7 @@ Public MustInherit Class TextFixer : Implements IFixer
     Protected Shared Sub LocationUpdateAddedCharacter(locations As IEnumerable(Of ILocation), addedAt As Integer)
         If locations Is Nothing Then Return
 
-        For Each location In locations.OfType(Of ITextLocation)
+        For Each location As ITextLocation In locations.OfType(Of ITextLocation)
             ' A location starting exactly at addedAt is pushed right, not grown. Only locations
             ' that start before addedAt and cover it grow.
             If location.StartIndexInShapeText0Based >= addedAt Then

@@ -21,6 +21,10 @@ Namespace PowerpointToolbox.SlideCheck.Warnings
             End Get
         End Property
 
+        Public MustOverride ReadOnly Property Context As String Implements IWarning(Of IShapeLocation).Context
+
+        Public MustOverride ReadOnly Property ExtendedContext As String Implements IWarning(Of IShapeLocation).ExtendedContext
+
         Public ReadOnly Property Focuser As Focusers.IFocuser Implements IWarning(Of IShapeLocation).Focuser
             Get
                 ' Single depends on the list built in the constructor staying at one item.

@@ -18,7 +18,7 @@ Namespace PowerpointToolbox.SlideCheck.UI.Commands
         End Sub
 
         Private Sub TryFix()
-            For Each fix In _fixers
+            For Each fix As FixCommand In _fixers
                 ' Passing False means no fixer refreshes the preview, and each invalid-object
                 ' handler is told this was not a single click.
                 fix.Fix(False)

@@ -145,14 +145,14 @@ Namespace PowerpointToolbox.SlideCheck.UI.ViewModel
             End If
 
             ' We wait 500 ms for the engine to be ready
-            Dim result = Await PowerpointToolbox.PowerPointEngineStateManager.WaitForEngine(500, _cancellationToken)
+            Dim result = Await PowerPointEngineStateManager.WaitForEngine(500, _cancellationToken)
             ' If the engine is not ready within the wait, no check runs. True is returned on both
             ' paths.
             If Not result Then
                 Return True
             End If
 
-            PowerPoint.InvokeWithEngine(Sub() CheckPresentationAndRefresh(_cancellationToken), SlideCheckProcessor.Checklist, _cancellationToken, "InvokeWithEngine", Nothing)
+            Engine.PowerPoint.InvokeWithEngine(Sub() CheckPresentationAndRefresh(_cancellationToken), SlideCheckProcessor.Checklist, _cancellationToken, "InvokeWithEngine", Nothing)
 
             Return True
         End Function

@@ -1,6 +1,7 @@
 Imports LorviLin.Engine.PowerpointToolbox.SlideCheck.Locations
+Imports LorviLin.Engine.PowerpointToolbox.SlideCheck.Warnings
 
-Namespace PowerpointToolbox.SlideCheck.Warnings
+Namespace PowerpointToolbox.SlideCheck.Checkers.FontStyleCheck
 
     ''' <summary>
     ''' A text warning that the font style check merges with others of the same NameForGrouping
