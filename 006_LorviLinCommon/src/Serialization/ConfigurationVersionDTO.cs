@@ -12,6 +12,7 @@ namespace LorviLin.Common.Serialization
         string MinimumLorviLinVersion { get; set; }
     }
 
+    [System.Serializable]
     public abstract class ConfigurationVersionDTO : IConfigurationVersion
     {
         public string MinimumLorviLinVersion { get; set; } = VersionHelper.GetCurrentVersion().ToString();
