@@ -57,7 +57,7 @@ Namespace PowerpointToolbox.TOCV3
                     Case NumberingTypes.FullArabic, NumberingTypes.ArabicAndLetters, NumberingTypes.ArabicAndCapitalLetters, NumberingTypes.ArabicAndSmallRoman
                         section.SectionNumberString = section.SectionNumber.ToString
                     Case NumberingTypes.RomanAndLetters, NumberingTypes.RomanAndArabic, NumberingTypes.RomanAndArabic2, NumberingTypes.RomanAndLettersLight, NumberingTypes.RomanAndSmallLettersLight
-                        section.SectionNumberString = Engine.Tools.Translation.Translator.IntToRoman(section.SectionNumber)
+                        section.SectionNumberString = Tools.Translation.Translator.IntToRoman(section.SectionNumber)
                     Case NumberingTypes.LettersAndArabic
                         tmp = section.SectionNumber
                         section.SectionNumberString = ""
@@ -66,14 +66,14 @@ Namespace PowerpointToolbox.TOCV3
                         ' or below leaves the string empty.
                         While tmp > 0
                             Dim letterOrdinal As Integer = (tmp - 1) Mod 26
-                            section.SectionNumberString = Engine.Tools.Translation.Translator.Alphabet(letterOrdinal).ToUpper() + section.SectionNumberString
+                            section.SectionNumberString = Tools.Translation.Translator.Alphabet(letterOrdinal).ToUpper() + section.SectionNumberString
                             ' tmp - letterOrdinal is always 26k + 1, so the division gives k +
                             ' 1/26 and CInt rounds it down to k. For example, 28 gives 27 / 26,
                             ' which rounds to 1.
                             tmp = CInt((tmp - letterOrdinal) / 26)
                         End While
                     Case NumberingTypes.FullChinese
-                        section.SectionNumberString = Engine.Tools.Translation.Translator.IntToChinese(section.SectionNumber)
+                        section.SectionNumberString = Tools.Translation.Translator.IntToChinese(section.SectionNumber)
                 End Select
             End If
         End Sub
@@ -92,17 +92,17 @@ Namespace PowerpointToolbox.TOCV3
                 Select Case NumType
                     ' Lower-case roman with no parent prefix, e.g. 2 gives "ii".
                     Case NumberingTypes.ArabicAndSmallRoman
-                        section.SectionNumberString = Engine.Tools.Translation.Translator.IntToRoman(section.SectionNumber).ToLower
+                        section.SectionNumberString = Tools.Translation.Translator.IntToRoman(section.SectionNumber).ToLower
                     Case NumberingTypes.FullArabic, NumberingTypes.RomanAndArabic2, NumberingTypes.LettersAndArabic
                         section.SectionNumberString = section.SectionNumber.ToString
                         ' Prefixes the parent's formatted string. For RomanAndArabic2, parent II
                         ' and subsection 3 give "II.3".
                         AppendParentSectionNumString(section)
                     Case NumberingTypes.ArabicAndLetters, NumberingTypes.RomanAndLetters
-                        section.SectionNumberString = Engine.Tools.Translation.Translator.IntToLetter(section.SectionNumber)
+                        section.SectionNumberString = Tools.Translation.Translator.IntToLetter(section.SectionNumber)
                         AppendParentSectionNumString(section)
                     Case NumberingTypes.ArabicAndCapitalLetters
-                        section.SectionNumberString = Engine.Tools.Translation.Translator.IntToLetter(section.SectionNumber).ToUpper
+                        section.SectionNumberString = Tools.Translation.Translator.IntToLetter(section.SectionNumber).ToUpper
                         AppendParentSectionNumString(section)
                     Case NumberingTypes.RomanAndArabic
                         section.SectionNumberString = section.SectionNumber.ToString
@@ -111,18 +111,18 @@ Namespace PowerpointToolbox.TOCV3
                         AppendParentSectionNum(section)
                     ' The "Light" styles never carry a parent prefix.
                     Case NumberingTypes.RomanAndLettersLight
-                        section.SectionNumberString = Engine.Tools.Translation.Translator.IntToLetter(section.SectionNumber).ToUpper
+                        section.SectionNumberString = Tools.Translation.Translator.IntToLetter(section.SectionNumber).ToUpper
                     Case NumberingTypes.RomanAndSmallLettersLight
-                        section.SectionNumberString = Engine.Tools.Translation.Translator.IntToLetter(section.SectionNumber)
+                        section.SectionNumberString = Tools.Translation.Translator.IntToLetter(section.SectionNumber)
                     Case NumberingTypes.FullChinese
-                        section.SectionNumberString = Engine.Tools.Translation.Translator.IntToChinese(section.SectionNumber)
+                        section.SectionNumberString = Tools.Translation.Translator.IntToChinese(section.SectionNumber)
                 End Select
             End If
         End Sub
 
         Private Shared Function GetThirdLevelSectionNumber(section As SubSection) As String
             ' For this client code, levels deeper than 1 show no number at all.
-            Select Case Engine.Config.ClientSettings.ClientSettingsHelper.GetClientCode
+            Select Case Config.ClientSettings.ClientSettingsHelper.GetClientCode
                 Case "Art02657"
                     Return ""
                 Case Else

@@ -275,18 +275,18 @@ Namespace PowerpointToolbox.TOCV3
         ''' <param name="presentationAsTocItem">The presentation to update</param>
         ''' <remarks></remarks>
         Public Sub UpdateFooters(presentationAsTocItem As IPresentationAsTocItem, suggestFootersRepair As Boolean)
-            Logging.Log.Info("Update footers : start", callingFunctionName:="UpdateFooters")
+            Logging.Log.Info("Update footers : start", memberName:="UpdateFooters")
             '-------------------------------------------------------------------------------------------------------------------
             'Exit if no footer
             If FooterScript = "" AndAlso DateScript = "" Then
-                Logging.Log.Info("Update footers : ended because no footer scripts found on slide", callingFunctionName:="UpdateFooters")
+                Logging.Log.Info("Update footers : ended because no footer scripts found on slide", memberName:="UpdateFooters")
                 Exit Sub
             End If
             '-------------------------------------------------------------------------------------------------------------------
 
             '-------------------------------------------------------------------------------------------------------------------
             'Get shapes from source slide
-            Logging.Log.Info("Update footers : build list of necessary shapes on title shape", callingFunctionName:="UpdateFooters")
+            Logging.Log.Info("Update footers : build list of necessary shapes on title shape", memberName:="UpdateFooters")
             Dim footerScriptSource As Dictionary(Of String, Microsoft.Office.Interop.PowerPoint.Shape) = GetFooterSourceShapes(presentationAsTocItem, suggestFootersRepair)
             '-------------------------------------------------------------------------------------------------------------------
 
@@ -305,7 +305,7 @@ Namespace PowerpointToolbox.TOCV3
             'Replace texts in the footers with new ones
             Me.ReplaceFooterTexts(presentationAsTocItem.Pres)
             '-------------------------------------------------------------------------------------------------------------------
-            Logging.Log.Info("Update footers : success.", callingFunctionName:="UpdateFooters")
+            Logging.Log.Info("Update footers : success.", memberName:="UpdateFooters")
         End Sub
 
         Private Function GetFooterSourceShapes(presentationAsTocItem As IPresentationAsTocItem, suggestFootersRepair As Boolean) As Dictionary(Of String, Microsoft.Office.Interop.PowerPoint.Shape)
@@ -315,21 +315,21 @@ Namespace PowerpointToolbox.TOCV3
             Dim footerSourceShapeIds = GetFooterSourceShapeIds()
 
             If Not footerSourceShapeIds.Any() Then 'no text variable to replace.
-                Logging.Log.Info("Update footers : no text variable to replace.", callingFunctionName:="GetFooterSourceShapes")
+                Logging.Log.Info("Update footers : no text variable to replace.", memberName:="GetFooterSourceShapes")
                 Return New Dictionary(Of String, Microsoft.Office.Interop.PowerPoint.Shape)
             End If
 
-            Logging.Log.Info("Update footers : get title slide", callingFunctionName:="GetFooterSourceShapes")
+            Logging.Log.Info("Update footers : get title slide", memberName:="GetFooterSourceShapes")
             Dim titleSlideWrapper = presentationAsTocItem.GetTitleSlideWrapper(footerSourceShapeIds)
 
             If titleSlideWrapper Is Nothing Then
                 StatsTracker.TrackSingleAction(LorviLinActions.PPTFooterIssueDetectedSlideMissing)
                 HandleMissingFooterSources(suggestFootersRepair, Messages.PowerPoint.Toc.Footers.NoTitleSlideFound, "no title slide found")
-                Logging.Log.Info("Update footers : title slide found.", callingFunctionName:="GetFooterSourceShapes")
+                Logging.Log.Info("Update footers : title slide found.", memberName:="GetFooterSourceShapes")
                 Return New Dictionary(Of String, Microsoft.Office.Interop.PowerPoint.Shape)
             End If
 
-            Logging.Log.Info("Update footers : get shapes from title slide", callingFunctionName:="GetFooterSourceShapes")
+            Logging.Log.Info("Update footers : get shapes from title slide", memberName:="GetFooterSourceShapes")
             Dim footerSourceShapes = titleSlideWrapper.GetFooterSourceShapes(footerSourceShapeIds)
 
             Dim hasMissingElementInTitleSlide = footerSourceShapeIds.Any(Function(id) Not footerSourceShapes.ContainsKey(id) OrElse footerSourceShapes(id) Is Nothing)
@@ -340,7 +340,7 @@ Namespace PowerpointToolbox.TOCV3
                 Return New Dictionary(Of String, Microsoft.Office.Interop.PowerPoint.Shape)
             End If
 
-            Logging.Log.Info("Update footers : all shapes found.", callingFunctionName:="GetFooterSourceShapes")
+            Logging.Log.Info("Update footers : all shapes found.", memberName:="GetFooterSourceShapes")
             Return footerSourceShapes
             '-------------------------------------------------------------------------------------------------------------------
         End Function
@@ -349,7 +349,7 @@ Namespace PowerpointToolbox.TOCV3
 
             '-------------------------------------------------------------------------------------------------------------------
             'Assign all fixed texts to the new TOC shape
-            Logging.Log.Info("Update footers : loop on title slide shapes and retrieve text.", callingFunctionName:="FillContentTextVariables")
+            Logging.Log.Info("Update footers : loop on title slide shapes and retrieve text.", memberName:="FillContentTextVariables")
             For Each shapeName As String In sourceShapes.Keys
                 'Contruct key from shape name
                 Dim keyConstant As String = ScriptingTool.ItemNameToKey(shapeName)
@@ -375,7 +375,7 @@ Namespace PowerpointToolbox.TOCV3
         ''' </summary>
         ''' <remarks></remarks>
         Private Sub FillAutoContentTextVariables()
-            Logging.Log.Info("Update footers : build auto texts.", callingFunctionName:="FillAutoContentTextVariables")
+            Logging.Log.Info("Update footers : build auto texts.", memberName:="FillAutoContentTextVariables")
             For Each autoContentScriptPair As KeyValuePair(Of AutoContentScripts, String) In AutoContentScriptKeys
                 'Contruct key from corresponding script
                 Dim keyConstant As String = ScriptingTool.ItemNameToKey(autoContentScriptPair.Value)
@@ -409,33 +409,33 @@ Namespace PowerpointToolbox.TOCV3
         Private Sub ReplaceFooterTexts(presentation As Microsoft.Office.Interop.PowerPoint.Presentation)
             '-------------------------------------------------------------------------------------------------------------------
             'First determine the text for the footers
-            Logging.Log.Info("Update footers : determine text.", callingFunctionName:="ReplaceFooterTexts")
+            Logging.Log.Info("Update footers : determine text.", memberName:="ReplaceFooterTexts")
             Dim resolvedFooter As String = _FootersScriptingTool.Replace(_footerScript)
             Dim resolvedDate As String = _DateScriptTool.Replace(_DateScript)
             '-------------------------------------------------------------------------------------------------------------------
 
             '-------------------------------------------------------------------------------------------------------------------
             'Assign to every single slide, then to masters and layouts
-            Logging.Log.Info("Update footers : loop on all layouts and master.", callingFunctionName:="ReplaceFooterTexts")
+            Logging.Log.Info("Update footers : loop on all layouts and master.", memberName:="ReplaceFooterTexts")
             For Each curSlide As Microsoft.Office.Interop.PowerPoint.Slide In presentation.Slides
                 TryReplaceText(curSlide.HeadersFooters, resolvedFooter, resolvedDate)
             Next
             TryReplaceTextInMastersAndLayoutsExceptToc(presentation, resolvedFooter, resolvedDate)
             '-------------------------------------------------------------------------------------------------------------------
-            Logging.Log.Info("Update footers : success.", callingFunctionName:="ReplaceFooterTexts")
+            Logging.Log.Info("Update footers : success.", memberName:="ReplaceFooterTexts")
         End Sub
 
         Private Sub HandleMissingFooterSources(suggestFootersRepair As Boolean, userMessage As String, logMessage As String)
             Dim message = $"Update footers : {logMessage}"
 
-            Logging.Log.Info(message, callingFunctionName:="HandleMissingFooterSources")
+            Logging.Log.Info(message, memberName:="HandleMissingFooterSources")
 
             If Not suggestFootersRepair Then
-                Logging.Log.Info($"{message} and pres is linked to template. Do not suggest footers repair.", callingFunctionName:="HandleMissingFooterSources")
+                Logging.Log.Info($"{message} and pres is linked to template. Do not suggest footers repair.", memberName:="HandleMissingFooterSources")
                 Return
             End If
 
-            Logging.Log.Info($"{message} and pres is linked to template. Suggest footers repair.", callingFunctionName:="HandleMissingFooterSources")
+            Logging.Log.Info($"{message} and pres is linked to template. Suggest footers repair.", memberName:="HandleMissingFooterSources")
             _footerRepairHelper.DisplayFooterRepairToaster(userMessage)
         End Sub
 

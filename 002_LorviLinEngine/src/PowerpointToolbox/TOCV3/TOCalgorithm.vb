@@ -120,6 +120,10 @@ Namespace PowerpointToolbox.TOCV3
                     Public BannerFillR As Integer = 242
                     Public BannerFillG As Integer = 242
                     Public BannerFillB As Integer = 242
+                    Public UseSubSecSpecificBanner As Boolean = False
+                    Public SubSecBannerFillR As Integer = 242
+                    Public SubSecBannerFillG As Integer = 242
+                    Public SubSecBannerFillB As Integer = 242
                 End Class
 
                 <Serializable()>

@@ -232,7 +232,7 @@ Namespace PowerpointToolbox.TOCV3
                 Select Case slideTypeInPres
                     ' These slides are already dividers or agenda slides, so a subsection marker
                     ' is refused on them.
-                    Case SlideDAL.SlideType.SectionSlide, SlideDAL.SlideType.SubSectionSlide,
+                    Case SlideDAL.SlideType.SectionDivider, SlideDAL.SlideType.SubSectionDivider,
                          SlideDAL.SlideType.TocSlide 'a subsection cannot start on these slides
                         Log.Error("User tried to make a subsection start on a slide of type " & slideTypeInPres.ToString())
                         Throw New ErrorMessageException(Language.Messages.PowerPoint.Toc.SubSectionCannotStartOnDevider)
@@ -435,7 +435,6 @@ Namespace PowerpointToolbox.TOCV3
                 For Each item In Toc.TocItems
                     Select Case item.Type
                         Case TocItem.TocItemType.Section,
-                            TocItem.TocItemType.Appendix,
                             TocItem.TocItemType.TocSlide
                             _tocAlgo.CustomTocShapesDAL.UpdateSlideIndexesInShapes(slides.FindBySlideID(item.SlideId),
                                                                                    Toc.tocOptions, Nothing)

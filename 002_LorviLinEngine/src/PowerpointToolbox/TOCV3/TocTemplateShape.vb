@@ -26,6 +26,7 @@ Public Class TocTemplateShape
         TextContainer
         Picture
         Any
+        CannotBeDeleted
     End Enum
 
     <System.Reflection.Obfuscation(Exclude:=True, Feature:="default")>

@@ -37,7 +37,7 @@ Namespace PowerpointToolbox.Templates
         Private Shared Function IsOnlyOneInstanceOfPowerPointRunning() As Boolean
             ' The count must be exactly 1. Zero fails as well as two or more. Only PowerPoint
             ' processes started from this installation are counted.
-            Return OfficeProcesses.CountLorviLinAppsStartedFromCurrentInstall(Common.Enums.OfficeAppType.Ppt) = 1
+            Return OfficeProcesses.CountLorviLinAppsStartedFromCurrentInstall(Common.Enums.OfficeAppType.PowerPoint) = 1
         End Function
 
 #Region " Display windows "

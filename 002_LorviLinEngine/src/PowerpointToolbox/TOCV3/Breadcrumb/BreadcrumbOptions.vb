@@ -26,9 +26,9 @@ Namespace PowerpointToolbox.TOCV3.Breadcrumb
                 Dim breadcrumbOptions As BreadcrumbOptions = JsonConvert.DeserializeObject(Of BreadcrumbOptions)(json)
 
                 If breadcrumbOptions IsNot Nothing Then
-                    ' Any value other than AllSections, including an integer that is not a defined
+                    ' Any value other than SectionsOnly, including an integer that is not a defined
                     ' member, becomes SubSectionsOnly.
-                    breadcrumbOptions.DisplayMode = If(breadcrumbOptions.DisplayMode = BreadcrumbDisplayMode.AllSections, BreadcrumbDisplayMode.AllSections, BreadcrumbDisplayMode.SubSectionsOnly)
+                    breadcrumbOptions.DisplayMode = If(breadcrumbOptions.DisplayMode = BreadcrumbDisplayMode.SectionsOnly, BreadcrumbDisplayMode.SectionsOnly, BreadcrumbDisplayMode.SubSectionsOnly)
 
                     Return breadcrumbOptions
                 End If
