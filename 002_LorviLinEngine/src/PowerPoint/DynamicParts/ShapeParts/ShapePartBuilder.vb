@@ -101,16 +101,4 @@ Namespace PowerPoint.DynamicParts.ShapeParts
             End Select
         End Sub
     End Class
-
-    Public Enum ShapeAlignements
-        TopLeft
-        BottomLeft
-        Center
-    End Enum
-
-    Public Enum ShapeFits
-        Width
-        Height
-        Both
-    End Enum
 End Namespace

@@ -14,7 +14,7 @@ Public Class FreezeShapes
 
     Public Shared Sub FreezeSelectedShapes()
 
-        Dim window = PowerPoint.Application.ActiveWindow()
+        Dim window = Engine.PowerPoint.Application.ActiveWindow()
         Dim selection As Selection = window.Selection
 
         ' Nothing selected: nothing to freeze.
@@ -24,7 +24,7 @@ Public Class FreezeShapes
 
         Dim selectionShapeRange As ShapeRange = selection.ShapeRange
 
-        Dim currentSlide = CType(PowerPoint.Application.ActiveWindow.View.Slide, Slide)
+        Dim currentSlide = CType(Engine.PowerPoint.Application.ActiveWindow.View.Slide, Slide)
         Dim layoutShapes As Shapes = currentSlide.CustomLayout.Shapes
         Dim missingShapes As New List(Of String)
         For Each shape As Shape In selectionShapeRange
@@ -53,7 +53,7 @@ Public Class FreezeShapes
     ''' shapes onto the current slide only.
     ''' </summary>
     Public Shared Sub UnfreezeShapes()
-        Dim window = PowerPoint.Application.ActiveWindow()
+        Dim window = Engine.PowerPoint.Application.ActiveWindow()
         Dim currentSlide As Slide = CType(window.View.Slide, Slide)
         Dim currentSlideLayout As CustomLayout = currentSlide.CustomLayout
         Dim slideShapes As Shapes = currentSlide.Shapes

@@ -212,7 +212,7 @@ Namespace PowerPoint.Studio.InsertGuides
         Public Sub New()
 
             ' Settings come from the presentation that is active when the view model is built.
-            Dim presentation = PowerPoint.Application.ActivePresentation
+            Dim presentation = Engine.PowerPoint.Application.ActivePresentation
 
             Dim parsedSizeUnit As SizeUnits
             ' A stored unit that does not parse falls back to the enum value 0.
@@ -313,7 +313,7 @@ Namespace PowerPoint.Studio.InsertGuides
         ''' current unit, which is stored alongside so they are read back in the right unit.
         ''' </summary>
         Private Sub UpdateTagsInPresentation()
-            Dim presentation = PowerPoint.Application.ActivePresentation
+            Dim presentation = Engine.PowerPoint.Application.ActivePresentation
             presentation.Tags.Add("ColumnsNumber", ColumnsNumberInput)
             presentation.Tags.Add("ColumnsGutter", ColumnsGutterInput)
             presentation.Tags.Add("RowsNumber", RowsNumberInput)

@@ -32,7 +32,7 @@ Namespace PowerPoint.TOCV3.UI
             ' runs.
             WithReminderDeletionAndControllerResetIfExists(
                 Sub()
-                    Dim presentationHelper = New Tools.Powerpoint.PresentationHelper(PowerPoint.Application)
+                    Dim presentationHelper = New Tools.Powerpoint.PresentationHelper(Engine.PowerPoint.Application)
                     Dim agendaCopier = New PowerpointToolbox.TOCV3.CustomAlgo.AgendaCopier(_path, Name,
                                                                                            presentationHelper,
                                                                                            Tools.NinjectHelpers.NinjectKernel.Get(
@@ -46,7 +46,7 @@ Namespace PowerPoint.TOCV3.UI
         Public Function IsReachable() As Boolean Implements IAgendaDesignSource.IsReachable
             ' A source open in PowerPoint under this path counts as reachable even without a file
             ' on disk. Otherwise the file must exist.
-            Dim presentation = PowerPoint.Application.Presentations.IsOpen(_path)
+            Dim presentation = Engine.PowerPoint.Application.Presentations.IsOpen(_path)
             If presentation Then Return True
             Dim file = New IO.FileInfo(_path)
             Return file.Exists

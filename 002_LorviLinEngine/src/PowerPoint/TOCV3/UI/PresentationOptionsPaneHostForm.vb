@@ -18,7 +18,7 @@ Namespace PowerPoint.TOCV3.UI
         Public ReadOnly Property CurrentPane As System.Windows.Forms.UserControl Implements IPaneHost.CurrentPane
             Get
                 ' Returns Nothing when the active window has no pane yet.
-                Dim pptWindow = PowerPoint.Application.ActiveWindow
+                Dim pptWindow = Engine.PowerPoint.Application.ActiveWindow
                 Dim pane = TryGetPane(Panes, pptWindow)
                 Return If(pane Is Nothing, Nothing, pane.Control)
             End Get
@@ -31,7 +31,7 @@ Namespace PowerPoint.TOCV3.UI
         Public Shared Sub ShowPane(Optional tabToSelect As String = Nothing)
             ClearPanesAndGarbageCollect(Panes)
 
-            Dim pptWindow = PowerPoint.Application.ActiveWindow
+            Dim pptWindow = Engine.PowerPoint.Application.ActiveWindow
             Dim pane = TryGetPane(Panes, pptWindow)
             If (pane Is Nothing) Then
                 pane = InitializePane(pptWindow)
@@ -75,7 +75,7 @@ Namespace PowerPoint.TOCV3.UI
             Dim form As New PresentationOptionsPaneHostForm()
 
             ' Init ViewModel
-            Dim pres = PowerPoint.Application.TryGetActivePresentation
+            Dim pres = Engine.PowerPoint.Application.TryGetActivePresentation
             ' The whole view model chain is built around the presentation that is active when the
             ' pane is created. The pane title uses that presentation's name.
             Dim pw As New PresentationWrapper(pres)
@@ -119,7 +119,7 @@ Namespace PowerPoint.TOCV3.UI
         End Sub
 
         Private Shared Sub HidePane()
-            Dim pptWindow = PowerPoint.Application.ActiveWindow
+            Dim pptWindow = Engine.PowerPoint.Application.ActiveWindow
             Dim pane = TryGetPane(Panes, pptWindow)
             pane.Visible = False
         End Sub

@@ -17,7 +17,7 @@ Public Class KeyboardMoveHelper
     ''' passed on.
     ''' </summary>
     Public Shared Function Move(key As System.Windows.Forms.Keys) As Boolean
-        Dim app = PowerPoint.Application
+        Dim app = Engine.PowerPoint.Application
         Dim activeWindow = app.ActiveWindow
         Dim currentView As View = activeWindow.View
         Dim zoom = currentView.Zoom

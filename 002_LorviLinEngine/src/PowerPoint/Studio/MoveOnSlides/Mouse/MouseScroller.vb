@@ -50,7 +50,7 @@ Friend Class MouseScroller
     ''' <param name="dx"> The number of scrolling units on the horizontal axis. </param>
     ''' <param name="dy"> The number of scrolling units on the vertical axis. </param>
     Private Shared Sub Scroll(dx As Integer, dy As Integer)
-        Dim app = PowerPoint.Application
+        Dim app = Engine.PowerPoint.Application
         Dim window = app.ActiveWindow
         Dim view = window.View
 

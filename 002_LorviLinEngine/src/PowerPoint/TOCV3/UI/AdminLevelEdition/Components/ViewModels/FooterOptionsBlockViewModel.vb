@@ -52,7 +52,7 @@ Public Class FooterOptionsBlockViewModel
         ' Clears PowerPoint's selection before the picker is built. The picker reads the active
         ' selection when it is created, so it starts with no shape and an empty error message, and
         ' the user picks the shape afresh.
-        PowerPoint.Application.TryGetActiveWindow()?.Selection?.Unselect()
+        Engine.PowerPoint.Application.TryGetActiveWindow()?.Selection?.Unselect()
         Dim stringOptionAsRichTextBoxPartsSourceViewModel As StringOptionAsRichTextBoxPartsSourceViewModel =
             DirectCast(parameters(0), StringOptionAsRichTextBoxPartsSourceViewModel)
         Dim cursorPosition As Integer = DirectCast(parameters(1), Integer)
@@ -61,7 +61,7 @@ Public Class FooterOptionsBlockViewModel
         Dim isDateTextBox As Boolean =
             stringOptionAsRichTextBoxPartsSourceViewModel.StringOptionViewModel.GetType Is
             GetType(LorviLin.Engine.PowerPoint.TOCV3.UI.Options.ViewModels.AdminLevel.Footers.SetDateContentViewModel)
-        Dim app = PowerPoint.Application
+        Dim app = Engine.PowerPoint.Application
         Dim windowTitle As String = If(isDateTextBox, FooterOptions.SelectFooterComponentWindow.DateWindowTitle, FooterOptions.SelectFooterComponentWindow.FootersWindowTitle)
         Dim selectFooterComponentWindowViewModel As New SelectFooterComponentWindowViewModel(app,
                                                                                              stringOptionAsRichTextBoxPartsSourceViewModel,
