@@ -20,6 +20,21 @@ Namespace PowerPoint.TOCV3.Helper
         End Sub
 
         ''' <summary>
+        ''' Shows the agenda storage layout of the given type in the master view, so that the user
+        ''' edits its shapes. Nothing happens when the presentation has no such layout.
+        ''' </summary>
+        Public Sub GoToTocLayout(layoutType As TocTemplateShape.TemplateUseType)
+            _layoutToSelect = GetLayoutOrNothing(layoutType)
+            If _layoutToSelect Is Nothing Then Return
+
+            If GetActiveViewType() <> Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewSlideMaster Then
+                _application.ActiveWindow.ViewType = Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewSlideMaster
+            End If
+            _layoutToSelect.Select()
+            RaiseEvent MasterViewActivatedAndLayoutSelected()
+        End Sub
+
+        ''' <summary>
         ''' Any failure during the lookup is logged and turned into Nothing, so callers must test
         ''' for Nothing rather than catch.
         ''' </summary>

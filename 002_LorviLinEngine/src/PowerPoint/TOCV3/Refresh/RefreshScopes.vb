@@ -7,5 +7,6 @@ Public Enum RefreshScopes
     UpdatedContent
     RecreateDividers
     RecreateEverything
+    RefreshThumbnailsOnly
 End Enum
 End Namespace

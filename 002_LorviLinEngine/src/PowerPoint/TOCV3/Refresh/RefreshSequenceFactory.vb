@@ -68,7 +68,7 @@ Namespace PowerPoint.TOCV3.Refresh
             ' For a thumbnails-only refresh, the breadcrumb is refreshed only if the deck already
             ' has one. Every other scope always refreshes it.
             If context.RefreshScope <> RefreshScopes.RefreshThumbnailsOnly OrElse
-                context.TocShapes.BreadcrumbState <> ShapeState.Missing Then
+                context.TocShapes.BreadcrumbState <> PowerpointToolbox.TOCV3.Breadcrumb.BreadcrumbStates.NotConfigured Then
                 operationTypeList.Add(OperationTypes.RefreshBreadcrumb)
             End If
 

@@ -1,3 +1,4 @@
+Imports LorviLin.Engine.PowerPoint.TOCV3.UI.AdminLevelEdition.Components.ViewModels
 Imports LorviLin.Common.Extensions
 Imports LorviLin.Common.Wpf
 Imports LorviLin.Engine.Tools.Extensions

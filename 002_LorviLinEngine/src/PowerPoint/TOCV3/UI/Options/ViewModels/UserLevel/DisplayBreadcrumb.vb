@@ -26,12 +26,12 @@ Namespace PowerPoint.TOCV3.UI.Options.ViewModels.UserLevel
             Get
                 ' Any state except NotAvailable means the template has a breadcrumb, so the option
                 ' can be offered.
-                Return TocController.CurrentTocShapes.BreadcrumbState <> Breadcrumb.BreadcrumbStates.NotAvailable
+                Return TocController.CurrentTocShapes.BreadcrumbState <> PowerpointToolbox.TOCV3.Breadcrumb.BreadcrumbStates.NotConfigured
             End Get
         End Property
         Protected Overrides Function InnerGetValue() As Boolean
             ' Only the Active state counts as on.
-            Return TocController.CurrentTocShapes.BreadcrumbState = Breadcrumb.BreadcrumbStates.Active
+            Return TocController.CurrentTocShapes.BreadcrumbState = PowerpointToolbox.TOCV3.Breadcrumb.BreadcrumbStates.Active
         End Function
 
         Protected Overrides Sub InnerSetValue(newValue As Boolean)

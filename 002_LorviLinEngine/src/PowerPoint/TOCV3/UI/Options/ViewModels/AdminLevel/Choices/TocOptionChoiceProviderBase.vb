@@ -4,7 +4,7 @@ Namespace PowerPoint.TOCV3.UI.Options.ViewModels.AdminLevel.Choices
     Public MustInherit Class TocOptionChoiceProviderBase(Of T)
         Implements ITocOptionChoiceProvider(Of T)
 
-        Public MustOverride ReadOnly Property AllChoices As List(Of ITocOptionChoice(Of T))
+        Public MustOverride ReadOnly Property AllChoices As List(Of ITocOptionChoice(Of T)) Implements ITocOptionChoiceProvider(Of T).AllChoices
 
         ''' <summary>
         ''' The filter sees every choice, and the result is copied into a new list.
