@@ -14,10 +14,10 @@ Namespace PowerPoint.NewOutline
         ''' Activating a presentation and toggling hidden items both refresh the outline. These
         ''' handlers are never removed.
         ''' </summary>
-        Public Sub New(tocProvider as ITocPresentationProvider)
+        Public Sub New(tocProvider As ITocProvider)
             Engine.Instance.Application.AddEventOnPresentationActivated(AddressOf Refresh)
 
-            _Outline = New OutlineViewModel(tocProvider)
+            _Outline = New Global.LorviLin.Engine.NewOutline.NewOutlineViewModel(tocProvider)
 
             AddHandler _Outline.TocVNext.ToggleShowHiddenItems, AddressOf Refresh
         End Sub

@@ -117,13 +117,13 @@ Public Class AgendaDisplayOptionsTabViewModel
         Return New UserTocOptionViewModelWithPropertyDisabling(userOption, Disabling)
     End Function
 
-    Public ReadOnly Property Header As String Implements AdminLevelEdition.IPresentationOptionsTab.Header
+    Public ReadOnly Property Header As String Implements AdminLevelEdition.IPresentationOptionsTabViewModel.Header
         Get
             Return Language.Messages.PowerPoint.Toc.EditAgenda.DisplayOptions.Title
         End Get
     End Property
 
-    Public ReadOnly Property IconKey As String Implements AdminLevelEdition.IPresentationOptionsTab.IconKey
+    Public ReadOnly Property IconKey As String Implements AdminLevelEdition.IPresentationOptionsTabViewModel.IconKey
         Get
             Return ""
         End Get
