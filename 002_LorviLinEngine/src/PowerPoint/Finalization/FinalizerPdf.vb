@@ -60,7 +60,7 @@ Namespace PowerPoint.Finalization
             ' Locked slides are unlocked only in a temporary copy, which is reopened without a
             ' window. The temporary presentation passed in is left unchanged.
             If SlideLocker.HasLockedSlides(temporaryPresentation.Slides) Then
-                Dim fpath = Config.FileSystem.CreateTempFileInfo("").FullName
+                Dim fpath = Common.Config.FileSystem.CreateTempFileInfo("").FullName
 
                 temporaryPresentation.SaveCopyAs(fpath)
 

@@ -29,7 +29,7 @@ Namespace PowerPoint.Translator
 
         Private Function BuildParameters(texts As IEnumerable(Of String)) As List(Of KeyValuePair(Of String, String))
             Dim parameters = New List(Of KeyValuePair(Of String, String))
-            For Each text In texts
+            For Each text As String In texts
                 ' Each text is added under the same "text" key, so one request carries the whole
                 ' batch in input order.
                 parameters.Add(New KeyValuePair(Of String, String)("text", text))

@@ -302,7 +302,7 @@ Namespace PowerPoint.Studio.InsertGuides
 
         Private Shared Function GetTagFromPresOrDefault(presentation As Microsoft.Office.Interop.PowerPoint.Presentation,
                                                         key As String, defaultValue As String) As String
-            Dim tag As String = Engine.PowerpointToolbox.TagKeys.PresentationTags.GetFromPres(presentation, key)
+            Dim tag As String = PowerpointToolbox.TagKeys.PresentationTags.GetFromPres(presentation, key)
             ' An empty result is replaced by the default, so a blank stored value reads back as
             ' the default.
             Return If(tag = "", defaultValue, tag)

@@ -55,7 +55,7 @@ Namespace PowerPoint.Templates.Repositories
             ' Each template gets its own folder, named by an id built from the template name,
             ' holding one file with the fixed name LorviLinTemplate.potx.
             Dim id = TemplateListHelper.BuildTemplateId(templateName)
-            Dim filePath = IO.Path.Combine(Config.FileSystem.PowerPointTemplates(True), id, "LorviLinTemplate.potx")
+            Dim filePath = IO.Path.Combine(Common.Config.FileSystem.PowerPointTemplates(True), id, "LorviLinTemplate.potx")
             Dim template = _templateRepositoryHelper.CreateStaticTemplate(presentation, id, templateName, details, filePath)
             ' Nothing means the helper refused, because of missing rights or a name that is too
             ' long. The list stays unchanged in that case.

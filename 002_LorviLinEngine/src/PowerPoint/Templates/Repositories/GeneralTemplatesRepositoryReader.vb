@@ -34,7 +34,7 @@ Namespace PowerPoint.Templates.Repositories
         End Sub
 
         Public Overrides Function GetAllTemplates() As IEnumerable(Of LorviLin.Engine.PowerpointToolbox.Templates.Template)
-            Return Engine.PowerpointToolbox.Templates.TemplateList.GetAllTemplates(True)
+            Return PowerpointToolbox.Templates.TemplateList.GetAllTemplates(True)
         End Function
 
         ''' <summary>
@@ -44,7 +44,7 @@ Namespace PowerPoint.Templates.Repositories
         ''' again on each enumeration.
         ''' </summary>
         Public Overrides Function GetDeletedTemplates() As IEnumerable(Of LorviLin.Engine.PowerpointToolbox.Templates.TemplateDTO)
-            Dim localTemplatesFolder = New LocalFolder(Config.FileSystem.PowerPointTemplates(True))
+            Dim localTemplatesFolder = New LocalFolder(Common.Config.FileSystem.PowerPointTemplates(True))
 
             Return (localTemplatesFolder.EnumerateFolders("*").
                     Where(Function(f) f.EnumerateFiles(PotxFilesPattern).Union(f.EnumerateFiles(PptxFilesPattern)).Count() = 0).

@@ -8,7 +8,7 @@ Namespace PowerPoint.Templates.Repositories
     ''' <summary>
     ''' Keeps a case-insensitive map from library root paths, with trailing slashes trimmed, to
     ''' generated GUID folder names. The map is persisted as JSON at
-    ''' Config.FileSystem.LibraryRootsMap.
+    ''' Common.Config.FileSystem.LibraryRootsMap.
     ''' </summary>
     Public Class LibraryRootsToTemplateFolderMappingHelper
         Implements ILibraryRootsToTemplateFolderMappingHelper
@@ -29,7 +29,7 @@ Namespace PowerPoint.Templates.Repositories
         Private Function GetMap() As Dictionary(Of String, String)
             ' An existing file wins. Roots added later get entries through
             ' GetTemplateFolderNameForRoot.
-            If IO.File.Exists(Config.FileSystem.LibraryRootsMap) Then
+            If IO.File.Exists(Common.Config.FileSystem.LibraryRootsMap) Then
                 Return DeserializeMap()
             Else
                 Return InitializeMap()
@@ -37,7 +37,7 @@ Namespace PowerPoint.Templates.Repositories
         End Function
 
         Private Function DeserializeMap() As Dictionary(Of String, String)
-            Return _serializationService.LoadFrom(Of Dictionary(Of String, String))(Config.FileSystem.LibraryRootsMap).
+            Return _serializationService.LoadFrom(Of Dictionary(Of String, String))(Common.Config.FileSystem.LibraryRootsMap).
                 ToCaseInsensitiveDictionary()
         End Function
 
@@ -50,7 +50,7 @@ Namespace PowerPoint.Templates.Repositories
                 ToCaseInsensitiveDictionary()
 
             ' The map is saved immediately so the generated GUIDs stay the same in later sessions.
-            _serializationService.SaveTo(initialMapping, Config.FileSystem.LibraryRootsMap)
+            _serializationService.SaveTo(initialMapping, Common.Config.FileSystem.LibraryRootsMap)
             Return initialMapping
         End Function
 
@@ -84,7 +84,7 @@ Namespace PowerPoint.Templates.Repositories
         Private Sub AddEntryToMap(path As String, folderName As String)
             ' The whole map is rewritten to the file on each new entry.
             Map.Add(path, folderName)
-            _serializationService.SaveTo(Map, Config.FileSystem.LibraryRootsMap)
+            _serializationService.SaveTo(Map, Common.Config.FileSystem.LibraryRootsMap)
         End Sub
 
         Private Function WithTrimmedSlashes(path As String) As String

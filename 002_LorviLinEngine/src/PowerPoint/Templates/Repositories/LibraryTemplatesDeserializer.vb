@@ -32,7 +32,7 @@ Namespace PowerPoint.Templates.Repositories
             End If
 
             Dim templatesSerializationService = New JsonFileSerializationService()
-            Dim templates = templatesSerializationService.LoadFrom(Of List(Of Engine.PowerpointToolbox.Templates.TemplateDTO))(_templateListJsonPath)
+            Dim templates = templatesSerializationService.LoadFrom(Of List(Of PowerpointToolbox.Templates.TemplateDTO))(_templateListJsonPath)
 
             Return templates _
                 .Select(Function(templateDto)

@@ -23,7 +23,7 @@ Namespace PowerPoint.Templates.Repositories
 
         Public Sub Save(templates As List(Of Template))
             Dim templatesDTO = templates _
-                            .Select(AddressOf Engine.PowerpointToolbox.Templates.TemplateDTO.FromTemplate) _
+                            .Select(AddressOf PowerpointToolbox.Templates.TemplateDTO.FromTemplate) _
                             .ToList()
             SaveSerializedTemplates(templatesDTO)
         End Sub
@@ -44,16 +44,16 @@ Namespace PowerPoint.Templates.Repositories
             SaveSerializedTemplates(templatesDTO)
         End Sub
 
-        Private Function CreateTemplateDtoFromPotx(potx As IFile) As Engine.PowerpointToolbox.Templates.TemplateDTO
+        Private Function CreateTemplateDtoFromPotx(potx As IFile) As PowerpointToolbox.Templates.TemplateDTO
             Dim builtTemplate As Template = Nothing
             _presentationHelper.WithOpenedReadOnlyPresentation(potx.FullName,
                                                                 Sub(presentation) builtTemplate = Template.BuildFromPres(presentation, potx.Parent.Parent.FullName))
             ' If the callback never runs, builtTemplate is still Nothing when it reaches
             ' FromTemplate.
-            Return Engine.PowerpointToolbox.Templates.TemplateDTO.FromTemplate(builtTemplate)
+            Return PowerpointToolbox.Templates.TemplateDTO.FromTemplate(builtTemplate)
         End Function
 
-        Private Sub SaveSerializedTemplates(templatesDto As List(Of Engine.PowerpointToolbox.Templates.TemplateDTO))
+        Private Sub SaveSerializedTemplates(templatesDto As List(Of PowerpointToolbox.Templates.TemplateDTO))
             Dim templatesSerializationService = New Serialization.JsonFileSerializationService()
 
             templatesSerializationService.SaveTo(templatesDto, _templateListJsonPath)

@@ -31,11 +31,11 @@ Namespace PowerPoint.TOCV3.UI.AdminLevelEdition.Components.ViewModels
 			End Get
 		End Property
 
-		Public ReadOnly Property AgendaDesignApplierViewModel As Engine.PowerPoint.TOCV3.UI.AgendaWizard.AgendaDesignApplierViewModel
+		Public ReadOnly Property AgendaDesignApplierViewModel As TOCV3.UI.AgendaWizard.AgendaDesignApplierViewModel
 
-		Public Sub New(presets As List(Of PreviewableAgendaDesignSourceViewModel), openPresentationRetriever As OpenPresentationsRetriever, presentationAsTocItemProvider As Engine.PowerPoint.IPresentationAsTocItemProvider)
+		Public Sub New(presets As List(Of PreviewableAgendaDesignSourceViewModel), openPresentationRetriever As OpenPresentationsRetriever, presentationAsTocItemProvider As TOCV3.IPresentationAsTocItemProvider)
 			' This uses the engine-wide Application, not an injected one.
-			Me.AgendaDesignApplierViewModel = New Engine.PowerPoint.TOCV3.UI.AgendaWizard.AgendaDesignApplierViewModel(presets, openPresentationRetriever, Engine.PowerPoint.Application, presentationAsTocItemProvider)
+			Me.AgendaDesignApplierViewModel = New TOCV3.UI.AgendaWizard.AgendaDesignApplierViewModel(presets, openPresentationRetriever, Engine.PowerPoint.Application, presentationAsTocItemProvider)
 			AddHandler Me.AgendaDesignApplierViewModel.DesignApplied, AddressOf Me.OnDesignApplied
 		End Sub
 
