@@ -1,8 +1,9 @@
 Imports LorviLin.Common.Wpf
 Imports LorviLin.Engine.ImportExcel.LorviLinLink
 Imports LorviLin.Engine.Tools.LorviLinTheme.Windows
+Imports LorviLin.Engine.ImportExcel.UpdateAll
 
-Namespace ImportExcel.UpdateAll
+Namespace ImportExcel
     ''' <summary>
     ''' One link in the update-all window: whether it is to be updated, its place in the update
     ''' order and what its last update gave.
