@@ -7,7 +7,6 @@ namespace LorviLin.Common.Collections
     /// </summary>
     public interface ITreeNode<out T> where T : IEnumerable
     {
-        bool IsExpanded { get; set; }
         ITreeNode<T> ParentNode { get; }
         T Children { get; }
     }

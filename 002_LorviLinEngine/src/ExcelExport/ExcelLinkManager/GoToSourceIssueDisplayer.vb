@@ -35,12 +35,12 @@ Namespace ExcelExport.ExcelLinkManager
             ' An already open manager for this presentation is reused. Otherwise a new one is
             ' opened.
             Dim excelLinkManager As ExcelLinkManagerViewModel = Me._openedExcelLinkManagers.TryGetExcelLinkManagerAssociatedTo(pptPresentation)
-            ' The update carries no candidate sources. A count of zero means UnableToFindSource,
-            ' and any other count, including one, means MoreThanOneSource.
+            ' The update carries no candidate sources. A count of zero means NoSource,
+            ' and any other count, including one, means MultipleSourcesConflict.
             Dim linkUpdate As LinkInformation = New LinkInformation(link.ExportedData.ID,
                                                                     link,
                                                                     New ObjectModel.ReadOnlyCollection(Of SourceInfo)(New List(Of SourceInfo)()),
-                                                                    If(nbSourceFound = 0, UpdateResult.UnableToFindSource, UpdateResult.MoreThanOneSource),
+                                                                    If(nbSourceFound = 0, UpdateResult.NoSource, UpdateResult.MultipleSourcesConflict),
                                                                     ImportExcel.Source.SourceAvailability.SourceAvailabilityType.Available)
 
             If excelLinkManager Is Nothing Then

@@ -15,6 +15,9 @@ Public Interface ITreeViewItemViewModel
 
     Property IsExpanded As Boolean
     Property IsVisible As Boolean
+    Property IsSelected As Boolean
+    Property IsLastItem As Boolean
+    ReadOnly Property Depth As Integer
 
     Sub ApplyFilter(filter As IFilter)
 

@@ -58,7 +58,7 @@ Namespace ImportExcel.Helpers
             If alreadyOpenedResult.HasValue Then
                 ' Focus only when the full path matches. A workbook with the same name from
                 ' another folder is reported without focusing it.
-                If alreadyOpenedResult = OpenSourceFileResult.FocusOnSource Then Focus(sourceWbPath)
+                If alreadyOpenedResult = OpenSourceFileResult.AlreadyOpened Then Focus(sourceWbPath)
                 Return alreadyOpenedResult.Value
             End If
             ' Confirmation is asked only after the checks above, and cancelling returns before any
@@ -130,8 +130,8 @@ Namespace ImportExcel.Helpers
                 ' Ordinal, case-sensitive equality, so a path differing only in case counts as
                 ' another workbook.
                 Return If(wb.FullName = wbFullName,
-                    OpenSourceFileResult.FocusOnSource,
-                    OpenSourceFileResult.OpenSourceWithSameNameIsAlreadyOpen)
+                    OpenSourceFileResult.AlreadyOpened,
+                    OpenSourceFileResult.SameNameAlreadyOpened)
             Catch
                 Return New OpenSourceFileResult?()
             End Try

@@ -185,9 +185,9 @@ Namespace ImportExcel.OfficeObjectsWrappers
 
             ' When the link manager pane is already open, neither the success toast nor the
             ' failure window appears. The single-missing-source prompt still can.
-            Dim excelLinkManagerAlreadyOpened = ExcelLinkManagerPaneHostForm.PaneAlreadyOpened(documentWindow:=documentWindow)
+            Dim excelLinkManagerAlreadyOpened = ExcelLinkManagerPaneHostForm.PaneAlreadyOpened(documentWindow)
             'Errors => error popup
-            If updatedImports.Any(Function(import) import.Value.Result <> UpdateResult.Success) Then
+            If updatedImports.Any(Function(import) import.Value.Result <> UpdateResult.Ok) Then
                 TreatFailure(updatedImports, excelLinkManagerAlreadyOpened)
             ElseIf excelLinkManagerAlreadyOpened = False Then
                 ShowSuccessMessage()

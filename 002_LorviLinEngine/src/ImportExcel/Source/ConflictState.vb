@@ -20,7 +20,7 @@ Namespace ImportExcel.Source
             Get
                 ' A conflict exists when the update did not succeed or no preferred source was
                 ' chosen.
-                Return UpdateResult <> UpdateResult.Success OrElse PreferredSource Is Nothing
+                Return UpdateResult <> UpdateResult.Ok OrElse PreferredSource Is Nothing
             End Get
         End Property
 

@@ -22,6 +22,9 @@ Namespace ImportExcel.Source
 
         ReadOnly Property SheetName As String
 
+        ''' <summary>The source's own name: the range's or chart's name in its workbook.</summary>
+        ReadOnly Property Name As String
+
         ReadOnly Property SheetId As String
 
         ReadOnly Property Application As MsExcel.Application

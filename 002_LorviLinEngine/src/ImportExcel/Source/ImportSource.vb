@@ -105,7 +105,7 @@ Namespace ImportExcel.Source
             End Get
         End Property
 
-        Public Property Name As String
+        Public Property Name As String Implements IImportSource.Name
             Get
                 Return _name
             End Get

@@ -33,7 +33,7 @@ Namespace Excel.Commands.Borders
 
         Protected Overrides Sub ChartAction(selection As Object)
 
-            _lastAppliedStyle = Charts.ChartFormatter.ApplyBordersToChartPart(selection)
+            _lastAppliedStyle = ExcelToolbox.Charts.ChartFormatter.ApplyBordersToChartPart(selection)
 
             StatsTracker.TrackSingleAction(LorviLinActions.XLSChartCustomBorders)
 

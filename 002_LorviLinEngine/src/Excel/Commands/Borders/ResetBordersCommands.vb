@@ -25,7 +25,7 @@ Namespace Excel.Commands.Borders
 
         Protected Overrides Sub ChartAction(selection As Object)
 
-            Charts.ChartFormatter.ApplyNoBorderToChartPart(selection)
+            ExcelToolbox.Charts.ChartFormatter.ApplyNoBorderToChartPart(selection)
             StatsTracker.TrackSingleAction(LorviLinActions.XLSChartCustomBordersDropdown, CustomBordersMetaData.NoBorderMetadata)
 
         End Sub

@@ -30,7 +30,7 @@ Namespace Excel.Commands.Borders
 
         Protected Overrides Sub ChartAction(selection As Object)
 
-            Charts.ChartFormatter.ApplyBordersToChartPart(selection, _borderFormat)
+            ExcelToolbox.Charts.ChartFormatter.ApplyBordersToChartPart(selection, _borderFormat)
             StatsTracker.TrackSingleAction(LorviLinActions.XLSChartCustomBordersDropdown)
 
         End Sub

@@ -28,7 +28,7 @@ Namespace Excel.Commands.Font
 
         Protected Overrides Sub ChartAction(selection As Object)
 
-            _lastUsedFontFormat = Charts.ChartFormatter.ApplyFontToChartPart(selection)
+            _lastUsedFontFormat = ExcelToolbox.Charts.ChartFormatter.ApplyFontToChartPart(selection)
 
             StatsTracker.TrackSingleAction(LorviLinActions.XLSChartFontButton)
         End Sub

@@ -22,7 +22,7 @@ Namespace Excel.Commands.Font
 
         Protected Overrides Sub ChartAction(selection As Object)
 
-            Charts.ChartFormatter.ApplyDefaultFontToChartPart(selection)
+            ExcelToolbox.Charts.ChartFormatter.ApplyDefaultFontToChartPart(selection)
             StatsTracker.TrackSingleAction(LorviLinActions.XLSChartFontDropdown)
         End Sub
 

@@ -29,7 +29,7 @@ Namespace Excel.Commands.Font
 
         Protected Overrides Sub ChartAction(selection As Object)
 
-            Charts.ChartFormatter.ApplyFontToChartPart(selection, _fontStyle)
+            ExcelToolbox.Charts.ChartFormatter.ApplyFontToChartPart(selection, _fontStyle)
             StatsTracker.TrackSingleAction(LorviLinActions.XLSChartFontDropdown)
 
         End Sub

@@ -93,7 +93,7 @@ Namespace ExcelExport.ExcelLinkManager.LinkItem
             NotifyPropertyChanged(NameOf(IsSelected))
         End Sub
 
-        Public Property IsSelected As Boolean
+        Public Property IsSelected As Boolean Implements ITreeViewItemViewModel.IsSelected
             Get
                 Return _isSelected
             End Get
@@ -153,7 +153,7 @@ Namespace ExcelExport.ExcelLinkManager.LinkItem
 
 #Region "ITreeViewViewModel implementation"
 
-        Public Property IsExpanded As Boolean Implements ITreeNode(Of ICollectionView).IsExpanded
+        Public Property IsExpanded As Boolean Implements ITreeViewItemViewModel.IsExpanded
 
         Public ReadOnly Property ParentNode As ITreeNode(Of ICollectionView) Implements ITreeNode(Of ICollectionView).ParentNode
 
@@ -179,7 +179,7 @@ Namespace ExcelExport.ExcelLinkManager.LinkItem
             End Get
         End Property
 
-        Public ReadOnly Property Depth As Integer
+        Public ReadOnly Property Depth As Integer Implements ITreeViewItemViewModel.Depth
             Get
                 Return TreeNodeHelper.GetDepth(Me)
             End Get
@@ -269,7 +269,7 @@ Namespace ExcelExport.ExcelLinkManager.LinkItem
 
 #Region "Change states"
 
-        Public Sub ApplyFilter(filter As IFilter)
+        Public Sub ApplyFilter(filter As IFilter) Implements ITreeViewItemViewModel.ApplyFilter
             IsVisible = filter.IsValid(Link)
         End Sub
 

@@ -1,10 +1,12 @@
 Namespace ExcelExport.ExcelLinkManager.LinkSelection
 Public Interface ILorvilinLinkSelection
 
-    ''' <summary>
-    ''' Only declares the handler delegate type and has no members to implement.
-    ''' </summary>
     Delegate Sub ChangedEventHandler(linkSelectionInformation As LinkSelectionInformation)
+
+    ''' <summary>
+    ''' Raised when a single link of the presentation is selected, or was selected before.
+    ''' </summary>
+    Event Changed As ChangedEventHandler
 
 End Interface
 End Namespace

@@ -59,8 +59,8 @@ Namespace ExcelExport.ExcelLinkManager.PaneWatcher
 
         Private Sub RaiseNoPaneOpenedOnActivePresentation(presentation As Microsoft.Office.Interop.PowerPoint.Presentation)
             ' Presentations are matched by reference. A Nothing presentation matches no pair,
-            ' since Nothing is never stored, so it reports Closed.
-            Dim visibility As PaneVisibility = If(_panePresentationPairs.Any(Function(pair) pair.Presentation Is presentation AndAlso pair.Pane.Visible), PaneVisibility.Opened, PaneVisibility.Closed)
+            ' since Nothing is never stored, so it reports NoPaneVisible.
+            Dim visibility As PaneVisibility = If(_panePresentationPairs.Any(Function(pair) pair.Presentation Is presentation AndAlso pair.Pane.Visible), PaneVisibility.AtLeastOneVisiblePane, PaneVisibility.NoPaneVisible)
             RaiseEvent PanesVisibilityOnActivePresentationUpdated(visibility)
         End Sub
 

@@ -187,8 +187,8 @@ Public Class LinksUpdater
 				End Function)
 
 			' Full success requires one successful update for every link passed in.
-			Return If(successfulUpdates.Count = linksToResolve.Count, ResolveResult.OneHundredPercent,
-				ResolveResult.PartialUpdateSuccess)
+			Return If(successfulUpdates.Count = linksToResolve.Count, ResolveResult.AllLinksUpdated,
+				ResolveResult.OneOrMoreLinksNotUpdated)
 		Catch ex As Exception
 			HandleUpdateLinksException(ex)
 			Return ResolveResult.OneOrMoreLinksNotUpdated

@@ -72,6 +72,8 @@ Namespace ExcelExport.ExcelLinkManager.IssuesPage.Container
 
         Private ReadOnly Property ObservableChildren As New ObservableCollection(Of ITreeViewItemViewModel)
 
+        Public Property IsLastItem As Boolean Implements IIssueTypeViewModel.IsLastItem
+
         Public ReadOnly Property ParentNode As ITreeNode(Of ICollectionView) Implements IIssueTypeViewModel.ParentNode
 
         Public ReadOnly Property Children As ICollectionView Implements IIssueTypeViewModel.Children
@@ -179,8 +181,8 @@ Namespace ExcelExport.ExcelLinkManager.IssuesPage.Container
                 Return _linkFactory.Create(linksWithAssociatedSlide.Single(), Me)
             Else
                 Dim displayMode As PotentialSourceGroupViewModel.NameDisplay = If(IssueType = LinkWithAssociatedSlide.UpdateStatus.OutdatedDataIssue,
-                                                                                  PotentialSourceGroupViewModel.NameDisplay.LinkName,
-                                                                                  PotentialSourceGroupViewModel.NameDisplay.Source)
+                                                                                  PotentialSourceGroupViewModel.NameDisplay.SourceName,
+                                                                                  PotentialSourceGroupViewModel.NameDisplay.PotentialSourceNumber)
                 Return New PotentialSourceGroupViewModel(linksWithAssociatedSlide, IssueType, _linkFactory, Me, Me._excelLinkManagerNavigationService, displayMode)
             End If
         End Function

@@ -8,7 +8,7 @@ Namespace ExcelExport.ExcelLinkManager.IssuesPage.Container
 ''' <summary>
 ''' One issue-type group in the issues tree, keyed by LinkWithAssociatedSlide.UpdateStatus.
 ''' ITreeViewItemViewModel here resolves to the link-manager interface, which already brings
-''' IComparable and INotifyPropertyChanged. IsSelected is declared here because that base lacks it.
+''' IComparable and INotifyPropertyChanged, and IsSelected and Depth.
 ''' </summary>
 Public Interface IIssueTypeViewModel
     Inherits ITreeViewItemViewModel
@@ -16,7 +16,6 @@ Public Interface IIssueTypeViewModel
     Inherits INotifyPropertyChanged
 
     ReadOnly Property Name As String
-    Property IsSelected As Boolean
     Property IsHovered As Boolean
 
     Event SelectionChanged(selected As Boolean)
@@ -24,8 +23,6 @@ Public Interface IIssueTypeViewModel
     ReadOnly Property IssueType As LinkWithAssociatedSlide.UpdateStatus
     ReadOnly Property NumberOfVisibleLinks As Integer
     ReadOnly Property Description As String
-
-    ReadOnly Property Depth As Integer
 
     ''' <summary>
     ''' Counter to be displayed in the UI

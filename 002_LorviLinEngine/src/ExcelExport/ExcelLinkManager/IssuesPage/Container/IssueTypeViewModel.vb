@@ -57,6 +57,8 @@ Public Class IssueTypeViewModel
 
     Private ReadOnly Property LinkViewModels As ObservableCollection(Of LinkViewModel) = New ObservableCollection(Of LinkViewModel)
 
+    Public Property IsLastItem As Boolean Implements IIssueTypeViewModel.IsLastItem
+
     Public ReadOnly Property ParentNode As ITreeNode(Of ICollectionView) Implements IIssueTypeViewModel.ParentNode
 
     Public ReadOnly Property Children As ICollectionView Implements IIssueTypeViewModel.Children

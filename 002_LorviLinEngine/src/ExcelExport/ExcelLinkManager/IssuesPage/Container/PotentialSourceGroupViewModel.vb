@@ -11,6 +11,7 @@ Imports LorviLin.Common.Language
 Imports LorviLin.Common.Helpers
 Imports LorviLin.Engine.Tools.LorviLinTheme.Commands
 Imports LorviLin.Engine.ExcelExport.ExcelLinkManager.Repository
+Imports LorviLin.Engine.ExcelExport.ExcelLinkManager.Filters
 
 Namespace ExcelExport.ExcelLinkManager.IssuesPage.Container
     ''' <summary>
@@ -92,7 +93,7 @@ Namespace ExcelExport.ExcelLinkManager.IssuesPage.Container
         End Sub
 
         Private _isSelected As Boolean
-        Public Property IsSelected As Boolean
+        Public Property IsSelected As Boolean Implements ITreeViewItemViewModel.IsSelected
             Set(value As Boolean)
                 _isSelected = value
                 ' Every child is set to the new value, even if it is unchanged, before the change
@@ -171,7 +172,7 @@ Namespace ExcelExport.ExcelLinkManager.IssuesPage.Container
         ''' <summary>
         ''' Disposes each child but leaves them in LinkViewModels.
         ''' </summary>
-        Public Sub Dispose()
+        Public Sub Dispose() Implements IDisposable.Dispose
             LinkViewModels.ForEach(Sub(linkViewModel)
                                        linkViewModel.Dispose()
                                    End Sub)
@@ -183,6 +184,8 @@ Namespace ExcelExport.ExcelLinkManager.IssuesPage.Container
 #Region "ITreeViewItemViewModel"
         Private ReadOnly _ParentNode As ITreeNode(Of ICollectionView)
         Private ReadOnly _Children As ICollectionView
+
+        Public Property IsLastItem As Boolean Implements ITreeViewItemViewModel.IsLastItem
 
         Public ReadOnly Property ParentNode As ITreeNode(Of ICollectionView) Implements ITreeViewItemViewModel.ParentNode
             Get
@@ -220,6 +223,12 @@ Namespace ExcelExport.ExcelLinkManager.IssuesPage.Container
                 NotifyPropertyChanged("IsVisible")
             End Set
         End Property
+
+        ''' <summary>A group is shown while the filter leaves one of its links.</summary>
+        Public Sub ApplyFilter(filter As IFilter) Implements ITreeViewItemViewModel.ApplyFilter
+            LinkViewModels.ForEach(Sub(linkViewModel) linkViewModel.ApplyFilter(filter))
+            IsVisible = LinkViewModels.Any(Function(linkViewModel) linkViewModel.IsVisible)
+        End Sub
 
         Public ReadOnly Property Depth As Integer Implements ITreeViewItemViewModel.Depth
             Get

@@ -86,6 +86,13 @@ Namespace ExcelExport.ExcelLinkManager.UpdatePage.SlidesView
         Public ReadOnly Property LinkViewModels As ObservableCollection(Of LinkViewModel)
 
         Public ReadOnly Property ParentNode As ITreeNode(Of ICollectionView) Implements ITreeViewItemViewModel.ParentNode
+        Public Property IsLastItem As Boolean Implements ITreeViewItemViewModel.IsLastItem
+
+        Public ReadOnly Property Depth As Integer Implements ITreeViewItemViewModel.Depth
+            Get
+                Return TreeNodeHelper.GetDepth(Me)
+            End Get
+        End Property
         Public ReadOnly Property Children As ICollectionView Implements ITreeViewItemViewModel.Children
 
         Private _isVisible As Boolean = True
@@ -161,7 +168,7 @@ Namespace ExcelExport.ExcelLinkManager.UpdatePage.SlidesView
             End Get
         End Property
 
-        Public Sub ApplyFilter(filter As IFilter)
+        Public Sub ApplyFilter(filter As IFilter) Implements ITreeViewItemViewModel.ApplyFilter
             LinkViewModels.ForEach(Sub(linkViewModel) linkViewModel.ApplyFilter(filter))
             ' A slide is hidden when the filter hides all its links, and also when it has no
             ' links.
@@ -254,7 +261,7 @@ Namespace ExcelExport.ExcelLinkManager.UpdatePage.SlidesView
                 Function(linkViewModel) linkViewModel.IsVisible)
         End Sub
 
-        Public Sub Dispose()
+        Public Sub Dispose() Implements IDisposable.Dispose
             ' Only the link view models are disposed. Handlers and the native slide are left as
             ' they are.
             If LinkViewModels Is Nothing Then Return
