@@ -6,6 +6,20 @@ Namespace ExcelToolbox.Undo.UndoEntries
         Inherits UndoEntry
 
         ''' <summary>
+        ''' Undoing puts the chart object back at the place and size it had when the entry was made.
+        ''' </summary>
+        Public Sub New(description As String, chartObject As ChartObject)
+            MyBase.New(description, GetActiveWorkbook(chartObject))
+            Dim left = chartObject.Left, top = chartObject.Top, width = chartObject.Width, height = chartObject.Height
+            AddUndoAction(Sub()
+                              chartObject.Left = left
+                              chartObject.Top = top
+                              chartObject.Width = width
+                              chartObject.Height = height
+                          End Sub)
+        End Sub
+
+        ''' <summary>
         ''' Returns the application's active workbook, which need not be the one holding the chart.
         ''' </summary>
         Private Shared Function GetActiveWorkbook(chartObject As ChartObject) As Workbook

@@ -9,6 +9,15 @@ Namespace ExcelToolbox.Undo.UndoEntries
         Inherits UndoEntry
 
         ''' <summary>
+        ''' Undoing runs the inverse operation on the same address of the same sheets.
+        ''' </summary>
+        Public Sub New(type As OperationType, applyToFormulas As Boolean, selectedSheets As Microsoft.Office.Interop.Excel.Sheets, addressLocal As String)
+            MyBase.New(GetDescription(type), selectedSheets.Application.ActiveWorkbook)
+            Dim inverse As New RangeOperation(GetInverseOperation(type), applyToFormulas, False)
+            AddUndoAction(Sub() inverse.PerformOperationOnEntireSelection(selectedSheets, addressLocal))
+        End Sub
+
+        ''' <summary>
         ''' Reuses the ribbon button label so the undo entry reads like the command that was run.
         ''' </summary>
         Private Shared Function GetDescription(type As OperationType) As String
