@@ -28,5 +28,25 @@ namespace ManagedWinapi.Accessibility
         public string DefaultAction { get; }
 
         public SystemAccessibleObject Parent { get; }
+
+        /// <summary>The accessible object of a window: needs Windows.</summary>
+        public static SystemAccessibleObject FromWindow(IntPtr window, AccessibleObjectID objectID)
+        {
+            throw new NotSupportedException("Accessible objects come from Windows (MSAA), which this machine does not have.");
+        }
+
+        public SystemAccessibleObject[] Children { get; } = new SystemAccessibleObject[0];
+
+        public int RoleIndex { get; }
+
+        /// <summary>Screen bounds: left, top, width, height.</summary>
+        public System.Drawing.Rectangle Location { get; }
+    }
+
+    /// <summary>Which accessible object of a window.</summary>
+    public enum AccessibleObjectID : uint
+    {
+        OBJID_WINDOW = 0,
+        OBJID_CLIENT = 0xFFFFFFFC
     }
 }

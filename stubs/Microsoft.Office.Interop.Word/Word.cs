@@ -258,7 +258,6 @@ namespace Microsoft.Office.Interop.Word
         public void Undo(object Times = null) => throw StandIn.Cannot("undo");
         public void UndoClear() { }
         public void PrintOut(object Background = null) => throw StandIn.Cannot("print");
-        public Rectangle GetRectangle() => throw StandIn.Cannot("lay out a document");
 
         /// <summary>Replaces [start, end) of a story, moving the bookmarks, fields, tables and shapes that lie after it.</summary>
         internal void Edit(Story story, int start, int end, string text)

@@ -1,5 +1,6 @@
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.PowerPoint
+Imports LorviLin.Engine.Tools.WindowsAPI
 
 Namespace Tools.Extensions
     Public Module PptPresentationExtension
@@ -9,6 +10,35 @@ Namespace Tools.Extensions
         <Runtime.CompilerServices.Extension()>
         Public Function IsProtected(presentation As Presentation) As Boolean
             Return presentation.ReadOnly = MsoTriState.msoTrue OrElse presentation.Final
+        End Function
+
+        ''' <summary>
+        ''' The bounds of the presentation's first window on the screen, in WPF units.
+        ''' </summary>
+        <Runtime.CompilerServices.Extension()>
+        Public Function GetWindowRectangle(presentation As Presentation) As RectangleF
+            Return WindowPosition.GetRectangle(New ManagedWindow(New IntPtr(presentation.Windows(1).HWND)))
+        End Function
+
+        ''' <summary>
+        ''' The slide in the presentation's first window, in WPF units: on the screen, or from the
+        ''' window's top left corner when relativeToWindow.
+        ''' </summary>
+        <Runtime.CompilerServices.Extension()>
+        Public Function GetSlidePaneRectangle(presentation As Presentation, Optional relativeToWindow As Boolean = False) As RectangleF
+            Dim window = presentation.Windows(1)
+            Dim left = window.PointsToScreenPixelsX(0) / WindowPosition.XScaling
+            Dim top = window.PointsToScreenPixelsY(0) / WindowPosition.YScaling
+            Dim right = window.PointsToScreenPixelsX(presentation.PageSetup.SlideWidth) / WindowPosition.XScaling
+            Dim bottom = window.PointsToScreenPixelsY(presentation.PageSetup.SlideHeight) / WindowPosition.YScaling
+            If relativeToWindow Then
+                Dim bounds = presentation.GetWindowRectangle()
+                left -= bounds.Left
+                right -= bounds.Left
+                top -= bounds.Top
+                bottom -= bounds.Top
+            End If
+            Return New RectangleF(left, top, right - left, bottom - top)
         End Function
     End Module
 End Namespace
