@@ -249,7 +249,7 @@ Namespace PowerPoint.Studio.InsertGuides
                 Return New EngineActionCommand(
                     Sub() TryGenerateGuides(),
                     Messages.Instance.Studio.InsertGuides,
-                    New PowerpointEngineCheckList(True, False))
+                    New PowerpointEngineCheckList(True, False), False)
             End Get
         End Property
 

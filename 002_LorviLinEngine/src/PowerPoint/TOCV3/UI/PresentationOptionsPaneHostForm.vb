@@ -82,7 +82,7 @@ Namespace PowerPoint.TOCV3.UI
             Dim agendaPreviewGenerator As New AgendaPreviewGenerator(pw)
             Dim agendaPreviewViewModel As New AgendaPreviewViewModel(agendaPreviewGenerator, form)
 
-            Dim tabsBuilder As New AgendaTabsBuilder(pw, agendaPreviewViewModel, MsPowerPoint.Application)
+            Dim tabsBuilder As New AgendaTabsBuilder(pw, agendaPreviewViewModel, Engine.PowerPoint.Application)
             Dim presentationOptionsViewModel As New PresentationOptionsViewModel(tabsBuilder.GetPresentationOptionsTabViewModels)
 
             ' Our UserControl is hosted inside a WPFHost which is a Windows.Form.Integration.ElementHost

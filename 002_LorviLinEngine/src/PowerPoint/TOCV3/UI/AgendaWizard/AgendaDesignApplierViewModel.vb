@@ -98,7 +98,7 @@ Namespace PowerPoint.TOCV3.UI.AgendaWizard
         End Property
         Private _applyOpenPresentationDesign As Boolean
 
-        Public Property ApplyCommand As ICommand = New ActionCommand(AddressOf Apply, True, Language_Lorvilin_TOC_AgendaWizard_applyDesignTemplate)
+        Public Property ApplyCommand As ICommand = New ActionCommand(Sub(parameter) Apply(), True, Language_Lorvilin_TOC_AgendaWizard_applyDesignTemplate)
 
         Private ReadOnly _application As Application
         Private ReadOnly _presentationAsTocItemProvider As IPresentationAsTocItemProvider
@@ -147,7 +147,7 @@ Namespace PowerPoint.TOCV3.UI.AgendaWizard
             ' An existing agenda gets a full refresh. A new one gets its global TOC slide inserted
             ' at position 2, and only when the deck has slides.
             If isAgendaAlreadySetUp Then
-                tocController.RefreshToc(generateUniqueId:=True, updateVariableElements:=True, updateGlobalTocSlides:=True, updateNumberingAndTextFormattingForContentSlides:=True)
+                tocController.RefreshToc(forceUpdate:=True)
             ElseIf tocController.Toc.Pres.HasSlides() Then
                 ' Title and global TOC layouts are assigned only when a TOC slide title is
                 ' configured.

@@ -21,10 +21,10 @@ Namespace PowerPoint.TOCV3.UI.UserLevelEdition
         ''' <summary>
         ''' Runs on every load: Selected is raised first, then the footer block is refreshed.
         ''' </summary>
-        Public ReadOnly Property OnLoadedCommand As ICommand = New ActionCommand(Sub()
+        Public ReadOnly Property OnLoadedCommand As ICommand = New ActionCommand(Sub(parameter)
                                                                                      RaiseEvent Selected()
                                                                                      FooterOptionsBlockViewModel.Refresh()
-                                                                                 End Sub)
+                                                                                 End Sub, True)
 
         Public ReadOnly Property Header As String Implements IPresentationOptionsTabViewModel.Header
             Get

@@ -19,7 +19,7 @@ Namespace PowerPoint.TOCV3.UI.UserLevelEdition
         Private ReadOnly _application As Application
         Private ReadOnly _presentationFootnotesOptions As FootnoteOptions.PresentationFootnotesOptions
 
-        Public ReadOnly Property PickFootnoteShapeCommand As ICommand = New ActionCommand(Sub() NavigateTo(State.Picking))
+        Public ReadOnly Property PickFootnoteShapeCommand As ICommand = New ActionCommand(Sub(parameter) NavigateTo(State.Picking), True)
 
         Public Sub New(application As Application, navigateTo As NavigateToDelegate)
             MyBase.New(navigateTo)

@@ -27,6 +27,21 @@ Namespace PowerPoint.TOCV3.UI.UserLevelEdition
         End Sub
 
         ''' <summary>
+        ''' While picking, each selection change is checked and Escape cancels.
+        ''' </summary>
+        Public Overrides Sub Activate()
+            AddHandler _application.WindowSelectionChange, AddressOf SelectionChanged
+            AddHandler _escapeHook.KeyPressed, AddressOf OnEscapePressed
+            _escapeHook.Hook()
+        End Sub
+
+        Public Overrides Sub Deactivate()
+            _escapeHook.UnHook()
+            RemoveHandler _escapeHook.KeyPressed, AddressOf OnEscapePressed
+            RemoveHandler _application.WindowSelectionChange, AddressOf SelectionChanged
+        End Sub
+
+        ''' <summary>
         ''' Escape ends picking the same way the cancel command does.
         ''' </summary>
         Private Sub OnEscapePressed(ByRef cancel As Boolean)
@@ -34,7 +49,7 @@ Namespace PowerPoint.TOCV3.UI.UserLevelEdition
             cancel = True
         End Sub
 
-        Public ReadOnly Property CancelPickingCommand As ICommand = New ActionCommand(AddressOf CancelPicking, True, "Footnote picking - Cancel Picking")
+        Public ReadOnly Property CancelPickingCommand As ICommand = New ActionCommand(Sub(parameter) CancelPicking(), True, "Footnote picking - Cancel Picking")
 
         Private Sub CancelPicking()
             NavigateTo(State.Normal)

@@ -40,7 +40,7 @@ Namespace PowerPoint.TOCV3.UI.UserLevelEdition
             CurrentState.Activate()
         End Sub
 
-        Public ReadOnly Property OnLoadedCommand As ICommand = New ActionCommand(AddressOf OnLoaded)
+        Public ReadOnly Property OnLoadedCommand As ICommand = New ActionCommand(Sub(parameter) OnLoaded(), True)
 
         ''' <summary>
         ''' Selected is raised before navigating, so listeners run before the Normal state builds
@@ -57,7 +57,7 @@ Namespace PowerPoint.TOCV3.UI.UserLevelEdition
             NavigateTo(FootnoteTabViewModelState.State.Normal)
         End Sub
 
-        Public ReadOnly Property OnUnloadedCommand As ICommand = New ActionCommand(AddressOf OnUnloaded)
+        Public ReadOnly Property OnUnloadedCommand As ICommand = New ActionCommand(Sub(parameter) OnUnloaded(), True)
 
         ''' <summary>
         ''' Only deactivates. The next load navigates to a new Normal state instead of reusing this

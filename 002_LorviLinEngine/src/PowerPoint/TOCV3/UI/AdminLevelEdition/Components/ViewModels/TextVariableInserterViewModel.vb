@@ -35,7 +35,7 @@ Namespace PowerPoint.TOCV3.UI.AdminLevelEdition.Components.ViewModels
 		''' </summary>
 		Public ReadOnly Property InsertTextVariableCommand As System.Windows.Input.ICommand = New EngineActionCommand(Sub()
 																															   Me.InsertTextVariable()
-																														   End Sub, Messages.PowerPoint.Toc.EditAgenda.InsertTextVariable, Nothing)
+																														   End Sub, Messages.PowerPoint.Toc.EditAgenda.InsertTextVariable, Nothing, False)
 
 		Public Sub New(application As Microsoft.Office.Interop.PowerPoint.Application)
 			Me._application = application
