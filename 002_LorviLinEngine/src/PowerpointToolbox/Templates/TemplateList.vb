@@ -1,63 +1,89 @@
-Imports Newtonsoft.Json
+Imports System.IO
+Imports Microsoft.Office.Interop.PowerPoint
+Imports LorviLin.Common.Attributes
+Imports LorviLin.Common.Config
+Imports LorviLin.Common.Exceptions
+Imports LorviLin.Common.Language
 Imports LorviLin.Common.Logging
 Imports LorviLin.Engine.OfficeAddin.TemplatesAndStylesChange
 Imports LorviLin.Engine.PowerPoint.Templates.Repositories
 
 Namespace PowerpointToolbox.Templates
+
     ''' <summary>
-    ''' The PowerPoint templates of this installation in the order the user sees them, saved by
-    ''' TemplateListPersistence (TemplateList.bin and TemplateList.json in the templates folder).
-    ''' Each template lives in its own folder, named by its ID, under that folder.
+    ''' The PowerPoint templates of the user, static and dynamic, in their display order. One
+    ''' instance is shared; it is read from TemplateList.bin/.json, or rebuilt from the templates
+    ''' folder when no stored list exists.
     ''' </summary>
     <Serializable>
-    <Common.Attributes.SerializedIn("TemplateList", Common.Attributes.Method.Document, "")>
-    Public Class TemplateList
-        Inherits Common.Serialization.ConfigurationVersionDTO
+    <SerializedIn("TemplateListPersistence", Method.Latest, "TemplateList.bin file")>
+    <SerializedIn("TemplateListPersistence", Method.Legacy, "TemplateList.json file")>
+    Public Class TemplateList : Inherits LorviLin.Common.Serialization.ConfigurationVersionDTO
         Implements ITemplateList
 
-        Public Const TemplateFileName As String = "LorviLinTemplate.potx"
+        Friend Const PotxTemplateFileName As String = "LorviLinTemplate.potx"
+        Private Const WizardConfigurationFileName As String = "wizardConfiguration.json"
 
         Private Shared _instance As TemplateList
 
-        Public Property AllTemplates As New List(Of Template) Implements ITemplateList.AllTemplates
-
+        Private _allTemplates As New List(Of Template)
+        <NonSerialized> Private _changeHandler As ITemplatesAndStylesChangeHandler
         <NonSerialized> Private _staticTemplateListById As Dictionary(Of String, Template)
         <NonSerialized> Private _dynamicTemplateList As Dictionary(Of String, Template)
 
         ''' <summary>
-        ''' With reload, the list is read again from its files (an empty list when there are none);
-        ''' otherwise the list read last is kept.
+        ''' The shared list. With rebuildIfMissing, a missing storage file is replaced by a list
+        ''' built from the templates folder and saved; without it, an empty list is returned and
+        ''' nothing is written. A storage file that cannot be read is reported, never rebuilt.
         ''' </summary>
-        Public Shared Function GetInstance(Optional reload As Boolean = False) As TemplateList
-            If reload OrElse _instance Is Nothing Then _instance = LoadOrCreate()
+        Public Shared Function GetInstance(Optional rebuildIfMissing As Boolean = True) As TemplateList
+            If _instance IsNot Nothing Then Return _instance
+
+            Dim persistence As New TemplateListPersistence(Nothing)
+            If File.Exists(persistence.GetBinaryFilePath()) OrElse File.Exists(persistence.GetJsonFilePath()) Then
+                Try
+                    _instance = TemplateListPersistence.Load()
+                Catch ex As Exception
+                    Log.Info("Deserialize template list : Failure", ex)
+                    Throw New ErrorMessageException(Messages.Instance.Common.LorviLinCustomizationCorrupted, ex)
+                End Try
+            ElseIf rebuildIfMissing Then
+                Log.Error("Template list storage file is missing: rebuilding it from the templates folder")
+                _instance = New TemplateList(OfficeAddin.TemplatesAndStylesChange.TemplatesAndStylesChangeHandler.Instance)
+                _instance.ExtractListFromFolders()
+                _instance.Save()
+            Else
+                Return New TemplateList(OfficeAddin.TemplatesAndStylesChange.TemplatesAndStylesChangeHandler.Instance)
+            End If
             Return _instance
         End Function
 
-        Public Shared Function GetAllTemplates(reload As Boolean) As List(Of Template)
-            Return GetInstance(reload).AllTemplates
+        Public Shared Function GetAllTemplates(rebuildIfMissing As Boolean) As List(Of Template)
+            Return GetInstance(rebuildIfMissing).AllTemplates
         End Function
 
-        Private Shared Function LoadOrCreate() As TemplateList
-            If Not IO.File.Exists(TemplateListPersistence.BinFilePath) AndAlso
-               Not IO.File.Exists(IO.Path.ChangeExtension(TemplateListPersistence.BinFilePath, ".json")) Then
-                Return New TemplateList()
-            End If
-            Try
-                Return TemplateListPersistence.Load()
-            Catch ex As Exception
-                Log.Error("Loading the template list failed, starting from an empty list", ex)
-                Return New TemplateList()
-            End Try
-        End Function
+        <Newtonsoft.Json.JsonConstructor>
+        Private Sub New()
+            Me.New(OfficeAddin.TemplatesAndStylesChange.TemplatesAndStylesChangeHandler.Instance)
+        End Sub
 
-        <JsonIgnore>
+        Public Sub New(changeHandler As ITemplatesAndStylesChangeHandler)
+            _changeHandler = changeHandler
+            Me.MinimumLorviLinVersion = "0.0.0.0"
+        End Sub
+
         Public ReadOnly Property TemplatesAndStylesChangeHandler As ITemplatesAndStylesChangeHandler Implements ITemplateList.TemplatesAndStylesChangeHandler
             Get
-                Return OfficeAddin.TemplatesAndStylesChange.TemplatesAndStylesChangeHandler.Instance
+                Return If(_changeHandler, OfficeAddin.TemplatesAndStylesChange.TemplatesAndStylesChangeHandler.Instance)
             End Get
         End Property
 
-        <JsonIgnore>
+        Public ReadOnly Property AllTemplates As List(Of Template) Implements ITemplateList.AllTemplates
+            Get
+                Return _allTemplates
+            End Get
+        End Property
+
         Public ReadOnly Property StaticTemplateListById As Dictionary(Of String, Template) Implements ITemplateList.StaticTemplateListById
             Get
                 If _staticTemplateListById Is Nothing Then FillTemplateLists()
@@ -65,7 +91,6 @@ Namespace PowerpointToolbox.Templates
             End Get
         End Property
 
-        <JsonIgnore>
         Public ReadOnly Property DynamicTemplateList As Dictionary(Of String, Template) Implements ITemplateList.DynamicTemplateList
             Get
                 If _dynamicTemplateList Is Nothing Then FillTemplateLists()
@@ -74,21 +99,11 @@ Namespace PowerpointToolbox.Templates
         End Property
 
         ''' <summary>
-        ''' Sorts AllTemplates into the static and the dynamic templates, each keyed by ID.
+        ''' Rebuilds the static and dynamic lists, keyed by id, from AllTemplates.
         ''' </summary>
         Public Sub FillTemplateLists() Implements ITemplateList.FillTemplateLists
-            _staticTemplateListById = AllTemplates.Where(Function(t) Not t.IsDynamic).ToDictionary(Function(t) t.ID)
-            _dynamicTemplateList = AllTemplates.Where(Function(t) t.IsDynamic).ToDictionary(Function(t) t.ID)
-        End Sub
-
-        ''' <summary>
-        ''' Gives each template read from the files its file manager, from its folder.
-        ''' </summary>
-        Public Sub PopulateTemplatesWithFileManager()
-            Dim templatesFolder = Common.Config.FileSystem.PowerPointTemplates(True)
-            For Each template In AllTemplates
-                template.FileManager = New TemplateFileManager(template.IsDynamic, IO.Path.Combine(templatesFolder, template.ID), TemplateFileName)
-            Next
+            _staticTemplateListById = _allTemplates.Where(Function(t) Not t.IsDynamic).ToDictionary(Function(t) t.ID)
+            _dynamicTemplateList = _allTemplates.Where(Function(t) t.IsDynamic).ToDictionary(Function(t) t.ID)
         End Sub
 
         Public Sub UpdateListsAndSave() Implements ITemplateList.UpdateListsAndSave
@@ -97,18 +112,36 @@ Namespace PowerpointToolbox.Templates
         End Sub
 
         Public Sub Save() Implements ITemplateList.Save
-            Dim persistence As New TemplateListPersistence(Me)
-            persistence.Save()
+            Call New TemplateListPersistence(Me).Save()
         End Sub
 
         Public Sub AddTemplateToList(template As Template) Implements ITemplateList.AddTemplateToList
-            AllTemplates.Add(template)
+            _allTemplates.Add(template)
             FillTemplateLists()
         End Sub
 
         Public Sub RemoveTemplateFromLists(template As Template) Implements ITemplateList.RemoveTemplateFromLists
-            AllTemplates.RemoveAll(Function(t) t.ID = template.ID)
+            _allTemplates.Remove(template)
             FillTemplateLists()
+        End Sub
+
+        ''' <summary>
+        ''' Swaps the template with its neighbour above or below; the first cannot go up nor the last
+        ''' down.
+        ''' </summary>
+        Public Sub MoveTemplate(id As String, direction As ShiftDirection) Implements ITemplateList.MoveTemplate
+            Dim index = _allTemplates.FindIndex(Function(t) t.ID = id)
+            If index < 0 Then Return
+            Dim newIndex = If(direction = ShiftDirection.Up, index - 1, index + 1)
+            If newIndex < 0 OrElse newIndex >= _allTemplates.Count Then Return
+            Dim template = _allTemplates(index)
+            _allTemplates(index) = _allTemplates(newIndex)
+            _allTemplates(newIndex) = template
+            FillTemplateLists()
+        End Sub
+
+        Public Sub SetAsDefault(id As String) Implements ITemplateList.SetAsDefault
+            GetTemplateListDefault().SetAsDefault(StaticTemplateListById(id))
         End Sub
 
         Public Function GetTemplateListDefault() As TemplateListDefault Implements ITemplateList.GetTemplateListDefault
@@ -116,40 +149,43 @@ Namespace PowerpointToolbox.Templates
         End Function
 
         ''' <summary>
-        ''' Swaps the template with its neighbour; the first cannot go up nor the last down.
+        ''' Creates the folder of a new dynamic template, lets createContent fill it (no presentation
+        ''' is open for it, so the second argument is Nothing), then adds it to the list.
         ''' </summary>
-        Public Sub MoveTemplate(id As String, direction As ShiftDirection) Implements ITemplateList.MoveTemplate
-            Dim index = AllTemplates.FindIndex(Function(t) t.ID = id)
-            If index < 0 Then Return
-            Dim otherIndex = If(direction = ShiftDirection.Up, index - 1, index + 1)
-            If otherIndex < 0 OrElse otherIndex >= AllTemplates.Count Then Return
-            Dim moved = AllTemplates(index)
-            AllTemplates(index) = AllTemplates(otherIndex)
-            AllTemplates(otherIndex) = moved
-            FillTemplateLists()
-            TemplatesAndStylesChangeHandler.SignalPowerPointTemplatesOrderHasChanged()
-        End Sub
-
-        Public Sub SetAsDefault(id As String) Implements ITemplateList.SetAsDefault
-            GetTemplateListDefault().SetAsDefault(StaticTemplateListById(id))
-            TemplatesAndStylesChangeHandler.SignalPowerPointDefaultTemplateHasChanged()
+        Public Sub CreateDynamicTemplate(name As String, description As String, createContent As Action(Of Template, Presentation), saveList As Boolean)
+            Dim id = TemplateListHelper.BuildTemplateId(name)
+            Dim filePath = Path.Combine(FileSystem.PowerPointTemplates(True), id, PotxTemplateFileName)
+            Dim template = TemplateListHelper.CreateEmptyTemplateAndFolder(name, id, description, True, filePath)
+            createContent(template, Nothing)
+            AddTemplateToList(template)
+            If saveList Then UpdateListsAndSave()
         End Sub
 
         ''' <summary>
-        ''' Makes the folder of a new dynamic template, lets createFiles fill it from the active
-        ''' presentation, and adds the template to the list (saved when asked).
+        ''' Stored templates carry no file manager: each one gets its folder's, under the templates
+        ''' folder.
         ''' </summary>
-        Public Sub CreateDynamicTemplate(name As String, description As String,
-                                         createFiles As Action(Of Template, MsPowerPoint.Presentation), save As Boolean)
-            Dim id = TemplateListHelper.BuildTemplateId(name)
-            Dim folder = IO.Path.Combine(Common.Config.FileSystem.PowerPointTemplates(True), id)
-            Dim template = TemplateListHelper.CreateEmptyTemplateAndFolder(name, id, description, True, IO.Path.Combine(folder, TemplateFileName))
-            createFiles(template, Engine.PowerPoint.Application.ActivePresentation)
-            AddTemplateToList(template)
-            If save Then
-                UpdateListsAndSave()
-                TemplatesAndStylesChangeHandler.SignalPowerPointTemplatesOutOfDate()
-            End If
+        Friend Sub PopulateTemplatesWithFileManager()
+            For Each template In _allTemplates
+                Dim folder = Path.Combine(FileSystem.PowerPointTemplates(True), template.ID)
+                template.FileManager = New TemplateFileManager(template.IsDynamic, folder, PotxTemplateFileName)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' One template a sub-folder of the templates folder holding a .potx or .pptx; a folder with
+        ''' a wizard configuration is a dynamic template.
+        ''' </summary>
+        Private Sub ExtractListFromFolders()
+            Dim templatesFolder = TemplateListHelper.GetTemplatesFolder()
+            If templatesFolder Is Nothing Then Return
+            For Each folder In templatesFolder.EnumerateDirectories().OrderBy(Function(d) d.Name)
+                If Not folder.EnumerateFiles("*.potx").Concat(folder.EnumerateFiles("*.pptx")).Any() Then Continue For
+                Dim isDynamic = File.Exists(Path.Combine(folder.FullName, WizardConfigurationFileName))
+                Dim template As New Template(folder.Name, folder.Name, New TemplateFileManager(isDynamic, folder.FullName, PotxTemplateFileName), String.Empty) With {.IsDynamic = isDynamic}
+                _allTemplates.Add(template)
+            Next
+            FillTemplateLists()
         End Sub
     End Class
 End Namespace

@@ -1,35 +1,43 @@
 Imports System.IO
-Imports Microsoft.Office.Core
+Imports Microsoft.Office.Interop.PowerPoint
+Imports LorviLin.Common.Config
 
 Namespace PowerpointToolbox.Templates
+
     ''' <summary>
-    ''' Files and folders of the templates of the template list.
+    ''' File work behind the template list: the templates folder, template ids and folders, and the
+    ''' template files written from presentations.
     ''' </summary>
     Public NotInheritable Class TemplateListHelper
+
         Private Sub New()
         End Sub
 
         ''' <summary>
-        ''' The templates folder, Nothing when the installation lacks it.
+        ''' Nothing when the templates folder does not exist.
         ''' </summary>
         Public Shared Function GetTemplatesFolder() As DirectoryInfo
-            Dim folder As New DirectoryInfo(Common.Config.FileSystem.PowerPointTemplates(True))
+            Dim folder As New DirectoryInfo(FileSystem.PowerPointTemplates(True))
             Return If(folder.Exists, folder, Nothing)
         End Function
 
         ''' <summary>
-        ''' The name, kept to the characters a folder name takes, and a unique suffix: "Q3 / Sales"
-        ''' gives "Q3Sales_" followed by 8 hexadecimal digits.
+        ''' The name with the characters a folder name cannot hold left out and spaces made
+        ''' underscores; a number is added when a template folder of that id already exists.
         ''' </summary>
         Public Shared Function BuildTemplateId(templateName As String) As String
-            Dim invalid = Path.GetInvalidFileNameChars()
-            Dim kept = New String(templateName.Where(Function(c) Not invalid.Contains(c) AndAlso Not Char.IsWhiteSpace(c)).ToArray())
-            Return $"{kept}_{Guid.NewGuid().ToString("N").Substring(0, 8)}"
+            Dim invalidCharacters = Path.GetInvalidFileNameChars()
+            Dim baseId = New String(templateName.Where(Function(c) Not invalidCharacters.Contains(c)).ToArray()).Trim().Replace(" "c, "_"c)
+            If baseId = String.Empty Then baseId = "Template"
+            Dim id = baseId
+            Dim counter = 1
+            While Directory.Exists(Path.Combine(FileSystem.PowerPointTemplates(True), id))
+                counter += 1
+                id = $"{baseId}_{counter}"
+            End While
+            Return id
         End Function
 
-        ''' <summary>
-        ''' A template whose file will be filePath, its folder created.
-        ''' </summary>
         Public Shared Function CreateEmptyTemplateAndFolder(templateName As String, id As String, details As String, isDynamic As Boolean, filePath As String) As Template
             Dim folder = Path.GetDirectoryName(filePath)
             Directory.CreateDirectory(folder)
@@ -37,36 +45,26 @@ Namespace PowerpointToolbox.Templates
             Return New Template(templateName, id, fileManager, details) With {.IsDynamic = isDynamic}
         End Function
 
-        ''' <summary>
-        ''' Writes the presentation as the template file, then its thumbnail.
-        ''' </summary>
-        Public Shared Sub CreateTemplateFromPresentation(template As Template, presentation As MsPowerPoint.Presentation)
+        Public Shared Sub CreateTemplateFromPresentation(template As Template, presentation As Presentation)
             SaveCopy(template, presentation)
-            SavePresentations(template)
-        End Sub
-
-        Public Shared Sub SaveCopy(template As Template, presentation As MsPowerPoint.Presentation)
-            template.TagPresentation(presentation)
-            presentation.SaveCopyAs(template.GetTemplatePath(TemplateList.TemplateFileName),
-                                    MsPowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLTemplate, MsoTriState.msoTriStateMixed)
-            template.FileManager.HasPotx = True
-            template.ResetModifiedDate()
         End Sub
 
         ''' <summary>
-        ''' Brings the files made from the template file up to date: the old .pptx copy where one
-        ''' is kept, and the thumbnail.
+        ''' Writes the presentation as the template's .potx file.
+        ''' </summary>
+        Public Shared Sub SaveCopy(template As Template, presentation As Presentation)
+            template.FileManager.HasPotx = True
+            presentation.SaveCopyAs(template.TemplatePath, PpSaveAsFileType.ppSaveAsOpenXMLTemplate)
+        End Sub
+
+        ''' <summary>
+        ''' Saves the presentations open on the template file, so that they match the file just
+        ''' written.
         ''' </summary>
         Public Shared Sub SavePresentations(template As Template)
-            If File.Exists(template.OldPptxTemplatePath) Then
-                Dim presentation = Engine.PowerPoint.Application.Presentations.Open(template.TemplatePath, MsoTriState.msoTrue, MsoTriState.msoFalse, MsoTriState.msoFalse)
-                Try
-                    presentation.SaveCopyAs(template.OldPptxTemplatePath, MsPowerPoint.PpSaveAsFileType.ppSaveAsOpenXMLPresentation, MsoTriState.msoTriStateMixed)
-                Finally
-                    presentation.Close()
-                End Try
-            End If
-            template.GenerateAndSaveThumbnail()
+            For Each presentation As Presentation In Engine.PowerPoint.Application.Presentations
+                If String.Equals(presentation.FullName, template.TemplatePath, StringComparison.OrdinalIgnoreCase) Then presentation.Save()
+            Next
         End Sub
     End Class
 End Namespace
