@@ -8,7 +8,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         ppViewMixed = -2, ppViewSlide = 1, ppViewSlideMaster = 2, ppViewNotesPage = 3, ppViewHandoutMaster = 4, ppViewNotesMaster = 5,
         ppViewOutline = 6, ppViewSlideSorter = 7, ppViewTitleMaster = 8, ppViewNormal = 9, ppViewPrintPreview = 10, ppViewThumbnails = 11,
-        ppViewMasterThumbnails = 12
+        ppViewMasterThumbnails = 12, ppViewNone = 0
     }
 
     public enum PpSelectionType { ppSelectionNone = 0, ppSelectionSlides = 1, ppSelectionShapes = 2, ppSelectionText = 3 }

@@ -347,6 +347,13 @@ namespace Microsoft.Office.Interop.PowerPoint
         public float Height => Presentation.PageSetup.SlideHeight;
         public ColorScheme ColorScheme { get; set; } = new ColorScheme();
         public OfficeTheme Theme { get; } = new OfficeTheme();
+        /// <summary>The hyperlinks on the shapes and in the text of this slide: those with an address or a sub-address.</summary>
+        public Hyperlinks Hyperlinks => new Hyperlinks(Shapes.Cast<Shape>().SelectMany(shape => shape.Hyperlinks()));
+    }
+
+    public class Hyperlinks : StandInCollection<Hyperlink>
+    {
+        internal Hyperlinks(IEnumerable<Hyperlink> hyperlinks) { items.AddRange(hyperlinks); }
     }
 
     public class Master : ShapeHost

@@ -62,6 +62,16 @@ namespace Microsoft.Office.Interop.PowerPoint
         public Adjustments Adjustments { get; } = new Adjustments();
         public ActionSettings ActionSettings => actionSettings ?? (actionSettings = new ActionSettings(this));
         ActionSettings actionSettings;
+
+        internal IEnumerable<Hyperlink> Hyperlinks()
+        {
+            var settings = new List<ActionSettings>();
+            if (actionSettings != null) settings.Add(actionSettings);
+            if (textFrame != null) settings.AddRange(textFrame.textActions.OrderBy(action => action.Key.Item1).Select(action => action.Value));
+            return settings.SelectMany(setting => new[] { setting[PpMouseActivation.ppMouseClick], setting[PpMouseActivation.ppMouseOver] })
+                           .Select(setting => setting.Hyperlink)
+                           .Where(link => link.Address.Length > 0 || link.SubAddress.Length > 0);
+        }
         public AnimationSettings AnimationSettings { get; } = new AnimationSettings();
         public SoftEdgeFormat SoftEdge { get; } = new SoftEdgeFormat();
         public MsoTriState HasSmartArt => Type == MsoShapeType.msoSmartArt ? MsoTriState.msoTrue : MsoTriState.msoFalse;
@@ -404,7 +414,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         internal ActionSetting(ActionSettings parent) { Parent = parent.owner; Hyperlink = new Hyperlink(this); }
         public object Parent { get; }
         public PpActionType Action { get; set; } = PpActionType.ppActionNone;
-        public string Run { get; set; } = "";
+        /// <summary>The macro a click runs; Nothing (a null string from the interop) when there is none.</summary>
+        public string Run { get; set; }
         public Hyperlink Hyperlink { get; }
     }
 
@@ -569,7 +580,13 @@ namespace Microsoft.Office.Interop.PowerPoint
         }
 
         public void Delete() => Text = "";
-        public void Select() { }
+        /// <summary>Puts the cursor on, or selects, this span in the window showing its presentation.</summary>
+        public void Select()
+        {
+            var shape = frame.Owner;
+            var window = (shape.Parent as ShapeHost)?.Presentation.Windows.LastActive;
+            window?.SelectText(this, new ShapeRange(new[] { shape }));
+        }
         public TextRange TrimText() => new TextRange(frame, start + (Text.Length - Text.TrimStart().Length), Text.Trim().Length);
         public void Copy() => throw StandIn.Cannot("copy to the clipboard");
         public void Cut() => throw StandIn.Cannot("cut to the clipboard");

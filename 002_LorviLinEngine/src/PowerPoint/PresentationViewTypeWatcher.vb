@@ -24,9 +24,11 @@ Namespace PowerPoint
 		'''<summary>
 		''' Event triggered when a change in presentation view type has been detected.
 		'''</summary>
-		Public Event PresentationViewTypeChanged(presentation As Microsoft.Office.Interop.PowerPoint.Presentation,
-												 from As Microsoft.Office.Interop.PowerPoint.PpViewType,
-												 [to] As Microsoft.Office.Interop.PowerPoint.PpViewType) Implements IPresentationViewTypeWatcher.PresentationViewTypeChanged
+		Public Event PresentationViewTypeChanged As PresentationViewTypeChangedEventHandler Implements IPresentationViewTypeWatcher.PresentationViewTypeChanged
+
+		Public Delegate Sub PresentationViewTypeChangedEventHandler(presentation As Microsoft.Office.Interop.PowerPoint.Presentation,
+																	from As Microsoft.Office.Interop.PowerPoint.PpViewType,
+																	[to] As Microsoft.Office.Interop.PowerPoint.PpViewType)
 
 
 #Region "IPresentationViewTypeWatcher"

@@ -1,9 +1,11 @@
 Imports System.Windows.Input
 Imports LorviLin.Common.Language
 Imports LorviLin.Common.Wpf
+Imports LorviLin.Engine.PowerPoint.CrossReferencing.Common
 Imports LorviLin.Engine.PowerPoint.CrossReferencing.Common.Interfaces
 Imports LorviLin.Engine.PowerPoint.CrossReferencing.Preview
 Imports LorviLin.Engine.Tools.LorviLinTheme.Commands
+Imports LorviLin.Engine.PowerpointToolbox.TOCV3
 
 Namespace PowerPoint.CrossReferencing.ViewModels
 ''' <summary>
@@ -15,8 +17,8 @@ Public Class PaneViewModel
 
     Private ReadOnly _crossReferenceProvider As ICrossReferenceProvider
 
-    Public ReadOnly Property PreviewTitle As String = CrossReferenceMessages.Preview
-    Public ReadOnly Property OutlineTitle As String = CrossReferenceMessages.Outline
+    Public ReadOnly Property PreviewTitle As String = Messages.CrossReferencing.Preview
+    Public ReadOnly Property OutlineTitle As String = Messages.CrossReferencing.InsertReferenceTo
     Public ReadOnly Property Preview As PreviewViewModel
     Public ReadOnly Property Outline As Outline.OutlineViewModel
     Public ReadOnly Property InsertViewModel As InsertViewModel
@@ -24,7 +26,7 @@ Public Class PaneViewModel
 
     Public ReadOnly Property RefreshCommand As ICommand
         Get
-            Return New ActionCommand(AddressOf Refresh)
+            Return New ActionCommand(Sub(o) Refresh(), True, "Cross-reference pane refresh")
         End Get
     End Property
 
@@ -39,14 +41,14 @@ Public Class PaneViewModel
 
 #Region "Init"
 
-    Public Sub New()
-        _crossReferenceProvider = New CrossReferenceProvider()
-        Preview = CreatePreviewViewModel(_crossReferenceProvider)
-        Outline = New Outline.DocumentViewModel(_crossReferenceProvider)
-        InsertViewModel = New InsertViewModel(_crossReferenceProvider)
+    Public Sub New(tocProvider As ITocProvider)
+        Outline = New Outline.CrossReferenceOutlineViewModel(tocProvider)
         ' Must come after Outline, because its constructor subscribes to the outline's selection
         ' event.
         OptionsViewModel = New OptionsViewModel(Outline)
+        _crossReferenceProvider = New CrossReferenceProvider(OptionsViewModel, New Outline.ReferenceableSlideProvider(Outline))
+        Preview = CreatePreviewViewModel(_crossReferenceProvider)
+        InsertViewModel = New InsertViewModel(_crossReferenceProvider)
 
         ' The handler is never removed, so this pane stays reachable from PresentationManager.
         AddHandler Engine.PowerPoint.EventsManager.PresentationManager.Deactivated, Sub() Refresh()

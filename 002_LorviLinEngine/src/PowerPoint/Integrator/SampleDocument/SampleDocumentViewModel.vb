@@ -23,7 +23,7 @@ Namespace PowerPoint.Integrator.SampleDocument
     Public Class SampleDocumentViewModel
         Inherits NotifyPropertyChangedBase
 
-        Private ReadOnly _inputsValidation As InputsValidation
+        Private ReadOnly _inputsValidation As Finalization.InputsValidation
         Private ReadOnly _presentation As Presentation
         Private ReadOnly _singleFolderBrowser As ISingleFolderBrowser
         Private ReadOnly _tableStyleService As ITableStyleService
@@ -172,7 +172,7 @@ Namespace PowerPoint.Integrator.SampleDocument
         End Sub
 
         Public Sub New(singleFolderBrowser As ISingleFolderBrowser, tableStyleService As ITableStyleService, shapeStyleRepository As IShapeStyleRepository)
-            BrowseCommand = New ActionCommand(New Action(AddressOf SelectFolder), True, "PowerPoint Sample Document browse")
+            BrowseCommand = New ActionCommand(Sub(o) SelectFolder(), True, "PowerPoint Sample Document browse")
             ' The command parameter must be the dialog Window, because it is hidden and then
             ' closed during generation.
             GenerateCommand = New ActionCommand(New Action(Of Object)(Sub(o As Object) GenerateSampleDocument(CType(o, System.Windows.Window))), True, "PowerPoint Sample Document generate")
@@ -182,7 +182,7 @@ Namespace PowerPoint.Integrator.SampleDocument
 
             Dim app As Application = Engine.PowerPoint.Application
             _presentation = app.ActivePresentation
-            _inputsValidation = New InputsValidation()
+            _inputsValidation = New Finalization.InputsValidation()
 
             ' A presentation named "Deck.pptx" gives the default name "Deck_Ref_Doc".
             NameWithoutExtension = $"{Path.GetFileNameWithoutExtension(_presentation.Name)}_Ref_Doc"

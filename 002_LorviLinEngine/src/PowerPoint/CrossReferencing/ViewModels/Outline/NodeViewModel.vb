@@ -33,7 +33,7 @@ Namespace PowerPoint.CrossReferencing.ViewModels.Outline
             Me.NodeIdentifier = nodeIdentifier
             ' Restores the recorded selection; since the parent already exists, this also marks
             ' its ancestors through IsAncestorOfSelectedNode.
-            Me.IsSelected = Me.OutlineInfo.SelectedNodeIdentifier.Equals(Me.NodeIdentifier)
+            Me.IsSelected = Me.NodeIdentifier IsNot Nothing AndAlso Me.NodeIdentifier.Equals(Me.OutlineInfo.SelectedNodeIdentifier)
         End Sub
 
     End Class

@@ -13,6 +13,33 @@ Namespace PowerPoint.CrossReferencing.ViewModels.Outline.Nodes
         Public ReadOnly Property IsSubsection As Boolean
 
         Public ReadOnly Property IsSection As Boolean
+
+        ''' <summary>
+        ''' A node of the table of contents: a section or subsection shows its number before its
+        ''' name; its children are the items under it.
+        ''' </summary>
+        Protected Sub New(item As PowerpointToolbox.TOCV3.ITocItem, parent As NodeViewModel, outlineInfo As OutlineInfo)
+            MyBase.New(TryCast(item, PowerpointToolbox.TOCV3.TocItem)?.Name, parent, outlineInfo, NodeIdentifier.From(item), True)
+            Dim tocItem = TryCast(item, PowerpointToolbox.TOCV3.TocItem)
+            SlideID = If(tocItem Is Nothing, 0, tocItem.SlideId)
+            IsSubsection = TypeOf item Is PowerpointToolbox.TOCV3.SubSection
+            IsSection = TypeOf item Is PowerpointToolbox.TOCV3.Section AndAlso Not IsSubsection
+            SectionNumber = If(TryCast(item, PowerpointToolbox.TOCV3.Section)?.SectionNumberString, String.Empty)
+            QualifierBeforeName = SectionNumber
+            Children = CreateNodes(item, Me, outlineInfo)
+        End Sub
+
+        ''' <summary>The nodes of the items under a table of contents item, by kind of item.</summary>
+        Public Shared Function CreateNodes(item As PowerpointToolbox.TOCV3.ITocItem, parent As NodeViewModel, outlineInfo As OutlineInfo) As IReadOnlyList(Of NodeViewModel)
+            Return item.Children.Select(Function(child) CreateNode(child, parent, outlineInfo)).ToList()
+        End Function
+
+        Private Shared Function CreateNode(item As PowerpointToolbox.TOCV3.ITocItem, parent As NodeViewModel, outlineInfo As OutlineInfo) As NodeViewModel
+            If TypeOf item Is PowerpointToolbox.TOCV3.SubSection Then Return New SubsectionViewModel(item, parent, outlineInfo)
+            If TypeOf item Is PowerpointToolbox.TOCV3.Section Then Return New SectionViewModel(item, parent, outlineInfo)
+            If TypeOf item Is PowerpointToolbox.TOCV3.TocSlide Then Return New TocSlideViewModel(item, parent, outlineInfo)
+            Return New SlideViewModel(item, parent, outlineInfo)
+        End Function
     End Class
 
     ''' <summary>

@@ -48,7 +48,7 @@ Namespace PowerPoint.CrossReferencing.ViewModels.Outline.Nodes
             Get
                 If _selectCommand Is Nothing Then
                     ' Only ever selects; the command never deselects.
-                    _selectCommand = New LorviLinActionCommand(Sub() IsSelected = True, True, "PowerPoint Cross Referencing outline select node")
+                    _selectCommand = New ActionCommand(Sub(o) IsSelected = True, True, "PowerPoint Cross Referencing outline select node")
                 End If
                 Return _selectCommand
             End Get

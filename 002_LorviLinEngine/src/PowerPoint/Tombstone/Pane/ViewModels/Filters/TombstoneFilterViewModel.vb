@@ -92,7 +92,7 @@ Namespace PowerPoint.Tombstone.Pane.ViewModels.Filters
             Throw New NotSupportedException
         End Function
 
-        Protected Overrides ReadOnly Property SelectedValues As Collections.IList
+        Protected Overrides ReadOnly Property SelectedValues As System.Collections.IList
             Get
                 Return ConstantPossibleValues.OfType(Of MultiComboBoxItem)().Where(Function(selectableItem) selectableItem.IsSelected).[Select](Function(selectableItem) selectableItem.Text).ToList()
             End Get
@@ -341,7 +341,7 @@ Namespace PowerPoint.Tombstone.Pane.ViewModels.Filters
         ''' Maps each selected choice to a Boolean, True for Yes and False for No. Selecting both
         ''' yields both values.
         ''' </summary>
-        Protected Overrides ReadOnly Property SelectedValues As Collections.IList
+        Protected Overrides ReadOnly Property SelectedValues As System.Collections.IList
             Get
                 Return ConstantPossibleValues.OfType(Of MultiComboBoxItem)().Where(Function(selectableItem) selectableItem.IsSelected).[Select](Function(selectableItem) selectableItem.Text = Messages.PowerPoint.Tombstone.Yes).ToList()
             End Get
