@@ -6,10 +6,11 @@ Namespace ExcelToolbox.Undo.UndoEntries
         Inherits UndoEntry
 
         ''' <summary>
-        ''' Undoing puts the chart object back at the place and size it had when the entry was made.
+        ''' Undoing puts the chart object back at the place and size it had when the entry was made;
+        ''' the entry is named after the chart object.
         ''' </summary>
-        Public Sub New(description As String, chartObject As ChartObject)
-            MyBase.New(description, GetActiveWorkbook(chartObject))
+        Public Sub New(chartObject As ChartObject)
+            MyBase.New(chartObject.Name, GetActiveWorkbook(chartObject))
             Dim left = chartObject.Left, top = chartObject.Top, width = chartObject.Width, height = chartObject.Height
             AddUndoAction(Sub()
                               chartObject.Left = left
