@@ -385,8 +385,12 @@ namespace Microsoft.Office.Interop.Excel
         internal Chart Owner => chart;
         public int Count => series.Count;
 
-        [IndexerName("Item")]
-        public Series this[object Index] =>
+        // Item is a method, as in Excel (a call may stand alone to probe for a series); the
+        // indexer stays the collection's default member.
+        [IndexerName("_Default")]
+        public Series this[object Index] => Item(Index);
+
+        public Series Item(object Index) =>
             (Index is string name ? series.FirstOrDefault(s => s.Name == name) : series.ElementAtOrDefault(Convert.ToInt32(Index) - 1))
             ?? throw new COMException("Invalid Parameter", unchecked((int)0x80070057));
 

@@ -103,3 +103,8 @@ namespace Microsoft.Office.Interop.Excel
     public enum XlDeleteShiftDirection { xlShiftToLeft = -4159, xlShiftUp = -4162 }
     public enum XlDisplayBlanksAs { xlInterpolated = 3, xlNotPlotted = 1, xlZero = 2 }
 }
+
+namespace Microsoft.Office.Interop.Excel
+{
+    public enum XlCommentDisplayMode { xlNoIndicator = 0, xlCommentIndicatorOnly = -1, xlCommentAndIndicator = 1 }
+}

@@ -121,6 +121,10 @@ namespace Microsoft.Office.Interop.Excel
         public object Run(object Macro, params object[] Args) => throw StandIn.Cannot("run a macro");
         public object Evaluate(object Name) => throw StandIn.Cannot("evaluate a formula");
         public object International(object Index) => throw StandIn.Cannot("read the regional settings");
+        public XlCommentDisplayMode DisplayCommentIndicator { get; set; } = XlCommentDisplayMode.xlCommentIndicatorOnly;
+        /// <summary>The entry Excel's undo list shows last, and the procedure that undoes it (OnUndo).</summary>
+        internal (string Text, string Procedure) undoEntry;
+        public void OnUndo(string Text, string Procedure) => undoEntry = (Text, Procedure);
         public void Calculate() { }
         public void CalculateFull() { }
         public void Quit() { foreach (var workbook in Workbooks.ToList()) workbook.Close(false); }
