@@ -532,7 +532,7 @@ namespace Microsoft.Office.Interop.Excel
         static readonly XlBordersIndex[] Edges = { XlBordersIndex.xlEdgeLeft, XlBordersIndex.xlEdgeTop, XlBordersIndex.xlEdgeBottom, XlBordersIndex.xlEdgeRight };
 
         [IndexerName("Item")]
-        public Border this[XlBordersIndex Index] => Edge(Index);
+        public object this[XlBordersIndex Index] => Edge(Index);
         Border Edge(XlBordersIndex index) => new Border(range, "Border" + (int)index + ".");
         public int Count => 6;
         public object Color { get => Edge(XlBordersIndex.xlEdgeTop).Color; set { foreach (var edge in Edges) Edge(edge).Color = value; } }

@@ -20,7 +20,7 @@ Namespace ExcelToolbox.Charts.Markers
 
         ''' <summary>Nothing when the chart has no such marker, or its shapes can't be read.</summary>
         Public Function GetMarkerShape(chart As Microsoft.Office.Interop.Excel.Chart, markerName As String) As Microsoft.Office.Interop.Excel.Shape
-            If Not chart.IsChartShapesAvailable() Then Return Nothing
+            If Not ExcelChartExtensions.IsChartShapesAvailable(chart) Then Return Nothing
             For Each shape As Microsoft.Office.Interop.Excel.Shape In chart.Shapes
                 If shape.Name = markerName Then Return shape
             Next

@@ -1,6 +1,6 @@
 Imports System.Globalization
 
-Namespace Excel.Helpers
+Namespace ExcelToolbox.Charts.Waterfall
     ''' <summary>
     ''' Builds formula parts for the helper cells the add-in writes (without the leading "=", so they
     ''' can be nested in larger formulas).
