@@ -22,6 +22,7 @@ Namespace Tools.Extensions
         Private Function SetWindowLong(ByVal hwnd As IntPtr, ByVal index As Integer, ByVal value As Integer) As Integer
         End Function
 
+        <Runtime.CompilerServices.Extension>
         Friend Sub HideMinimizeAndMaximizeButtons(window As Window)
             Dim hwnd As IntPtr = window.GetWindowHandle()
             Dim value As Integer = GetWindowLong(hwnd, GWL_STYLE)
@@ -30,15 +31,18 @@ Namespace Tools.Extensions
             SetWindowLong(hwnd, GWL_STYLE, (value And Not WS_MAXIMIZEBOX) And Not WS_MINIMIZEBOX)
         End Sub
 
+        <Runtime.CompilerServices.Extension>
         Friend Sub SetOwner(window As Window, ownerHandler As IntPtr)
             Dim wih As WindowInteropHelper = New WindowInteropHelper(window)
             wih.Owner = ownerHandler
         End Sub
 
+        <Runtime.CompilerServices.Extension>
         Friend Sub CenterWindowVerticallyOnScreen(window As Window)
             CenterWindowOnScreen(window, WpfScreen.GetScreenFrom(window), True, False)
         End Sub
 
+        <Runtime.CompilerServices.Extension>
         Public Sub CenterWindowOnScreen(window As Window, screen As IWpfScreen)
             CenterWindowOnScreen(window, screen, True, True)
         End Sub
@@ -50,6 +54,7 @@ Namespace Tools.Extensions
             If centerHorizontaly Then window.Left = area.X + area.Width / 2.0 - window.Width / 2.0
         End Sub
 
+        <Runtime.CompilerServices.Extension>
         Friend Sub FitSizeToRectangle(window As Window, rectangle As RectangleF)
             window.Left = rectangle.Left
             window.Top = rectangle.Top
@@ -57,6 +62,7 @@ Namespace Tools.Extensions
             window.Height = rectangle.Height
         End Sub
 
+        <Runtime.CompilerServices.Extension>
         Public Function SafeWidthChange(window As Window, change As Double, Optional positive As Boolean = True) As Double
 
             ' With positive False the change is subtracted, but the returned value keeps the
@@ -75,6 +81,7 @@ Namespace Tools.Extensions
             End If
         End Function
 
+        <Runtime.CompilerServices.Extension>
         Public Function SafeHeightChange(window As Window, change As Double, Optional positive As Boolean = True) As Double
 
             Dim potentialSize As Double = If(positive,
@@ -90,6 +97,7 @@ Namespace Tools.Extensions
         End Function
 
         '/!\ Synchronous (see its backing method)
+        <Runtime.CompilerServices.Extension>
         Friend Function SaferShowDialogWithOwner(window As Window, engineInstance As IEngine, Optional exceptionTextIfRunningFromTests As String = Nothing) As Boolean?
             UserDialog.ThrowIfRunningFromTests(If(exceptionTextIfRunningFromTests,
                                                   "Trying to show a window from tests"))
@@ -98,6 +106,7 @@ Namespace Tools.Extensions
         End Function
 
         '/!\ Synchronous (ShowDialog)
+        <Runtime.CompilerServices.Extension>
         Friend Function ShowDialogWithOwner(window As Window, engineInstance As IEngine) As Boolean?
 
             If EnvironmentDetector.IsRunningFromPreviewPane Then
@@ -119,12 +128,14 @@ Namespace Tools.Extensions
             Return result
         End Function
 
+        <Runtime.CompilerServices.Extension>
         Friend Function SaferShowDialogWithOwner(window As Window) As Boolean?
             Return SaferShowDialogWithOwner(window, Engine.Instance)
         End Function
         ''' <summary>
         ''' Unlike the engine overload, this one does no preview-pane check.
         ''' </summary>
+        <Runtime.CompilerServices.Extension>
         Friend Function ShowDialogWithOwner(window As Window, parent As Window) As Boolean?
             Dim mainHWndHandler As IntPtr = parent.GetWindowHandle()
             SetOwner(window, mainHWndHandler)

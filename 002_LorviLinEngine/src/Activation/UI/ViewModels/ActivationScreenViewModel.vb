@@ -286,7 +286,7 @@ Public Class ActivationScreenViewModel
     Private Function GetMessage(ByVal result As LicensingRequestResult) As String
         ' A server connection failure that comes with its own message falls through and shows that
         ' message.
-        If (result.UpdateLicenseStatus = UpdateLicenseStatus.ServerConnectionFailed AndAlso
+        If (result.UpdateLicenseStatus = UpdateLicenseStatus.ServerFailure AndAlso
             String.IsNullOrEmpty(result.Message)) Then
             ' This flag is set as a side effect of building the message, and only when the server
             ' gave no text of its own. ValidateAsync clears it before each attempt.
