@@ -549,6 +549,7 @@ namespace Microsoft.Office.Interop.Excel
         public string Text { get; set; } = "";
         public string Formula { get; set; } = "";
         public string Caption { get => Text; set => Text = value; }
+        public XlChartElementPosition Position { get; set; } = XlChartElementPosition.xlChartElementPositionAutomatic;
         public object Delete() => true;
     }
 
