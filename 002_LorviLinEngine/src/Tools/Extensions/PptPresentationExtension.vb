@@ -40,5 +40,45 @@ Namespace Tools.Extensions
             End If
             Return New RectangleF(left, top, right - left, bottom - top)
         End Function
+
+        <Runtime.CompilerServices.Extension()>
+        Public Function SlideList(presentation As Presentation) As List(Of Slide)
+            Return presentation.Slides.Cast(Of Slide)().ToList()
+        End Function
+
+        <Runtime.CompilerServices.Extension()>
+        Public Function DesignsList(presentation As Presentation) As List(Of Design)
+            Return presentation.Designs.Cast(Of Design)().ToList()
+        End Function
+
+        <Runtime.CompilerServices.Extension()>
+        Public Function HasSlides(presentation As Presentation) As Boolean
+            Return presentation.Slides.Count > 0
+        End Function
+
+        ''' <summary>
+        ''' True for a presentation opened without a window.
+        ''' </summary>
+        <Runtime.CompilerServices.Extension()>
+        Public Function IsWindowless(presentation As Presentation) As Boolean
+            Return presentation.Windows.Count = 0
+        End Function
+
+        ''' <summary>
+        ''' The presentation's first window, or Nothing when it has none.
+        ''' </summary>
+        <Runtime.CompilerServices.Extension()>
+        Public Function TryGetActiveWindow(presentation As Presentation) As DocumentWindow
+            Return If(presentation.IsWindowless(), Nothing, presentation.Windows(1))
+        End Function
+
+        ''' <summary>
+        ''' Closes the presentation and drops its unsaved changes.
+        ''' </summary>
+        <Runtime.CompilerServices.Extension()>
+        Public Sub CloseWithoutSaving(presentation As Presentation)
+            presentation.Saved = MsoTriState.msoTrue
+            presentation.Close()
+        End Sub
     End Module
 End Namespace

@@ -1,0 +1,96 @@
+Imports System.Runtime.CompilerServices
+Imports Microsoft.Office.Core
+Imports Microsoft.Office.Interop.PowerPoint
+Imports LorviLin.Common.Logging
+
+Namespace Tools.Extensions
+    ''' <summary>
+    ''' Extensions for PowerPoint <see cref="Shape"/>: its kind, its edges and its text.
+    ''' </summary>
+    Public Module PptShapeExtensions
+
+        <Extension>
+        Public Function IsTable(shape As Shape) As Boolean
+            Return shape.HasTable = MsoTriState.msoTrue
+        End Function
+
+        <Extension>
+        Public Function IsGroupShape(shape As Shape) As Boolean
+            Return shape.Type = MsoShapeType.msoGroup
+        End Function
+
+        ''' <summary>
+        ''' True for a shape inside a group.
+        ''' </summary>
+        <Extension>
+        Public Function IsPartOfGroup(shape As Shape) As Boolean
+            Return shape.Child = MsoTriState.msoTrue
+        End Function
+
+        <Extension>
+        Public Function IsPlaceholder(shape As Shape) As Boolean
+            Return shape.Type = MsoShapeType.msoPlaceholder
+        End Function
+
+        <Extension>
+        Public Function Right(shape As Shape) As Single
+            Return shape.Left + shape.Width
+        End Function
+
+        <Extension>
+        Public Function Bottom(shape As Shape) As Single
+            Return shape.Top + shape.Height
+        End Function
+
+        <Extension>
+        Public Function HorizontalCenter(shape As Shape) As Single
+            Return shape.Left + shape.Width / 2
+        End Function
+
+        <Extension>
+        Public Function VerticalMiddle(shape As Shape) As Single
+            Return shape.Top + shape.Height / 2
+        End Function
+
+        ''' <summary>
+        ''' The shape's text, or an empty string for a shape without a text frame.
+        ''' </summary>
+        <Extension>
+        Public Function Text(shape As Shape) As String
+            If shape.HasTextFrame <> MsoTriState.msoTrue Then Return String.Empty
+            Return shape.TextFrame.TextRange.Text
+        End Function
+
+        <Extension>
+        Public Sub SetText(shape As Shape, value As String)
+            shape.TextFrame.TextRange.Text = value
+        End Sub
+
+        <Extension>
+        Public Sub SetBold(shape As Shape, bold As Boolean)
+            shape.TextFrame.TextRange.Font.Bold = If(bold, MsoTriState.msoTrue, MsoTriState.msoFalse)
+        End Sub
+
+        ''' <summary>
+        ''' The text of a shape that holds some, else Nothing.
+        ''' </summary>
+        <Extension>
+        Public Function GetNonEmptyTextRangeOrNothing(shape As Shape) As TextRange
+            If shape.HasTextFrame <> MsoTriState.msoTrue OrElse shape.TextFrame.HasText <> MsoTriState.msoTrue Then Return Nothing
+            Return shape.TextFrame.TextRange
+        End Function
+
+        ''' <summary>
+        ''' Names the shape; a name PowerPoint refuses is logged and the old name stays.
+        ''' </summary>
+        <Extension>
+        Public Sub SaferSetName(shape As Shape, name As String)
+            Try
+                shape.Name = name
+            Catch ex As Exception
+                Log.Warning($"Could not name the shape '{name}'", ex)
+            End Try
+        End Sub
+
+    End Module
+End Namespace
