@@ -14,6 +14,10 @@ Public MustInherit Class BaseShape
     Public MustOverride ReadOnly Property ShapeInfo As PowerBiV2.Model.ShapeInfo Implements OfficeShape.IShape.ShapeInfo
     Public MustOverride Property ShapeFormat As OfficeShape.IShapeFormat Implements OfficeShape.IShape.ShapeFormat
     ''' <summary>
+    ''' The shape's tag under a key; Nothing when it has none.
+    ''' </summary>
+    Default Public MustOverride Property Tags(key As String) As String
+    ''' <summary>
     ''' Creates a thumbnail of the shape's range
     ''' </summary>
     ''' <returns></returns>

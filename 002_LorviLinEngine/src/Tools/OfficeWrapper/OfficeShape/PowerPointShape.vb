@@ -1,3 +1,4 @@
+Imports LorviLin.Common.Network.WebRequest
 Imports LorviLin.Engine.PowerBiV2.Model
 Imports LorviLin.Engine.PowerBiV2.Service
 Imports Office = Microsoft.Office.Core
@@ -11,6 +12,8 @@ Namespace Tools.OfficeWrapper.OfficeShape
     ''' </summary>
     Partial Public Class PowerPointShape
         Inherits BaseShape
+
+        Private ReadOnly Property UnderlyingShape As MsPowerPoint.Shape
 
         ''' <summary>
         ''' slideIndex is stored as GroupIndex as given; the format wrapper is built over the same
@@ -29,7 +32,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
 
         Public Overrides ReadOnly Property Visible As Boolean
             Get
-                Return UnderlyingShape.Visible = Office.MsoTriState.msoTrue
+                Return UnderlyingShape.Visible = Microsoft.Office.Core.MsoTriState.msoTrue
             End Get
         End Property
 
@@ -49,7 +52,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
         ''' <summary>
         ''' Missing keys read as Nothing because HasTag is checked before indexing Tags.
         ''' </summary>
-        Public Overrides Property Tags(key As String) As String
+        Default Public Overrides Property Tags(key As String) As String
             Get
                 Return If(HasTag(key), UnderlyingShape.Tags(key), Nothing)
             End Get
@@ -71,7 +74,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
         End Function
 
         Public Overrides Sub [Select]()
-            UnderlyingShape.Select(Office.MsoTriState.msoTrue)
+            UnderlyingShape.Select(Microsoft.Office.Core.MsoTriState.msoTrue)
         End Sub
 
         ''' <summary>
@@ -101,8 +104,8 @@ Namespace Tools.OfficeWrapper.OfficeShape
             ' size. This leaves the real shape's scale untouched. The duplicate is deleted right
             ' after.
             Dim duplicatedShape As MsPowerPoint.ShapeRange = UnderlyingShape.Duplicate()
-            duplicatedShape.ScaleWidth(1, Office.MsoTriState.msoTrue, Office.MsoScaleFrom.msoScaleFromTopLeft)
-            duplicatedShape.ScaleHeight(1, Office.MsoTriState.msoTrue, Office.MsoScaleFrom.msoScaleFromTopLeft)
+            duplicatedShape.ScaleWidth(1, Microsoft.Office.Core.MsoTriState.msoTrue, Microsoft.Office.Core.MsoScaleFrom.msoScaleFromTopLeft)
+            duplicatedShape.ScaleHeight(1, Microsoft.Office.Core.MsoTriState.msoTrue, Microsoft.Office.Core.MsoScaleFrom.msoScaleFromTopLeft)
             pictureWidth = duplicatedShape.PictureFormat.Crop.PictureWidth
             pictureHeight = duplicatedShape.PictureFormat.Crop.PictureHeight
             duplicatedShape.Delete()

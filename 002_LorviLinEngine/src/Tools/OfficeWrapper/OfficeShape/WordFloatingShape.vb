@@ -28,7 +28,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
 
         Public Overrides ReadOnly Property Visible As Boolean
             Get
-                Return UnderlyingShape.Visible = Office.MsoTriState.msoTrue
+                Return UnderlyingShape.Visible = Microsoft.Office.Core.MsoTriState.msoTrue
             End Get
         End Property
 
@@ -88,8 +88,8 @@ Namespace Tools.OfficeWrapper.OfficeShape
             ' A duplicate is rescaled to 1 relative to its original size to read the full picture
             ' size. The real shape is never rescaled. The duplicate is deleted right after.
             Dim duplicatedShape As MsWord.Shape = UnderlyingShape.Duplicate()
-            duplicatedShape.ScaleWidth(1, Office.MsoTriState.msoTrue, Office.MsoScaleFrom.msoScaleFromTopLeft)
-            duplicatedShape.ScaleHeight(1, Office.MsoTriState.msoTrue, Office.MsoScaleFrom.msoScaleFromTopLeft)
+            duplicatedShape.ScaleWidth(1, Microsoft.Office.Core.MsoTriState.msoTrue, Microsoft.Office.Core.MsoScaleFrom.msoScaleFromTopLeft)
+            duplicatedShape.ScaleHeight(1, Microsoft.Office.Core.MsoTriState.msoTrue, Microsoft.Office.Core.MsoScaleFrom.msoScaleFromTopLeft)
             pictureWidth = duplicatedShape.PictureFormat.Crop.PictureWidth
             pictureHeight = duplicatedShape.PictureFormat.Crop.PictureHeight
             duplicatedShape.Delete()
