@@ -5,5 +5,9 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model
         ''' Lets callers drop solutions that look alike.
         ''' </summary>
         Function IsSimilar(other As ISolution) As Boolean
+        ReadOnly Property Type As SolutionType
+        ReadOnly Property GetLineCount As Integer
+        ReadOnly Property GetColumnCount As Integer
+        ReadOnly Property NumberOfShapes As Integer
     End Interface
 End Namespace

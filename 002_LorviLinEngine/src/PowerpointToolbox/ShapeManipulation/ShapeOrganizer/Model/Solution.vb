@@ -19,7 +19,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model
         ''' <summary>
         ''' Type of the solution 
         ''' </summary>
-        Friend ReadOnly Property Type As SolutionType
+        Friend ReadOnly Property Type As SolutionType Implements ISolution.Type
 
         Friend Score As Double
 
@@ -35,7 +35,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model
         ''' <summary>
         ''' Getter for the number of shapes in the solution
         ''' </summary>
-        Friend ReadOnly Property NumberOfShapes As Integer
+        Friend ReadOnly Property NumberOfShapes As Integer Implements ISolution.NumberOfShapes
             Get
                 Return Shapes.Sum(Function(list) list.Count)
             End Get
@@ -50,7 +50,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model
             Me.Container = container
         End Sub
 
-        Friend ReadOnly Property GetColumnCount As Integer
+        Friend ReadOnly Property GetColumnCount As Integer Implements ISolution.GetColumnCount
             Get
                 ' Lines may differ in length, so the column count is the length of the longest
                 ' line. Max throws on an empty Shapes list.
@@ -58,7 +58,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model
             End Get
         End Property
 
-        Friend ReadOnly Property GetLineCount As Integer
+        Friend ReadOnly Property GetLineCount As Integer Implements ISolution.GetLineCount
             Get
                 Return Shapes.Count
             End Get

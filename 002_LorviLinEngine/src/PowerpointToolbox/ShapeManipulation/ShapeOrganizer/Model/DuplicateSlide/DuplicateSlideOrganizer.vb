@@ -45,7 +45,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model.DuplicateSlid
                 Return solutions
             End If
 
-            Dim organizer = New ShapeOrganizer.ShapeOrganizer()
+            Dim organizer = New ShapeOrganizer()
 
             ' Only the first group is laid out. Each proposal is then applied to every group
             ' through the duplicator.
