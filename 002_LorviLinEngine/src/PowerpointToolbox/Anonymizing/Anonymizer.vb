@@ -32,7 +32,7 @@ Friend Class Anonymizer
         _reporter = reporter
 
         ' The picture replacer gets its own temp file path. It is released through Dispose.
-        _pictureReplacer = New PictureReplacer("LorviLin.Engine.confidential.png", Config.FileSystem.CreateTempFileInfo("", False))
+        _pictureReplacer = New PictureReplacer("LorviLin.Engine.confidential.png", Common.Config.FileSystem.CreateTempFileInfo("", False))
         _textReplacer = New TextReplacer(LoremIpsum)
     End Sub
 
@@ -88,7 +88,7 @@ Friend Class Anonymizer
     End Sub
 
     Private Sub ReplaceInLayouts(ByVal layouts As List(Of CustomLayout))
-        For Each layout In layouts
+        For Each layout As CustomLayout In layouts
             Dim shapes As Shapes = layout.Shapes
             ReplaceInShapes(shapes)
         Next
@@ -132,7 +132,7 @@ Friend Class Anonymizer
         ' Takes a snapshot first, because replacing a picture changes the Shapes collection while
         ' it is being walked.
         Dim shapeList As List(Of Shape) = shapes.ToList()
-        For Each shape In shapeList
+        For Each shape As Shape In shapeList
             ReplaceInShape(shape, shapes)
         Next
     End Sub

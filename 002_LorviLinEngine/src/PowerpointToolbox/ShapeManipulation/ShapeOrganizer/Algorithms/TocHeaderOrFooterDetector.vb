@@ -21,7 +21,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Algorithms
         Private Shared Function IsHeaderOrFooter(shape As MsPowerPoint.Shape) As Boolean
             If shape.Type = Microsoft.Office.Core.MsoShapeType.msoPlaceholder AndAlso
                HeaderAndFooterPlaceholders.Contains(shape.PlaceholderFormat.Type) Then Return True
-            Return TagKeys.ShapesTags.IsFoundOnShape(shape, TOCV3.TocTemplateShape.IDTagKey) OrElse
+            Return TagKeys.ShapesTags.IsFoundOnShape(shape, TagKeys.ShapesTags.Toc.TocTemplateShape.ID) OrElse
                    TagKeys.ShapesTags.IsFoundOnShape(shape, TagKeys.ShapesTags.Toc.BuildTocShapeTag)
         End Function
     End Class
