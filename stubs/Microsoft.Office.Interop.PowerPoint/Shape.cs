@@ -426,6 +426,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     {
         internal string text = "";
         internal readonly Dictionary<(int, int), ActionSettings> textActions = new Dictionary<(int, int), ActionSettings>();
+        internal readonly Dictionary<(int, int), Font> textFonts = new Dictionary<(int, int), Font>();
         readonly Shape shape;
         internal TextFrame(Shape shape) { this.shape = shape; }
 
@@ -490,7 +491,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         internal TextFrame Owner => frame;
         public Application Application => frame.Owner.Application;
         public int Count => 1;
-        public Font Font => font ?? (font = new Font());
+        public Font Font => font ?? (font = frame.textFonts.TryGetValue((start, Length), out var spanFont) ? spanFont : frame.textFonts[(start, Length)] = new Font());
         public ParagraphFormat ParagraphFormat => paragraphFormat ?? (paragraphFormat = new ParagraphFormat());
         public ActionSettings ActionSettings => frame.textActions.TryGetValue((start, Length), out var settings) ? settings : frame.textActions[(start, Length)] = new ActionSettings(this);
         public int IndentLevel { get; set; } = 1;
