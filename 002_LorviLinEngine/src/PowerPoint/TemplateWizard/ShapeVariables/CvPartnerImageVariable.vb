@@ -25,14 +25,14 @@ Namespace PowerPoint.TemplateWizard.ShapeVariables
                 Return Nothing
             End If
 
-            Dim inputValues As InputValues = Await ContentProvider.GetInputValuesAsync(wizardFieldValuesById, Id)
+            Dim inputValues As InputValues = Await ContentProvider.GetInputValuesAsync(wizardFieldValuesById, Id, Nothing)
             ' The input value stored under this variable's Id is used as the user id.
             Dim user As String = inputValues(Id)
             Dim bytes As Byte() = Nothing
 
             ' A download failure is logged, not rethrown, so callers get no exception from it.
             Try
-                bytes = Await CvPartnerService.GetImageAsync(user)
+                bytes = Await CvPartnerService.GetImageAsync(user, False)
             Catch e As Exception
                 Log.[Error]($"Template Wizard: failed to retrieve image for user id {user}")
             End Try
