@@ -16,7 +16,7 @@ Namespace PowerPoint.TemplateWizard.Apis
         Private ReadOnly _dto As ApiDTO
         Private ReadOnly _url As String
         Private ReadOnly _authenticator As IAuthenticator
-        Friend ReadOnly Property ApiMethodsPerRoute As Dictionary(Of String, IApiMethod)
+        Friend ReadOnly Property ApiMethodsPerRoute As Dictionary(Of String, IApiMethod) Implements IApi.ApiMethodsPerRoute
 
         Public Sub New(dto As ApiDTO, authenticators As Dictionary(Of String, IAuthenticator))
             _dto = dto
