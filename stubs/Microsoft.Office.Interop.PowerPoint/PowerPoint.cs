@@ -24,6 +24,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     public delegate void EApplication_SlideShowBeginEventHandler(SlideShowWindow Wn);
     public delegate void EApplication_PresentationCloseEventHandler(Presentation Pres);
     public delegate void EApplication_PresentationSaveEventHandler(Presentation Pres);
+    public delegate void EApplication_PresentationBeforeSaveEventHandler(Presentation Pres, ref bool Cancel);
     public delegate void EApplication_PresentationOpenEventHandler(Presentation Pres);
     public delegate void EApplication_AfterNewPresentationEventHandler(Presentation Pres);
     public delegate void EApplication_SlideSelectionChangedEventHandler(SlideRange SldRange);
@@ -72,6 +73,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         public event EApplication_SlideShowBeginEventHandler SlideShowBegin;
         public event EApplication_PresentationCloseEventHandler PresentationClose;
         public event EApplication_PresentationSaveEventHandler PresentationSave;
+        /// <summary>Never raised: the stand-in writes no presentation file.</summary>
+        public event EApplication_PresentationBeforeSaveEventHandler PresentationBeforeSave;
         public event EApplication_PresentationOpenEventHandler PresentationOpen;
         public event EApplication_AfterNewPresentationEventHandler AfterNewPresentation;
         public event EApplication_SlideSelectionChangedEventHandler SlideSelectionChanged;

@@ -112,6 +112,24 @@ Namespace PowerPoint.Templates
         End Sub
 
         ''' <summary>
+        ''' Follows the saves and the closing of the presentations PowerPoint handles; each handler
+        ''' acts only on the presentation this editor opened.
+        ''' </summary>
+        Private Sub AddHandlers()
+            Dim application = Engine.PowerPoint.Application
+            AddHandler application.PresentationBeforeSave, AddressOf OnPresentationBeforeSave
+            AddHandler application.PresentationSave, AddressOf OnPresentationSaved
+            AddHandler application.PresentationClose, AddressOf OnPresentationClosed
+        End Sub
+
+        Private Sub RemoveHandlers()
+            Dim application = Engine.PowerPoint.Application
+            RemoveHandler application.PresentationBeforeSave, AddressOf OnPresentationBeforeSave
+            RemoveHandler application.PresentationSave, AddressOf OnPresentationSaved
+            RemoveHandler application.PresentationClose, AddressOf OnPresentationClosed
+        End Sub
+
+        ''' <summary>
         ''' Compares COM object references, not names or paths.
         ''' </summary>
         Protected Function IsCurrentPresentation(other As Presentation) As Boolean

@@ -8,7 +8,7 @@ Namespace PowerPoint.DynamicParts.ShapeParts
     Public Class ShapePartBuilder : Implements IDynamicPartsFinder
         Private Const FieldKeyGroup As String = "FieldKey"
         Private Const OptionsGroup As String = "Options"
-        Private Const RegexOptions As RegexOptions = Text.RegularExpressions.RegexOptions.IgnoreCase Or Text.RegularExpressions.RegexOptions.ExplicitCapture Or Text.RegularExpressions.RegexOptions.Singleline
+        Private Const RegexOptions As RegexOptions = Global.System.Text.RegularExpressions.RegexOptions.IgnoreCase Or Global.System.Text.RegularExpressions.RegexOptions.ExplicitCapture Or Global.System.Text.RegularExpressions.RegexOptions.Singleline
 
         ''' <summary>
         ''' Matches "&lt;#ShapePart=Key,options#&gt;". The lazy key stops at the first comma and the

@@ -36,7 +36,7 @@ Namespace PowerPoint.Templates.Repositories
             Dim templatesDTO = LibraryDirectory _
                     .EnumerateFolders("*") _
                     .SelectMany(Function(templateDirectory) _
-                                    templateDirectory.EnumerateFiles(PotxFilesPattern) _
+                                    templateDirectory.EnumerateFiles(TemplateRepositoryReaderBase.PotxFilesPattern) _
                                ) _
                     .Where(Function(file) Not file.Name.Contains("~$")) _
                     .Select(AddressOf CreateTemplateDtoFromPotx) _

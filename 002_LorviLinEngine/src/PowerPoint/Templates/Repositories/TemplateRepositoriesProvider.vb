@@ -152,7 +152,7 @@ Namespace PowerPoint.Templates.Repositories
         Private Function GetLibraryTemplateRepository(libraryMetadata As LibraryMetadata) As LibraryTemplateRepository
             ' A library's local folder is the current templates folder plus a name the mapping
             ' helper derives from the library path. The folder is created if missing.
-            Dim currentLibraryTemplateFolder = FileSystem.ExistingCurrentTemplatesFolder.ToStructuredPath.Combine(MappingHelper.GetTemplateFolderNameForRoot(libraryMetadata.Path)).PathAsString
+            Dim currentLibraryTemplateFolder = FileSystem.ExistingCurrentTemplatesFolder.FullName.ToStructuredPath.Combine(MappingHelper.GetTemplateFolderNameForRoot(libraryMetadata.Path)).PathAsString
             FileSystem.EnsureFolderIsCreated(currentLibraryTemplateFolder)
             Dim repositoryFolder = New LocalFolder(currentLibraryTemplateFolder)
             ' Each call builds a new persistence and repository instance for the folder.

@@ -120,7 +120,7 @@ Public Class TemplateLocationViewModel
     End Sub
 
     'Publishing
-    Public ReadOnly Property OpenPublishWindowCommand As ICommand = New ActionCommand(New Action(AddressOf RaiseRequestPublishEvent), True, "Template Manager show publish window")
+    Public ReadOnly Property OpenPublishWindowCommand As ICommand = New ActionCommand(Sub(parameter) RaiseRequestPublishEvent(), True, "Template Manager show publish window")
     Private Sub RaiseRequestPublishEvent()
         RaiseEvent RequestedPublish()
     End Sub
@@ -197,7 +197,7 @@ Public Class TemplateLocationViewModel
     End Sub
 
     'Commands
-    Public ReadOnly Property AddFromFolderCommand As ICommand = New ActionCommand(New Action(AddressOf DisplayAddFromFolderWindow), True, "Template Manager add dynamic template from folder")
+    Public ReadOnly Property AddFromFolderCommand As ICommand = New ActionCommand(Sub(parameter) DisplayAddFromFolderWindow(), True, "Template Manager add dynamic template from folder")
     Private Sub DisplayAddFromFolderWindow()
         ' The template limit is checked before any dialog opens, so the user never fills in a
         ' folder that cannot be added.
@@ -269,7 +269,7 @@ Public Class TemplateLocationViewModel
         MarkModifiedAndRefreshView()
     End Sub
 
-    Public ReadOnly Property MoveTemplateFromLinkCommand As ICommand = New ActionCommand(New Action(AddressOf MoveTemplateFromLink), False, "Template manager move template to other location (discovery)")
+    Public ReadOnly Property MoveTemplateFromLinkCommand As ICommand = New ActionCommand(Sub(parameter) MoveTemplateFromLink(), False, "Template manager move template to other location (discovery)")
 
     Private Sub MoveTemplateFromLink()
         Dim viewModel = New MoveTemplateViewModel(Nothing, TemplateRepository, _templateLibraryRootsHelper)

@@ -104,7 +104,7 @@ Public Class TemplateRequirementsHelper
     Private Shared Function CheckFooterScripts() As Boolean
         ' This reads the application's active presentation, not the one given to the constructor.
         ' When no presentation is open, the footers count as broken.
-        Dim presentation As Microsoft.Office.Interop.PowerPoint.Presentation = Application.TryGetActivePresentation()
+        Dim presentation As Microsoft.Office.Interop.PowerPoint.Presentation = Engine.PowerPoint.Application.TryGetActivePresentation()
         If presentation Is Nothing Then
             Return False
         End If

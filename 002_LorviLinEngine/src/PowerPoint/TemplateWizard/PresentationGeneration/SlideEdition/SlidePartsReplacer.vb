@@ -119,7 +119,7 @@ Namespace PowerPoint.TemplateWizard.PresentationGeneration.SlideEdition
                 _statusDisplay.Details = String.Format(Messages.TemplateWizard.WaitForm.ReplaceSlideFromLibraryPartsDetails, i, slidePartsFromLibrary.Count)
                 ' Parts are handled one at a time. Inserting decks shifts slide indexes, so two
                 ' overlapping insertions would use stale positions.
-                Await _mainThreadDispatcher.DispatchAsync(Async Function() Await ReplaceSlideFromLibraryPartAsync(slidePartToReplace, presentation))
+                Await _mainThreadDispatcher.DispatchAsync(Function() ReplaceSlideFromLibraryPartAsync(slidePartToReplace, presentation))
             Next
         End Function
 

@@ -26,7 +26,7 @@ Public NotInheritable Class DynamicTemplateEditor
     End Sub
 
     Public Overrides Sub OpenPotx(potxName As String)
-        Dim presentations As Microsoft.Office.Interop.PowerPoint.Presentations = Application.Presentations
+        Dim presentations As Microsoft.Office.Interop.PowerPoint.Presentations = Engine.PowerPoint.Application.Presentations
         Dim potxPath As String = Path.Combine(Template.TemplatePath, potxName)
         Try
             ' Interop collections start at 1, so this is the first open presentation.

@@ -1,5 +1,6 @@
 Imports System.ComponentModel
 Imports LorviLin.Common.Extensions
+Imports LorviLin.Engine.Tools.Extensions
 Imports LorviLin.Engine.PowerPoint.TemplateWizard.ContentProviders
 Imports LorviLin.Engine.PowerPoint.TemplateWizard.WizardFields
 
