@@ -6,6 +6,7 @@ Imports LorviLin.Common.Wpf
 Imports LorviLin.Engine.PowerPoint.ColorReplacement.ColorApplier
 Imports LorviLin.Engine.PowerPoint.ColorsToolbar.ColorsAppliers
 Imports LorviLin.Engine.PowerPoint.ColorsToolbar.Replacers
+Imports LorviLin.Engine.PowerPoint.ConversionTools.RecoloringTool.ColorReplacementPanel.ColorPickers
 Imports LorviLin.Engine.PowerPoint.ConversionTools.RecoloringTool.ColorReplacementPanel.ColorPickers.ColorProviders
 Imports LorviLin.Engine.PowerPoint.Helpers.OpenXml
 Imports LorviLin.Engine.Tools
@@ -23,9 +24,9 @@ Public Class ColorsToolbarViewModel
     Inherits NotifyPropertyChangedBase
 
     Private ReadOnly _themeColorsProvider As IThemeColorsProvider
-    Private ReadOnly _fillApplier As IColorApplier
-    Private ReadOnly _outlineApplier As IColorApplier
-    Private ReadOnly _fontApplier As IColorApplier
+    Private ReadOnly _fillApplier As ColorsAppliers.IColorApplier
+    Private ReadOnly _outlineApplier As ColorsAppliers.IColorApplier
+    Private ReadOnly _fontApplier As ColorsAppliers.IColorApplier
     Private ReadOnly _activePresentation As PowerPointA.Presentation
 
     Public ReadOnly Property LastUsedFillColor As Color?
@@ -157,9 +158,9 @@ Public Class ColorsToolbarViewModel
         Dim defaultFillColor = ThemeColors.FirstOrDefault()
         Dim colorReplacer = NinjectKernel.Get(Of IColorToolbarReplacer)()
         Dim factory = New ColorApplierFactory()
-        _fillApplier = New FillApplier(PowerPoint.Application, defaultFillColor.Color, colorReplacer, factory)
-        _outlineApplier = New OutlineApplier(PowerPoint.Application, defaultFillColor.Color, colorReplacer, factory)
-        _fontApplier = New FontApplier(PowerPoint.Application, defaultFillColor.Color)
+        _fillApplier = New FillApplier(Engine.PowerPoint.Application, defaultFillColor.Color, colorReplacer, factory)
+        _outlineApplier = New OutlineApplier(Engine.PowerPoint.Application, defaultFillColor.Color, colorReplacer, factory)
+        _fontApplier = New FontApplier(Engine.PowerPoint.Application, defaultFillColor.Color)
         _activePresentation = presentation
 
         ' Loading runs in the background, and its result is not awaited here. CustomColors stays
@@ -191,7 +192,7 @@ Public Class ColorsToolbarViewModel
         ' Any failure of the built-in command is replaced with a user-facing message, and the
         ' original exception is discarded.
         Try
-            PowerPoint.Application.CommandBars.ExecuteMso("EyedropperFill")
+            Engine.PowerPoint.Application.CommandBars.ExecuteMso("EyedropperFill")
         Catch
             Throw New ErrorMessageException(Messages.Instance.ColorsPane.NoShapesSelected)
         End Try
@@ -213,7 +214,7 @@ Public Class ColorsToolbarViewModel
 
     Private Shared Sub EyeDropOutline()
         Try
-            PowerPoint.Application.CommandBars.ExecuteMso("EyedropperOutline")
+            Engine.PowerPoint.Application.CommandBars.ExecuteMso("EyedropperOutline")
         Catch
             Throw New ErrorMessageException(Messages.Instance.ColorsPane.NoShapesSelected)
         End Try
@@ -235,7 +236,7 @@ Public Class ColorsToolbarViewModel
 
     Private Shared Sub EyeDropFont()
         Try
-            PowerPoint.Application.CommandBars.ExecuteMso("EyedropperFillText")
+            Engine.PowerPoint.Application.CommandBars.ExecuteMso("EyedropperFillText")
         Catch
             Throw New ErrorMessageException(Messages.Instance.ColorsPane.NoTextSelected)
         End Try

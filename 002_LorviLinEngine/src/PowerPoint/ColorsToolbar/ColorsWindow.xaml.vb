@@ -77,6 +77,12 @@ Partial Public Class ColorsWindow
 
     Private ReadOnly _pres As Presentation
 
+    Public Sub New(viewModel As ColorsToolbarViewModel, presentation As Presentation)
+        InitializeComponent()
+        DataContext = viewModel
+        _pres = presentation
+    End Sub
+
 #Region "Docking logic"
 
     Private Sub OnWindowContentRendered() Handles Me.ContentRendered

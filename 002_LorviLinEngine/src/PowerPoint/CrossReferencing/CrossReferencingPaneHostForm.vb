@@ -46,7 +46,7 @@ Class CrossReferencingPaneHostForm
     _instance = New CrossReferencingPaneHostForm()
     _instance.WPFHost.Child = panel
     Try
-      _customTaskPaneCollectionWrapper = New CustomTaskPaneCollectionWrapper(application, customPanes, _instance, Common.Language.Messages.CrossReferencing.CrossReferencingPaneTitle)
+      _customTaskPaneCollectionWrapper = New CustomTaskPaneCollectionWrapper(application, customPanes, _instance, Global.LorviLin.Common.Language.Messages.CrossReferencing.CrossReferencingPaneTitle)
     Catch ex As Exception
       Engine.Instance.HandleException(ex, "Cross-reference pane host form", True, Nothing)
     End Try

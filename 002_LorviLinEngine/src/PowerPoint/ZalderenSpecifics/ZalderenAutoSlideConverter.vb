@@ -4,6 +4,7 @@ Imports LorviLin.Common.Helpers
 Imports LorviLin.Engine.PowerPoint.SelectionBackUp
 Imports LorviLin.Engine.PowerPoint.SelectionWrapping
 Imports LorviLin.Engine.PowerPoint.Paragraph
+Imports LorviLin.Engine.PowerPoint.Paragraph.ParagraphStyles
 Imports LorviLin.Engine.PowerPoint.SlideConverter.Converters
 Imports LorviLin.Engine.PowerPoint.SlideConverter.Converters.DifferentPresentations
 Imports LorviLin.Engine.PowerPoint.SlideConverter.MigrationOperations
@@ -100,7 +101,7 @@ Namespace PowerPoint.ZalderenSpecifics
             presentationToCopy.Slides.Range().Select()
             Engine.Instance.DoEvents(True)
             Dim slides = presentationToCopy.Slides.ToList()
-            Dim migrationOperationSequence = New MigrationOperationSequence(OperationType.ZalderenSlideCopier)
+            Dim migrationOperationSequence = New MigrationOperationSequence({OperationType.ZalderenSlideCopier})
             Dim converter = New SlideConverter.Converters.SlideConverter(
                 New MigrationOperationFactory(New ParagraphStyleConversionFactory, New ClosestLayoutFinder()), True)
             Dim converterWithReport As New SlideConverterWithReport(converter)

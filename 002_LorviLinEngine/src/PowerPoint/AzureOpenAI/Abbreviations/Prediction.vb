@@ -25,7 +25,7 @@ Public Module Prediction
         Dim bodyFactory As New RequestBodyFactory(endpoint, promptData.Temperature, promptData.MaxToken)
         Dim aiController As New AzureAiController(bodyFactory, bodyFactory.ResponseHandler, azureAIAuthentication)
         Dim abbreviationQueryStrat = New AbbreviationQueryStrategy(aiController, promptData, endpoint)
-        Dim abbreviationExtractionStrategy As IAbbreviationPredictionStrategy = New AbbreviationExtractionPredictionStrategy(abbreviationQueryStrat)
+        Dim abbreviationExtractionStrategy As IAbbreviationPredictionStrategy = New AbbreviationSlidePredictionStrategy(abbreviationQueryStrat)
         Return abbreviationExtractionStrategy
     End Function
 

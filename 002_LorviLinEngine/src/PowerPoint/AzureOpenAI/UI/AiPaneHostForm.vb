@@ -20,7 +20,7 @@ Public Class AiPaneHostForm
     Public Shared Sub ShowPane(aiPaneViewModel As AiPaneViewModel)
         ' Stale panes are cleared before the lookup for the active window.
         ClearPanesAndGarbageCollect(Panes)
-        Dim activeWindow = PowerPoint.Application.ActiveWindow
+        Dim activeWindow = Engine.PowerPoint.Application.ActiveWindow
         Dim customPane As CustomTaskPane = TryGetPane(Panes, activeWindow)
 
         If customPane Is Nothing Then

@@ -30,12 +30,12 @@ Namespace PowerPoint.AzureOpenAI.UI
 
 		Public ReadOnly Property Tooltip As String
 
-		Public ReadOnly Property InsertInActiveSlideCommand As New Tools.LorviLinTheme.Commands.ActionCommand(AddressOf InsertInActiveSlide)
+		Public ReadOnly Property InsertInActiveSlideCommand As New Tools.LorviLinTheme.Commands.ActionCommand(Sub(o) InsertInActiveSlide(), True, "AI image insert in active slide")
 
 		Public Sub InsertInActiveSlide()
 			' Needs an active document window whose view shows a slide. Other windows or views
 			' fail the casts.
-			Dim documentWindow = CType(Instance.ActiveWindow, Microsoft.Office.Interop.PowerPoint.DocumentWindow)
+			Dim documentWindow = CType(Engine.PowerPoint.Application.ActiveWindow, Microsoft.Office.Interop.PowerPoint.DocumentWindow)
 
 			Dim slide As Microsoft.Office.Interop.PowerPoint.Slide = CType(documentWindow.View.Slide,
 				Microsoft.Office.Interop.PowerPoint.Slide)

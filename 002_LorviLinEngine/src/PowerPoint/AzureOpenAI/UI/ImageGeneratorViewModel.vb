@@ -9,6 +9,7 @@ Imports LorviLin.Common.Extensions
 Imports LorviLin.Common.Helpers
 Imports LorviLin.Common.Logging
 Imports LorviLin.Common.Network
+Imports LorviLin.Common.Network.WebRequest
 Imports LorviLin.Common.Wpf
 Imports LorviLin.Engine.Config
 Imports LorviLin.Engine.PowerPoint.AzureOpenAI.Authentication

@@ -205,7 +205,7 @@ Public Class TextGeneratorViewModel
     End Sub
 
     Private Sub InsertOutput()
-        Dim selection = PowerPoint.Application.TryGetSelection()
+        Dim selection = Engine.PowerPoint.Application.TryGetSelection()
         ' With no selection the method returns silently. An empty selection shows a warning.
         If selection Is Nothing Then : Return
         End If

@@ -54,8 +54,8 @@ Public Class TableStyleViewModel
 	''' </summary>
 	Private Sub Apply()
 		_onApplyCallBack.Invoke()
-		PowerPoint.TryApplyTableStyle(_tableStyle, False)
-		PowerPoint.Application.ActiveWindow.Activate()
+		Engine.PowerPoint.TryApplyTableStyle(_tableStyle, False)
+		Engine.PowerPoint.Application.ActiveWindow.Activate()
 	End Sub
 End Class
 

@@ -23,6 +23,22 @@ Namespace PowerPoint.ShapeManipulation.Locker
         ''' </summary>
         Private Const Offset = 16
 
+        ''' <summary>How often the banner checks the view, the slide and the window.</summary>
+        Private Shared ReadOnly RefreshInterval As TimeSpan = TimeSpan.FromMilliseconds(500)
+
+        Private ReadOnly _timer As New Threading.DispatcherTimer With {.Interval = RefreshInterval}
+
+        Public Sub New(viewModel As LockedSlideBannerViewModel, eventSource As SlideChangedEventSource, pres As Presentation, presentationViewTypeWatcher As IPresentationViewTypeWatcher)
+            InitializeComponent()
+            DataContext = viewModel
+            _eventSource = eventSource
+            _pres = pres
+            _presentationViewTypeWatcher = presentationViewTypeWatcher
+            _associatedPowerpointWindow = pres.TryGetActiveWindow()
+            AddHandler _timer.Tick, AddressOf OnTick
+            _timer.Start()
+        End Sub
+
         Private Sub OnTick(sender As Object, e As EventArgs)
             SetPositionAndVisibility()
         End Sub
@@ -34,10 +50,10 @@ Namespace PowerPoint.ShapeManipulation.Locker
         Private Sub SetPositionAndVisibility()
             If _presentationViewTypeWatcher.GetActualViewType(_pres) <> PpViewType.ppViewNormal Then
                 Hide()
-            ElseIf Not IsActiveWindowAssociatedWindow() OrElse Not PowerPoint.Application.TryGetActivePresentation()?.HasSlides = True Then
+            ElseIf Not IsActiveWindowAssociatedWindow() OrElse Not Engine.PowerPoint.Application.TryGetActivePresentation()?.HasSlides = True Then
                 Return
             Else
-                Dim currentSlide = PowerPoint.Application.TryGetActiveSlide()
+                Dim currentSlide = Engine.PowerPoint.Application.TryGetActiveSlide()
                 If currentSlide.IsLocked() Then
                     RefreshPositionOrHide()
                 Else
@@ -48,7 +64,7 @@ Namespace PowerPoint.ShapeManipulation.Locker
 
         Private Function IsActiveWindowAssociatedWindow() As Boolean
             Try
-                Dim activeWinHWND = PowerPoint.Application.TryGetActiveWindow().HWND
+                Dim activeWinHWND = Engine.PowerPoint.Application.TryGetActiveWindow().HWND
                 Dim ownerWinHWND = _associatedPowerpointWindow.HWND
                 Return activeWinHWND = ownerWinHWND
             Catch ex As Exception
@@ -80,7 +96,7 @@ Namespace PowerPoint.ShapeManipulation.Locker
             If pres.IsWindowless() Then Return
 
             Dim viewModel As LockedSlideBannerViewModel = New LockedSlideBannerViewModel()
-            Dim slideChangedEventSource As SlideChangedEventSource = New SlideChangedEventSource(pres, MsPowerPoint.Application)
+            Dim slideChangedEventSource As SlideChangedEventSource = New SlideChangedEventSource(pres, Engine.PowerPoint.Application)
             Dim presentationViewTypeWatcher As IPresentationViewTypeWatcher = NinjectKernel.[Get](Of IPresentationViewTypeWatcher)()
             Dim x As LockedSlideBanner = New LockedSlideBanner(viewModel, slideChangedEventSource, pres, presentationViewTypeWatcher)
         End Sub

@@ -9,10 +9,10 @@ Namespace PowerPoint.ShapeManipulation.Locker
         ''' No slide is captured here; PowerPoint.UnlockSlide decides which slide to act on when the
         ''' command runs.
         ''' </summary>
-        Public ReadOnly Property UnlockCurrentSlideCommand As ICommand = New ActionCommand(AddressOf UnlockCurrentSlide, enabled:=True)
+        Public ReadOnly Property UnlockCurrentSlideCommand As ICommand = New ActionCommand(Sub(o) UnlockCurrentSlide(), True, "Unlock current slide")
 
         Private Shared Sub UnlockCurrentSlide()
-            PowerPoint.UnlockSlide()
+            Engine.PowerPoint.UnlockSlide()
         End Sub
     End Class
 End Namespace

@@ -45,7 +45,7 @@ Namespace PowerPoint.SlideConverter.MigrationOperations
       End Function
 
       Private Shared Sub TryToDeleteLayoutsFromTargetPresentation(layoutsToRemove As List(Of PPT.CustomLayout))
-          For Each layout In layoutsToRemove
+          For Each layout As PPT.CustomLayout In layoutsToRemove
               TryDelete(layout)
           Next
       End Sub

@@ -29,7 +29,7 @@ Class MarginConversion
             Dim allShapes As IEnumerable(Of Microsoft.Office.Interop.PowerPoint.Shape) = GetAllShapes(slideRange)
             ' Placeholders and TOC shapes keep their margins. The query is lazy and runs inside
             ' ApplyDefaultMargins, so enumeration errors still reach the Finally.
-            Dim shapesInSlides = allShapes.Where(Function(s) Not Engine.PowerpointToolbox.TOCV3.ShapeDAL.IsTocShape(s) AndAlso
+            Dim shapesInSlides = allShapes.Where(Function(s) Not PowerpointToolbox.TOCV3.ShapeDAL.IsTocShape(s) AndAlso
                                                              s.Type <> Microsoft.Office.Core.MsoShapeType.msoPlaceholder)
 
             ApplyDefaultMargins(shapesInSlides, defaultTextBox, defaultShape)

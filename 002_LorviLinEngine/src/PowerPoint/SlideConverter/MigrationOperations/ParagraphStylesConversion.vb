@@ -121,7 +121,7 @@ Public Class ParagraphStylesConversion
                                                      .DistinctBy(Function(i) i) _
                                                      .OrderBy(Function(i) i).ToList()
 
-        For Each paragraph In listOfParagraphs
+        For Each paragraph As MsPOWERPOINT.TextRange In listOfParagraphs
             Dim style As ParagraphStyles.ParagraphStyle = Nothing
             If paragraph.HasBullets() Then
                 ' Never -1, because every paragraph's indent is in the list.

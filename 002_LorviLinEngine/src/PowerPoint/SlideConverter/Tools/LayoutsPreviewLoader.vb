@@ -75,7 +75,7 @@ Namespace PowerPoint.SlideConverter.Tools
 
                                       ' Images go to previews by position, the i-th image to the
                                       ' i-th preview. Each iteration touches only its own preview.
-                                      Threading.Tasks.Parallel.For(0, infos.Count,
+                                      System.Threading.Tasks.Parallel.For(0, infos.Count,
                                           Sub(i) previews(i).LoadThumbnail(infos(i)))
                                   End Sub
                                                           ).FireAndForget(Nothing)

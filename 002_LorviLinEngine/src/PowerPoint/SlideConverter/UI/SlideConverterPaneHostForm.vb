@@ -148,7 +148,7 @@ Namespace PowerPoint.SlideConverter.UI
         ''' <summary>
         ''' Returns Nothing when the window has no pane.
         ''' </summary>
-        Public Shared Function TryGetPane(window As DocumentWindow) As CustomTaskPane
+        Public Overloads Shared Function TryGetPane(window As DocumentWindow) As CustomTaskPane
             Return TryGetPane(Panes, window)
         End Function
 

@@ -52,6 +52,17 @@ Namespace PowerPoint.ConversionTools.RecoloringTool.ColorReplacementPanel
             UpdateCanApply()
         End Sub
 
+        Private Sub AddCanApplyHandlers()
+            AddHandler _application.WindowSelectionChange, AddressOf UpdateCanApply
+            AddHandler _application.SlideSelectionChanged, AddressOf UpdateCanApply
+            UpdateCanApply()
+        End Sub
+
+        Private Sub RemoveCanApplyHandlers()
+            RemoveHandler _application.WindowSelectionChange, AddressOf UpdateCanApply
+            RemoveHandler _application.SlideSelectionChanged, AddressOf UpdateCanApply
+        End Sub
+
         Private Sub UpdateCanApply()
             NotifyPropertiesChanged(NameOf(CanApply))
         End Sub

@@ -71,13 +71,13 @@ Public Class AddCustomShapes
 
         Private Shared ReadOnly Property SlideWidth As Single
             Get
-                Return Application.ActivePresentation.PageSetup.SlideWidth
+                Return Engine.PowerPoint.Application.ActivePresentation.PageSetup.SlideWidth
             End Get
         End Property
 
         Private Shared ReadOnly Property SlideHeight As Single
             Get
-                Return Application.ActivePresentation.PageSetup.SlideHeight
+                Return Engine.PowerPoint.Application.ActivePresentation.PageSetup.SlideHeight
             End Get
         End Property
 

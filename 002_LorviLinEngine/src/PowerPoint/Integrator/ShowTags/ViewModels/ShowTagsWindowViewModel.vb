@@ -2,6 +2,7 @@ Imports System.Windows
 Imports System.Windows.Input
 Imports LorviLin.Common.Wpf
 Imports LorviLin.Engine.Tools.Extensions
+Imports LorviLin.Engine.Tools.LorviLinTheme.Commands
 
 Namespace PowerPoint.Integrator.ShowTags.ViewModels
 
@@ -19,6 +20,19 @@ Namespace PowerPoint.Integrator.ShowTags.ViewModels
         Public ReadOnly Property CopyTagsCommand As ICommand
 
         Public ReadOnly Property AddTagCommand As ICommand
+
+        ''' <summary>
+        ''' Lists the tags of what is selected, and lists them again at each change of selection.
+        ''' </summary>
+        Public Sub New(application As Microsoft.Office.Interop.PowerPoint.Application)
+            _application = application
+            WindowCloseCommand = New ActionCommand(Sub(window) DirectCast(window, Window).Close(), True, "Show tags close")
+            DeleteAllTagsCommand = New ActionCommand(Sub(element) DeleteAllTags(DirectCast(element, TaggableElement)), True, "Show tags delete all")
+            CopyTagsCommand = New ActionCommand(Sub(element) CopyTags(DirectCast(element, TaggableElement)), True, "Show tags copy")
+            AddTagCommand = New ActionCommand(AddressOf OpenAddDialogFromMultibindingObject, True, "Show tags add")
+            AddHandler _application.WindowSelectionChange, AddressOf OnSelectionChanged
+            OnSelectionChanged(_application.TryGetSelection())
+        End Sub
 
         Private Sub OpenAddDialogFromMultibindingObject(obj As Object)
             ' The multibinding must deliver the element first and the owner window last. Any other

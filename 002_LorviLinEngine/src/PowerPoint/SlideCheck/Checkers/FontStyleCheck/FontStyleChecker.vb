@@ -15,7 +15,7 @@ Namespace PowerPoint.SlideCheck.Checkers.FontStyleCheck
 		''' </summary>
 		Private Shared ReadOnly AllRules As IEnumerable(Of FontStyleRules) = System.Enum.GetValues(GetType(FontStyleRules)).Cast(Of FontStyleRules)()
 		Private ReadOnly Property FontChecks As Dictionary(Of FontStyleRules, IFontStyleChecker)
-		Public Property WarningsByShapeID As WarningsByShapeIdMap Implements IChecker(Of SlideLocation).WarningsByShapeID
+		Public Property WarningsByShapeID As WarningsByShapeIdMap
 
 		Public Sub New()
 			' One checker per rule, built once per instance and reused for every shape on every
@@ -73,6 +73,6 @@ Namespace PowerPoint.SlideCheck.Checkers.FontStyleCheck
 										End Function)
 		End Function
 
-		Public ReadOnly Property Name As String = "FontStyleChecker"
+		Public ReadOnly Property Name As String = "FontStyleChecker" Implements IChecker.Name
 	End Class
 End Namespace

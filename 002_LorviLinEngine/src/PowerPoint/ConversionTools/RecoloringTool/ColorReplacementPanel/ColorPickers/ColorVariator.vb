@@ -1,3 +1,4 @@
+Imports LorviLin.Engine.PowerPoint.ConversionTools.RecoloringTool.ColorReplacementPanel.ColorPickers.ColorProviders
 Namespace PowerPoint.ConversionTools.RecoloringTool.ColorReplacementPanel.ColorPickers
     Public Class ColorVariator
         Implements IColorVariator

@@ -1,6 +1,7 @@
 Imports DocumentFormat.OpenXml
+Imports LorviLin.Engine.PowerPoint.Helpers.OpenXml.OpenXmlWrappers
 
-Namespace PowerPoint.Helpers.OpenXml.OpenXmlWrappers
+Namespace PowerPoint.Helpers.OpenXml
     ''' <summary>
     ''' Wraps a shape, a group shape or a text run so that its solid fill can be read alike.
     ''' </summary>
