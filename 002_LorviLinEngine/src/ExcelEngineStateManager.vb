@@ -16,7 +16,7 @@ Class ExcelEngineStateManager
     ''' Start Engine with "Disable at start" mode
     ''' </summary>
     ''' <returns>False if already running, True if successfully started</returns>
-    Public Function StartEngine() As Boolean Implements IEngineStateManager.StartEngine
+    Public Function IOfficeStateManager_StartEngine() As Boolean Implements IEngineStateManager.StartEngine
         Return StartEngine(AppStatusStorageMode.DisableAtStart)
     End Function
 
@@ -72,7 +72,7 @@ Class ExcelEngineStateManager
                     _restoreStoredAppStatus = True
             End Select
         Catch ex As Exception
-            Engine.Instance.HandleException(ex)
+            Engine.Instance.HandleException(ex, "ExcelEngineStateManager.StartEngine")
             Return False
         End Try
 

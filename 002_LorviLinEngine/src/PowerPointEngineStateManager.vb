@@ -3,7 +3,7 @@ Imports LorviLin.Common.Logging
 Friend Class PowerPointEngineStateManager
     Implements IEngineStateManager
 
-    Public Function StartEngine() As Boolean Implements IEngineStateManager.StartEngine
+    Public Function IOfficeStateManager_StartEngine() As Boolean Implements IEngineStateManager.StartEngine
         Return StartEngine(True)
     End Function
 

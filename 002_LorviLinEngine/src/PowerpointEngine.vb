@@ -125,6 +125,25 @@ Public Class PowerpointEngine
 
     Private ReadOnly Property LogPrefix As String
 
+    ''' <summary>
+    ''' The engine of the PowerPoint add-in: it becomes Engine.PowerPoint and Engine.Instance, and
+    ''' follows the presentations' lifetime to know when PowerPoint is leaving.
+    ''' </summary>
+    Public Sub New(application As Application, customTaskPanes As CustomTaskPaneCollection)
+        MyBase.New(customTaskPanes, New PowerPointEngineStateManager())
+        Me.Application = application
+        _FriendlyName = "PowerPoint"
+        _LogPrefix = "[PowerpointEngine]"
+        _ModalWindowDisplayer = NinjectKernel.Get(Of IModalWindowDisplayer)()
+        _SourceFinder = New SourceFinder(_ModalWindowDisplayer)
+        _slideLocker = New SlideLocker()
+        Engine.PowerPoint = Me
+
+        AddHandler application.AfterNewPresentation, AddressOf OnNewPresentation
+        AddHandler application.PresentationOpen, AddressOf OnPresentationOpen
+        AddHandler application.PresentationCloseFinal, AddressOf OnPresentationCloseFinal
+    End Sub
+
     Private Sub OnNewPresentation(pres As Presentation)
         Try
             ' Only windowless presentations are logged; nothing else happens on creation.
@@ -1568,7 +1587,7 @@ Public Class PowerpointEngine
                                            End Sub, New PowerpointEngineCheckList(False, True))
     End Sub
 
-    Public Function ShowCrossReferencing() As CustomTaskPaneCollectionWrapper
+    Public Function ShowCrossReferencing() As CustomTaskPaneCollectionWrapper Implements IPowerpointEngine.ShowCrossReferencing
         If Not PowerPointEngineStateManager.StartEngine() Then
             Return Nothing
         End If
@@ -1596,7 +1615,7 @@ Public Class PowerpointEngine
         End Try
     End Function
 
-    Public Function ShowNewOutlinePane() As CustomTaskPaneCollectionWrapper
+    Public Function ShowNewOutlinePane() As CustomTaskPaneCollectionWrapper Implements IPowerpointEngine.ShowNewOutlinePane
         If Not PowerPointEngineStateManager.StartEngine() Then
             Return Nothing
         End If

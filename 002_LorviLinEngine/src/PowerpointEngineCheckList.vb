@@ -36,9 +36,10 @@ Public Class PowerpointEngineCheckList
         Return PerformChecksAndDisplayUserMessages(Engine.PowerPoint.Application, Me).CheckResult
     End Function
 
-    Public Shared Function PerformChecksAndDisplayUserMessages(app As Application, checkList As PowerpointEngineCheckList) As PowerpointEngineCheckResult
+    ''' <summary>displayMessages False leaves the failure's message in the result for the caller to report.</summary>
+    Public Shared Function PerformChecksAndDisplayUserMessages(app As Application, checkList As PowerpointEngineCheckList, Optional displayMessages As Boolean = True) As PowerpointEngineCheckResult
         Dim result = PerformChecks(app, checkList)
-        If Not result.CheckResult AndAlso Not String.IsNullOrEmpty(result.ErrorMessage) Then
+        If displayMessages AndAlso Not result.CheckResult AndAlso Not String.IsNullOrEmpty(result.ErrorMessage) Then
             Common.UserDialog.ShowMsgBox(result.ErrorMessage, MsgBoxStyle.Critical + MsgBoxStyle.MsgBoxSetForeground,
                                          Messages.Instance.Common.TitleActionImpossible)
         End If

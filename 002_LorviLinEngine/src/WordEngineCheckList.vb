@@ -188,6 +188,14 @@ Partial Friend Class WordEngineCheckList
 
     End Sub
 
+    ''' <summary>An inline shape selected inside a SmartArt cannot be worked on alone.</summary>
+    Private Shared Sub AssertInlineShapeIsNotPartOfSmartArt(selection As Microsoft.Office.Interop.Word.Selection)
+        If selection.Type <> WdSelectionType.wdSelectionInlineShape Then Return
+        If selection.InlineShapes.Cast(Of InlineShape)().Any(Function(shape) shape.Type = WdInlineShapeType.wdInlineShapeSmartArt) Then
+            Throw New ImpossibleActionMessageException(Messages.Instance.Word.IncorrectSelection)
+        End If
+    End Sub
+
     Private Shared Sub AssertSelectionIsNotAShape(selection As Microsoft.Office.Interop.Word.Selection)
         If selection.Type = WdSelectionType.wdSelectionShape Then
             ' This raises an error message, unlike the other checks, which report an impossible

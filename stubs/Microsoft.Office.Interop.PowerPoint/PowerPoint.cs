@@ -23,6 +23,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     public delegate void EApplication_WindowDeactivateEventHandler(Presentation Pres, DocumentWindow Wn);
     public delegate void EApplication_SlideShowBeginEventHandler(SlideShowWindow Wn);
     public delegate void EApplication_PresentationCloseEventHandler(Presentation Pres);
+    public delegate void EApplication_PresentationCloseFinalEventHandler(Presentation Pres);
     public delegate void EApplication_PresentationSaveEventHandler(Presentation Pres);
     public delegate void EApplication_PresentationOpenEventHandler(Presentation Pres);
     public delegate void EApplication_AfterNewPresentationEventHandler(Presentation Pres);
@@ -71,13 +72,15 @@ namespace Microsoft.Office.Interop.PowerPoint
         public event EApplication_WindowDeactivateEventHandler WindowDeactivate;
         public event EApplication_SlideShowBeginEventHandler SlideShowBegin;
         public event EApplication_PresentationCloseEventHandler PresentationClose;
+        /// <summary>Raised once a presentation really closes, after PresentationClose and while it is still in Presentations.</summary>
+        public event EApplication_PresentationCloseFinalEventHandler PresentationCloseFinal;
         public event EApplication_PresentationSaveEventHandler PresentationSave;
         public event EApplication_PresentationOpenEventHandler PresentationOpen;
         public event EApplication_AfterNewPresentationEventHandler AfterNewPresentation;
         public event EApplication_SlideSelectionChangedEventHandler SlideSelectionChanged;
 
         internal void OnNewPresentation(Presentation presentation) => AfterNewPresentation?.Invoke(presentation);
-        internal void OnPresentationClose(Presentation presentation) => PresentationClose?.Invoke(presentation);
+        internal void OnPresentationClose(Presentation presentation) { PresentationClose?.Invoke(presentation); PresentationCloseFinal?.Invoke(presentation); }
         internal void OnPresentationSave(Presentation presentation) => PresentationSave?.Invoke(presentation);
         internal void OnPresentationOpen(Presentation presentation) => PresentationOpen?.Invoke(presentation);
 

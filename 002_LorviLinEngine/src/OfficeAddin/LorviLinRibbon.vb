@@ -113,6 +113,22 @@ Public MustInherit Class LorviLinRibbon
 
     Protected MustOverride Sub RemoveNonExistingControls(ribbonDocument As XDocument)
 
+    ''' <summary>
+    ''' Removes the controls naming a callback (an attribute onXxx, getXxx or loadImage) that this
+    ''' ribbon has no public method for, such as a shared part's control another host's ribbon
+    ''' handles: Office would refuse the whole ribbon for one missing callback.
+    ''' </summary>
+    Protected Sub RemoveControlsWithoutCallback(ribbonDocument As XDocument)
+        Dim callbacks As New HashSet(Of String)(Me.GetType().GetMethods(BindingFlags.Public Or BindingFlags.Instance).Select(Function(method) method.Name))
+        ribbonDocument.Root.Descendants() _
+            .Where(Function(element) element.Attributes().Any(Function(attribute) IsCallbackAttribute(attribute.Name.LocalName) AndAlso Not callbacks.Contains(attribute.Value))) _
+            .Remove()
+    End Sub
+
+    Private Shared Function IsCallbackAttribute(attributeName As String) As Boolean
+        Return attributeName.StartsWith("on") OrElse attributeName.StartsWith("get") OrElse attributeName = "loadImage"
+    End Function
+
 #Region "Main tabs"
 
     ''' <summary>

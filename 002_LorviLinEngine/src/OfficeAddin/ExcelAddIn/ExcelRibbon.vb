@@ -1,0 +1,369 @@
+Imports System.Resources
+Imports System.Xml.Linq
+Imports Microsoft.Office.Core
+Imports LorviLin.Engine.ExcelExport
+Imports LorviLin.Engine.ExcelToolbox.Charts
+Imports LorviLin.Engine.ExcelToolbox.Helpers
+Imports LorviLin.Engine.ExcelToolbox.Operation
+Imports LorviLin.Engine.ImportExcel
+Imports LorviLin.Engine.OfficeAddin.RibbonViewModels
+Imports LorviLin.Engine.PowerPoint.Templates.UI
+Imports LorviLin.Engine.Tools.NinjectHelpers
+Imports LorviLin.Engine.Tools.UI.UserPrompts
+
+Namespace OfficeAddin.ExcelAddIn
+    ''' <summary>
+    ''' The Excel ribbon Office asks the add-in for: its XML, adapted by LorviLinRibbon to the
+    ''' licence and the Office version, and a callback for each of its controls. Each job's button
+    ''' calls the engine member that starts the job, and only once the ribbon is activated (a
+    ''' licence found); before that a press does nothing.
+    ''' </summary>
+    <Runtime.InteropServices.ComVisible(True)>
+    Public Class ExcelRibbon
+        Inherits LorviLinRibbon
+        Implements IRibbonExtensibility, IRibbonUpdater
+
+        Private ReadOnly _addIn As ILorviLinAddIn
+
+        Public Sub New(addIn As ILorviLinAddIn)
+            _addIn = addIn
+            ResourceMan = New ResourceManager("LorviLin.Engine.RibbonLabels", GetType(LorviLinRibbon).Assembly)
+            IconProviderFactory = New IconProviders.IconProviderFactory(ResourceMan)
+        End Sub
+
+        Protected Overrides ReadOnly Property LorviLinAddIn As ILorviLinAddIn
+            Get
+                Return _addIn
+            End Get
+        End Property
+
+        ''' <summary>The ribbon XML before LorviLinRibbon adapts it.</summary>
+        Public Shared ReadOnly Property RibbonXml As XElement =
+            <customUI xmlns="http://schemas.microsoft.com/office/2009/07/customui" xmlns:LorviLin="Jalbera.LorviLin" onLoad="RibbonLoad" loadImage="GetButtonImages">
+                <ribbon>
+                    <tabs>
+                        <tab idQ="LorviLin:Finance" getKeytip="GetLorviLinTabKeytip">
+                            <group id="LicenseGroup" getLabel="GetControlLabel" getVisible="NotIsAddinRegistered">
+                                <button id="GetLicenseButton" size="large" image="GetLicenseButton.Large" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="GetLicenseButton_Click"/>
+                            </group>
+                            <group id="FormatGroup" getLabel="GetControlLabel">
+                                <button id="RepeatLastCommandButton" image="RepeatLastCommandButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="RepeatLastCommandButton_Click"/>
+                                <button id="AutocolorButton" image="AutocolorButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="AutocolorButton_Click"/>
+                                <button id="UncolorButton" image="UncolorButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UncolorButton_Click"/>
+                                <button id="ThemeManagerButton" image="ThemeManagerButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ThemeManagerButton_Click"/>
+                            </group>
+                            <group id="ModelingGroup" getLabel="GetControlLabel">
+                                <button id="SmartTrackPrecedentsButton" image="SmartTrackPrecedentsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SmartTrackPrecedentsButton_Click"/>
+                                <button id="SmartTrackDependentsButton" image="SmartTrackDependentsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SmartTrackDependentsButton_Click"/>
+                                <button id="ExplorerPaneButton" image="ExplorerPaneButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ExplorerPaneButton_Click"/>
+                                <button id="InsertTocButton" image="InsertTocButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="InsertTocButton_Click"/>
+                                <button id="CleanButton" image="CleanButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="CleanButton_Click"/>
+                                <button id="PrepareButton" image="PrepareButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PrepareButton_Click"/>
+                                <button id="IfErrorButton" image="IfErrorButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="IfErrorButton_Click"/>
+                                <button id="DivideButton" image="DivideButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="DivideButton_Click"/>
+                                <button id="MultiplyButton" image="MultiplyButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="MultiplyButton_Click"/>
+                                <button id="ChangeSignButton" image="ChangeSignButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ChangeSignButton_Click"/>
+                                <button id="UndoButton" image="UndoButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UndoButton_Click"/>
+                            </group>
+                            <group id="CopyPasteGroup" getLabel="GetControlLabel">
+                                <button id="PasteExactButton" image="PasteExactButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PasteExactButton_Click"/>
+                                <button id="PasteDuplicateButton" image="PasteDuplicateButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PasteDuplicateButton_Click"/>
+                                <button id="FastFillRightButton" image="FastFillRightButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="FastFillRightButton_Click"/>
+                                <button id="FastFillDownButton" image="FastFillDownButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="FastFillDownButton_Click"/>
+                                <button id="PasteRowHeightButton" image="PasteRowHeightButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PasteRowHeightButton_Click"/>
+                                <button id="PasteNumberFormatButton" image="PasteNumberFormatButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PasteNumberFormatButton_Click"/>
+                            </group>
+                            <group id="ChartsGroup" getLabel="GetControlLabel">
+                                <button id="StackedWaterfallButton" image="StackedWaterfallButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="StackedWaterfallButton_Click"/>
+                                <button id="BridgeButton" image="BridgeButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="BridgeButton_Click"/>
+                                <button id="MarimekkoButton" image="MarimekkoButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="MarimekkoButton_Click"/>
+                                <button id="UpdateChartsButton" image="UpdateChartsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UpdateChartsButton_Click"/>
+                                <button id="TotalLabelsButton" image="TotalLabelsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="TotalLabelsButton_Click"/>
+                                <button id="CagrButton" image="CagrButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="CagrButton_Click"/>
+                                <button id="CagrTableButton" image="CagrTableButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="CagrTableButton_Click"/>
+                                <button id="ChartLabelDesignerButton" image="ChartLabelDesignerButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ChartLabelDesignerButton_Click"/>
+                                <button id="ChartHelpButton" image="ChartHelpButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ChartHelpButton_Click"/>
+                            </group>
+                            <group id="ExportGroup" getLabel="GetControlLabel">
+                                <button id="PowerPointExportButton" image="PowerPointExportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PowerPointExportButton_Click"/>
+                                <button id="WordExportButton" image="WordExportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="WordExportButton_Click"/>
+                                <button id="AdvancedExportButton" image="AdvancedExportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="AdvancedExportButton_Click"/>
+                                <button id="GoToDestinationButton" image="GoToDestinationButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="GoToDestinationButton_Click"/>
+                                <button id="HighlightLinksButton" image="HighlightLinksButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="HighlightLinksButton_Click"/>
+                                <button id="SizingGuideButton" image="SizingGuideButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SizingGuideButton_Click"/>
+                                <button id="LinkInfoButton" image="LinkInfoButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="LinkInfoButton_Click"/>
+                            </group>
+                            <group id="SendGroup" getLabel="GetControlLabel">
+                                <button id="SmartPrintButton" image="SmartPrintButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SmartPrintButton_Click"/>
+                                <button id="SendSelectionInBodyButton" image="SendSelectionInBodyButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SendSelectionInBodyButton_Click"/>
+                                <button id="SendSheetsOrSelectionButton" image="SendSheetsOrSelectionButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SendSheetsOrSelectionButton_Click"/>
+                            </group>
+                            <group id="HelpGroup" getLabel="GetControlLabel">
+                                <button id="SettingsButton" image="SettingsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SettingsButton_Click"/>
+                                <button id="HelpButton" image="HelpButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="HelpButton_Click"/>
+                                <button id="WebinarsButton" image="WebinarsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="WebinarsButton_Click"/>
+                                <button id="TutorialsButton" image="TutorialsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="TutorialsButton_Click"/>
+                                <button id="FeedbackButton" image="FeedbackButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="FeedbackButton_Click"/>
+                                <button id="UserGuidesButton" image="UserGuidesButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UserGuidesButton_Click"/>
+                                <button id="ContactSupportButton" image="ContactSupportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ContactSupportButton_Click"/>
+                            </group>
+                        </tab>
+                        <tab idQ="LorviLin:Integrator" getVisible="UserIsAdminOrIntegrator">
+                            <group id="CustomizationGroup"/>
+                            <group id="IntegratorGroup" getLabel="GetControlLabel" getVisible="UserIsIntegrator">
+                                <button id="AnonymizeButton" image="AnonymizeButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="AnonymizeButton_Click"/>
+                                <button id="ApplyFontNameButton" image="ApplyFontNameButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="ApplyFontNameButton_Click"/>
+                                <button id="ChangeColorButton" image="ChangeColorButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="ChangeColorButton_Click"/>
+                                <button id="CreateSampleDocumentButton" image="CreateSampleDocumentButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="CreateSampleDocumentButton_Click"/>
+                                <button id="CopyChartColorButton" image="CopyChartColorButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="CopyChartColorButton_Click"/>
+                                <button id="PasteChartColorButton" image="PasteChartColorButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="PasteChartColorButton_Click"/>
+                                <button id="LockWorkbookButton" image="LockWorkbookButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="LockWorkbookButton_Click"/>
+                                <button id="UnlockWorkbookButton" image="UnlockWorkbookButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="UnlockWorkbookButton_Click"/>
+                                <button id="SmartPainterButton" image="SmartPainterButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="SmartPainterButton_Click"/>
+                            </group>
+                            <group id="DevFeaturesGroup"/>
+                        </tab>
+                    </tabs>
+                </ribbon>
+            </customUI>
+
+        Public Function GetCustomUI(ribbonID As String) As String Implements IRibbonExtensibility.GetCustomUI
+            Return EditRibbonXMLDynamically(RibbonXml.ToString())
+        End Function
+
+        Protected Overrides Sub RemoveNonExistingControls(ribbonDocument As XDocument)
+            RemoveControlsWithoutCallback(ribbonDocument)
+        End Sub
+
+        ''' <summary>No formatting previews are cached by this ribbon.</summary>
+        Protected Overrides Sub ClearFormattingPreviewCaches()
+        End Sub
+
+        ''' <summary>
+        ''' The ribbon is enabled when a licence is found, unless asked to disable; the controls then
+        ''' re-read their state.
+        ''' </summary>
+        Public Overrides Sub UpdateEnabling(forceDisable As Boolean)
+            If Not forceDisable AndAlso Tools.Licensing.LicensingSystem.HasLicenseAndIsActivated() Then
+                ActivateRibbon()
+            Else
+                DeactivateRibbon()
+            End If
+        End Sub
+
+        Private Sub TryUpdateEnabling(forceDisable As Boolean) Implements IRibbonUpdater.TryUpdateEnabling
+            UpdateEnabling(forceDisable)
+        End Sub
+
+        ''' <summary>The Settings button's view model, made at the first click (its factory comes from the kernel).</summary>
+        Private ReadOnly Property SettingsViewModel As SettingsButtonViewModel
+            Get
+                If _settingsViewModel Is Nothing Then _settingsViewModel = New SettingsButtonViewModel(IconProviderFactory, NinjectKernel.Get(Of SettingsViewModelFactory)())
+                Return _settingsViewModel
+            End Get
+        End Property
+        Private _settingsViewModel As SettingsButtonViewModel
+
+
+
+        Public Sub RepeatLastCommandButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.CommandInvoker.RepeatLastExecutedCommand()
+        End Sub
+
+        Public Sub AutocolorButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.Autocolor(True)
+        End Sub
+
+        Public Sub UncolorButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.Autocolor(False)
+        End Sub
+
+        Public Sub ThemeManagerButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.OpenThemeManager()
+        End Sub
+
+        Public Sub SmartTrackPrecedentsButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.ToggleSmartTrack(True, False)
+        End Sub
+
+        Public Sub SmartTrackDependentsButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.ToggleSmartTrack(False, False)
+        End Sub
+
+        Public Sub ExplorerPaneButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.ShowExplorerPane()
+        End Sub
+
+        Public Sub InsertTocButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.InsertToc("Insert TOC", New WorkbookSaveHelper(NinjectKernel.Get(Of IUserPromptService)()))
+        End Sub
+
+        Public Sub CleanButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.DisplayCleanForm()
+        End Sub
+
+        Public Sub PrepareButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.DisplayPrepareForm()
+        End Sub
+
+        Public Sub IfErrorButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToUseIfError()
+        End Sub
+
+        Public Sub DivideButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryOperation(OperationType.Division)
+        End Sub
+
+        Public Sub MultiplyButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryOperation(OperationType.Multiplication)
+        End Sub
+
+        Public Sub ChangeSignButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryOperation(OperationType.ChangeSign)
+        End Sub
+
+        Public Sub UndoButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.Undo()
+        End Sub
+
+        Public Sub PasteExactButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.PasteExact("Paste Exact")
+        End Sub
+
+        Public Sub PasteDuplicateButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.PasteDuplicate("Paste Duplicate")
+        End Sub
+
+        Public Sub FastFillRightButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.FastFillRight("Fast Fill Right")
+        End Sub
+
+        Public Sub FastFillDownButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.FastFillDown("Fast Fill Down")
+        End Sub
+
+        Public Sub PasteRowHeightButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.PasteRowHeight("Paste Row Height")
+        End Sub
+
+        Public Sub PasteNumberFormatButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.PasteNumberFormat("Paste Number Format")
+        End Sub
+
+        Public Sub StackedWaterfallButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToCreateChart(ChartBuilderFactory.GetChartBuilder(Charting.ChartType.StackedWaterfall))
+        End Sub
+
+        Public Sub BridgeButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToCreateChart(ChartBuilderFactory.GetChartBuilder(Charting.ChartType.Bridge))
+        End Sub
+
+        Public Sub MarimekkoButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToCreateChart(ChartBuilderFactory.GetChartBuilder(Charting.ChartType.Marimekko))
+        End Sub
+
+        Public Sub UpdateChartsButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToUpdateCharts()
+        End Sub
+
+        Public Sub TotalLabelsButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToAddTotalDataLabelsToStackedChart()
+        End Sub
+
+        Public Sub CagrButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToDisplayCagr()
+        End Sub
+
+        Public Sub CagrTableButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToDisplayCagrTableForm()
+        End Sub
+
+        Public Sub ChartLabelDesignerButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.LaunchChartLabelDesigner()
+        End Sub
+
+        Public Sub ChartHelpButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToLaunchChartHelpForm()
+        End Sub
+
+        Public Sub PowerPointExportButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToExport(ExportDestination.Powerpoint, New ParametersForExport(New ExportOptions(False, False, True), False), "Export to PowerPoint")
+        End Sub
+
+        Public Sub WordExportButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToExport(ExportDestination.Word, New ParametersForExport(New ExportOptions(False, False, True), False), "Export to Word")
+        End Sub
+
+        Public Sub AdvancedExportButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.OpenAdvancedExportWindow()
+        End Sub
+
+        Public Sub GoToDestinationButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TryToGoToDestination()
+        End Sub
+
+        Public Sub HighlightLinksButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.ShowOrHideLinksHighlight()
+        End Sub
+
+        Public Sub SizingGuideButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.ShowOrHideSizingGuide()
+        End Sub
+
+        Public Sub LinkInfoButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.DisplayLinkInfo()
+        End Sub
+
+        Public Sub SmartPrintButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TrySmartPrint()
+        End Sub
+
+        Public Sub SendSelectionInBodyButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TrySendSelectionInBody()
+        End Sub
+
+        Public Sub SendSheetsOrSelectionButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.TrySendSheetsOrSelection()
+        End Sub
+
+        Public Sub SettingsButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then SettingsViewModel.SettingsButton_Click()
+        End Sub
+
+        Public Sub AnonymizeButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.AnonymizeWorkbook()
+        End Sub
+
+        Public Sub ApplyFontNameButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.ApplyFontNameInWorkbook()
+        End Sub
+
+        Public Sub ChangeColorButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.DisplayChangeColorInWorkbook()
+        End Sub
+
+        Public Sub CreateSampleDocumentButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.CreateSampleDocument()
+        End Sub
+
+        Public Sub CopyChartColorButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.CopyChartColor()
+        End Sub
+
+        Public Sub PasteChartColorButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.PasteChartColor()
+        End Sub
+
+        Public Sub LockWorkbookButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.LockWorkbook()
+        End Sub
+
+        Public Sub UnlockWorkbookButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.UnlockWorkbook()
+        End Sub
+
+        Public Sub SmartPainterButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Excel.DisplaySmartPainter()
+        End Sub
+    End Class
+End Namespace

@@ -1,0 +1,181 @@
+Imports System.Resources
+Imports System.Xml.Linq
+Imports Microsoft.Office.Core
+Imports LorviLin.Engine.OfficeAddin.RibbonViewModels
+Imports LorviLin.Engine.PowerPoint.Templates.UI
+Imports LorviLin.Engine.Tools.NinjectHelpers
+Imports LorviLin.Engine.Tools.UI
+Imports LorviLin.Engine.WordToolbox.SmartCheck.UI
+Imports LorviLin.Engine.WordToolbox.Template
+
+Namespace OfficeAddin.WordAddIn
+    ''' <summary>
+    ''' The Word ribbon Office asks the add-in for: its XML, adapted by LorviLinRibbon to the
+    ''' licence and the Office version, and a callback for each of its controls. Each job's button
+    ''' calls the engine member that starts the job, and only once the ribbon is activated (a
+    ''' licence found); before that a press does nothing.
+    ''' </summary>
+    <Runtime.InteropServices.ComVisible(True)>
+    Public Class WordRibbon
+        Inherits LorviLinRibbon
+        Implements IRibbonExtensibility, IRibbonUpdater
+
+        Private ReadOnly _addIn As ILorviLinAddIn
+
+        Public Sub New(addIn As ILorviLinAddIn)
+            _addIn = addIn
+            ResourceMan = New ResourceManager("LorviLin.Engine.RibbonLabels", GetType(LorviLinRibbon).Assembly)
+            IconProviderFactory = New IconProviders.IconProviderFactory(ResourceMan)
+            _AutoFillUserPanes = New WordPanePerWindowWrapper(Of AutoFillUserForm)(addIn.CustomTaskPanes)
+            _AutoFillIntegratorPanes = New WordPanePerWindowWrapper(Of AutoFillIntegratorForm)(addIn.CustomTaskPanes)
+            _SmartCheckPanes = New WordPanePerWindowWrapper(Of SmartCheckForm)(addIn.CustomTaskPanes)
+        End Sub
+
+        Protected Overrides ReadOnly Property LorviLinAddIn As ILorviLinAddIn
+            Get
+                Return _addIn
+            End Get
+        End Property
+
+        ''' <summary>The ribbon XML before LorviLinRibbon adapts it.</summary>
+        Public Shared ReadOnly Property RibbonXml As XElement =
+            <customUI xmlns="http://schemas.microsoft.com/office/2009/07/customui" xmlns:LorviLin="Jalbera.LorviLin" onLoad="RibbonLoad" loadImage="GetButtonImages">
+                <ribbon>
+                    <tabs>
+                        <tab idQ="LorviLin:Finance" getKeytip="GetLorviLinTabKeytip">
+                            <group id="LicenseGroup" getLabel="GetControlLabel" getVisible="NotIsAddinRegistered">
+                                <button id="GetLicenseButton" size="large" image="GetLicenseButton.Large" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="GetLicenseButton_Click"/>
+                            </group>
+                            <group id="ContentGroup" getLabel="GetControlLabel">
+                                <button id="TemplatesButton" image="TemplatesButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="TemplatesButton_Click"/>
+                                <button id="SmartCheckButton" image="SmartCheckButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SmartCheckButton_Click"/>
+                                <button id="NumberToWordsButton" image="NumberToWordsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="NumberToWordsButton_Click"/>
+                            </group>
+                            <group id="ExcelDataGroup" getLabel="GetControlLabel">
+                                <button id="UpdateButton" image="UpdateButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UpdateButton_Click"/>
+                                <button id="GoToSourceButton" image="GoToSourceButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="GoToSourceButton_Click"/>
+                                <button id="ContentUpdaterButton" image="ContentUpdaterButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ContentUpdaterButton_Click"/>
+                                <button id="FindTheSourceButton" image="FindTheSourceButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="FindTheSourceButton_Click"/>
+                            </group>
+                            <group id="PowerBiGroup" getLabel="GetControlLabel">
+                                <button id="PowerBiImportButton" image="PowerBiImportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PowerBiImportButton_Click"/>
+                                <button id="PowerBiUpdateButton" image="PowerBiUpdateButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PowerBiUpdateButton_Click"/>
+                            </group>
+                            <group id="HelpGroup" getLabel="GetControlLabel">
+                                <button id="SettingsButton" image="SettingsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SettingsButton_Click"/>
+                                <button id="HelpButton" image="HelpButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="HelpButton_Click"/>
+                                <button id="WebinarsButton" image="WebinarsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="WebinarsButton_Click"/>
+                                <button id="TutorialsButton" image="TutorialsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="TutorialsButton_Click"/>
+                                <button id="FeedbackButton" image="FeedbackButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="FeedbackButton_Click"/>
+                                <button id="UserGuidesButton" image="UserGuidesButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UserGuidesButton_Click"/>
+                                <button id="ContactSupportButton" image="ContactSupportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ContactSupportButton_Click"/>
+                            </group>
+                        </tab>
+                        <tab idQ="LorviLin:Integrator" getVisible="UserIsAdminOrIntegrator">
+                            <group id="CustomizationGroup"/>
+                            <group id="IntegratorGroup" getLabel="GetControlLabel" getVisible="UserIsIntegrator">
+                                <button id="AnonymizeButton" image="AnonymizeButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="AnonymizeButton_Click"/>
+                                <button id="ChangeColorButton" image="ChangeColorButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="ChangeColorButton_Click"/>
+                                <button id="TemplateEditionButton" image="TemplateEditionButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="TemplateEditionButton_Click"/>
+                            </group>
+                            <group id="DevFeaturesGroup"/>
+                        </tab>
+                    </tabs>
+                </ribbon>
+            </customUI>
+
+        Public Function GetCustomUI(ribbonID As String) As String Implements IRibbonExtensibility.GetCustomUI
+            Return EditRibbonXMLDynamically(RibbonXml.ToString())
+        End Function
+
+        Protected Overrides Sub RemoveNonExistingControls(ribbonDocument As XDocument)
+            RemoveControlsWithoutCallback(ribbonDocument)
+        End Sub
+
+        ''' <summary>No formatting previews are cached by this ribbon.</summary>
+        Protected Overrides Sub ClearFormattingPreviewCaches()
+        End Sub
+
+        ''' <summary>
+        ''' The ribbon is enabled when a licence is found, unless asked to disable; the controls then
+        ''' re-read their state.
+        ''' </summary>
+        Public Overrides Sub UpdateEnabling(forceDisable As Boolean)
+            If Not forceDisable AndAlso Tools.Licensing.LicensingSystem.HasLicenseAndIsActivated() Then
+                ActivateRibbon()
+            Else
+                DeactivateRibbon()
+            End If
+        End Sub
+
+        Private Sub TryUpdateEnabling(forceDisable As Boolean) Implements IRibbonUpdater.TryUpdateEnabling
+            UpdateEnabling(forceDisable)
+        End Sub
+
+        ''' <summary>The Settings button's view model, made at the first click (its factory comes from the kernel).</summary>
+        Private ReadOnly Property SettingsViewModel As SettingsButtonViewModel
+            Get
+                If _settingsViewModel Is Nothing Then _settingsViewModel = New SettingsButtonViewModel(IconProviderFactory, NinjectKernel.Get(Of SettingsViewModelFactory)())
+                Return _settingsViewModel
+            End Get
+        End Property
+        Private _settingsViewModel As SettingsButtonViewModel
+
+        ''' <summary>The Word panes, one per document window, that the Templates, SmartCheck and template edition buttons open.</summary>
+        Private ReadOnly Property AutoFillUserPanes As WordPanePerWindowWrapper(Of AutoFillUserForm)
+        Private ReadOnly Property AutoFillIntegratorPanes As WordPanePerWindowWrapper(Of AutoFillIntegratorForm)
+        Private ReadOnly Property SmartCheckPanes As WordPanePerWindowWrapper(Of SmartCheckForm)
+
+        Public Sub TemplatesButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.OpenAndLoadAutoFillPanel(AutoFillUserPanes)
+        End Sub
+
+        Public Sub SmartCheckButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.TryToToggleSmartCheckTaskPane(SmartCheckPanes)
+        End Sub
+
+        Public Sub NumberToWordsButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.TryTransformNumberToWords()
+        End Sub
+
+        Public Sub UpdateButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.TryToUpdateData()
+        End Sub
+
+        Public Sub GoToSourceButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.TryGoToSourceIfUnique()
+        End Sub
+
+        Public Sub ContentUpdaterButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.TryLaunchContentUpdater()
+        End Sub
+
+        Public Sub FindTheSourceButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.TryLaunchFindTheSourceForm()
+        End Sub
+
+        Public Sub PowerBiImportButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.OpenImportWindow()
+        End Sub
+
+        Public Sub PowerBiUpdateButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.OpenPbiUpdatePane()
+        End Sub
+
+        Public Sub SettingsButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then SettingsViewModel.SettingsButton_Click()
+        End Sub
+
+        Public Sub AnonymizeButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.AnonymizeDocument()
+        End Sub
+
+        Public Sub ChangeColorButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.DisplayChangeColor()
+        End Sub
+
+        Public Sub TemplateEditionButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Engine.Word.TryloadTemplateEditionForm(AutoFillIntegratorPanes, AutoFillUserPanes)
+        End Sub
+    End Class
+End Namespace
