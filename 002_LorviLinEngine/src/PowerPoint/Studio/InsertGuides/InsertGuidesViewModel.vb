@@ -212,7 +212,7 @@ Namespace PowerPoint.Studio.InsertGuides
         Public Sub New()
 
             ' Settings come from the presentation that is active when the view model is built.
-            Dim presentation = PowerPoint.Application.ActivePresentation
+            Dim presentation = Engine.PowerPoint.Application.ActivePresentation
 
             Dim parsedSizeUnit As SizeUnits
             ' A stored unit that does not parse falls back to the enum value 0.
@@ -249,7 +249,7 @@ Namespace PowerPoint.Studio.InsertGuides
                 Return New EngineActionCommand(
                     Sub() TryGenerateGuides(),
                     Messages.Instance.Studio.InsertGuides,
-                    New PowerpointEngineCheckList(True, False))
+                    New PowerpointEngineCheckList(True, False), False)
             End Get
         End Property
 
@@ -302,7 +302,7 @@ Namespace PowerPoint.Studio.InsertGuides
 
         Private Shared Function GetTagFromPresOrDefault(presentation As Microsoft.Office.Interop.PowerPoint.Presentation,
                                                         key As String, defaultValue As String) As String
-            Dim tag As String = Engine.PowerpointToolbox.TagKeys.PresentationTags.GetFromPres(presentation, key)
+            Dim tag As String = PowerpointToolbox.TagKeys.PresentationTags.GetFromPres(presentation, key)
             ' An empty result is replaced by the default, so a blank stored value reads back as
             ' the default.
             Return If(tag = "", defaultValue, tag)
@@ -313,7 +313,7 @@ Namespace PowerPoint.Studio.InsertGuides
         ''' current unit, which is stored alongside so they are read back in the right unit.
         ''' </summary>
         Private Sub UpdateTagsInPresentation()
-            Dim presentation = PowerPoint.Application.ActivePresentation
+            Dim presentation = Engine.PowerPoint.Application.ActivePresentation
             presentation.Tags.Add("ColumnsNumber", ColumnsNumberInput)
             presentation.Tags.Add("ColumnsGutter", ColumnsGutterInput)
             presentation.Tags.Add("RowsNumber", RowsNumberInput)
