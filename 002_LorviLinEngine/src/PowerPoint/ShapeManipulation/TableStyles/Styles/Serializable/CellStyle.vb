@@ -31,9 +31,9 @@ Namespace PowerPoint.ShapeManipulation.TableStyles.Styles.Serializable
             End Set
         End Property
 
-        Public Property BordersStyle As Dictionary(Of Microsoft.Office.Interop.PowerPoint.PpBorderType, IBorderStyle)
+        Public Property BordersStyle As Dictionary(Of Microsoft.Office.Interop.PowerPoint.PpBorderType, IBorderStyle) Implements ICellStyle.BordersStyle
 
-        Public Property FontStyle As IFontStyle
+        Public Property FontStyle As IFontStyle Implements ICellStyle.FontStyle
 
         Public Property AlignmentStyle As IAlignmentStyle
         Public Property MarginStyle As IMarginStyle

@@ -16,7 +16,7 @@ Namespace PowerPoint.ShapeManipulation.TableStyles.Styles.Serializable
         Public Property Bold As Boolean
         Public Property Italic As Boolean
         Public Property Underline As Boolean
-        Public Property Size As Single
+        Public Property Size As Single Implements IFontStyle.Size
         Public Property Name As String
 
         ''' <summary>

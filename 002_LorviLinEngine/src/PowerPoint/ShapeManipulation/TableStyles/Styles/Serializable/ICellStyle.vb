@@ -11,5 +11,9 @@ Public Interface ICellStyle
 
     Function CopyAndUpdateFontStyle(newFont As IFontStyle) As ICellStyle
 
+    Property BordersStyle As Dictionary(Of Microsoft.Office.Interop.PowerPoint.PpBorderType, IBorderStyle)
+
+    Property FontStyle As IFontStyle
+
 End Interface
 End Namespace

@@ -12,5 +12,7 @@ Public Interface IFontStyle
     ''' </summary>
     Function WithFontSize(newSize As Single) As IFontStyle
 
+    Property Size As Single
+
 End Interface
 End Namespace
