@@ -23,6 +23,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     public delegate void EApplication_WindowDeactivateEventHandler(Presentation Pres, DocumentWindow Wn);
     public delegate void EApplication_SlideShowBeginEventHandler(SlideShowWindow Wn);
     public delegate void EApplication_PresentationCloseEventHandler(Presentation Pres);
+    public delegate void EApplication_PresentationCloseFinalEventHandler(Presentation Pres);
     public delegate void EApplication_PresentationSaveEventHandler(Presentation Pres);
     public delegate void EApplication_PresentationBeforeSaveEventHandler(Presentation Pres, ref bool Cancel);
     public delegate void EApplication_PresentationOpenEventHandler(Presentation Pres);
@@ -72,6 +73,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         public event EApplication_WindowDeactivateEventHandler WindowDeactivate;
         public event EApplication_SlideShowBeginEventHandler SlideShowBegin;
         public event EApplication_PresentationCloseEventHandler PresentationClose;
+        /// <summary>Raised once a presentation really closes, after PresentationClose and while it is still in Presentations.</summary>
+        public event EApplication_PresentationCloseFinalEventHandler PresentationCloseFinal;
         public event EApplication_PresentationSaveEventHandler PresentationSave;
         /// <summary>Never raised: the stand-in writes no presentation file.</summary>
         public event EApplication_PresentationBeforeSaveEventHandler PresentationBeforeSave;
@@ -80,7 +83,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public event EApplication_SlideSelectionChangedEventHandler SlideSelectionChanged;
 
         internal void OnNewPresentation(Presentation presentation) => AfterNewPresentation?.Invoke(presentation);
-        internal void OnPresentationClose(Presentation presentation) => PresentationClose?.Invoke(presentation);
+        internal void OnPresentationClose(Presentation presentation) { PresentationClose?.Invoke(presentation); PresentationCloseFinal?.Invoke(presentation); }
         internal void OnPresentationSave(Presentation presentation) => PresentationSave?.Invoke(presentation);
         internal void OnPresentationOpen(Presentation presentation) => PresentationOpen?.Invoke(presentation);
 
