@@ -69,7 +69,7 @@ Namespace LibraryV2.ContentSources
 #Region "Methods"
 
         Public Sub Insert()
-            Dim currentSlide = ToolsPpt.GetActiveSlidesOrNothing(PowerPoint.Application)(1)
+            Dim currentSlide = ToolsPpt.GetActiveSlidesOrNothing(Engine.PowerPoint.Application)(1)
             Dim shape = PptShapeSerializer.DeserializeAndPaste(currentSlide, _template.GetShapeData)
             shape.Select()
         End Sub

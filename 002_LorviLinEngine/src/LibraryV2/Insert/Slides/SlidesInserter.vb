@@ -93,7 +93,7 @@ Namespace LibraryV2.Insert.Slides
         End Function
 
         Private Shared Sub EnsurePresentationWontBeClosed(presentation As Presentation)
-            Dim slides As Slides = presentation.Slides
+            Dim slides As MsPowerPoint.Slides = presentation.Slides
             Dim tags As Tags = presentation.Tags
             If Not presentation.ReallySaved() AndAlso slides.Count = 1 AndAlso tags.Count = 0 Then
                 'if presentation don't know it is not empty 
@@ -112,7 +112,7 @@ Namespace LibraryV2.Insert.Slides
                 From storedSlide As IStoredSlide
                 In storedSlides
                 Select storedSlide.GetSlide(presentation).SlideIndex).ToArray()
-            Dim slides As Slides = presentation.Slides
+            Dim slides As MsPowerPoint.Slides = presentation.Slides
             Return slides.Range(slidesIndexes)
         End Function
 

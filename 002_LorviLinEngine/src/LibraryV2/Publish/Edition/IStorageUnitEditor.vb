@@ -9,6 +9,7 @@ Namespace LibraryV2.Publish.Edition
 		Function DeleteAsync(cachedItem As ICache(Of IStoredItem)) As Task
 		Function ReplaceAsync(cachedItem As ICache(Of IStoredItem)) As Task
 		Function ManageTagsAsync(cachedItem As ICache(Of IStoredItem)) As Task
+		Function RepublishFullStorageUnitAsync(cachedItem As ICache(Of IStoredItem)) As Task
         ''' <summary>
         ''' Returns the publish step as a Func(Of Task), so the caller decides when to run it after
         ''' the local deletion.

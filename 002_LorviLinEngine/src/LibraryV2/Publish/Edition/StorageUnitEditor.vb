@@ -111,6 +111,12 @@ Namespace LibraryV2.Publish.Edition
         Public MustOverride Function ReplaceAsync(cachedItem As ICache(Of IStoredItem)) As Task _
             Implements IStorageUnitEditor.ReplaceAsync
 
+        ''' <summary>
+        ''' Publishes the storage unit again with all of its items, as they are now.
+        ''' </summary>
+        Protected MustOverride Function RepublishFullStorageUnitAsync(cachedItem As ICache(Of IStoredItem)) As Task _
+            Implements IStorageUnitEditor.RepublishFullStorageUnitAsync
+
         Protected MustOverride Function DeleteSomeItemsLocallyAndReturnPublishCallback(cachedItems As List(Of ICache(Of IStoredItem))) _
             As Func(Of Task)
     End Class

@@ -51,7 +51,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher
                                                   storedItem As IStoredSlideDeck, slideTagger As ISlideTagger,
                                                   subsectionMarkersRemover As ISubsectionMarkersRemover, message As String, toasterDisplayer As IToasterDisplayer) _
             As PowerPointSuggestionPublisher
-            Dim app = PowerPoint.Application
+            Dim app = Engine.PowerPoint.Application
             Dim presentation = app.ActivePresentation
             Dim range = ToolsPpt.GetActiveSlidesOrNothing(app)
             ' The name is built from the stored deck id, the Windows user name and a UTC

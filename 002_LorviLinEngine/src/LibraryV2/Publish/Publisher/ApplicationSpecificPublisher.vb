@@ -21,7 +21,7 @@ Namespace LibraryV2.Publish.Publisher
             Return LorviLin.Common.Config.FileSystem.CreateTempFileInfo(extension, createFile)
         End Function
 
-        Protected Overridable Function PublishAsync(content As PublishableContent, storedItems As List(Of IStoredItem), storageUnitName As String) As Task(Of IDistantStorageUnit)
+        Public Overridable Function PublishAsync(content As PublishableContent, storedItems As List(Of IStoredItem), storageUnitName As String) As Task(Of IDistantStorageUnit)
             If storageUnitName IsNot Nothing Then Me.StorageUnitName = storageUnitName
             Dim storedContent As New Storage.StoredContent.StoredContent(storedItems)
             Return MyBase.PublishAsync(New ArchiveFiller(storedContent, content.Data, ContentFileNameWithoutExtension & content.Extension))

@@ -7,6 +7,7 @@ Namespace LibraryV2.Publish.Publisher
         ''' <summary>
         ''' Wraps the publisher so each PublishAsync call records stat before publishing.
         ''' </summary>
+        <System.Runtime.CompilerServices.Extension>
         Public Function WithStatsTracking(publisher As IPublisherWithParameters, stat As LorviLinActions) As IPublisherWithParameters
             Return New Decorators.WithStatsTracking(publisher, stat)
         End Function

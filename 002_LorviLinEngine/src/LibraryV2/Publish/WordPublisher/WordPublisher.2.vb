@@ -28,8 +28,8 @@ Friend Class WordPublisher
         _storedDocumentFactory = New StoredDocumentFactory(thumbnailCreator)
     End Sub
 
-    Private Shared Function CreateEmptyDocument() As Document
-        Dim doc As Document = Engine.Word.Application.Documents.Add(Visible:=MsoTriState.msoFalse)
+    Private Shared Function CreateEmptyDocument() As MsWord.Document
+        Dim doc As MsWord.Document = Engine.Word.Application.Documents.Add(Visible:=MsoTriState.msoFalse)
         Dim fileName As Object = LorviLin.Common.Config.FileSystem.CreateTempFileInfo("", False).FullName
         ' Gives the hidden scratch document a temporary file path without adding it to the recent
         ' files list.
@@ -37,7 +37,7 @@ Friend Class WordPublisher
         Return doc
     End Function
 
-    Friend Shared Function GetDocument(sourceDocument As Document) As WordContent
+    Friend Shared Function GetDocument(sourceDocument As MsWord.Document) As WordContent
         ' The template copy is disposed as soon as WordContent is built, even though the Return
         ' sits inside the Using.
         Using temporaryDocumentCopy As New TemporaryDocumentTemplateCopy(sourceDocument)
@@ -46,7 +46,7 @@ Friend Class WordPublisher
     End Function
 
     Public Async Function PublishSelectedRangeAsync(selection As Selection) As Task(Of IDistantStorageUnit)
-        Dim document As Document = Nothing
+        Dim document As MsWord.Document = Nothing
         Try
             document = CreateEmptyDocument()
             Dim editableDocument As New EditableDocument(document, New List(Of IStoredItem))
@@ -61,7 +61,7 @@ Friend Class WordPublisher
         End Try
     End Function
 
-    Public Async Function PublishDocumentAsync(document As Document, Optional id As String = Nothing, Optional tags As Tags = Nothing) As Task(Of IDistantStorageUnit)
+    Public Async Function PublishDocumentAsync(document As MsWord.Document, Optional id As String = Nothing, Optional tags As Tags = Nothing) As Task(Of IDistantStorageUnit)
         ' Unsaved documents are rejected before any stored document or archive is built.
         If Not document.ReallySaved() Then Throw New ErrorMessageException(Messages.Instance.Word.Library.DocMustBeSaved)
         Dim storedDocument As IStoredDocument = _storedDocumentFactory.Build(document, StorageUnitName, id, tags)

@@ -118,7 +118,7 @@ Namespace LibraryV2.Publish.ExcelPublisher.Sheet
         End Sub
 
         Public Shared Function GetActiveSheetName() As String
-            Dim workbook As ExcelInterop.Workbook = Excel.Application.ActiveWorkbook
+            Dim workbook As ExcelInterop.Workbook = Engine.Excel.Application.ActiveWorkbook
             ' ActiveSheet may be a worksheet or a chart, so Name is read late-bound.
             Dim currentSheet As Object = workbook.ActiveSheet
             Dim rpcRetryWrapper As New Tools.RpcRetryWrapper
@@ -126,7 +126,7 @@ Namespace LibraryV2.Publish.ExcelPublisher.Sheet
         End Function
 
         Public Shared Function GetActiveWorkbookName() As String
-            Dim workbook As ExcelInterop.Workbook = Excel.Application.ActiveWorkbook
+            Dim workbook As ExcelInterop.Workbook = Engine.Excel.Application.ActiveWorkbook
             Dim name As String = workbook.Name
             Dim rpcRetryWrapper As New Tools.RpcRetryWrapper
             Return rpcRetryWrapper.RetryFunction(Function() name, True)

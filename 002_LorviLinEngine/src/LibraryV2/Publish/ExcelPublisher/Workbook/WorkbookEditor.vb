@@ -32,11 +32,18 @@ Friend Class WorkbookEditor
     ''' The returned callback does nothing; deleting and replacing the stored items happens during
     ''' publish.
     ''' </summary>
-    Protected Overrides Function DeleteSomeItemsLocallyAndReturnPublishCallback(cachedItems As List(Of LocalCache.ICache(Of IStoredItem))) As Func(Of Task)
+    Protected Overrides Function DeleteSomeItemsLocallyAndReturnPublishCallback(cachedItems As List(Of ICache(Of IStoredItem))) As Func(Of Task)
         Return Function()
                    ' Nothing to do, publish will actually delete and replace items
                    Return TaskExtensions2.CompletedTask
                End Function
+    End Function
+
+    ''' <summary>
+    ''' A workbook entry is its own storage unit, published whole; nothing is added into it.
+    ''' </summary>
+    Public Overrides Function AddAsync(cachedStorageUnit As ICachedStorageUnit) As Task(Of IStoredItem)
+        Throw New NotSupportedException
     End Function
 
     Public Overrides Async Function ReplaceAsync(cachedItem As ICache(Of IStoredItem)) As Task

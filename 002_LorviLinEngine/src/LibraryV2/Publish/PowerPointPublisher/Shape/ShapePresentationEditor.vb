@@ -51,7 +51,7 @@ Friend Class ShapePresentationEditor
     End Sub
 
     Private Shared Sub ThrowIfWrongView()
-        Dim activeWindow = PowerPoint.Application.ActiveWindow
+        Dim activeWindow = Engine.PowerPoint.Application.ActiveWindow
         ' Only Normal view with the slide pane in Panes(2) is accepted. Any other view throws
         ' before anything is copied.
         If activeWindow.ViewType = PpViewType.ppViewNormal AndAlso

@@ -88,7 +88,7 @@ Friend Class SlideDeckPresentationEditor
 
         Dim sourceSlideHelper = New SourceSlideHelper(NinjectHelpers.NinjectKernel.Get(Of ILocalCache))
 
-        Dim replaceWindowFactory = New LibraryV2.Publish.PowerPointPublisher.SlideDeck.UI.PublishWindowFactory(
+        Dim replaceWindowFactory = New PublishWindowFactory(
             New LibraryV2.Publish.Thumbnail.ThumbnailProvider(New LibraryV2.Publish.Thumbnail.ThumbnailCreator(), sourceSlideHelper), sourceSlideHelper)
 
         Dim selectedSlides = Engine.PowerPoint.Application.TryGetSelection.SaferSlideRange()

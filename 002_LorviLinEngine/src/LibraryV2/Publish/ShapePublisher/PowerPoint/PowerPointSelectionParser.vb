@@ -12,7 +12,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
     ''' </summary>
     Public Class PowerPointSelectionParser
 
-        Public Shared Function GetRelevantAndCompatibleShapesInSelectionOrThrow() As List(Of Shape)
+        Public Shared Function GetRelevantAndCompatibleShapesInSelectionOrThrow() As List(Of MsPowerPoint.Shape)
             Dim presentationWindow As DocumentWindow = Engine.PowerPoint.Application.ActiveWindow
             Dim selection As Selection = presentationWindow.Selection
 
@@ -20,7 +20,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
             Select Case selection.Type
                 Case PpSelectionType.ppSelectionShapes, PpSelectionType.ppSelectionText
                     '' If text is selected, we search for the shape anyway in the following function
-                    Dim compatibleShapes As List(Of Shape) = PowerPointSelectionParser.ExtractCompatibleShapes(selection.ShapeRange)
+                    Dim compatibleShapes As List(Of MsPowerPoint.Shape) = PowerPointSelectionParser.ExtractCompatibleShapes(selection.ShapeRange)
                     ' An empty result means every picked shape failed the compatibility check.
                     If compatibleShapes.Count = 0 Then
                         Throw New ImpossibleActionMessageException(Messages.LibraryV2.Publish.NoCompatibleShapeSelected)
@@ -30,7 +30,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
                 ' pass IsRelevant, so hidden, title, header, footer and TOC shapes are dropped.
                 Case PpSelectionType.ppSelectionSlides
                     Dim slides As IList(Of Slide) = selection.SaferSlides
-                    Dim foundShapes As List(Of Shape) = PowerPointSelectionParser.ExtractRelevantAndCompatibleShapes(slides.ToList)
+                    Dim foundShapes As List(Of MsPowerPoint.Shape) = PowerPointSelectionParser.ExtractRelevantAndCompatibleShapes(slides.ToList)
                     If foundShapes.Count = 0 Then
                         Throw New ImpossibleActionMessageException(Messages.LibraryV2.Publish.NoPublishableShapes)
                     End If
@@ -41,8 +41,8 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
             End Select
         End Function
 
-        Private Shared Function ExtractCompatibleShapes(shapeRange As ShapeRange) As List(Of Shape)
-            Dim foundPptShapes = New List(Of Shape)
+        Private Shared Function ExtractCompatibleShapes(shapeRange As ShapeRange) As List(Of MsPowerPoint.Shape)
+            Dim foundPptShapes = New List(Of MsPowerPoint.Shape)
             For Each pptShape In shapeRange.ToList
                 If IsCompatibleWithLibrary(pptShape) Then
                     foundPptShapes.Add(pptShape)
@@ -54,14 +54,14 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
         ''' <summary>
         ''' Extract relevant and compatible shapes from the presentation
         ''' </summary>
-        Public Shared Function GetAllShapes(presentation As Presentation) As List(Of Shape)
+        Public Shared Function GetAllShapes(presentation As Presentation) As List(Of MsPowerPoint.Shape)
             Return ExtractRelevantAndCompatibleShapes(presentation.SlideList)
         End Function
 
         ''' <summary>
         ''' Agenda slides and section or subsection dividers are skipped entirely.
         ''' </summary>
-        Private Shared Function ExtractRelevantAndCompatibleShapes(slides As List(Of Slide)) As List(Of Shape)
+        Private Shared Function ExtractRelevantAndCompatibleShapes(slides As List(Of Slide)) As List(Of MsPowerPoint.Shape)
             Return slides.Where(Function(slide) Not slide.IsAgendaSlideOrSectionOrSubsectionDivider()) _
                 .SelectMany(Function(slide) PowerPointSelectionParser.ExtractRelevantAndCompatibleShapes(slide)) _
                 .ToList()
@@ -70,7 +70,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
         ''' <summary>
         ''' The result is lazy, so the filters run each time it is enumerated.
         ''' </summary>
-        Public Shared Function ExtractRelevantAndCompatibleShapes(slide As Slide) As IEnumerable(Of Shape)
+        Public Shared Function ExtractRelevantAndCompatibleShapes(slide As Slide) As IEnumerable(Of MsPowerPoint.Shape)
             Return slide.ShapeList.
                 Where(Function(shape) IsCompatibleWithLibrary(shape) AndAlso IsRelevant(shape))
         End Function
@@ -79,7 +79,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
         ''' Excludes unpublishable placeholders, embedded OLE objects, shapes with OLE links,
         ''' zero-size shapes other than connectors, and groups that contain a table.
         ''' </summary>
-        Private Shared Function IsCompatibleWithLibrary(shape As Shape) As Boolean
+        Private Shared Function IsCompatibleWithLibrary(shape As MsPowerPoint.Shape) As Boolean
             Return Not (ToolsPpt.IsUnpublishablePlaceholder(shape) OrElse
                         ToolsPpt.ShapeIsEmbeddedOleObject(shape) OrElse
                         ToolsPpt.ShapeContainsOleLink(shape) OrElse
@@ -90,7 +90,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
         ''' <summary>
         ''' Relevance only matters when shapes are gathered from slides.
         ''' </summary>
-        Private Shared Function IsRelevant(shape As Shape) As Boolean
+        Private Shared Function IsRelevant(shape As MsPowerPoint.Shape) As Boolean
             Return Not (shape.IsFooterOrHeader OrElse
                         ShapeDAL.IsTocShape(shape) OrElse
                         shape.Visible = Microsoft.Office.Core.MsoTriState.msoFalse OrElse

@@ -19,13 +19,13 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
             MyBase.New(fileNameWithoutExtension, publishDirectoryPath)
         End Sub
 
-        Private Function GetSelectedShapesOrThrow() As List(Of (IStoredShape, Shape))
+        Private Function GetSelectedShapesOrThrow() As List(Of (IStoredShape, MsPowerPoint.Shape))
             Dim selectedShapes = PowerPointSelectionParser.GetRelevantAndCompatibleShapesInSelectionOrThrow()
             Return BuildStoredShapes(selectedShapes)
         End Function
 
-        Public Function BuildStoredShapes(shapes As List(Of Shape)) As List(Of (IStoredShape, Shape))
-            Dim allStoredShapes As New List(Of (IStoredShape, Shape))
+        Public Function BuildStoredShapes(shapes As List(Of MsPowerPoint.Shape)) As List(Of (IStoredShape, MsPowerPoint.Shape))
+            Dim allStoredShapes As New List(Of (IStoredShape, MsPowerPoint.Shape))
             For Each slideShape In shapes
 
                 ' Runs before the wrapper and factory read the shape, so they see it without

@@ -18,10 +18,10 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
         Public ReadOnly Property PositionRelativeToSlide As (Single, Single)? Implements IShapeWrapper.PositionRelativeToSlide
         Public ReadOnly Property ExcelImportInfo As String Implements IShapeWrapper.ExcelImportInfo
         Public ReadOnly Property PowerBiMetadata As String Implements IShapeWrapper.PowerBiMetadata
-        Public ReadOnly Property Shape As Shape
+        Public ReadOnly Property Shape As MsPowerPoint.Shape
         Private ReadOnly _shapeTagService As IShapeTagService = New ShapeTagService()
 
-        Public Sub New(shape As Shape)
+        Public Sub New(shape As MsPowerPoint.Shape)
             Me.Name = shape.Name
             Me.Shape = shape
             Me.Text = GetAllContainedText(shape)
@@ -37,7 +37,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
         ''' 960-wide slide gives 0.5. A centre outside the slide gives a value below 0 or above 1.
         ''' The DirectCast throws if the parent is not a Slide.
         ''' </summary>
-        Public Shared Function GetPositionRelativeToSlide(shape As Shape) As (Single, Single)
+        Public Shared Function GetPositionRelativeToSlide(shape As MsPowerPoint.Shape) As (Single, Single)
             Dim slide As Slide = DirectCast(shape.Parent, Slide)
             Dim presentation As Presentation = slide.TryGetParentPresentation
             Dim layout As PageSetup = presentation.PageSetup
@@ -50,7 +50,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
         ''' <summary>
         ''' Groups are read item by item, recursing into nested groups and tables.
         ''' </summary>
-        Private Shared Function GetAllContainedText(shape As Shape) As String
+        Private Shared Function GetAllContainedText(shape As MsPowerPoint.Shape) As String
             Select Case shape.Type
                 Case MsoShapeType.msoGroup
                     Return GetSearchableContentFromGroup(shape)
@@ -61,10 +61,10 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
             End Select
         End Function
 
-        Private Shared Function GetSearchableContentFromGroup(shape As Shape) As String
+        Private Shared Function GetSearchableContentFromGroup(shape As MsPowerPoint.Shape) As String
             Dim result As String = ""
 
-            For Each shp As Shape In shape.GroupItems
+            For Each shp As MsPowerPoint.Shape In shape.GroupItems
                 result = ConcatenateContent(result, GetSearchableContent(shp))
             Next
 
@@ -75,7 +75,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
         ''' Any failure while reading one group item gives an empty string, so the other items still
         ''' contribute text.
         ''' </summary>
-        Private Shared Function GetSearchableContent(shape As Shape) As String
+        Private Shared Function GetSearchableContent(shape As MsPowerPoint.Shape) As String
             Try
                 Return GetAllContainedText(shape)
             Catch
@@ -87,7 +87,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
         ''' Cells are read row by row, left to right. Errors here are only caught when the table
         ''' sits inside a group.
         ''' </summary>
-        Private Shared Function GetSearchableContentFromTable(shape As Shape) As String
+        Private Shared Function GetSearchableContentFromTable(shape As MsPowerPoint.Shape) As String
             Dim result = String.Empty
 
             Dim table As Table = shape.Table
@@ -96,7 +96,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
                 ' ...for each cell of table
                 Dim cells As CellRange = row.Cells
                 For Each cell As Cell In cells
-                    Dim shp As Shape = cell.Shape
+                    Dim shp As MsPowerPoint.Shape = cell.Shape
                     result = ConcatenateContent(result, shp.Text)
                 Next
             Next
@@ -118,7 +118,7 @@ Namespace LibraryV2.Publish.ShapePublisher.PowerPoint
         ''' Returns Nothing when the shape has no such link or when reading or converting the link
         ''' fails.
         ''' </summary>
-        Private Shared Function GetExcelImportInfo(shape As Shape) As String
+        Private Shared Function GetExcelImportInfo(shape As MsPowerPoint.Shape) As String
             If LinkStoredInformation.IsLorviLinLink(shape) Then
                 Try
                     Dim linkInfo = New LinkStoredInformation(shape)

@@ -50,7 +50,7 @@ Namespace LibraryV2.Publish.WordPublisher.Range
         End Function
 
         Public Overrides Async Function AddAsync(cachedStorageUnit As ICachedStorageUnit) As Task(Of IStoredItem)
-            Dim wordWindow As MsWord.Window = Global.Engine.Word.Application.ActiveWindow
+            Dim wordWindow As MsWord.Window = Engine.Word.Application.ActiveWindow
             Dim selection As MsWord.Selection = wordWindow.Selection
             ' Text and range are captured before the copy opens, since opening it can move the
             ' selection.
@@ -78,7 +78,7 @@ Namespace LibraryV2.Publish.WordPublisher.Range
         End Function
 
         Public Overrides Async Function ReplaceAsync(cachedItem As ICache(Of IStoredItem)) As Task
-            Dim wordWindow As MsWord.Window = Global.Engine.Word.Application.ActiveWindow
+            Dim wordWindow As MsWord.Window = Engine.Word.Application.ActiveWindow
             Dim selection As MsWord.Selection = wordWindow.Selection
             Dim initialText As String = selection.Text
             Dim initialRange As MsWord.Range = selection.Range

@@ -24,7 +24,7 @@ Namespace LibraryV2.Publish.WordPublisher.Range
         End Function
 
         Public Async Function PublishAsync() As Task(Of IDistantStorageUnit) Implements IPublisher.PublishAsync
-            Dim application As MsWord.Application = Global.Engine.Word.Application
+            Dim application As MsWord.Application = Engine.Word.Application
             Dim wordWindow As MsWord.Window = application.ActiveWindow
             ' The selection is read when publishing starts, so whatever is selected in the active
             ' window at that moment is published.

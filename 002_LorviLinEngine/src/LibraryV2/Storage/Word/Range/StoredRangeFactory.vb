@@ -52,7 +52,7 @@ Friend Class StoredRangeFactory
         Dim shapeIndices As New List(Of Integer)
 
         'Shapes
-        For Each shape As Shape In range.ShapeRange
+        For Each shape As MsWord.Shape In range.ShapeRange
             Dim shapeRange As Microsoft.Office.Interop.Word.Range = shape.Anchor
             ' The offset is relative to the range start so it indexes into range.Text. Example:
             ' range starts at 100 and the shape anchor at 104, giving index 4.

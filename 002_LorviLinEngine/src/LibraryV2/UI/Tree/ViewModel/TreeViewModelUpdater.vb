@@ -39,7 +39,7 @@ Friend Class TreeViewModelUpdater
             ' Checked only after the unit is added and unmarked; exactly one of fallback or
             ' refresh runs.
             If Not cachedStorageUnits.requirementBeforeUpdatingTree.IsMet() Then
-                cachedStorageUnits.requirementBeforeUpdatingTree.FailedCallback.Invoke()
+                cachedStorageUnits.requirementBeforeUpdatingTree.FailedCallback()
             Else
                 _updateTreeWithResults.Invoke()
             End If
