@@ -70,7 +70,7 @@ Public Class UpdateInteractiveChecker
                 Dim message = String.Format(Messages.Instance.AutoUpdate.Deactivated, Config.ClientSettings.ClientSettingsHelper.GetClientCode())
                 InformVersionIsUpToDate(message, Nothing)
                 Return True
-            Case UpdateRestriction.VersionLimited
+            Case UpdateRestriction.Limited
                 Dim limit = updateEx.RestrictionInformations.VersionLimit
                 Dim message = String.Format(Messages.Instance.AutoUpdate.VersionIsLimited, Config.ClientSettings.ClientSettingsHelper.GetClientCode(), limit)
                 InformVersionIsUpToDate(message, Nothing)

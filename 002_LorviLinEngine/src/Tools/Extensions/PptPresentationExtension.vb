@@ -80,5 +80,13 @@ Namespace Tools.Extensions
             presentation.Saved = MsoTriState.msoTrue
             presentation.Close()
         End Sub
+        ''' <summary>
+        ''' Closes the presentation and lets go of it.
+        ''' </summary>
+        <Runtime.CompilerServices.Extension()>
+        Public Sub CloseAndRelease(presentation As Presentation)
+            presentation.Close()
+            If Runtime.InteropServices.Marshal.IsComObject(presentation) Then Runtime.InteropServices.Marshal.ReleaseComObject(presentation)
+        End Sub
     End Module
 End Namespace

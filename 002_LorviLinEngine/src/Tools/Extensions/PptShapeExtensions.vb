@@ -92,5 +92,35 @@ Namespace Tools.Extensions
             End Try
         End Sub
 
+        ''' <summary>
+        ''' True for a placeholder of the given master.
+        ''' </summary>
+        <Extension>
+        Public Function IsPlaceholder(shape As Shape, master As Master) As Boolean
+            Return master.Shapes.Placeholders.Cast(Of Shape)().Any(Function(placeholder) placeholder.Id = shape.Id)
+        End Function
+
+        ''' <summary>
+        ''' True for a placeholder of the given layout.
+        ''' </summary>
+        <Extension>
+        Public Function IsPlaceholder(shape As Shape, layout As CustomLayout) As Boolean
+            Return layout.Shapes.Placeholders.Cast(Of Shape)().Any(Function(placeholder) placeholder.Id = shape.Id)
+        End Function
+
+        <Extension>
+        Public Function IsPlaceholderOfType(shape As Shape, types As IEnumerable(Of PpPlaceholderType)) As Boolean
+            Return shape.IsPlaceholder() AndAlso types.Contains(shape.PlaceholderFormat.Type)
+        End Function
+
+        ''' <summary>
+        ''' The shapes of a group, or the shape itself.
+        ''' </summary>
+        <Extension>
+        Public Function InnerShapes(shape As Shape) As IEnumerable(Of Shape)
+            If shape.IsGroupShape() Then Return shape.GroupItems.Cast(Of Shape)()
+            Return New Shape() {shape}
+        End Function
+
     End Module
 End Namespace

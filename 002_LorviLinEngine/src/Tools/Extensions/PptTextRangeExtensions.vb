@@ -38,5 +38,17 @@ Namespace Tools.Extensions
             run.Text = text
         End Sub
 
+        ''' <summary>
+        ''' The shape that holds the text, or Nothing for text outside a shape.
+        ''' </summary>
+        <Extension>
+        Public Function TryGetParentShape(textRange As TextRange) As Shape
+            Try
+                Return TryCast(TryCast(textRange.Parent, TextFrame)?.Parent, Shape)
+            Catch ex As Exception
+                Return Nothing
+            End Try
+        End Function
+
     End Module
 End Namespace

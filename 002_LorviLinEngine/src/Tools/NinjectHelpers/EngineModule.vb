@@ -1,12 +1,18 @@
 Imports Ninject.Modules
+Imports LorviLin.Common.Event
+Imports LorviLin.Common.Network.WebRequest
+Imports LorviLin.Engine.Config.UpdateSystem
+Imports LorviLin.Engine.CrossAppMarshaling.LorviLinAddinFinder
+Imports LorviLin.Engine.Onboarding.UI.Helpers
 Imports LorviLin.Engine.Tools.AutoUpdate.Certificates
 Imports LorviLin.Engine.Tools.LorviLinTheme.Windows
 Imports LorviLin.Engine.Tools.UI.UserPrompts
+Imports LorviLin.Engine.Tools.UI.WPF.Toasters
 
 Namespace Tools.NinjectHelpers
     ''' <summary>
     ''' Binds the engine services that the code takes from NinjectKernel. Services shared by all
-    ''' their users (prompts, windows) are singletons.
+    ''' their users (prompts, windows, toasters, events) are singletons.
     ''' </summary>
     Public Class EngineModule
         Inherits NinjectModule
@@ -18,6 +24,19 @@ Namespace Tools.NinjectHelpers
             Bind(Of IAutoUpdateCertificateFinder)().To(Of AutoUpdateCertificateFinder)()
             Bind(Of PowerpointToolbox.Anonymizing.IReporter)().To(Of PowerpointToolbox.Anonymizing.MsgBoxReporter)()
             Bind(Of LorviLin.Common.IAsyncHelper)().To(Of Async.AsyncHelper)()
+            Bind(Of IToasterDisplayer)().To(Of ToasterDisplayer)().InSingletonScope()
+            Bind(Of IWindowRectangleService)().To(Of WindowRectangleService)()
+            Bind(Of IEventDispatcher)().To(Of EventDispatcher)().InSingletonScope()
+            Bind(Of IHttpClientWrapper)().To(Of HttpClientWrapper)()
+            Bind(Of IAddinFinder)().To(Of AddinFinder)()
+            Bind(Of IEffectiveSettings)().ToMethod(Function(context) Config.AccountSettings.EffectiveSettings.EffectiveSettings.Instance)
+            Bind(Of ICustomizationRetrievalService)().To(Of CustomizationRetrievalService)()
+            Bind(Of LibraryV2.Publish.ITemplateChecker)().To(Of LibraryV2.Publish.TemplateChecker)()
+            Bind(Of LibraryV2.UI.ActionCommands.IAdminActionPermission)().To(Of LibraryV2.UI.ActionCommands.AdminActionPermission)()
+            Bind(Of LibraryV2.LibraryFavorites.Serialization.IFavoritesRepository)().To(Of LibraryV2.LibraryFavorites.Serialization.FavoritesRepository)().InSingletonScope()
+            Bind(Of PowerPoint.TOCV3.IPresentationAsTocItemProvider)().To(Of PowerPoint.TOCV3.PresentationAsTocItemProvider)()
+            Bind(Of PowerPoint.ShapeManipulation.Locker.ILockedSlideWatermarker)().To(Of PowerPoint.ShapeManipulation.Locker.LockedSlideWatermarker)()
+            Bind(Of ExcelExport.HideTextExports.Manager.IHideTextExportsManager)().To(Of ExcelExport.HideTextExports.Manager.HideTextExportsManager)().InSingletonScope()
         End Sub
     End Class
 End Namespace

@@ -29,7 +29,7 @@ Namespace Config.AccountSettings.EffectiveSettings
 
                 ' Sources are matched to EffectiveSettings by position, so this argument order
                 ' must stay in step with its constructor.
-                Return New EffectiveSettings.EffectiveSettings(New GlobalDefaultSettings(), New LegacySettings(New LegacyUserSettings(), New ClientSettings.LegacyClientSettings()), PersistableSettings.From(installSettingsFile), PersistableSettings.From(accountSettingsFile), PersistableSettings.From(userSettingsFile))
+                Return New EffectiveSettings(New GlobalDefaultSettings(), New LegacySettings(New LegacyUserSettings(), New ClientSettings.LegacyClientSettings()), PersistableSettings.From(installSettingsFile), PersistableSettings.From(accountSettingsFile), PersistableSettings.From(userSettingsFile))
             Catch ex As Exception
                 Log.Fatal("Unexpected failure", ex)
                 Return Nothing

@@ -110,7 +110,7 @@ Friend Class GlobalDefaultSettings
   ''' This property does not implement an ISettings member, so it is reachable only through this
   ''' class and not through the interface.
   ''' </summary>
-  Public Property TrackLibraryMetadata As Nullable(Of Boolean)
+  Public Property TrackLibraryMetadata As Nullable(Of Boolean) Implements ISettings.TrackLibraryMetadata
   Public Property DeactivateLorviLinRemoteDeactivation As Nullable(Of Boolean) Implements ISettings.DeactivateLorviLinRemoteDeactivation
   Public Property IManageServerName As String Implements ISettings.IManageServerName
   Public Property ExportResizeRatio As Nullable(Of Double) Implements ISettings.ExportResizeRatio

@@ -43,6 +43,7 @@ Namespace Config.AccountSettings.Settings
         Property StatsSendPeriodInDays As Integer?
         Property DisableCustomizationLookup As Boolean?
         Property DeactivateUsageStats As Boolean?
+        Property TrackLibraryMetadata As Boolean?
         Property DeactivateLorviLinRemoteDeactivation As Boolean?
         Property IManageServerName As String
         Property ExportResizeRatio As Double?

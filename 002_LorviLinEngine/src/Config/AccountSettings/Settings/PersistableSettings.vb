@@ -46,7 +46,7 @@ Namespace Config.AccountSettings.Settings
 
         Public Property DisableCustomizationLookup As Boolean? Implements IPersistableSettings.DisableCustomizationLookup
         Public Property DeactivateUsageStats As Boolean? Implements IPersistableSettings.DeactivateUsageStats
-        Public Property TrackLibraryMetadata As Boolean?
+        Public Property TrackLibraryMetadata As Boolean? Implements IPersistableSettings.TrackLibraryMetadata
 
         Public Property DeactivateLorviLinRemoteDeactivation As Boolean? Implements IPersistableSettings.DeactivateLorviLinRemoteDeactivation
         Public Property IManageServerName As String Implements IPersistableSettings.IManageServerName
