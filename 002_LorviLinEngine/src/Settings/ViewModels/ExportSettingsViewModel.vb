@@ -290,7 +290,7 @@ Namespace Settings.ViewModels
                                                      userSettingsProperties,
                                                      effectiveSettingsProperties,
                                                      AddressOf NotifyAllPropertiesChanged,
-                                                     NameOf(IEffectiveSettings.GetExportSettingsFromServer))
+                                                     NameOf(UserSettings.GetExportSettingsFromServer))
         End Function
 
     End Class

@@ -19,7 +19,7 @@ Namespace Tools.Licensing
             ' The licence update runs on a thread-pool task that this method does not await.
             ' HandleException is passed as the failure handler, so the method returns before the
             ' update ends.
-            Task.Run(Async Function() Await updateLicenseProcess.UpdateLicenseAutomaticallyAsync(currentUserInfo)).
+            Task.Run(Function() updateLicenseProcess.UpdateLicenseAutomaticallyAsync(currentUserInfo)).
                 FireAndForget(AddressOf HandleException)
 
         End Sub

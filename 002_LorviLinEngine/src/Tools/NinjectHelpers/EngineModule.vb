@@ -29,14 +29,14 @@ Namespace Tools.NinjectHelpers
             Bind(Of IEventDispatcher)().To(Of EventDispatcher)().InSingletonScope()
             Bind(Of IHttpClientWrapper)().To(Of HttpClientWrapper)()
             Bind(Of IAddinFinder)().To(Of AddinFinder)()
-            Bind(Of IEffectiveSettings)().ToMethod(Function(context) Config.AccountSettings.EffectiveSettings.EffectiveSettings.Instance)
+            Bind(Of Global.LorviLin.Engine.Config.AccountSettings.EffectiveSettings.IEffectiveSettings)().ToMethod(Function(context) Global.LorviLin.Engine.Config.AccountSettings.EffectiveSettings.EffectiveSettings.Instance)
             Bind(Of ICustomizationRetrievalService)().To(Of CustomizationRetrievalService)()
-            Bind(Of LibraryV2.Publish.ITemplateChecker)().To(Of LibraryV2.Publish.TemplateChecker)()
-            Bind(Of LibraryV2.UI.ActionCommands.IAdminActionPermission)().To(Of LibraryV2.UI.ActionCommands.AdminActionPermission)()
-            Bind(Of LibraryV2.LibraryFavorites.Serialization.IFavoritesRepository)().To(Of LibraryV2.LibraryFavorites.Serialization.FavoritesRepository)().InSingletonScope()
-            Bind(Of PowerPoint.TOCV3.IPresentationAsTocItemProvider)().To(Of PowerPoint.TOCV3.PresentationAsTocItemProvider)()
-            Bind(Of PowerPoint.ShapeManipulation.Locker.ILockedSlideWatermarker)().To(Of PowerPoint.ShapeManipulation.Locker.LockedSlideWatermarker)()
-            Bind(Of ExcelExport.HideTextExports.Manager.IHideTextExportsManager)().To(Of ExcelExport.HideTextExports.Manager.HideTextExportsManager)().InSingletonScope()
+            Bind(Of Global.LorviLin.Engine.LibraryV2.Publish.ITemplateChecker)().To(Of Global.LorviLin.Engine.LibraryV2.Publish.TemplateChecker)()
+            Bind(Of Global.LorviLin.Engine.LibraryV2.UI.ActionCommands.IAdminActionPermission)().To(Of Global.LorviLin.Engine.LibraryV2.UI.ActionCommands.AdminActionPermission)()
+            Bind(Of Global.LorviLin.Engine.LibraryV2.LibraryFavorites.Serialization.IFavoritesRepository)().To(Of Global.LorviLin.Engine.LibraryV2.LibraryFavorites.Serialization.FavoritesRepository)().InSingletonScope()
+            Bind(Of Global.LorviLin.Engine.PowerPoint.TOCV3.IPresentationAsTocItemProvider)().To(Of Global.LorviLin.Engine.PowerPoint.TOCV3.PresentationAsTocItemProvider)()
+            Bind(Of Global.LorviLin.Engine.PowerPoint.ShapeManipulation.Locker.ILockedSlideWatermarker)().To(Of Global.LorviLin.Engine.PowerPoint.ShapeManipulation.Locker.LockedSlideWatermarker)()
+            Bind(Of Global.LorviLin.Engine.ExcelExport.HideTextExports.Manager.IHideTextExportsManager)().To(Of Global.LorviLin.Engine.ExcelExport.HideTextExports.Manager.HideTextExportsManager)().InSingletonScope()
         End Sub
     End Class
 End Namespace
