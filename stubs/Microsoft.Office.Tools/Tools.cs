@@ -110,4 +110,24 @@ namespace Microsoft.Office.Tools
 
         public void Dispose() => CustomTaskPanes.Dispose();
     }
+
+    /// <summary>What Office hands a ribbon callback: the control the user pressed, with its id and tag.</summary>
+    public class PressedRibbonControl : IRibbonControl
+    {
+        public PressedRibbonControl(string id, string tag = null, object context = null) { Id = id; Tag = tag; Context = context; }
+        public string Id { get; }
+        public string Tag { get; }
+        public object Context { get; }
+    }
+
+    /// <summary>The loaded ribbon Office hands to the ribbon's onLoad: it keeps what the add-in asks to redraw.</summary>
+    public class LoadedRibbonUI : IRibbonUI
+    {
+        public List<string> Invalidated { get; } = new List<string>();
+        public string ActivatedTab { get; private set; }
+        public void Invalidate() => Invalidated.Add("*");
+        public void InvalidateControl(string ControlID) => Invalidated.Add(ControlID);
+        public void InvalidateControlMso(string ControlID) => Invalidated.Add(ControlID);
+        public void ActivateTab(string ControlID) => ActivatedTab = ControlID;
+    }
 }

@@ -221,7 +221,7 @@ Public MustInherit Class LorviLinRibbon
         ' ExcelLink controls stand alone.
         If _
             FeatureManager.GetInstance().IsFeatureActive(Features.ExcelLink) _
-            AndAlso Not FeatureManager.GetInstance().IsFeatureActive(Features.LorviLin) Then
+            AndAlso Not FeatureManager.GetInstance().IsFeatureActive(Features.Branding) Then
             Return Microsoft.Office.Core.RibbonControlSize.RibbonControlSizeLarge
         Else
             Return Microsoft.Office.Core.RibbonControlSize.RibbonControlSizeRegular
@@ -628,7 +628,7 @@ Public MustInherit Class LorviLinRibbon
     Public MustOverride Sub UpdateEnabling(forceDisable As Boolean)
 
     Public Function UserIsAdmin(control As IRibbonControl) As Boolean
-        Return FeatureManager.GetInstance().IsAdminOrIntegrator() AndAlso IsRibbonActivated AndAlso FeatureManager.GetInstance().IsFeatureActive(Features.LorviLin)
+        Return FeatureManager.GetInstance().IsAdminOrIntegrator() AndAlso IsRibbonActivated AndAlso FeatureManager.GetInstance().IsFeatureActive(Features.Branding)
     End Function
 
     Public Function IsAddinRegistered(control As Microsoft.Office.Core.IRibbonControl) As Boolean
@@ -640,7 +640,7 @@ Public MustInherit Class LorviLinRibbon
     End Function
 
     Public Function LicenseIncludesBrandingFeatures(control As IRibbonControl) As Boolean
-        Return RibbonActivatedAndLicenseIncludes(Features.LorviLin)
+        Return RibbonActivatedAndLicenseIncludes(Features.Branding)
     End Function
 
     Public Function LicenseIncludesPowerBiLink(control As IRibbonControl) As Boolean

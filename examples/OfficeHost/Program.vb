@@ -1,0 +1,132 @@
+Imports System.Reflection
+Imports System.Xml.Linq
+Imports Microsoft.Office.Core
+Imports Microsoft.Office.Tools
+Imports LorviLin.Engine
+Imports LorviLin.Engine.OfficeAddin
+Imports MsExcel = Microsoft.Office.Interop.Excel
+Imports MsPowerPoint = Microsoft.Office.Interop.PowerPoint
+Imports MsWord = Microsoft.Office.Interop.Word
+
+''' <summary>
+''' Plays Office's part for the LorviLin add-in, and no more: it makes a stand-in PowerPoint, Excel
+''' or Word holding a small document, loads the host's ThisAddIn as VSTO would (its ribbon object,
+''' GetCustomUI, startup, the ribbon's onLoad), prints the ribbon, then presses the control named on
+''' the command line, or calls the engine member named instead, and prints what changed.
+'''   OfficeHost PowerPoint SpreadWidthButton     (pressed: refused, no licence)
+'''   OfficeHost PowerPoint TrySpreadWidth        (the job, at the engine member the control calls)
+''' </summary>
+Module Program
+
+    Function Main(args As String()) As Integer
+        If args.Length = 0 Then
+            Console.WriteLine("usage: OfficeHost PowerPoint|Excel|Word [control id | engine member]")
+            Return 2
+        End If
+        Dim host = OpenHost(args(0))
+        If host Is Nothing Then
+            Console.WriteLine($"unknown host {args(0)}")
+            Return 2
+        End If
+
+        ' What VSTO does: the ribbon object first, its XML, then startup and the ribbon's onLoad.
+        Dim ribbon = host.AddIn.GetRibbonExtensibility()
+        Dim ribbonXml = XDocument.Parse(ribbon.GetCustomUI(host.RibbonId))
+        host.AddIn.OnStartup()
+        Callback(ribbon, ribbonXml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
+        PrintRibbon(ribbon, ribbonXml)
+
+        If args.Length < 2 Then Return 0
+        Dim before = host.Describe()
+        Dim control = ribbonXml.Descendants().FirstOrDefault(Function(element) element.Attribute("id")?.Value = args(1))
+        If control IsNot Nothing Then
+            Console.WriteLine($"pressing {args(1)}")
+            Callback(ribbon, control.Attribute("onAction").Value).Invoke(ribbon, {New PressedRibbonControl(args(1))})
+        Else
+            Console.WriteLine($"calling the engine's {args(1)}")
+            Engine.Instance.GetType().GetMethod(args(1), Type.EmptyTypes).Invoke(Engine.Instance, Nothing)
+        End If
+        PrintChanges(before, host.Describe())
+        host.AddIn.OnShutdown()
+        Return 0
+    End Function
+
+    ''' <summary>A host: its add-in, the id of its ribbon, and what its document holds, line by line.</summary>
+    Private Class Host
+        Public AddIn As AddInBase
+        Public RibbonId As String
+        Public Describe As Func(Of List(Of String))
+    End Class
+
+    Private Function OpenHost(name As String) As Host
+        Select Case name.ToLowerInvariant()
+            Case "powerpoint"
+                Dim application As New MsPowerPoint.Application()
+                Dim slide = application.Presentations.Add().Slides.Add(1, MsPowerPoint.PpSlideLayout.ppLayoutBlank)
+                For Each width In {100, 150, 200}
+                    slide.Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 50 + width * 2, 100, width, 80)
+                Next
+                slide.Shapes.Range().Select()
+                Return New Host With {
+                    .AddIn = New OfficeAddin.PowerPointAddIn.ThisAddIn(application),
+                    .RibbonId = "Microsoft.PowerPoint.Presentation",
+                    .Describe = Function() slide.Shapes.Cast(Of MsPowerPoint.Shape)().Select(Function(shape) $"{shape.Name}: left {shape.Left}, top {shape.Top}, width {shape.Width}, height {shape.Height}").ToList()}
+            Case "excel"
+                Dim application As New MsExcel.Application()
+                Dim workbook = application.Workbooks.Add()
+                Dim sheet = DirectCast(workbook.ActiveSheet, MsExcel.Worksheet)
+                sheet.Range("A1").Value2 = 1200
+                sheet.Range("A2").Formula = "=A1*2"
+                sheet.Range("A1:A2").Select()
+                Return New Host With {
+                    .AddIn = New OfficeAddin.ExcelAddIn.ThisAddIn(application),
+                    .RibbonId = "Microsoft.Excel.Workbook",
+                    .Describe = Function() New List(Of String) From {
+                        $"workbook structure protected: {workbook.ProtectStructure}",
+                        $"{sheet.Name} protected: {sheet.ProtectContents}",
+                        $"A1: {sheet.Range("A1").Value2}, A2: {sheet.Range("A2").Formula}"}}
+            Case "word"
+                Dim application As New MsWord.Application()
+                Dim document = application.Documents.Add()
+                document.Content.Text = "1234.50"
+                document.Content.Select()
+                Return New Host With {
+                    .AddIn = New OfficeAddin.WordAddIn.ThisAddIn(application),
+                    .RibbonId = "Microsoft.Word.Document",
+                    .Describe = Function() New List(Of String) From {$"text: {document.Content.Text}"}}
+        End Select
+        Return Nothing
+    End Function
+
+    Private Function Callback(ribbon As Object, name As String) As MethodInfo
+        Return ribbon.GetType().GetMethod(name, BindingFlags.Public Or BindingFlags.Instance)
+    End Function
+
+    ''' <summary>Prints each tab, group and control with the label the ribbon gives it, as Office shows them.</summary>
+    Private Sub PrintRibbon(ribbon As Object, ribbonXml As XDocument)
+        For Each element In ribbonXml.Descendants().Where(Function(e) e.Attribute("id") IsNot Nothing OrElse e.Attribute("idQ") IsNot Nothing)
+            Dim depth = element.Ancestors().Count() - 3
+            Dim id = If(element.Attribute("id")?.Value, element.Attribute("idQ").Value)
+            Dim label = element.Attribute("label")?.Value
+            Dim getLabel = element.Attribute("getLabel")?.Value
+            If label Is Nothing AndAlso getLabel IsNot Nothing Then
+                label = CStr(Callback(ribbon, getLabel).Invoke(ribbon, {New PressedRibbonControl(id)}))
+            End If
+            Console.WriteLine($"{New String(" "c, Math.Max(0, depth) * 2)}{element.Name.LocalName} {id}: {label}")
+        Next
+    End Sub
+
+    Private Sub PrintChanges(before As List(Of String), after As List(Of String))
+        Dim changed = after.Except(before).ToList()
+        If changed.Count = 0 Then
+            Console.WriteLine("nothing changed")
+            Return
+        End If
+        For Each line In before.Except(after)
+            Console.WriteLine($"- {line}")
+        Next
+        For Each line In changed
+            Console.WriteLine($"+ {line}")
+        Next
+    End Sub
+End Module
