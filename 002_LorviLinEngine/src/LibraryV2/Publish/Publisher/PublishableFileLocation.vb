@@ -26,6 +26,10 @@ Namespace LibraryV2.Publish.Publisher
         Public MustOverride Sub HandlePublishException(ex As Exception) Implements IPublishableFileLocation.HandlePublishException
         Protected MustOverride Sub CleanTemporaryFiles()
 
+        Public Function PublishConflictExists() As Boolean
+            Return GetConflictFinder().PublishConflictExists()
+        End Function
+
         Public Function IsOverrideUnNecessaryOrAuthorizedByUser() As Boolean Implements IPublishableFileLocation.IsOverrideUnNecessaryOrAuthorizedByUser
             Dim conflictFinder = GetConflictFinder()
             If Not conflictFinder.PublishConflictExists() Then Return True

@@ -45,6 +45,13 @@ Namespace LibraryV2.Publish.Publisher
             Return Location.IsOverrideUnNecessaryOrAuthorizedByUser()
         End Function
 
+        ''' <summary>
+        ''' True when the distant file changed since this copy of the library last saw it.
+        ''' </summary>
+        Public Function IsConflict() As Boolean
+            Return Location.PublishConflictExists()
+        End Function
+
         Protected Async Function PublishAsync(archiveFiller As IArchiveFiller) As Task(Of IDistantStorageUnit)
             Dim fileLocation = Location
             Await Task.Run(Sub() fileLocation.Upload(archiveFiller))

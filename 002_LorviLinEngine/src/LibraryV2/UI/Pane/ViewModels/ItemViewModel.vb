@@ -390,6 +390,26 @@ Public MustInherit Class ItemViewModel
 		Await CreateEditor().ReplaceAsync(CachedItem)
 	End Function
 
+	''' <summary>
+	''' With a window, the editor lets the user choose how the selection replaces the item.
+	''' </summary>
+	Public Async Function DoReplaceAsync(withWindow As Boolean) As Task
+		If withWindow Then
+			Await CreateEditor().ReplaceWithWindowAsync(CachedItem, New Tools.UI.Validation.Requirements.RequirementsSequence())
+		Else
+			Await DoEditAsync()
+		End If
+	End Function
+
+	''' <summary>
+	''' The id of the stored item shown.
+	''' </summary>
+	Public ReadOnly Property ItemId As String
+		Get
+			Return CachedItem.StoredItem.Id
+		End Get
+	End Property
+
 	Private Async Function ManageTagsAsync() As Task
 		Await CreateEditor().ManageTagsAsync(CachedItem)
 	End Function

@@ -7,7 +7,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
 Public Class ItemsInserterProvider
     Private ReadOnly _userInsertItemExtraStat As LorviLinActions
 
-    Public Sub New(userInsertItemExtraStat As LorviLinActions)
+    Public Sub New(Optional userInsertItemExtraStat As LorviLinActions = LorviLinActions.NoTrack)
         _userInsertItemExtraStat = userInsertItemExtraStat
     End Sub
 

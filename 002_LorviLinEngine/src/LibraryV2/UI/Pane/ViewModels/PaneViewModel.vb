@@ -118,7 +118,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
             AddHandler PaneBottomViewModel.UpdateRequestedTreeSelectedItem, AddressOf ResultsViewModel.SelectAndHighlightInRequestedTree
             OpenLibrarySettings = New ActionCommand(Sub()
                                                         Dim settingsViewModel = settingsViewModelFactory.Create()
-                                                        Instance.DisplaySettings(settingsViewModel, SettingsTab.Library)
+                                                        Engine.Instance.DisplaySettings(settingsViewModel, SettingsTab.Library)
                                                     End Sub, Name:="Library Pane display settings")
 
             SuggestionsViewModel = New SuggestionsViewModel(AddressOf GetCachedItem, Nothing, attachedPopupWindowDisplayer)
@@ -153,7 +153,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
             AddHandler PaneBottomViewModel.UpdateRequestedTreeSelectedItem, AddressOf ResultsViewModel.SelectAndHighlightInRequestedTree
             OpenLibrarySettings = New ActionCommand(Sub()
                                                         Dim settingsViewModel = _settingsViewModelFactory.Create()
-                                                        Instance.DisplaySettings(settingsViewModel, SettingsTab.Library)
+                                                        Engine.Instance.DisplaySettings(settingsViewModel, SettingsTab.Library)
                                                     End Sub, Name:="Library Pane display settings")
             _MostSelectedItems = New MostSelectedItemsViewModel()
             SuggestionsViewModel = New SuggestionsViewModel(AddressOf GetCachedItem, syncSystem.LibrarySynchronizer, attachedPopupWindowDisplayer)
@@ -294,7 +294,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
                     End If
                 End If
             Catch ex As Exception
-                Instance.HandleException(ex, functionName:=NameOf(TryShowSuggestions))
+                Engine.Instance.HandleException(ex, NameOf(TryShowSuggestions))
             End Try
         End Sub
 
@@ -307,7 +307,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
                 SuggestionsViewModel.DisplaySuggestions = True
                 SuggestionsViewModel.RefreshSuggestions(originalItemId)
             Catch ex As Exception
-                Instance.HandleException(ex, functionName:=NameOf(TryShowSuggestions))
+                Engine.Instance.HandleException(ex, NameOf(TryShowSuggestions))
             End Try
         End Sub
 
@@ -403,11 +403,11 @@ Namespace LibraryV2.UI.Pane.ViewModels
             ' SelectLibraryRoot from calling First on an empty list, which would throw.
             If Not dependentItems.Any() Then
                 Log.Info($"Could not view dependent slides of deck{sourceDeck.Name}. They are probably being synchronized or have been deleted.",
-                         functionName:=NameOf(ViewDependent))
+                         memberName:=NameOf(ViewDependent))
                 Return
             End If
 
-            Dim dependentItemsSearchResults = FromCachedItems(dependentItems)
+            Dim dependentItemsSearchResults = SearchResults.FromCachedItems(dependentItems)
             ResultsViewModel.TreeViewModel.ApplyFilter(New SearchFilter(dependentItemsSearchResults))
             Dim dependentsViewModels = dependentItems.Cast(Of ICache(Of IStoredSlideDeck)). _
                   Select(Function(di) New PowerpointSlideDeckItemViewModel(di, _attachedPopupWindowDisplayer)).Cast(Of ItemViewModel)().ToList()
