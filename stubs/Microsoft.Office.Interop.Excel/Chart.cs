@@ -432,7 +432,7 @@ namespace Microsoft.Office.Interop.Excel
         public int MarkerForegroundColor { get; set; }
         public XlColorIndex MarkerForegroundColorIndex { get; set; } = XlColorIndex.xlColorIndexAutomatic;
         public ChartFormat Format { get; } = new ChartFormat();
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public Interior Interior { get; } = new Interior();
         public ChartFillFormat Fill { get; } = new ChartFillFormat();
         public ErrorBars ErrorBars { get; } = new ErrorBars();
@@ -466,8 +466,8 @@ namespace Microsoft.Office.Interop.Excel
     }
 
     public class ChartFillFormat : FillFormat { public void OneColorGradient(int Style, int Variant, float Degree) => Type = MsoFillType.msoFillGradient; }
-    public class ErrorBars { public Border Border { get; } = new Border(); public XlEndStyleCap EndStyle { get; set; } = XlEndStyleCap.xlCap; public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
-    public class LeaderLines { public Border Border { get; } = new Border(); public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
+    public class ErrorBars { public Border Border { get; } = new BorderModel(); public XlEndStyleCap EndStyle { get; set; } = XlEndStyleCap.xlCap; public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
+    public class LeaderLines { public Border Border { get; } = new BorderModel(); public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
 
     public class Points : IEnumerable
     {
@@ -485,7 +485,7 @@ namespace Microsoft.Office.Interop.Excel
         public object Parent => Owner;
         public bool HasDataLabel { get; set; }
         public DataLabel DataLabel { get; } = new DataLabel();
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public Interior Interior { get; } = new Interior();
         public ChartFillFormat Fill { get; } = new ChartFillFormat();
         public ChartFormat Format { get; } = new ChartFormat();
@@ -508,7 +508,7 @@ namespace Microsoft.Office.Interop.Excel
     public abstract class ChartElement
     {
         protected ChartElement() { Font = new Font { Parent = this }; }
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public Interior Interior { get; } = new Interior();
         public ChartFillFormat Fill { get; } = new ChartFillFormat();
         public Font Font { get; }
@@ -615,7 +615,7 @@ namespace Microsoft.Office.Interop.Excel
         public double CrossesAt { get; set; }
         public bool HasDisplayUnitLabel { get; set; }
         public DisplayUnitLabel DisplayUnitLabel { get; } = new DisplayUnitLabel();
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public ChartFormat Format { get; } = new ChartFormat();
         public double Left { get; set; }
         public double Top { get; set; }

@@ -505,13 +505,25 @@ namespace Microsoft.Office.Interop.Excel
         public object TintAndShade { get => Get("TintAndShade", 0.0); set => Set("TintAndShade", value); }
     }
 
-    public class Border
+    /// <summary>One border line (an edge of a range, or the outline of a chart part); an interface, as in Excel.</summary>
+    public interface Border
+    {
+        object Color { get; set; }
+        object ColorIndex { get; set; }
+        object LineStyle { get; set; }
+        object Weight { get; set; }
+        object ThemeColor { get; set; }
+        object TintAndShade { get; set; }
+    }
+
+    /// <summary>The stand-in's border: a range's edge keeps its values in the range's cells, another border keeps its own.</summary>
+    public class BorderModel : Border
     {
         readonly Range range;
         readonly string prefix;
         readonly Dictionary<string, object> own = new Dictionary<string, object>();
-        internal Border(Range range, string prefix) { this.range = range; this.prefix = prefix; }
-        public Border() { }
+        internal BorderModel(Range range, string prefix) { this.range = range; this.prefix = prefix; }
+        public BorderModel() { }
 
         object Get(string key, object fallback) => range != null ? range.Get(prefix + key, fallback) : own.TryGetValue(key, out var value) ? value : fallback;
         void Set(string key, object value) { if (range != null) range.Set(prefix + key, value); else own[key] = value; }
@@ -532,8 +544,8 @@ namespace Microsoft.Office.Interop.Excel
         static readonly XlBordersIndex[] Edges = { XlBordersIndex.xlEdgeLeft, XlBordersIndex.xlEdgeTop, XlBordersIndex.xlEdgeBottom, XlBordersIndex.xlEdgeRight };
 
         [IndexerName("Item")]
-        public object this[XlBordersIndex Index] => Edge(Index);
-        Border Edge(XlBordersIndex index) => new Border(range, "Border" + (int)index + ".");
+        public Border this[XlBordersIndex Index] => Edge(Index);
+        Border Edge(XlBordersIndex index) => new BorderModel(range, "Border" + (int)index + ".");
         public int Count => 6;
         public object Color { get => Edge(XlBordersIndex.xlEdgeTop).Color; set { foreach (var edge in Edges) Edge(edge).Color = value; } }
         public object ColorIndex { get => Edge(XlBordersIndex.xlEdgeTop).ColorIndex; set { foreach (var edge in Edges) Edge(edge).ColorIndex = value; } }
