@@ -158,6 +158,12 @@ namespace Xilium.CefGlue
         public CefBrowserHost GetHost() => throw CefRuntime.NotPresent();
 
         public CefFrame GetMainFrame() => throw CefRuntime.NotPresent();
+
+        public void Reload() => throw CefRuntime.NotPresent();
+
+        public string[] GetFrameNames() => throw CefRuntime.NotPresent();
+
+        public CefFrame GetFrame(string name) => throw CefRuntime.NotPresent();
     }
 
     public sealed class CefBrowserHost
@@ -171,6 +177,55 @@ namespace Xilium.CefGlue
         public void ShowDevTools(CefWindowInfo windowInfo, CefClient client, CefBrowserSettings browserSettings, CefPoint inspectElementAt) => throw CefRuntime.NotPresent();
 
         public IntPtr GetWindowHandle() => throw CefRuntime.NotPresent();
+
+        public void CloseBrowser(bool forceClose) => throw CefRuntime.NotPresent();
+
+        public void WasResized() => throw CefRuntime.NotPresent();
+
+        public void SendMouseMoveEvent(CefMouseEvent mouseEvent, bool mouseLeave) => throw CefRuntime.NotPresent();
+
+        public void SendMouseClickEvent(CefMouseEvent mouseEvent, CefMouseButtonType type, bool mouseUp, int clickCount) => throw CefRuntime.NotPresent();
+
+        public void SendMouseWheelEvent(CefMouseEvent mouseEvent, int deltaX, int deltaY) => throw CefRuntime.NotPresent();
+
+        public void SendKeyEvent(CefKeyEvent keyEvent) => throw CefRuntime.NotPresent();
+    }
+
+    public struct CefMouseEvent
+    {
+        public CefMouseEvent(int x, int y, CefEventFlags modifiers)
+        {
+            X = x;
+            Y = y;
+            Modifiers = modifiers;
+        }
+
+        public int X { get; set; }
+        public int Y { get; set; }
+        public CefEventFlags Modifiers { get; set; }
+    }
+
+    public enum CefMouseButtonType
+    {
+        Left,
+        Middle,
+        Right,
+    }
+
+    public enum CefKeyEventType
+    {
+        RawKeyDown,
+        KeyDown,
+        KeyUp,
+        Char,
+    }
+
+    public sealed class CefKeyEvent
+    {
+        public CefKeyEventType EventType { get; set; }
+        public int WindowsKeyCode { get; set; }
+        public char Character { get; set; }
+        public CefEventFlags Modifiers { get; set; }
     }
 
     public sealed class CefFrame
@@ -180,6 +235,8 @@ namespace Xilium.CefGlue
         }
 
         public void ExecuteJavaScript(string code, string url, int line) => throw CefRuntime.NotPresent();
+
+        public void LoadUrl(string url) => throw CefRuntime.NotPresent();
     }
 
     /// <summary>Where a browser is shown: kept until CreateBrowser, which needs the runtime.</summary>
@@ -206,6 +263,14 @@ namespace Xilium.CefGlue
             ParentHandle = parentHandle;
             Name = windowName;
         }
+
+        public bool WindowlessRendering { get; private set; }
+
+        public void SetAsWindowless(IntPtr parentHandle, bool transparent)
+        {
+            ParentHandle = parentHandle;
+            WindowlessRendering = true;
+        }
     }
 
     public sealed class CefCommandLine
@@ -224,6 +289,31 @@ namespace Xilium.CefGlue
         }
 
         public string Url { get; set; }
+
+        public CefPostData PostData { get; set; }
+    }
+
+    /// <summary>A request's body, in the elements the page sent it in.</summary>
+    public sealed class CefPostData
+    {
+        private readonly System.Collections.Generic.List<CefPostDataElement> _elements = new System.Collections.Generic.List<CefPostDataElement>();
+
+        public static CefPostData Create() => new CefPostData();
+
+        public void Add(CefPostDataElement element) => _elements.Add(element);
+
+        public CefPostDataElement[] GetElements() => _elements.ToArray();
+    }
+
+    public sealed class CefPostDataElement
+    {
+        private byte[] _bytes = new byte[0];
+
+        public static CefPostDataElement Create() => new CefPostDataElement();
+
+        public void SetToBytes(byte[] bytes) => _bytes = (byte[])bytes.Clone();
+
+        public byte[] GetBytes() => (byte[])_bytes.Clone();
     }
 
     public sealed class CefResponse

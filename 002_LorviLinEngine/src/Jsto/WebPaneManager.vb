@@ -17,7 +17,7 @@ Namespace Jsto
     ''' dictionaries, keyed by window, must stay in step.
     ''' </summary>
     Class WebPaneManager : Implements IDisposable
-        Private ReadOnly _customTaskPaneCollection As CustomTaskPaneCollection = PowerPoint.TaskPanes
+        Private ReadOnly _customTaskPaneCollection As CustomTaskPaneCollection = Engine.PowerPoint.TaskPanes
         Private ReadOnly _panes As New Dictionary(Of MsPowerPoint.DocumentWindow, CustomTaskPane)
         Private ReadOnly _browsers As New Dictionary(Of MsPowerPoint.DocumentWindow, Browser)
         Private ReadOnly _updatePanesControllers As New Dictionary(Of MsPowerPoint.DocumentWindow, UpdatePaneController)
@@ -35,7 +35,7 @@ Namespace Jsto
             ' Stale panes are purged first so that a closed window's pane is not reused.
             ClearPanesAndGarbageCollect()
 
-            Dim activeWindow = PowerPoint.Application.ActiveWindow
+            Dim activeWindow = Engine.PowerPoint.Application.ActiveWindow
             Dim pane = TryGetPane(activeWindow)
             If pane Is Nothing Then
                 Dim wpfForm = New WPFHostForm()

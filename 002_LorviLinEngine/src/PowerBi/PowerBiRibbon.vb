@@ -91,7 +91,7 @@ Namespace PowerBi
                                        ' The presentation is captured now, so the controller
                                        ' factory binds to the presentation that was active when
                                        ' the pane was opened.
-                                       Dim shownOnPresentation = Global.Engine.PowerPoint.Application.ActiveWindow.Presentation
+                                       Dim shownOnPresentation = Engine.PowerPoint.Application.ActiveWindow.Presentation
                                        _updatePaneManager.Value.ShowPane(Function(browser) New UpdatePaneController(shownOnPresentation, browser, AddressOf SendAuthenticationToImportWindow, AddressOf SendGoToSourceToImportWindow), Sub(browser, controller)
                                                                                                                                                                                                                                      ' The browser is refreshed only when its controller
                                                                                                                                                                                                                                      ' is not in the middle of an update.
@@ -143,13 +143,13 @@ Namespace PowerBi
             Catch ex As UserCancelledOperationException
                 Return True
             Catch ex As ChromiumUpdateException
-                WindowExtensions.SaferShowDialogWithOwner(New ErrorWindow(PowerBiLinkMessages.BinariesUpdateErrorTitle, ex.Message))
+                Tools.Extensions.WindowExtensions.SaferShowDialogWithOwner(New ErrorWindow(PowerBiLinkMessages.BinariesUpdateErrorTitle, ex.Message))
             Catch ex As MultipleInstanceException
-                WindowExtensions.SaferShowDialogWithOwner(New ErrorWindow(PowerBiLinkMessages.BinariesUpdateMultipleInstances, ex.Message))
+                Tools.Extensions.WindowExtensions.SaferShowDialogWithOwner(New ErrorWindow(PowerBiLinkMessages.BinariesUpdateMultipleInstances, ex.Message))
             Catch ex As MultipleChromiumVersionException
-                WindowExtensions.SaferShowDialogWithOwner(New ErrorWindow(PowerBiLinkMessages.BinariesUpdateErrorTitle, PowerBiLinkMessages.MultipleChromiumVersionError))
+                Tools.Extensions.WindowExtensions.SaferShowDialogWithOwner(New ErrorWindow(PowerBiLinkMessages.BinariesUpdateErrorTitle, PowerBiLinkMessages.MultipleChromiumVersionError))
             Catch ex As Exception
-                Global.Engine.Instance.HandleException(ex, callerName, True, Nothing)
+                Engine.Instance.HandleException(ex, callerName, True, Nothing)
             End Try
 
             ' This line is reached only after one of the handled exceptions above.

@@ -77,5 +77,6 @@ namespace LorviLin.Common.Attributes
         Post = 69,
         Text = 70,
         RouteName = 71,
+        Serializable = 72,
     }
 }

@@ -49,6 +49,12 @@ namespace LorviLin.Common.Config
         public static string BlobStorageAddress(string storageName) =>
             TargetEnvironment == TargetEnvironment.Local ? "http://localhost:10000/" + storageName : "https://" + storageName + ".blob.core.windows.net";
 
+        /// <summary>
+        /// The Power BI REST API: the Local target is a server on this machine.
+        /// </summary>
+        public static string PowerBiRestApi =>
+            TargetEnvironment == TargetEnvironment.Local ? LocalAddress + "/powerbi" : "https://api.powerbi.com";
+
         public static string StatisticsSaveAddress => GetDomain(ApiDomain.Statistics) + "/statistics/save";
 
         public static string PortalPublicApiDomain => GetDomain(ApiDomain.PublicApi);

@@ -77,7 +77,7 @@ Namespace Jsto.Binaries
                                                               Messages.Instance.Jsto.DownloadConfirmMessage) _
                 .WithCustomConfirmButtonText(Messages.Instance.Common.Proceed)
             Dim userChoice = userPromptService.Warn(warningParameters)
-            If userChoice <> Message.UserChoices.Yes Then Throw New UserCancelledOperationException()
+            If userChoice <> Message.UserChoices.Confirmation Then Throw New UserCancelledOperationException()
         End Sub
 
         Private Shared Function ChromiumVersionEndPoint(requirements As ChromiumRequirements) As String

@@ -7,6 +7,7 @@ Namespace Jsto.Screenshot
 	Public Interface IScreenshotEngine
 		Inherits IDisposable
 
+		ReadOnly Property Id As String
 		Event JavaScriptAction(action As JavaScriptAction)
 		Function WaitUntilRenderingIdleAsync() As Threading.Tasks.Task(Of Object)
 		''' <summary>

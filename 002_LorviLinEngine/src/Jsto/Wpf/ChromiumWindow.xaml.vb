@@ -326,7 +326,7 @@ Friend NotInheritable Class WpfClient
         Return _contextMenuHandler
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overloads Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
         If _lifeSpanHandler IsNot Nothing AndAlso _owner IsNot Nothing Then
             ' Unsubscribe before disposing the owner.

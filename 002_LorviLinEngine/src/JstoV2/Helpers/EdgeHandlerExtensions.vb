@@ -8,10 +8,12 @@ Namespace JstoV2.Helpers
     ''' attached.
     ''' </summary>
     Public Module EdgeHandlerExtensions
+        <System.Runtime.CompilerServices.Extension>
         Public Sub Attach(handlers As IEnumerable(Of IEdgeHandler), coreWebView2 As CoreWebView2)
             handlers.ForEach(Sub(handler) handler.Attach(coreWebView2))
         End Sub
 
+        <System.Runtime.CompilerServices.Extension>
         Public Sub Detach(handlers As IEnumerable(Of IEdgeHandler))
             handlers.ForEach(Sub(handler) handler.Detach())
         End Sub

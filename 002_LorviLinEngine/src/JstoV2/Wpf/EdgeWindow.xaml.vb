@@ -36,7 +36,7 @@ Partial Public Class EdgeWindow
 		' Creation properties only take effect if set before setting Source starts CoreWebView2
 		' initialization.
 		WebView.CreationProperties = New CoreWebView2CreationProperties With {
-			.UserDataFolder = Config.FileSystem.EdgeDataPath
+			.UserDataFolder = Global.LorviLin.Common.Config.FileSystem.EdgeDataPath
 		}
 		WebView.Source = source
 		AddHandler WebView.CoreWebView2InitializationCompleted, AddressOf OnWebViewInitialized

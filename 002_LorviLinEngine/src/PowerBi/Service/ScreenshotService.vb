@@ -7,6 +7,7 @@ Imports LorviLin.Common
 Imports LorviLin.Common.Extensions
 Imports LorviLin.Common.Logging
 Imports LorviLin.Engine.Jsto.Screenshot
+Imports LorviLin.Engine.JstoV2.Exceptions
 
 Namespace PowerBi.Service
 
@@ -73,7 +74,7 @@ Namespace PowerBi.Service
             Dim jsonConfig = Serialization.JavaScriptSerializer.SerializeToJavaScriptJson(payload)
             ' URL-safe Base64 turns the JSON into a plain string that can sit inside the quoted
             ' load argument.
-            Dim configEncoded = Encoders.Base64Encoder.UrlSafeEncode(jsonConfig)
+            Dim configEncoded = Encoders.Base64Encoder.UrlSafeEncode(System.Text.Encoding.UTF8.GetBytes(jsonConfig))
             Me.Engine.ExecuteJavaScript($"load(""{CStr(configEncoded)}"")")
         End Sub
 

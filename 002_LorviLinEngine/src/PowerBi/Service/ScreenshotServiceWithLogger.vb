@@ -1,6 +1,8 @@
 Imports System.Drawing
 Imports System.Runtime.CompilerServices
 Imports LorviLin.Common.Extensions
+Imports LorviLin.Common.Logging
+Imports LorviLin.Common.Serialization
 
 Namespace PowerBi.Service
     Friend Class ScreenshotServiceWithLogger
@@ -40,9 +42,9 @@ Namespace PowerBi.Service
 
         Private Sub LogTimer(operation As String, watch As Stopwatch)
             Dim payload = New TimerLogPayload(Engine.Id, _screenshotId, operation, watch.ElapsedMilliseconds)
-            Dim message = Serialization.JavaScriptSerializer.SerializeToJavaScriptJson(payload)
+            Dim message = JavaScriptSerializer.SerializeToJavaScriptJson(payload)
 
-            Logging.Log.AdditionalInfo($"[PBI:Screenshot] [TIMER LOG] {message}")
+            Log.AdditionalInfo($"[PBI:Screenshot] [TIMER LOG] {message}")
         End Sub
         
         Public Overrides Async Function LoadAndCaptureVisualAsync(type As String, config As Model.ConfigurationConstructor, filters As Object, accessToken As String, Optional tokenType As Model.TokenType = Model.TokenType.Aad, Optional changes As Object = Nothing) As Task(Of Model.VisualUpdateResult)

@@ -11,7 +11,7 @@ Namespace PowerBi.Service
         ''' Binds to the running PowerPoint application.
         ''' </summary>
         Public Sub New()
-            Me.New(PowerPoint.Application)
+            Me.New(Engine.PowerPoint.Application)
         End Sub
 
         Public Sub New(application As Application)
@@ -23,7 +23,7 @@ Namespace PowerBi.Service
         ''' first, since the range is 1-based.
         ''' </summary>
         Public Function GetActiveSlide() As Slide Implements ISlideService.GetActiveSlide
-            Dim slideRange As SlideRange = _application.GetActiveSlidesOrNothing
+            Dim slideRange As SlideRange = ToolsPpt.GetActiveSlidesOrNothing(_application)
 
             If slideRange Is Nothing Then
                 Throw New NoSlideSelectedException

@@ -39,7 +39,7 @@ Namespace WordToolbox.Anonymizing
 
         Private Sub TryAnonymizeShape(ByVal sh As MsWord.Shape)
             Try
-                If sh.Type = Office.MsoShapeType.msoPicture Then _pictureReplacer.ReplaceWordPictureShape(sh)
+                If sh.Type = Microsoft.Office.Core.MsoShapeType.msoPicture Then _pictureReplacer.ReplaceWordPictureShape(sh)
             Catch
             End Try
         End Sub

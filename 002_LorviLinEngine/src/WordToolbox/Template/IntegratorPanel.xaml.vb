@@ -473,7 +473,7 @@ Partial Public Class IntegratorPanel
         Try
             Dim renamingGroup = (_selectedAutoFillOption Is Nothing)
             Dim oldName As String = CStr(DirectCast(AFOutlineTreeView.SelectedItem, TreeViewItem).Header)
-            Dim newNameForm = New UI.NameInputForm(If(renamingGroup, Messages.Instance.Word.Template.AutoDoc.RenameGroup, Messages.Instance.Word.Template.AutoDoc.RenameOption), oldName)
+            Dim newNameForm = New Tools.UI.NameInputForm(If(renamingGroup, Messages.Instance.Word.Template.AutoDoc.RenameGroup, Messages.Instance.Word.Template.AutoDoc.RenameOption), oldName)
             newNameForm.ShowDialogForLorviLin()
             Dim newName = newNameForm.TextValue
             ' Cancel or an unchanged name leaves everything untouched.

@@ -81,12 +81,12 @@ Public Class UserPanel : Implements INotifyPropertyChanged
         Me.autoDocPaneManager = autoDocPaneManager
 
         ' This call is required by the designer.
-        Dim culture = Threading.Thread.CurrentThread.CurrentUICulture
+        Dim culture = System.Threading.Thread.CurrentThread.CurrentUICulture
         ' The UI culture is switched only while InitializeComponent runs, so the XAML loads in the
         ' LorviLin language. The thread's own culture is then put back.
-        Threading.Thread.CurrentThread.CurrentUICulture = LorviLin.Common.Language.LangManager.LorviLinUICulture
+        System.Threading.Thread.CurrentThread.CurrentUICulture = LorviLin.Common.Language.LangManager.LorviLinUICulture
         InitializeComponent()
-        Threading.Thread.CurrentThread.CurrentUICulture = culture
+        System.Threading.Thread.CurrentThread.CurrentUICulture = culture
 
         ' Add any initialization after the InitializeComponent() call.
         GenerateOptionFillers()
@@ -207,7 +207,7 @@ Public Class UserPanel : Implements INotifyPropertyChanged
 
 
     Private Sub AFUPreviewDoc_Click(sender As Object, e As RoutedEventArgs)
-        Engine.Tools.ToolsWord.CustomRecordWrapper(Common.Language.Messages.Instance.Word.UndoRecord.AutodocRefresh, AddressOf RefreshAutodoc)
+        Tools.ToolsWord.CustomRecordWrapper(Common.Language.Messages.Instance.Word.UndoRecord.AutodocRefresh, AddressOf RefreshAutodoc)
     End Sub
 
     Private Sub RefreshAutodoc()
@@ -231,7 +231,7 @@ Public Class UserPanel : Implements INotifyPropertyChanged
             ' Regeneration from the template runs only after the wait form is closed and screen
             ' updating is back on.
             If refreshFailed = True Then
-                Word.RegenerateAutodocFromTemplate(autoDocPaneManager, _AutoFillOptionSet, False)
+                Engine.Word.RegenerateAutodocFromTemplate(autoDocPaneManager, _AutoFillOptionSet, False)
             End If
         End Try
     End Sub

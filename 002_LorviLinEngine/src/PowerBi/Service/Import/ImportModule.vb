@@ -27,7 +27,7 @@ Namespace PowerBi.Service.Import
         End Function
 
         Private Function GetApplication(arg As IContext) As Microsoft.Office.Interop.PowerPoint.Application
-            Return PowerPoint.Application
+            Return Engine.PowerPoint.Application
         End Function
     End Class
 

@@ -36,7 +36,7 @@ Namespace PowerBi.Service.Import
         End Sub
 
         Public Sub InsertBitmap(bitmap As Bitmap, size As Size, tags As String)
-            Dim application = PowerPoint.Application
+            Dim application = Engine.PowerPoint.Application
 
             ' Makes insertion and positioning a single undo step.
             application.StartNewUndoEntry()
