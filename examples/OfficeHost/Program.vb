@@ -29,6 +29,9 @@ Module Program
             Return 2
         End If
 
+        ' The add-in's servers are those of this machine.
+        LorviLin.Engine.Config.LocalSettings.UserSettings.Instance.TargetEnvironment = LorviLin.Common.Config.TargetEnvironment.Local
+
         ' What VSTO does: the ribbon object first, its XML, then startup and the ribbon's onLoad.
         Dim ribbon = host.AddIn.GetRibbonExtensibility()
         Dim ribbonXml = XDocument.Parse(ribbon.GetCustomUI(host.RibbonId))

@@ -17,6 +17,7 @@ Namespace Start
     ''' </summary>
     Public Class AddInStartTests
         Private Shared Function Load(addIn As AddInBase, ribbonId As String) As (Ribbon As IRibbonExtensibility, Xml As XDocument)
+            Config.LocalSettings.UserSettings.Instance.TargetEnvironment = LorviLin.Common.Config.TargetEnvironment.Local
             Dim ribbon = addIn.GetRibbonExtensibility()
             Dim xml = XDocument.Parse(ribbon.GetCustomUI(ribbonId))
             addIn.OnStartup()
