@@ -78,5 +78,6 @@ namespace LorviLin.Common.Attributes
         Text = 70,
         RouteName = 71,
         NOT_SPECIFIED = 72,
+        Serializable = 73,
     }
 }
