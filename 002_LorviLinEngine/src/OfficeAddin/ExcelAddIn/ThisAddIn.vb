@@ -45,7 +45,7 @@ Namespace OfficeAddin.ExcelAddIn
             _OAuth2ServiceFactory = New OAuth2ServiceFactory(EffectiveSettings.Instance)
             InitializeShortCuts()
             SpecificAddInStartup()
-            _LorviLinAsyncUpdater = New LorviLinAddIn.LorviLinAsyncUpdater(Ribbon, New NothingSpecificToUpdate())
+            _LorviLinAsyncUpdater = New LorviLinAddIn.LorviLinAsyncUpdater(Ribbon, Function() New NothingSpecificToUpdate())
             LorviLinAsyncUpdater.UpdateAsync()
         End Sub
 

@@ -18,9 +18,11 @@ Namespace OfficeAddin.LorviLinAddIn
     ''' </summary>
     Public Class LorviLinAsyncUpdater
         Private ReadOnly _ribbonUpdater As IRibbonUpdater
-        Private ReadOnly _applicationSpecificUpdater As IApplicationSpecificUpdater
+        Private ReadOnly _applicationSpecificUpdater As Func(Of IApplicationSpecificUpdater)
 
-        Public Sub New(ribbonUpdater As IRibbonUpdater, applicationSpecificUpdater As IApplicationSpecificUpdater)
+        ''' <param name="applicationSpecificUpdater">Makes the host's updater when the update runs, so a
+        ''' failure to make it is logged like the update's own.</param>
+        Public Sub New(ribbonUpdater As IRibbonUpdater, applicationSpecificUpdater As Func(Of IApplicationSpecificUpdater))
             _ribbonUpdater = ribbonUpdater
             _applicationSpecificUpdater = applicationSpecificUpdater
         End Sub
@@ -30,7 +32,7 @@ Namespace OfficeAddin.LorviLinAddIn
             Try
                 AutomaticActivation.LaunchLicenseUpdate()
                 If LicensingSystem.HasLicenseAndIsActivated() Then StartLicensedSession()
-                _applicationSpecificUpdater?.Execute()
+                _applicationSpecificUpdater?.Invoke()?.Execute()
                 _ribbonUpdater?.TryUpdateEnabling(forceDisable)
             Catch ex As Exception
                 Log.Error("LorviLinAsyncUpdater: update failed", ex)

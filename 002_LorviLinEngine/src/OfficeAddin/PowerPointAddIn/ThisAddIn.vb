@@ -46,7 +46,7 @@ Namespace OfficeAddin.PowerPointAddIn
             _OAuth2ServiceFactory = New OAuth2ServiceFactory(EffectiveSettings.Instance)
             InitializeShortCuts()
             SpecificAddInStartup()
-            _LorviLinAsyncUpdater = New LorviLinAddIn.LorviLinAsyncUpdater(Ribbon, NinjectKernel.Get(Of PowerPointSpecificUpdater)())
+            _LorviLinAsyncUpdater = New LorviLinAddIn.LorviLinAsyncUpdater(Ribbon, Function() NinjectKernel.Get(Of PowerPointSpecificUpdater)())
             LorviLinAsyncUpdater.UpdateAsync()
         End Sub
 

@@ -48,7 +48,7 @@ Namespace OfficeAddin.WordAddIn
             _OAuth2ServiceFactory = New OAuth2ServiceFactory(EffectiveSettings.Instance)
             InitializeShortCuts()
             SpecificAddInStartup()
-            _LorviLinAsyncUpdater = New LorviLinAddIn.LorviLinAsyncUpdater(Ribbon, New NothingSpecificToUpdate())
+            _LorviLinAsyncUpdater = New LorviLinAddIn.LorviLinAsyncUpdater(Ribbon, Function() New NothingSpecificToUpdate())
             LorviLinAsyncUpdater.UpdateAsync()
         End Sub
 
