@@ -25,6 +25,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     public delegate void EApplication_PresentationCloseEventHandler(Presentation Pres);
     public delegate void EApplication_PresentationCloseFinalEventHandler(Presentation Pres);
     public delegate void EApplication_PresentationSaveEventHandler(Presentation Pres);
+    public delegate void EApplication_PresentationBeforeSaveEventHandler(Presentation Pres, ref bool Cancel);
     public delegate void EApplication_PresentationOpenEventHandler(Presentation Pres);
     public delegate void EApplication_AfterNewPresentationEventHandler(Presentation Pres);
     public delegate void EApplication_SlideSelectionChangedEventHandler(SlideRange SldRange);
@@ -75,6 +76,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         /// <summary>Raised once a presentation really closes, after PresentationClose and while it is still in Presentations.</summary>
         public event EApplication_PresentationCloseFinalEventHandler PresentationCloseFinal;
         public event EApplication_PresentationSaveEventHandler PresentationSave;
+        /// <summary>Never raised: the stand-in writes no presentation file.</summary>
+        public event EApplication_PresentationBeforeSaveEventHandler PresentationBeforeSave;
         public event EApplication_PresentationOpenEventHandler PresentationOpen;
         public event EApplication_AfterNewPresentationEventHandler AfterNewPresentation;
         public event EApplication_SlideSelectionChangedEventHandler SlideSelectionChanged;
