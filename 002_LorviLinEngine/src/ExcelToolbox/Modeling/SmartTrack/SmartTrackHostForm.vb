@@ -6,7 +6,7 @@ Imports Microsoft.Office.Tools
 Namespace ExcelToolbox.Modeling.SmartTrack
 <Reflection.Obfuscation(Feature:="default", Exclude:=True, ApplyToMembers:=False)>
 Public Class SmartTrackHostForm
-    Inherits UI.WPFHostForm
+    Inherits Tools.UI.WPFHostForm
 
 #Region "Static/Public Panes"
     ''' <summary>

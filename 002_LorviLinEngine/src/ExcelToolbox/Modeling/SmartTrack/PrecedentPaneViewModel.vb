@@ -1,0 +1,21 @@
+Namespace ExcelToolbox.Modeling.SmartTrack
+    ''' <summary>The precedents pane: the audited cell, then what its formula reads, level by level.</summary>
+    <Reflection.Obfuscation(Feature:="default", Exclude:=True)>
+    Public Class PrecedentPaneViewModel
+        Inherits PaneViewModel
+
+        Protected Overrides Function GetRootNodeViewModel(range As Microsoft.Office.Interop.Excel.Range) As NodeViewModel
+            Return New NodeViewModel(New RangeNode(range, Nothing), Nothing, Me)
+        End Function
+
+        Friend Overrides Sub RefreshTree()
+            LoadTreeViewModel()
+        End Sub
+
+        Public Overrides ReadOnly Property FormulaColorBrush As System.Windows.Media.Brush
+            Get
+                Return DefaultBrush
+            End Get
+        End Property
+    End Class
+End Namespace
