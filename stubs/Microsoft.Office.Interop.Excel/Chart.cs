@@ -385,8 +385,12 @@ namespace Microsoft.Office.Interop.Excel
         internal Chart Owner => chart;
         public int Count => series.Count;
 
-        [IndexerName("Item")]
-        public Series this[object Index] =>
+        // Item is a method, as in Excel (a call may stand alone to probe for a series); the
+        // indexer stays the collection's default member.
+        [IndexerName("_Default")]
+        public Series this[object Index] => Item(Index);
+
+        public Series Item(object Index) =>
             (Index is string name ? series.FirstOrDefault(s => s.Name == name) : series.ElementAtOrDefault(Convert.ToInt32(Index) - 1))
             ?? throw new COMException("Invalid Parameter", unchecked((int)0x80070057));
 
@@ -428,7 +432,7 @@ namespace Microsoft.Office.Interop.Excel
         public int MarkerForegroundColor { get; set; }
         public XlColorIndex MarkerForegroundColorIndex { get; set; } = XlColorIndex.xlColorIndexAutomatic;
         public ChartFormat Format { get; } = new ChartFormat();
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public Interior Interior { get; } = new Interior();
         public ChartFillFormat Fill { get; } = new ChartFillFormat();
         public ErrorBars ErrorBars { get; } = new ErrorBars();
@@ -462,8 +466,8 @@ namespace Microsoft.Office.Interop.Excel
     }
 
     public class ChartFillFormat : FillFormat { public void OneColorGradient(int Style, int Variant, float Degree) => Type = MsoFillType.msoFillGradient; }
-    public class ErrorBars { public Border Border { get; } = new Border(); public XlEndStyleCap EndStyle { get; set; } = XlEndStyleCap.xlCap; public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
-    public class LeaderLines { public Border Border { get; } = new Border(); public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
+    public class ErrorBars { public Border Border { get; } = new BorderModel(); public XlEndStyleCap EndStyle { get; set; } = XlEndStyleCap.xlCap; public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
+    public class LeaderLines { public Border Border { get; } = new BorderModel(); public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
 
     public class Points : IEnumerable
     {
@@ -481,7 +485,7 @@ namespace Microsoft.Office.Interop.Excel
         public object Parent => Owner;
         public bool HasDataLabel { get; set; }
         public DataLabel DataLabel { get; } = new DataLabel();
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public Interior Interior { get; } = new Interior();
         public ChartFillFormat Fill { get; } = new ChartFillFormat();
         public ChartFormat Format { get; } = new ChartFormat();
@@ -504,7 +508,7 @@ namespace Microsoft.Office.Interop.Excel
     public abstract class ChartElement
     {
         protected ChartElement() { Font = new Font { Parent = this }; }
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public Interior Interior { get; } = new Interior();
         public ChartFillFormat Fill { get; } = new ChartFillFormat();
         public Font Font { get; }
@@ -545,6 +549,7 @@ namespace Microsoft.Office.Interop.Excel
         public string Text { get; set; } = "";
         public string Formula { get; set; } = "";
         public string Caption { get => Text; set => Text = value; }
+        public XlChartElementPosition Position { get; set; } = XlChartElementPosition.xlChartElementPositionAutomatic;
         public object Delete() => true;
     }
 
@@ -610,7 +615,7 @@ namespace Microsoft.Office.Interop.Excel
         public double CrossesAt { get; set; }
         public bool HasDisplayUnitLabel { get; set; }
         public DisplayUnitLabel DisplayUnitLabel { get; } = new DisplayUnitLabel();
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public ChartFormat Format { get; } = new ChartFormat();
         public double Left { get; set; }
         public double Top { get; set; }

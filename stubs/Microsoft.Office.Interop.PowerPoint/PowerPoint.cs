@@ -23,7 +23,9 @@ namespace Microsoft.Office.Interop.PowerPoint
     public delegate void EApplication_WindowDeactivateEventHandler(Presentation Pres, DocumentWindow Wn);
     public delegate void EApplication_SlideShowBeginEventHandler(SlideShowWindow Wn);
     public delegate void EApplication_PresentationCloseEventHandler(Presentation Pres);
+    public delegate void EApplication_PresentationCloseFinalEventHandler(Presentation Pres);
     public delegate void EApplication_PresentationSaveEventHandler(Presentation Pres);
+    public delegate void EApplication_PresentationBeforeSaveEventHandler(Presentation Pres, ref bool Cancel);
     public delegate void EApplication_PresentationOpenEventHandler(Presentation Pres);
     public delegate void EApplication_AfterNewPresentationEventHandler(Presentation Pres);
     public delegate void EApplication_SlideSelectionChangedEventHandler(SlideRange SldRange);
@@ -71,13 +73,17 @@ namespace Microsoft.Office.Interop.PowerPoint
         public event EApplication_WindowDeactivateEventHandler WindowDeactivate;
         public event EApplication_SlideShowBeginEventHandler SlideShowBegin;
         public event EApplication_PresentationCloseEventHandler PresentationClose;
+        /// <summary>Raised once a presentation really closes, after PresentationClose and while it is still in Presentations.</summary>
+        public event EApplication_PresentationCloseFinalEventHandler PresentationCloseFinal;
         public event EApplication_PresentationSaveEventHandler PresentationSave;
+        /// <summary>Never raised: the stand-in writes no presentation file.</summary>
+        public event EApplication_PresentationBeforeSaveEventHandler PresentationBeforeSave;
         public event EApplication_PresentationOpenEventHandler PresentationOpen;
         public event EApplication_AfterNewPresentationEventHandler AfterNewPresentation;
         public event EApplication_SlideSelectionChangedEventHandler SlideSelectionChanged;
 
         internal void OnNewPresentation(Presentation presentation) => AfterNewPresentation?.Invoke(presentation);
-        internal void OnPresentationClose(Presentation presentation) => PresentationClose?.Invoke(presentation);
+        internal void OnPresentationClose(Presentation presentation) { PresentationClose?.Invoke(presentation); PresentationCloseFinal?.Invoke(presentation); }
         internal void OnPresentationSave(Presentation presentation) => PresentationSave?.Invoke(presentation);
         internal void OnPresentationOpen(Presentation presentation) => PresentationOpen?.Invoke(presentation);
 
@@ -347,6 +353,13 @@ namespace Microsoft.Office.Interop.PowerPoint
         public float Height => Presentation.PageSetup.SlideHeight;
         public ColorScheme ColorScheme { get; set; } = new ColorScheme();
         public OfficeTheme Theme { get; } = new OfficeTheme();
+        /// <summary>The hyperlinks on the shapes and in the text of this slide: those with an address or a sub-address.</summary>
+        public Hyperlinks Hyperlinks => new Hyperlinks(Shapes.Cast<Shape>().SelectMany(shape => shape.Hyperlinks()));
+    }
+
+    public class Hyperlinks : StandInCollection<Hyperlink>
+    {
+        internal Hyperlinks(IEnumerable<Hyperlink> hyperlinks) { items.AddRange(hyperlinks); }
     }
 
     public class Master : ShapeHost

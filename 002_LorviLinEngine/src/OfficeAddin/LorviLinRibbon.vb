@@ -113,6 +113,22 @@ Public MustInherit Class LorviLinRibbon
 
     Protected MustOverride Sub RemoveNonExistingControls(ribbonDocument As XDocument)
 
+    ''' <summary>
+    ''' Removes the controls naming a callback (an attribute onXxx, getXxx or loadImage) that this
+    ''' ribbon has no public method for, such as a shared part's control another host's ribbon
+    ''' handles: Office would refuse the whole ribbon for one missing callback.
+    ''' </summary>
+    Protected Sub RemoveControlsWithoutCallback(ribbonDocument As XDocument)
+        Dim callbacks As New HashSet(Of String)(Me.GetType().GetMethods(BindingFlags.Public Or BindingFlags.Instance).Select(Function(method) method.Name))
+        ribbonDocument.Root.Descendants() _
+            .Where(Function(element) element.Attributes().Any(Function(attribute) IsCallbackAttribute(attribute.Name.LocalName) AndAlso Not callbacks.Contains(attribute.Value))) _
+            .Remove()
+    End Sub
+
+    Private Shared Function IsCallbackAttribute(attributeName As String) As Boolean
+        Return attributeName.StartsWith("on") OrElse attributeName.StartsWith("get") OrElse attributeName = "loadImage"
+    End Function
+
 #Region "Main tabs"
 
     ''' <summary>
@@ -205,7 +221,7 @@ Public MustInherit Class LorviLinRibbon
         ' ExcelLink controls stand alone.
         If _
             FeatureManager.GetInstance().IsFeatureActive(Features.ExcelLink) _
-            AndAlso Not FeatureManager.GetInstance().IsFeatureActive(Features.LorviLin) Then
+            AndAlso Not FeatureManager.GetInstance().IsFeatureActive(Features.Branding) Then
             Return Microsoft.Office.Core.RibbonControlSize.RibbonControlSizeLarge
         Else
             Return Microsoft.Office.Core.RibbonControlSize.RibbonControlSizeRegular
@@ -612,7 +628,7 @@ Public MustInherit Class LorviLinRibbon
     Public MustOverride Sub UpdateEnabling(forceDisable As Boolean)
 
     Public Function UserIsAdmin(control As IRibbonControl) As Boolean
-        Return FeatureManager.GetInstance().IsAdminOrIntegrator() AndAlso IsRibbonActivated AndAlso FeatureManager.GetInstance().IsFeatureActive(Features.LorviLin)
+        Return FeatureManager.GetInstance().IsAdminOrIntegrator() AndAlso IsRibbonActivated AndAlso FeatureManager.GetInstance().IsFeatureActive(Features.Branding)
     End Function
 
     Public Function IsAddinRegistered(control As Microsoft.Office.Core.IRibbonControl) As Boolean
@@ -624,7 +640,7 @@ Public MustInherit Class LorviLinRibbon
     End Function
 
     Public Function LicenseIncludesBrandingFeatures(control As IRibbonControl) As Boolean
-        Return RibbonActivatedAndLicenseIncludes(Features.LorviLin)
+        Return RibbonActivatedAndLicenseIncludes(Features.Branding)
     End Function
 
     Public Function LicenseIncludesPowerBiLink(control As IRibbonControl) As Boolean
