@@ -48,6 +48,7 @@ Namespace OfficeAddin.PowerPointAddIn
                                 <button id="ApplyMasterFormatButton" image="ApplyMasterFormatButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ApplyMasterFormatButton_Click"/>
                                 <button id="AddFacingPageButton" image="AddFacingPageButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="AddFacingPageButton_Click"/>
                             </group>
+                            <group id="CustomGroup" getLabel="GetControlLabel"/>
                             <group id="AgendaGroup" getLabel="GetControlLabel">
                                 <button id="InsertSectionButton" image="InsertSectionButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="InsertSectionButton_Click"/>
                                 <button id="InsertGlobalTocButton" image="InsertGlobalTocButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="InsertGlobalTocButton_Click"/>
@@ -139,6 +140,33 @@ Namespace OfficeAddin.PowerPointAddIn
         Protected Overrides Sub RemoveNonExistingControls(ribbonDocument As XDocument)
             RemoveControlsWithoutCallback(ribbonDocument)
         End Sub
+
+        Private ReadOnly _contentSourceControls As New List(Of RibbonControl)
+
+        ''' <summary>A large button for each content source shown in the ribbon, in the content sources' group.</summary>
+        Protected Overrides Sub AddCustomControls(ribbonDocument As XDocument)
+            Dim contentSources As New ContentSourcesRibbon(_contentSourceControls, NameOf(ContentSourceButton_Click), NameOf(GetContentSourceScreenTip), NameOf(GetContentSourceSuperTip), NameOf(IsAddinRegistered))
+            contentSources.AddButtons(ribbonDocument)
+        End Sub
+
+        ''' <summary>Opens the library on the content source's tab.</summary>
+        Public Sub ContentSourceButton_Click(control As IRibbonControl)
+            If Not IsRibbonActivated Then Return
+            LibraryViewModel.ShowLibrary()
+            ContentSourcesRibbon.FocusTab(control.Id)
+        End Sub
+
+        Public Function GetContentSourceScreenTip(control As IRibbonControl) As String
+            Return ContentSourcesRibbon.GetContentSourceScreenTip(control.Id)
+        End Function
+
+        Public Function GetContentSourceSuperTip(control As IRibbonControl) As String
+            Return ContentSourcesRibbon.GetContentSourceSuperTip(control.Id)
+        End Function
+
+        Public Function LicenseIncludesDynamicLibraries(control As IRibbonControl) As Boolean
+            Return RibbonActivatedAndLicenseIncludes(Tools.Licensing.Features.DynamicLibraries)
+        End Function
 
         ''' <summary>No formatting previews are cached by this ribbon.</summary>
         Protected Overrides Sub ClearFormattingPreviewCaches()
