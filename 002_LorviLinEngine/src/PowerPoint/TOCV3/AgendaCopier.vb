@@ -43,7 +43,7 @@ Namespace PowerPoint.TOCV3
 
             ' When the destination has options, its own layout choice overrides the template's.
             ' When it has none, ?. yields Nothing and the template's layouts are kept.
-            Dim tocLayout As Options.UsedLayouts = destinationPresentationAsTocItem.tocOptions?.UsedSlideLayouts
+            Dim tocLayout As PowerpointToolbox.TOCV3.Options.UsedLayouts = destinationPresentationAsTocItem.tocOptions?.UsedSlideLayouts
             LogWithContext("copy options")
             Dim optionsFromPres = TocContentOptions.GetFromPres(templatePresentation)
             If tocLayout IsNot Nothing Then

@@ -300,8 +300,8 @@ Public MustInherit Class SendAndFinalizeWindowViewModelBase : Inherits Common.Wp
         HasSelectedSlides = FolderAndFirstFileNameInputsValidation.IsAnySlideSelected(application.ActiveWindow)
         ' Defaults to the selected slides when the active window has a selection, otherwise to all
         ' slides.
-        Me.SlidesSelectionMode = If(HasSelectedSlides, Document.SlidesSelectionMode.Selection,
-                                                       Document.SlidesSelectionMode.All)
+        Me.SlidesSelectionMode = If(HasSelectedSlides, SlidesSelectionMode.SelectedSlides,
+                                                       SlidesSelectionMode.FullPresentation)
     End Sub
 
     Private Function GetExtensionWithSelectedFormat() As String

@@ -21,7 +21,7 @@ Public Class GuidesFacade
 	''' slide's layout. Any other view throws.
 	''' </summary>
 	Public Sub InsertGuides()
-		Dim activePresentation = Application.ActivePresentation
+		Dim activePresentation = Engine.PowerPoint.Application.ActivePresentation
 
 		Dim activeWindow = activePresentation.TryGetActiveWindow
 		If activeWindow Is Nothing Then Return
@@ -64,7 +64,7 @@ Public Class GuidesFacade
 	End Function
 
 	Private Sub InsertInMasterView(presentation As MsPowerPoint.Presentation, view As MsPowerPoint.View)
-		Dim uniqueLayouts As List(Of Office.Interop.PowerPoint.CustomLayout) = presentation.LayoutsList(False)
+		Dim uniqueLayouts As List(Of MsPowerPoint.CustomLayout) = presentation.LayoutsList(False)
 		Dim slide = New LayoutLikeObject(view.Slide)
 		Dim master = slide.SlideMaster
 		Dim masterObject As New MasterLikeObject(master)

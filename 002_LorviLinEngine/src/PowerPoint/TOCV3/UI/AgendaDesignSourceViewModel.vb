@@ -34,7 +34,7 @@ Namespace PowerPoint.TOCV3.UI
             WithReminderDeletionAndControllerResetIfExists(
                 Sub()
                     Dim presentationHelper = New Tools.Powerpoint.PresentationHelper(Engine.PowerPoint.Application)
-                    Dim agendaCopier = New PowerpointToolbox.TOCV3.CustomAlgo.AgendaCopier(_path, Name,
+                    Dim agendaCopier = New AgendaCopier(_path, Name,
                                                                                            presentationHelper,
                                                                                            Tools.NinjectHelpers.NinjectKernel.Get(
                                                                                                Of Tools.UI.WPF.Toasters.IToasterDisplayer))

@@ -26,7 +26,7 @@ Public Class WizardFieldViewModel
             ' updates or clears. Fields without an error stay unflagged until ValidateInput runs.
             If HasError Then
                 Engine.Instance.MainThreadDispatcher.InvokeAsync(Sub() ValidateInput(),
-                                                                 Threading.DispatcherPriority.Background).FireAndForget()
+                                                                 Global.System.Windows.Threading.DispatcherPriority.Background).FireAndForget()
             End If
         End Set
     End Property
