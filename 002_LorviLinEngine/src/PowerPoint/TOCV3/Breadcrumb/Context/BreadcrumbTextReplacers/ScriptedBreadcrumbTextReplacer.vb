@@ -3,7 +3,7 @@ Imports LorviLin.Engine.Tools.Extensions
 Namespace PowerPoint.TOCV3.Breadcrumb.Context.BreadcrumbTextReplacers
     Friend Class ScriptedBreadcrumbTextReplacer
         Implements IBreadcrumbTextReplacer
-        Private ReadOnly _scriptingTool As Engine.Tools.Scripting.ScriptingTool
+        Private ReadOnly _scriptingTool As Tools.Scripting.ScriptingTool
         Private ReadOnly _scriptingToolContextProvider As IScriptingToolContextProvider
 
         Public Sub New(scriptingTool As Tools.Scripting.ScriptingTool, scriptingToolContextProvider As IScriptingToolContextProvider)
