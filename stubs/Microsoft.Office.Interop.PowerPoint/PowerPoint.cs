@@ -23,6 +23,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     public delegate void EApplication_WindowDeactivateEventHandler(Presentation Pres, DocumentWindow Wn);
     public delegate void EApplication_SlideShowBeginEventHandler(SlideShowWindow Wn);
     public delegate void EApplication_PresentationCloseEventHandler(Presentation Pres);
+    public delegate void EApplication_PresentationBeforeCloseEventHandler(Presentation Pres, ref bool Cancel);
     public delegate void EApplication_PresentationCloseFinalEventHandler(Presentation Pres);
     public delegate void EApplication_PresentationSaveEventHandler(Presentation Pres);
     public delegate void EApplication_PresentationOpenEventHandler(Presentation Pres);
@@ -72,6 +73,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public event EApplication_WindowDeactivateEventHandler WindowDeactivate;
         public event EApplication_SlideShowBeginEventHandler SlideShowBegin;
         public event EApplication_PresentationCloseEventHandler PresentationClose;
+        public event EApplication_PresentationBeforeCloseEventHandler PresentationBeforeClose;
         /// <summary>Raised once a presentation really closes, after PresentationClose and while it is still in Presentations.</summary>
         public event EApplication_PresentationCloseFinalEventHandler PresentationCloseFinal;
         public event EApplication_PresentationSaveEventHandler PresentationSave;
@@ -80,6 +82,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public event EApplication_SlideSelectionChangedEventHandler SlideSelectionChanged;
 
         internal void OnNewPresentation(Presentation presentation) => AfterNewPresentation?.Invoke(presentation);
+        internal bool OnPresentationBeforeClose(Presentation presentation) { var cancel = false; PresentationBeforeClose?.Invoke(presentation, ref cancel); return cancel; }
         internal void OnPresentationClose(Presentation presentation) { PresentationClose?.Invoke(presentation); PresentationCloseFinal?.Invoke(presentation); }
         internal void OnPresentationSave(Presentation presentation) => PresentationSave?.Invoke(presentation);
         internal void OnPresentationOpen(Presentation presentation) => PresentationOpen?.Invoke(presentation);
@@ -180,6 +183,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public void Close()
         {
             if (Closed) return;
+            if (Application.OnPresentationBeforeClose(this)) return;
             Application.OnPresentationClose(this);
             Closed = true;
             foreach (var window in Windows.ToList()) Application.Windows.Forget(window);

@@ -23,12 +23,16 @@ Public Class CannotCreateIfExcelLinkContextualMenuIsVisible
 		Return Not _excelContextualMenuIsVisible AndAlso _contextualMenuFactory.CanCreateContextualMenu(selection)
 	End Function
 
+	''' <summary>Nothing to prepare: the processor is subscribed to the display events where it is registered.</summary>
+	Public Sub Initialize() Implements IEventProcessor.Initialize
+	End Sub
+
 	Public Sub Process(e As IEvent) Implements IEventProcessor.Process
 		' The type must match exactly, so subclasses of the event are ignored. The flag clears
 		' only when that window raises Disappeared. Each display event adds another handler.
 		If e.GetType = GetType(Onboarding.Infra.Events.ExcelLinkContextualMenuDisplayed) Then
 			Dim excelLinkEvent = DirectCast(e, Onboarding.Infra.Events.ExcelLinkContextualMenuDisplayed)
-			Dim excelLinkContextualMenuWindow = DirectCast(excelLinkEvent.ExcelLinkContextualMenuWindow, Engine.PowerPoint.ContextualMenu.ExcelLinkContextualMenu.IHighlightableElement)
+			Dim excelLinkContextualMenuWindow = DirectCast(excelLinkEvent.ExcelLinkContextualMenuWindow, ExcelLinkContextualMenu.IHighlightableElement)
 			_excelContextualMenuIsVisible = True
 			AddHandler excelLinkContextualMenuWindow.Disappeared, Sub()
 																  _excelContextualMenuIsVisible = False

@@ -98,5 +98,26 @@ Partial Public Class ExcelLinkContextualMenuViewModel
     Public Property LinkToCopiedShapeCommand As ICommand
 
     Public ReadOnly Property CloseCommand As ICommand
+    ''' <summary>
+    ''' The menu closes on a change of slide or of selection, before a presentation closes, when a
+    ''' slide show begins, on a new paste and when the clipboard changes.
+    ''' </summary>
+    Private Sub AddHandlers()
+        AddHandler _application.SlideSelectionChanged, AddressOf CloseMenu
+        AddHandler _application.WindowSelectionChange, AddressOf CloseMenuOnSelectionChange
+        AddHandler _application.PresentationBeforeClose, AddressOf CloseMenu
+        AddHandler _application.SlideShowBegin, AddressOf CloseMenu
+        AddHandler _userPasteEventBearer.BeforePasteEvent, AddressOf CloseMenu
+        AddHandler _notifyClipboardChanged.ClipboardChanged, AddressOf CloseMenu
+    End Sub
+
+    Private Sub RemoveHandlers()
+        RemoveHandler _application.SlideSelectionChanged, AddressOf CloseMenu
+        RemoveHandler _application.WindowSelectionChange, AddressOf CloseMenuOnSelectionChange
+        RemoveHandler _application.PresentationBeforeClose, AddressOf CloseMenu
+        RemoveHandler _application.SlideShowBegin, AddressOf CloseMenu
+        RemoveHandler _userPasteEventBearer.BeforePasteEvent, AddressOf CloseMenu
+        RemoveHandler _notifyClipboardChanged.ClipboardChanged, AddressOf CloseMenu
+    End Sub
 End Class
 End Namespace

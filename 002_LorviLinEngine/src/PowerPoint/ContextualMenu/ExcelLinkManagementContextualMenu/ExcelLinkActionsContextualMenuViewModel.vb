@@ -165,5 +165,19 @@ Namespace PowerPoint.ContextualMenu.ExcelLinkManagementContextualMenu
             ShouldBeClosed = True
         End Sub
 
+        Private Sub AddHandlers()
+            AddHandler _application.SlideSelectionChanged, AddressOf CloseMenuOnSlideSelectionChanged
+            AddHandler _application.WindowSelectionChange, AddressOf CloseMenuOnWindowSelectionChanged
+            AddHandler _application.PresentationBeforeClose, AddressOf CloseMenuOnPresentationBeforeClose
+            AddHandler _application.SlideShowBegin, AddressOf CloseMenuOnSlideShowBegin
+        End Sub
+
+        Private Sub RemoveHandlers()
+            RemoveHandler _application.SlideSelectionChanged, AddressOf CloseMenuOnSlideSelectionChanged
+            RemoveHandler _application.WindowSelectionChange, AddressOf CloseMenuOnWindowSelectionChanged
+            RemoveHandler _application.PresentationBeforeClose, AddressOf CloseMenuOnPresentationBeforeClose
+            RemoveHandler _application.SlideShowBegin, AddressOf CloseMenuOnSlideShowBegin
+        End Sub
+
     End Class
 End Namespace

@@ -18,7 +18,7 @@ Namespace PowerPoint.ContextualMenu.ExcelLinkManagementContextualMenu
         End Sub
 
         Public Shadows Sub Show()
-            Me.SetOwner(Instance.GetMainWindowHandle())
+            Me.SetOwner(Engine.Instance.GetMainWindowHandle())
 
             ' The hook is installed before the window shows and is released only in OnClose.
             _mouseHook.Hook(AddressOf OnMouseEvent)

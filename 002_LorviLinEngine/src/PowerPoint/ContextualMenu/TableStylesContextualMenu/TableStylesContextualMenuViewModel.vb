@@ -87,5 +87,16 @@ Namespace PowerPoint.ContextualMenu.TableStylesContextualMenu
             End If
             NotifyPropertiesChanged(NameOf(TableStyleViewModels))
         End Sub
+        ''' <summary>The menu closes on a change of selection and follows the styles of the repository.</summary>
+        Private Sub AddHandlers()
+            AddHandler _application.WindowSelectionChange, AddressOf CloseMenuOnSelectionChanged
+            AddHandler _tableStyleRepository.Updated, AddressOf UpdateViewModels
+        End Sub
+
+        Private Sub RemoveHandlers()
+            RemoveHandler _application.WindowSelectionChange, AddressOf CloseMenuOnSelectionChanged
+            RemoveHandler _tableStyleRepository.Updated, AddressOf UpdateViewModels
+        End Sub
+
     End Class
 End Namespace

@@ -14,7 +14,7 @@ Partial Public Class TableStylesContextualMenuWindow
 	End Sub
 
 	Public Shadows Sub Show()
-		Me.SetOwner(Instance.GetMainWindowHandle())
+		Me.SetOwner(Engine.Instance.GetMainWindowHandle())
 
 		_mouseHook.Hook(AddressOf OnMouseEvent)
 
