@@ -3,11 +3,15 @@ using System;
 namespace LorviLin.Common.DateTimeProvider
 {
     /// <summary>
-    /// The current time, behind an interface so that the code measuring delays (how long ago a
-    /// paste happened, how old a notification is) reads it from one place.
+    /// The current local time, behind an interface so that time-dependent code can be given another clock.
     /// </summary>
     public interface IDateTimeProvider
     {
         DateTime Now();
+    }
+
+    public class SystemDateTimeProvider : IDateTimeProvider
+    {
+        public DateTime Now() => DateTime.Now;
     }
 }
