@@ -78,8 +78,8 @@ Namespace PowerPoint.ShapeManipulation.Locker
 
         Private Sub PreparePresentationCopy(ByVal presentation As Presentation, ByVal slideRange As SlideRange, ByVal chosenPath As String, ByVal lockSlides As Boolean)
             ' Create a temp copy of the original presentation with all slides that are not selected removed from it
-            Using temporaryPresentation = TemporaryPresentation.FromCopyOf(presentation, PpSaveAsFileType.ppSaveAsOpenXMLPresentation)
-                Dim tmpPresentation = temporaryPresentation.Presentation
+            Using temporaryCopy = TemporaryPresentation.FromCopyOf(presentation, PpSaveAsFileType.ppSaveAsOpenXMLPresentation)
+                Dim tmpPresentation = temporaryCopy.Presentation
 
                 Dim slides = tmpPresentation.SlideList
 

@@ -231,6 +231,10 @@ Namespace PowerPoint.ShapeManipulation.TableStyles
             DataContext = tableStylesManagerWindowViewModel
         End Sub
 
+        Private Sub Window_Closing(sender As Object, e As ComponentModel.CancelEventArgs)
+            ViewModel.OnWindowClosingCommand.Execute(Nothing)
+        End Sub
+
         Private Sub InsertMenuItem_OnClick(sender As Object, e As RoutedEventArgs)
             ' Closes the popup that hosts the insert menu by walking MenuItem, Menu, Border,
             ' Popup. Any change to that nesting makes a cast throw.

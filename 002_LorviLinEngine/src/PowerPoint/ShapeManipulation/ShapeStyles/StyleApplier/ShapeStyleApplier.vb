@@ -11,7 +11,6 @@ Imports LorviLin.Engine.Tools.WindowsAPI.ClipboardAPI.Serialization.PptSerializa
 Imports LorviLin.Engine.Config.LocalSettings
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.PowerPoint
-Imports DesignerApp = Engine.PowerPoint.Application
 
 Namespace PowerPoint.ShapeManipulation.ShapeStyles.StyleApplier
 
@@ -207,7 +206,7 @@ Namespace PowerPoint.ShapeManipulation.ShapeStyles.StyleApplier
         End Sub
 
         Private Shared Function IsSystemCompatibleWithLivePreview(storageShape As Shape) As Boolean
-            Dim activeWindow = DesignerApp.ActiveWindow
+            Dim activeWindow = Engine.PowerPoint.Application.ActiveWindow
             Dim selection = activeWindow.Selection
 
             ' If the pasted storage shape took the selection, the system counts as incompatible
@@ -249,7 +248,7 @@ Namespace PowerPoint.ShapeManipulation.ShapeStyles.StyleApplier
         ''' </summary>
         Public Shared Sub Undo()
             Try
-                DesignerApp.CommandBars.ExecuteMso("Undo")
+                Engine.PowerPoint.Application.CommandBars.ExecuteMso("Undo")
             Catch ex As Exception
                 Log.[Error]("ShapeStyleOperator.Undo ExecuteMso Undo failed", ex)
             End Try
