@@ -23,7 +23,7 @@ Public Class TestDpiBox
         UseLayoutRounding = layoutRounding
         InitializeComponent()
         DataContext = Me
-        SetOwner(Me, New IntPtr(Engine.Instance.GetMainWindowHandle()))
+        Me.SetOwner(New IntPtr(Engine.Instance.GetMainWindowHandle()))
     End Sub
 
     Public Shared Sub ShowAllWindows()

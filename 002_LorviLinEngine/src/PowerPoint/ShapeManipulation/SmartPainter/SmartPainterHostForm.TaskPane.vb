@@ -17,7 +17,7 @@ Namespace PowerPoint.ShapeManipulation.SmartPainter
             _slideShowBeginHandler = AddressOf OnSlideShowBegin
             _instance = New SmartPainterHostForm()
             _instance.WPFHost.Child = New SmartPainterPane(_viewModel)
-            _customTaskPaneCollectionWrapper = New CustomTaskPaneCollectionWrapper(application, customPanes, _instance, Global.LorviLin.Common.Language.Messages.PowerPoint.SmartPainter.PaneTitle)
+            _customTaskPaneCollectionWrapper = New CustomTaskPaneCollectionWrapper(application, customPanes, _instance, Global.LorviLin.Common.Language.Messages.PowerPoint.ShapeManipulation.SmartPainter.PaneTitle)
             _customTaskPaneCollectionWrapper.SetDpiIndependentWidth(PaneWidth)
             AddHandler _customTaskPaneCollectionWrapper.VisibilityChanged, Sub(visible) PaneVisibilityChanged()
         End Sub

@@ -49,7 +49,7 @@ Public Class AddDefaultPPTCharts
         Log.Info("Creating Clustered Chart - CloseAndRelease")
         ' The column chart spans X 22 to 384. The doughnut starts at 403, which leaves a 19-point
         ' gap between them.
-        Dim objChart As Shape = chartSlide.Shapes.AddChart(XlChartType.xlColumnClustered, 22, 107, 362, 355)
+        Dim objChart As Shape = chartSlide.Shapes.AddChart(MsExcel.XlChartType.xlColumnClustered, 22, 107, 362, 355)
 
         'Set chart data to series
         Dim xlWb As Microsoft.Office.Interop.Excel.Workbook = Nothing
@@ -89,7 +89,7 @@ Public Class AddDefaultPPTCharts
     Private Shared Sub CreateDoughnutChart(ByVal chartSlide As Slide)
         'Add chart
         Log.Info("Creating Doughnut Chart - CloseAndRelease")
-        Dim objChart2 As Shape = chartSlide.Shapes.AddChart(XlChartType.xlDoughnut, 403, 107, 362, 355)
+        Dim objChart2 As Shape = chartSlide.Shapes.AddChart(MsExcel.XlChartType.xlDoughnut, 403, 107, 362, 355)
         Dim xlWb As Microsoft.Office.Interop.Excel.Workbook = Nothing
 
         objChart2.Chart.ChartData.Activate()
