@@ -437,7 +437,7 @@ namespace Microsoft.Office.Interop.Excel
         public ChartFillFormat Fill { get; } = new ChartFillFormat();
         public ErrorBars ErrorBars { get; } = new ErrorBars();
         public LeaderLines LeaderLines { get; } = new LeaderLines();
-        readonly DataLabels dataLabels = new DataLabels();
+        DataLabels dataLabels;
 
         public object Values
         {
@@ -452,7 +452,7 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public object Points(object Index = null) => Index == null ? new Points(points) : (object)points[Convert.ToInt32(Index) - 1];
-        public object DataLabels(object Index = null) => Index == null ? dataLabels : (object)points[Convert.ToInt32(Index) - 1].DataLabel;
+        public object DataLabels(object Index = null) => Index == null ? dataLabels ?? (dataLabels = new DataLabels(points)) : (object)points[Convert.ToInt32(Index) - 1].DataLabel;
         public object ApplyDataLabels(object Type = null, object LegendKey = null, object AutoText = null, object HasLeaderLines = null) { HasDataLabels = true; return true; }
 
         public object ErrorBar(XlErrorBarDirection Direction, XlErrorBarInclude Include, XlErrorBarType Type, object Amount = null, object MinusValues = null)
@@ -466,6 +466,8 @@ namespace Microsoft.Office.Interop.Excel
     }
 
     public class ChartFillFormat : FillFormat { public void OneColorGradient(int Style, int Variant, float Degree) => Type = MsoFillType.msoFillGradient; }
+    public class Trendline { public Border Border { get; } = new BorderModel(); public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
+    public class DropLines { public Border Border { get; } = new BorderModel(); public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
     public class ErrorBars { public Border Border { get; } = new BorderModel(); public XlEndStyleCap EndStyle { get; set; } = XlEndStyleCap.xlCap; public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
     public class LeaderLines { public Border Border { get; } = new BorderModel(); public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
 
@@ -533,8 +535,14 @@ namespace Microsoft.Office.Interop.Excel
         public object Delete() => true;
     }
 
-    public class DataLabels : ChartElement
+    /// <summary>The data labels of a series: their shared format, and each point's label in turn.</summary>
+    public class DataLabels : ChartElement, IEnumerable
     {
+        readonly List<Point> points = new List<Point>();
+        internal DataLabels(List<Point> points) { this.points = points; }
+        public DataLabels() { }
+        public int Count => points.Count;
+        public IEnumerator GetEnumerator() => points.Select(point => point.DataLabel).ToList().GetEnumerator();
         public object Position { get; set; } = (int)XlDataLabelPosition.xlLabelPositionBestFit;
         public bool NumberFormatLinked { get; set; } = true;
         public object NumberFormat { get; set; } = "General";

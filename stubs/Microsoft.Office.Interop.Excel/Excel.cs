@@ -29,6 +29,8 @@ namespace Microsoft.Office.Interop.Excel
     public delegate void AppEvents_NewWorkbookEventHandler(Workbook Wb);
     public delegate void AppEvents_WorkbookBeforeCloseEventHandler(Workbook Wb, ref bool Cancel);
     public delegate void AppEvents_WorkbookBeforeSaveEventHandler(Workbook Wb, bool SaveAsUI, ref bool Cancel);
+    public delegate void AppEvents_WorkbookBeforePrintEventHandler(Workbook Wb, ref bool Cancel);
+    public delegate void AppEvents_WorkbookAfterSaveEventHandler(Workbook Wb, bool Success);
     public delegate void AppEvents_WorkbookNewSheetEventHandler(Workbook Wb, object Sh);
     public delegate void AppEvents_WorkbookNewChartEventHandler(Workbook Wb, Chart Ch);
     public delegate void AppEvents_WindowActivateEventHandler(Workbook Wb, Window Wn);
@@ -153,6 +155,8 @@ namespace Microsoft.Office.Interop.Excel
         public event AppEvents_NewWorkbookEventHandler NewWorkbook;
         public event AppEvents_WorkbookBeforeCloseEventHandler WorkbookBeforeClose;
         public event AppEvents_WorkbookBeforeSaveEventHandler WorkbookBeforeSave;
+        public event AppEvents_WorkbookBeforePrintEventHandler WorkbookBeforePrint;
+        public event AppEvents_WorkbookAfterSaveEventHandler WorkbookAfterSave;
         public event AppEvents_WorkbookNewSheetEventHandler WorkbookNewSheet;
         public event AppEvents_WorkbookNewChartEventHandler WorkbookNewChart;
         public event AppEvents_WindowActivateEventHandler WindowActivate;

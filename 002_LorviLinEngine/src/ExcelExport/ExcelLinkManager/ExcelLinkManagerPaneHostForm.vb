@@ -25,7 +25,7 @@ Namespace ExcelExport.ExcelLinkManager
 
         Public ReadOnly Property CurrentPane As UserControl Implements IPaneHost.CurrentPane
             Get
-                Dim activeWindow As Microsoft.Office.Interop.PowerPoint.DocumentWindow = PowerPoint.Application.ActiveWindow
+                Dim activeWindow As Microsoft.Office.Interop.PowerPoint.DocumentWindow = Engine.PowerPoint.Application.ActiveWindow
                 Return TryGetPane(Panes, activeWindow)?.Control
             End Get
         End Property
@@ -36,7 +36,7 @@ Namespace ExcelExport.ExcelLinkManager
 
             ClearPanesAndGarbageCollect(Panes)
 
-            Dim activeWindow As Microsoft.Office.Interop.PowerPoint.DocumentWindow = PowerPoint.Application.ActiveWindow
+            Dim activeWindow As Microsoft.Office.Interop.PowerPoint.DocumentWindow = Engine.PowerPoint.Application.ActiveWindow
 
             ' An existing pane for the window is reused. Only a newly created pane is tracked as
             ' an open action, so reshowing a hidden pane is not counted.
@@ -82,7 +82,7 @@ Namespace ExcelExport.ExcelLinkManager
             Dim pane = simpleHost.AddPane(Panes, activeWindow, PaneWidth, ExcelCommonMessages.ExcelLinkManager.ExcelLinkManagerPaneTitle)
 
             ' The pane is paired with the presentation that is active at creation time.
-            excelLinkManagerPaneWatcher.AddPaneToWatch(pane, MsPowerPoint.Application.ActivePresentation)
+            excelLinkManagerPaneWatcher.AddPaneToWatch(pane, Engine.PowerPoint.Application.ActivePresentation)
 
             ' The lambda captures this pane's view model, so each pane disposes only its own.
             AddHandler pane.VisibleChanged, Sub(sender, args) DisposePaneViewModelIfIsClosed(sender, excelLinkManagerViewModel)

@@ -288,11 +288,11 @@ Namespace ExcelToolbox.IntegratorTools
         End Sub
 
         ''' <summary>
-        ''' Leaves color as it was unless ColorMustBeReplaced accepts it, in which case it becomes
+        ''' Leaves color as it was unless the replacer's ColorMustBeReplaced accepts it, in which case it becomes
         ''' NewColor.
         ''' </summary>
         Private Sub SetColorIfNeeded(ByRef color As Integer)
-            If ColorMustBeReplaced(color) Then
+            If Replacer.ColorMustBeReplaced(color) Then
                 color = NewColor
             End If
         End Sub

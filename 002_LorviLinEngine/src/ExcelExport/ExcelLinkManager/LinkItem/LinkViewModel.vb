@@ -121,7 +121,7 @@ Namespace ExcelExport.ExcelLinkManager.LinkItem
         End Property
 
         Dim _isVisible As Boolean = True
-        Public Property IsVisible() As Boolean
+        Public Property IsVisible() As Boolean Implements ITreeViewItemViewModel.IsVisible
             Get
                 Return _isVisible
             End Get

@@ -17,6 +17,13 @@ Friend Class PrepareManager
 
     Private ReadOnly _prepareWorkbookManager As PrepareWorkbookManager
 
+    ''' <summary>The Excel the add-in runs in.</summary>
+    Private Shared ReadOnly Property Application As Microsoft.Office.Interop.Excel.Application
+        Get
+            Return Engine.Excel.Application
+        End Get
+    End Property
+
     Private ReadOnly _prepareWaitForm As PrepareWaitForm
 
     Private ReadOnly _finalReport As New FinalReport

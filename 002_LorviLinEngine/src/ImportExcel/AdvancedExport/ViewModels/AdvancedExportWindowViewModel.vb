@@ -95,7 +95,7 @@ Public Class AdvancedExportWindowViewModel
     ' Settings are saved before the export runs, so they persist even if it throws. In that case
     ' the request is not tracked.
     LocalSettings.UserSettings.Instance.AdvancedExportSettings = New AdvancedExportSettings(Destination, options)
-    ExporterBase.ExportCalledFromExcel(Destination, exportParameters, True, MsExcel.Application)
+    ExporterBase.ExportCalledFromExcel(Destination, exportParameters, True, Engine.Excel.Application)
     StatsTracker.TrackSingleAction(LorviLinActions.EXCEL_ADVANCED_EXPORT_REQUEST)
   End Sub
 End Class
