@@ -74,7 +74,7 @@ Namespace Word.ContextualMenu.ExcelLink
         ExporterBase.ExportCalledFromDestinationApp(ImportExcel.ExportDestination.Word, importOptions, False, officeDestSelection, importSource)
       Finally
         ' Runs on success, on the protection warning and on an exception.
-        Com.GarbageCollect()
+        CrossAppMarshaling.GarbageCollection.GarbageCollect()
       End Try
     End Sub
 
