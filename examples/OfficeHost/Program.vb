@@ -11,7 +11,7 @@ Imports MsWord = Microsoft.Office.Interop.Word
 ''' <summary>
 ''' Plays Office's part for the LorviLin add-in, and no more: it makes a stand-in PowerPoint, Excel
 ''' or Word holding a small document, loads the host's ThisAddIn as VSTO would (its ribbon object,
-''' GetCustomUI, startup, the ribbon's onLoad), prints the ribbon, then presses the control named on
+''' GetCustomUI, startup, its COM add-in entry, the ribbon's onLoad), prints the ribbon, then presses the control named on
 ''' the command line, or calls the engine member named instead, and prints what changed.
 '''   OfficeHost PowerPoint SpreadWidthButton     (pressed: refused, no licence)
 '''   OfficeHost PowerPoint TrySpreadWidth        (the job, at the engine member the control calls)
@@ -36,6 +36,7 @@ Module Program
         Dim ribbon = host.AddIn.GetRibbonExtensibility()
         Dim ribbonXml = XDocument.Parse(ribbon.GetCustomUI(host.RibbonId))
         host.AddIn.OnStartup()
+        host.AddIn.ConnectTo(host.ComAddIns, host.AddIn.GetType().GetCustomAttribute(Of Runtime.InteropServices.ProgIdAttribute)().Value)
         Callback(ribbon, ribbonXml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
         PrintRibbon(ribbon, ribbonXml)
 
@@ -57,6 +58,7 @@ Module Program
     ''' <summary>A host: its add-in, the id of its ribbon, and what its document holds, line by line.</summary>
     Private Class Host
         Public AddIn As AddInBase
+        Public ComAddIns As COMAddIns
         Public RibbonId As String
         Public Describe As Func(Of List(Of String))
     End Class
@@ -72,6 +74,7 @@ Module Program
                 slide.Shapes.Range().Select()
                 Return New Host With {
                     .AddIn = New OfficeAddin.PowerPointAddIn.ThisAddIn(application),
+                    .ComAddIns = application.COMAddIns,
                     .RibbonId = "Microsoft.PowerPoint.Presentation",
                     .Describe = Function() slide.Shapes.Cast(Of MsPowerPoint.Shape)().Select(Function(shape) $"{shape.Name}: left {shape.Left}, top {shape.Top}, width {shape.Width}, height {shape.Height}").ToList()}
             Case "excel"
@@ -83,6 +86,7 @@ Module Program
                 sheet.Range("A1:A2").Select()
                 Return New Host With {
                     .AddIn = New OfficeAddin.ExcelAddIn.ThisAddIn(application),
+                    .ComAddIns = application.COMAddIns,
                     .RibbonId = "Microsoft.Excel.Workbook",
                     .Describe = Function() New List(Of String) From {
                         $"workbook structure protected: {workbook.ProtectStructure}",
@@ -95,6 +99,7 @@ Module Program
                 document.Content.Select()
                 Return New Host With {
                     .AddIn = New OfficeAddin.WordAddIn.ThisAddIn(application),
+                    .ComAddIns = application.COMAddIns,
                     .RibbonId = "Microsoft.Word.Document",
                     .Describe = Function() New List(Of String) From {$"text: {document.Content.Text}"}}
         End Select

@@ -108,6 +108,13 @@ namespace Microsoft.Office.Tools
         public IRibbonExtensibility GetRibbonExtensibility() => CreateRibbonExtensibilityObject();
         public object GetAutomationObject() => RequestComAddInAutomationService();
 
+        /// <summary>
+        /// What the host does once it has loaded the add-in: lists it, connected, among its COM add-ins
+        /// under its ProgID, with the automation object the add-in hands out as the entry's Object.
+        /// </summary>
+        public COMAddIn ConnectTo(COMAddIns hostAddIns, string progId) =>
+            hostAddIns.Keep(new COMAddIn { ProgId = progId, Connect = true, Object = GetAutomationObject() });
+
         public void Dispose() => CustomTaskPanes.Dispose();
     }
 

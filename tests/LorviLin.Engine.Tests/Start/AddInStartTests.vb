@@ -1,4 +1,7 @@
 Imports System.Reflection
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
+Imports LorviLin.Engine.CrossAppMarshaling.LorviLinAddinFinder
 Imports System.Xml.Linq
 Imports LorviLin.Engine.OfficeAddin
 Imports Microsoft.Office.Core
@@ -67,6 +70,33 @@ Namespace Start
 
             Assert.Equal(0, engineStarts)
             Assert.False(CBool(loaded.Ribbon.GetType().GetMethod("IsAddinRegistered").Invoke(loaded.Ribbon, {New PressedRibbonControl(control)})))
+        End Sub
+
+        <Fact>
+        Public Sub AnotherOfficeApplicationReachesTheAddInThroughItsComAddIn()
+            Dim application As New MsPowerPoint.Application()
+            Dim addIn As New PowerPointAddIn.ThisAddIn(application)
+            Load(addIn, "Microsoft.PowerPoint.Presentation")
+            addIn.ConnectTo(application.COMAddIns, GetType(PowerPointAddIn.ThisAddIn).GetCustomAttribute(Of ProgIdAttribute)().Value)
+
+            Dim pptMethods = New AddinFinder().GetPowerPointAddinWrapper(application)
+
+            Assert.True(pptMethods.ExposedIsRunningFromTests())
+        End Sub
+
+        <Fact>
+        Public Sub ClosingTheLastVisiblePresentationClosesTheHiddenOnesAndTheAddInsPanes()
+            Dim application As New MsPowerPoint.Application()
+            Dim visible = application.Presentations.Add()
+            application.Presentations.Add(MsoTriState.msoFalse)
+            Dim addIn As New PowerPointAddIn.ThisAddIn(application)
+            Load(addIn, "Microsoft.PowerPoint.Presentation")
+            addIn.CustomTaskPanes.Add(New UserControl(), "LorviLin")
+
+            visible.Close()
+
+            Assert.Equal(0, application.Presentations.Count)
+            Assert.Equal(0, addIn.CustomTaskPanes.Count)
         End Sub
 
         <Fact>
