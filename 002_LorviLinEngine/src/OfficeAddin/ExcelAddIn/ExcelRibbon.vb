@@ -1,8 +1,16 @@
 Imports System.Resources
 Imports System.Xml.Linq
 Imports Microsoft.Office.Core
+Imports LorviLin.Engine.Excel.Commands
+Imports LorviLin.Engine.Excel.Commands.BackgroundColor
+Imports LorviLin.Engine.Excel.Commands.Borders
+Imports LorviLin.Engine.Excel.Commands.Font
+Imports LorviLin.Engine.Excel.Commands.Other
+Imports LorviLin.Engine.Excel.MiseEnPage
+Imports LorviLin.Engine.Excel.MiseEnPage.GalleryBorder
 Imports LorviLin.Engine.ExcelExport
 Imports LorviLin.Engine.ExcelToolbox.Charts
+Imports LorviLin.Engine.ExcelToolbox.Formatting
 Imports LorviLin.Engine.ExcelToolbox.Helpers
 Imports LorviLin.Engine.ExcelToolbox.Operation
 Imports LorviLin.Engine.ImportExcel
@@ -10,6 +18,7 @@ Imports LorviLin.Engine.OfficeAddin.RibbonViewModels
 Imports LorviLin.Engine.PowerPoint.Templates.UI
 Imports LorviLin.Engine.Tools.NinjectHelpers
 Imports LorviLin.Engine.Tools.UI.UserPrompts
+Imports LorviLin.Stats.Tracking
 
 Namespace OfficeAddin.ExcelAddIn
     ''' <summary>
@@ -45,6 +54,27 @@ Namespace OfficeAddin.ExcelAddIn
                         <tab idQ="LorviLin:Finance" getKeytip="GetLorviLinTabKeytip">
                             <group id="LicenseGroup" getLabel="GetControlLabel" getVisible="NotIsAddinRegistered">
                                 <button id="GetLicenseButton" size="large" image="GetLicenseButton.Large" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="GetLicenseButton_Click"/>
+                            </group>
+                            <group id="FormattingGroup" getLabel="GetControlLabel">
+                                <button id="SmartFormatButton" image="SmartFormatButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SmartFormatButton_Click"/>
+                                <button id="FontCycleButton" image="FontCycleButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="FontCycleButton_Click"/>
+                                <gallery id="FontsGallery" image="FontsGallery" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" columns="1" getItemCount="FontsGallery_ItemCount" getItemImage="FontsGallery_ItemImage" getItemWidth="FontsGallery_ItemWidth" getItemHeight="FontsGallery_ItemHeight" invalidateContentOnDrop="true" onAction="FontsGallery_Click">
+                                    <button id="DefaultFontButton" image="DefaultFontButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="DefaultFontButton_Click"/>
+                                </gallery>
+                                <button id="BackgroundColorCycleButton" image="BackgroundColorCycleButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="BackgroundColorCycleButton_Click"/>
+                                <gallery id="BackgroundColorGallery" image="BackgroundColorGallery" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" columns="1" getItemCount="BackgroundColorGallery_ItemCount" getItemImage="BackgroundColorGallery_ItemImage" getItemWidth="BackgroundColorGallery_ItemWidth" getItemHeight="BackgroundColorGallery_ItemHeight" invalidateContentOnDrop="true" onAction="BackgroundColorGallery_Click">
+                                    <button id="NoFillButton" image="NoFillButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="NoFillButton_Click"/>
+                                </gallery>
+                                <button id="BordersCycleButton" image="BordersCycleButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="BordersCycleButton_Click"/>
+                                <gallery id="BordersGallery" image="BordersGallery" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" columns="1" getItemCount="BordersGallery_ItemCount" getItemImage="BordersGallery_ItemImage" getItemWidth="BordersGallery_ItemWidth" getItemHeight="BordersGallery_ItemHeight" invalidateContentOnDrop="true" onAction="BordersGallery_Click">
+                                    <button id="ResetBordersButton" image="ResetBordersButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ResetBordersButton_Click"/>
+                                </gallery>
+                                <button id="NumberFormatCycleButton" image="NumberFormatCycleButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="NumberFormatCycleButton_Click"/>
+                                <gallery id="NumberFormatsGallery" image="NumberFormatsGallery" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" columns="1" getItemCount="NumberFormatsGallery_ItemCount" getItemImage="NumberFormatsGallery_ItemImage" getItemScreentip="NumberFormatsGallery_ItemScreentip" getItemWidth="NumberFormatsGallery_ItemWidth" getItemHeight="NumberFormatsGallery_ItemHeight" invalidateContentOnDrop="true" onAction="NumberFormatsGallery_Click">
+                                </gallery>
+                                <button id="LineStyleCycleButton" image="LineStyleCycleButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="LineStyleCycleButton_Click"/>
+                                <gallery id="LineStylesGallery" image="LineStylesGallery" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" columns="1" getItemCount="LineStylesGallery_ItemCount" getItemImage="LineStylesGallery_ItemImage" getItemScreentip="LineStylesGallery_ItemScreentip" getItemWidth="LineStylesGallery_ItemWidth" getItemHeight="LineStylesGallery_ItemHeight" invalidateContentOnDrop="true" onAction="LineStylesGallery_Click">
+                                </gallery>
                             </group>
                             <group id="FormatGroup" getLabel="GetControlLabel">
                                 <button id="RepeatLastCommandButton" image="RepeatLastCommandButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="RepeatLastCommandButton_Click"/>
@@ -135,9 +165,199 @@ Namespace OfficeAddin.ExcelAddIn
             RemoveControlsWithoutCallback(ribbonDocument)
         End Sub
 
-        ''' <summary>No formatting previews are cached by this ribbon.</summary>
+        ''' <summary>The galleries' previews are made again at their next showing.</summary>
         Protected Overrides Sub ClearFormattingPreviewCaches()
+            _fontsGallery = New GalleryFonts()
+            _backgroundColorGallery = New GalleryBackgroundColor()
+            _bordersGallery = New GalleryBorders()
+            _numberFormatsGallery = Nothing
+            _lineStyles = Nothing
+            TryInvalidateRibbon()
         End Sub
+
+#Region "Formatting commands and their galleries"
+
+        Private _fontsGallery As New GalleryFonts()
+        Private _backgroundColorGallery As New GalleryBackgroundColor()
+        Private _bordersGallery As New GalleryBorders()
+        Private _numberFormatsGallery As NumberFormats
+        Private _lineStyles As List(Of LineStyleViewModel)
+
+        Private Shared ReadOnly Property ActiveStyle As TableStyle
+            Get
+                Return StyleLibrary.GetInstance(False).ActiveStyle
+            End Get
+        End Property
+
+        Private ReadOnly Property NumberFormatsGallery As NumberFormats
+            Get
+                If _numberFormatsGallery Is Nothing Then _numberFormatsGallery = New NumberFormats(Engine.Excel.Application, Threading.Thread.CurrentThread.CurrentCulture)
+                Return _numberFormatsGallery
+            End Get
+        End Property
+
+        ''' <summary>The active style's line styles, as the gallery shows them; made again when the gallery drops.</summary>
+        Private ReadOnly Property LineStyles As List(Of LineStyleViewModel)
+            Get
+                If _lineStyles Is Nothing Then _lineStyles = ActiveStyle.LineStyleList.Select(Function(style) New LineStyleViewModel(style, Engine.Excel.CommandInvoker)).ToList()
+                Return _lineStyles
+            End Get
+        End Property
+
+        Private Shared Sub Invoke(command As IRepeatableLorviLinCommand)
+            Engine.Excel.CommandInvoker.Invoke(command)
+        End Sub
+
+        Public Sub SmartFormatButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Invoke(New SmartFormatCommand(control.Id))
+        End Sub
+
+        Public Sub FontCycleButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Invoke(New CyclingFontCommand(control.Id))
+        End Sub
+
+        Public Sub DefaultFontButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Invoke(New DefaultFontCommand(control.Id))
+        End Sub
+
+        Public Function FontsGallery_ItemCount(control As IRibbonControl) As Integer
+            _fontsGallery.Update()
+            Return _fontsGallery.Count()
+        End Function
+
+        Public Function FontsGallery_ItemImage(control As IRibbonControl, index As Integer) As stdole.IPictureDisp
+            Return _fontsGallery.GetImage(index)
+        End Function
+
+        Public Function FontsGallery_ItemWidth(control As IRibbonControl) As Integer
+            Return _fontsGallery.ItemWidth
+        End Function
+
+        Public Function FontsGallery_ItemHeight(control As IRibbonControl) As Integer
+            Return _fontsGallery.ItemHeight
+        End Function
+
+        Public Sub FontsGallery_Click(control As IRibbonControl, selectedId As String, selectedIndex As Integer)
+            If IsRibbonActivated Then Invoke(New SpecificFontCommand(control.Id, ActiveStyle.GetFonts()(selectedIndex)))
+        End Sub
+
+        Public Sub BackgroundColorCycleButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Invoke(New CyclingBackgroundColorCommand(control.Id, StyleLibrary.GetInstance(False).GetInteriorColorList()))
+        End Sub
+
+        Public Sub NoFillButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Invoke(New NoFillBackgroundColorCommand(control.Id))
+        End Sub
+
+        Public Function BackgroundColorGallery_ItemCount(control As IRibbonControl) As Integer
+            _backgroundColorGallery.Update()
+            Return _backgroundColorGallery.Count()
+        End Function
+
+        Public Function BackgroundColorGallery_ItemImage(control As IRibbonControl, index As Integer) As stdole.IPictureDisp
+            Return _backgroundColorGallery.GetImage(index)
+        End Function
+
+        Public Function BackgroundColorGallery_ItemWidth(control As IRibbonControl) As Integer
+            Return _backgroundColorGallery.ItemWidth
+        End Function
+
+        Public Function BackgroundColorGallery_ItemHeight(control As IRibbonControl) As Integer
+            Return _backgroundColorGallery.ItemHeight
+        End Function
+
+        Public Sub BackgroundColorGallery_Click(control As IRibbonControl, selectedId As String, selectedIndex As Integer)
+            If IsRibbonActivated Then Invoke(New SpecificBackgroundColorCommand(control.Id, StyleLibrary.GetInstance(False).GetInteriorColorList()(selectedIndex)))
+        End Sub
+
+        Public Sub BordersCycleButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Invoke(New CyclingBordersCommand(control.Id))
+        End Sub
+
+        Public Sub ResetBordersButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Invoke(New ResetBordersCommands(control.Id))
+        End Sub
+
+        Public Function BordersGallery_ItemCount(control As IRibbonControl) As Integer
+            _bordersGallery.Update()
+            Return _bordersGallery.Count()
+        End Function
+
+        Public Function BordersGallery_ItemImage(control As IRibbonControl, index As Integer) As stdole.IPictureDisp
+            Return _bordersGallery.GetImage(index)
+        End Function
+
+        Public Function BordersGallery_ItemWidth(control As IRibbonControl) As Integer
+            Return _bordersGallery.ItemWidth
+        End Function
+
+        Public Function BordersGallery_ItemHeight(control As IRibbonControl) As Integer
+            Return _bordersGallery.ItemHeight
+        End Function
+
+        Public Sub BordersGallery_Click(control As IRibbonControl, selectedId As String, selectedIndex As Integer)
+            If IsRibbonActivated Then Invoke(New SpecificBordersCommand(control.Id, ActiveStyle.BorderFormatList(selectedIndex)))
+        End Sub
+
+        Public Sub NumberFormatCycleButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Invoke(New CyclingRangeFormatCommand(control.Id, ActiveStyle.NumFormatList, LorviLinActions.XLSNumberFormat, LorviLinActions.XLSNumberFormat))
+        End Sub
+
+        Public Function NumberFormatsGallery_ItemCount(control As IRibbonControl) As Integer
+            NumberFormatsGallery.Update()
+            Return NumberFormatsGallery.Count()
+        End Function
+
+        Public Function NumberFormatsGallery_ItemImage(control As IRibbonControl, index As Integer) As stdole.IPictureDisp
+            Return NumberFormatsGallery.GetGalleryImage(index)
+        End Function
+
+        Public Function NumberFormatsGallery_ItemScreentip(control As IRibbonControl, index As Integer) As String
+            Return NumberFormatsGallery.BuildTooltip(index)
+        End Function
+
+        Public Function NumberFormatsGallery_ItemWidth(control As IRibbonControl) As Integer
+            Return NumberFormats.GalleryItemWidth
+        End Function
+
+        Public Function NumberFormatsGallery_ItemHeight(control As IRibbonControl) As Integer
+            Return NumberFormats.GalleryItemHeight
+        End Function
+
+        Public Sub NumberFormatsGallery_Click(control As IRibbonControl, selectedId As String, selectedIndex As Integer)
+            If IsRibbonActivated Then Invoke(New SpecificRangeFormatCommand(control.Id, ActiveStyle.NumFormatList(selectedIndex), LorviLinActions.XLSNumberFormatDropdown))
+        End Sub
+
+        Public Sub LineStyleCycleButton_Click(control As IRibbonControl)
+            If IsRibbonActivated Then Invoke(New CyclingRangeLineStyleCommand(control.Id, ActiveStyle.LineStyleList, LorviLinActions.XlBorders))
+        End Sub
+
+        Public Function LineStylesGallery_ItemCount(control As IRibbonControl) As Integer
+            _lineStyles = Nothing
+            Return LineStyles.Count
+        End Function
+
+        Public Function LineStylesGallery_ItemImage(control As IRibbonControl, index As Integer) As stdole.IPictureDisp
+            Return LineStyles(index).GetPreview()
+        End Function
+
+        Public Function LineStylesGallery_ItemScreentip(control As IRibbonControl, index As Integer) As String
+            Return LineStyles(index).GetTip()
+        End Function
+
+        Public Function LineStylesGallery_ItemWidth(control As IRibbonControl) As Integer
+            Return GalleryBorders.BitmapSize * 4
+        End Function
+
+        Public Function LineStylesGallery_ItemHeight(control As IRibbonControl) As Integer
+            Return GalleryBorders.BitmapSize
+        End Function
+
+        Public Sub LineStylesGallery_Click(control As IRibbonControl, selectedId As String, selectedIndex As Integer)
+            If IsRibbonActivated Then LineStyles(selectedIndex).ApplyToCurrentSelection(control.Id)
+        End Sub
+
+#End Region
 
         ''' <summary>
         ''' The ribbon is enabled when a licence is found, unless asked to disable; the controls then
