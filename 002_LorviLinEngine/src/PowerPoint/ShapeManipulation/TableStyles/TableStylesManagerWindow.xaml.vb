@@ -107,7 +107,7 @@ Namespace PowerPoint.ShapeManipulation.TableStyles
             ' This is tracked before the confirmation, so cancelled replacements are counted too.
             TrackStatWithMetadata("ReplaceCommand")
 
-            Dim userChoices = NinjectKernel.Get(Of IUserPromptService).Warn(New UserPrompts.Warnings.UserWarningParameters(Messages.PowerPoint.ShapeManipulation.ShapeStyles.ReplaceWithSelectedTableConfirmTitle, Messages.Instance.Common.ReplaceConfirmMessage).WithCustomConfirmButtonText(Messages.Instance.Common.Replace))
+            Dim userChoices = NinjectKernel.Get(Of IUserPromptService).Warn(New Tools.UI.UserPrompts.Warnings.UserWarningParameters(Messages.PowerPoint.ShapeManipulation.ShapeStyles.ReplaceWithSelectedTableConfirmTitle, Messages.Instance.Common.ReplaceConfirmMessage).WithCustomConfirmButtonText(Messages.Instance.Common.Replace))
 
             ' Any prompt result other than 0 leaves the style unchanged.
             If userChoices <> 0 Then
@@ -153,7 +153,7 @@ Namespace PowerPoint.ShapeManipulation.TableStyles
             TrackStatWithMetadata("DeleteCommand")
 
             Dim warningMessage = String.Format(Messages.PowerPoint.ShapeManipulation.ShapeStyles.ConfirmDeletion, tableStyleViewModel.Name)
-            Dim userChoice = NinjectKernel.Get(Of IUserPromptService).Warn(New UserPrompts.Warnings.UserWarningParameters(Messages.PowerPoint.ShapeManipulation.ShapeStyles.ConfirmDeletionTitle, warningMessage).WithCustomConfirmButtonText(Messages.Instance.Common.Delete))
+            Dim userChoice = NinjectKernel.Get(Of IUserPromptService).Warn(New Tools.UI.UserPrompts.Warnings.UserWarningParameters(Messages.PowerPoint.ShapeManipulation.ShapeStyles.ConfirmDeletionTitle, warningMessage).WithCustomConfirmButtonText(Messages.Instance.Common.Delete))
             If userChoice = UserChoices.Cancellation Then
                 Return
             End If
