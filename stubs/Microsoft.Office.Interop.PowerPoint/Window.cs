@@ -179,7 +179,8 @@ namespace Microsoft.Office.Interop.PowerPoint
             slides ?? (window.View.Slide is Slide slide ? new SlideRange(new[] { slide }) : throw new COMException("Nothing appropriate is currently selected."));
 
         public ShapeRange ShapeRange => shapes ?? throw new COMException("Nothing appropriate is currently selected.");
-        public TextRange TextRange => text ?? throw new COMException("Nothing appropriate is currently selected.");
+        /// <summary>The selected text; with one shape selected, all of its text.</summary>
+        public TextRange TextRange => text ?? (shapes != null && shapes.Count == 1 ? shapes[1].TextFrame.TextRange : throw new COMException("Nothing appropriate is currently selected."));
         public TextRange2 TextRange2 => new TextRange2(() => TextRange.Text, value => TextRange.Text = value);
         public MsoTriState HasChildShapeRange => shapes != null && shapes.Any(shape => shape.Child == MsoTriState.msoTrue) ? MsoTriState.msoTrue : MsoTriState.msoFalse;
         public ShapeRange ChildShapeRange => HasChildShapeRange == MsoTriState.msoTrue ? new ShapeRange(shapes.Where(shape => shape.Child == MsoTriState.msoTrue)) : throw new COMException("No child shape is selected.");

@@ -69,6 +69,22 @@ Namespace PowerPoint
         End Sub
 
         <Fact>
+        Public Sub AReferenceGoesOnlyWhereTextCanBeTyped()
+            Dim slide = AddSlide()
+            Dim referenceable As New ReferenceableSlide(slide, "Results", "")
+            Dim reference = New InsertableCrossReference(referenceable, Format(CrossReferenceFormatType.Name))
+            slide.Select()
+            Dim slidesSelected = New SelectionWrapper(_presentation.Application.ActiveWindow.Selection)
+            Assert.Throws(Of InvalidSelectionException)(Sub() slidesSelected.AddCrossReference(reference))
+
+            Dim box = slide.Shapes.AddTextbox(MsoTextOrientation.msoTextOrientationHorizontal, 0, 0, 300, 50)
+            box.TextFrame.TextRange.Text = "Go to "
+            box.Select()
+            Call New SelectionWrapper(_presentation.Application.ActiveWindow.Selection).AddCrossReference(reference)
+            Assert.Equal("Go to " & HyperlinkCreator.CrossReferenceMark & "Results", box.TextFrame.TextRange.Text)
+        End Sub
+
+        <Fact>
         Public Sub TheScreenTipKeepsGuidAndFormatAndTheSubAddressTheSlideId()
             Dim guid As Guid = Guid.NewGuid()
             Dim tip = ScreenTipHelper.Create(guid, Format(CrossReferenceFormatType.Custom, "p. #SlideNumber | x"))

@@ -45,7 +45,7 @@ Namespace PowerPoint.AzureOpenAI.Controller
         Private Shared Function WaitWhilePumping(Of T)(task As Task(Of T)) As T
             If Not task.IsCompleted Then
                 Dim frame As New DispatcherFrame()
-                task.ContinueWith(Sub(t) frame.Continue = False, TaskScheduler.Default)
+                task.ContinueWith(Sub(finished) frame.Continue = False, TaskScheduler.Default)
                 Dispatcher.PushFrame(frame)
             End If
             Return task.GetAwaiter().GetResult()
