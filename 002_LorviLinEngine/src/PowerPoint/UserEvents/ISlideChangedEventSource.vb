@@ -3,8 +3,9 @@ Imports Microsoft.Office.Interop.PowerPoint
 Namespace PowerPoint.UserEvents
     Public Interface ISlideChangedEventSource
         ''' <summary>
-        ''' Declares only a handler delegate. The interface itself has no members to implement.
+        ''' Handlers receive the slide being left.
         ''' </summary>
         Delegate Sub SlideChangedEventHandler(lastSlide As Slide)
+        Event SlideChanged As SlideChangedEventHandler
     End Interface
 End Namespace

@@ -17,6 +17,23 @@ Namespace PowerPoint.UserEvents
             _application = application
         End Sub
 
+        ''' <summary>
+        ''' PowerPoint's slide selection is followed only while a handler listens.
+        ''' </summary>
+        Public Custom Event SlideChanged As ISlideChangedEventSource.SlideChangedEventHandler Implements ISlideChangedEventSource.SlideChanged
+            AddHandler(value As ISlideChangedEventSource.SlideChangedEventHandler)
+                If _eventHandlers.Count = 0 Then AddHandler _application.SlideSelectionChanged, AddressOf OnSlideSelectionChanged
+                _eventHandlers.Add(value)
+            End AddHandler
+            RemoveHandler(value As ISlideChangedEventSource.SlideChangedEventHandler)
+                _eventHandlers.Remove(value)
+                If _eventHandlers.Count = 0 Then RemoveHandler _application.SlideSelectionChanged, AddressOf OnSlideSelectionChanged
+            End RemoveHandler
+            RaiseEvent(lastSlide As Slide)
+                RaiseSlideChanged(lastSlide)
+            End RaiseEvent
+        End Event
+
         Private Sub RaiseSlideChanged(lastSlide As Slide)
             _eventHandlers.ForEach(Sub(handler) handler.Invoke(lastSlide))
         End Sub

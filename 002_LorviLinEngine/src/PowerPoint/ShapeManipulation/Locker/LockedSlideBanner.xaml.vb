@@ -35,6 +35,7 @@ Namespace PowerPoint.ShapeManipulation.Locker
             _pres = pres
             _presentationViewTypeWatcher = presentationViewTypeWatcher
             _associatedPowerpointWindow = pres.TryGetActiveWindow()
+            AddHandler _eventSource.SlideChanged, AddressOf OnSlideChanged
             AddHandler _timer.Tick, AddressOf OnTick
             _timer.Start()
         End Sub
