@@ -99,7 +99,7 @@ Namespace PowerPoint
 
 		End Sub
 
-		Private Sub StopTracking(presentation As Microsoft.Office.Interop.PowerPoint.Presentation)
+		Private Sub StopTracking(presentation As Microsoft.Office.Interop.PowerPoint.Presentation) Handles _application.PresentationClose
 			_trackedPresentationsViewType.Remove(GetKey(presentation))
 		End Sub
 

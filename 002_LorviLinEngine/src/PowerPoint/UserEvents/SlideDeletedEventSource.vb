@@ -17,6 +17,23 @@ Namespace PowerPoint.UserEvents
             _application = application
         End Sub
 
+        ''' <summary>
+        ''' PowerPoint's slide selection is followed only while a handler listens.
+        ''' </summary>
+        Public Custom Event SlideDeleted As ISlideDeletedEventSource.SlideDeletedEventHandler Implements ISlideDeletedEventSource.SlideDeleted
+            AddHandler(value As ISlideDeletedEventSource.SlideDeletedEventHandler)
+                If _eventHandlers.Count = 0 Then AddHandler _application.SlideSelectionChanged, AddressOf OnSlideSelectionChanged
+                _eventHandlers.Add(value)
+            End AddHandler
+            RemoveHandler(value As ISlideDeletedEventSource.SlideDeletedEventHandler)
+                _eventHandlers.Remove(value)
+                If _eventHandlers.Count = 0 Then RemoveHandler _application.SlideSelectionChanged, AddressOf OnSlideSelectionChanged
+            End RemoveHandler
+            RaiseEvent()
+                RaiseSlideDeleted()
+            End RaiseEvent
+        End Event
+
         Private Sub RaiseSlideDeleted()
             _eventHandlers.ForEach(Sub(handler) handler.Invoke())
         End Sub
