@@ -11,6 +11,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         ppViewMasterThumbnails = 12, ppViewNone = 0
     }
 
+    public enum PpSlideShowRangeType { ppShowAll = 1, ppShowSlideRange = 2, ppShowNamedSlideShow = 3 }
+
     public enum PpSelectionType { ppSelectionNone = 0, ppSelectionSlides = 1, ppSelectionShapes = 2, ppSelectionText = 3 }
 
     public enum PpParagraphAlignment

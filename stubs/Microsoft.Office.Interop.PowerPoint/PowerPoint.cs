@@ -152,6 +152,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public string Path { get; private set; } = "";
         public string FullName => Path.Length == 0 ? Name : System.IO.Path.Combine(Path, Name);
         public Slides Slides { get; }
+        public SlideShowSettings SlideShowSettings { get; } = new SlideShowSettings();
         public Designs Designs { get; }
         public Master SlideMaster => Designs[1].SlideMaster;
         public Master TitleMaster => null;
@@ -531,6 +532,15 @@ namespace Microsoft.Office.Interop.PowerPoint
         }
 
         public void ApplyTemplate(string FileName) => throw StandIn.Cannot("read the template " + FileName);
+    }
+
+    /// <summary>Which slides a slide show runs; running one needs a screen, which the stand-in lacks.</summary>
+    public class SlideShowSettings
+    {
+        public PpSlideShowRangeType RangeType { get; set; } = PpSlideShowRangeType.ppShowAll;
+        public int StartingSlide { get; set; } = 1;
+        public int EndingSlide { get; set; } = 1;
+        public SlideShowWindow Run() => throw StandIn.Cannot("run a slide show");
     }
 
     public class SlideShowTransition { public MsoTriState Hidden { get; set; } = MsoTriState.msoFalse; public PpEntryEffect EntryEffect { get; set; } = PpEntryEffect.ppEffectNone; public PpAdvanceMode AdvanceMode { get; set; } = PpAdvanceMode.ppAdvanceOnClick; }
