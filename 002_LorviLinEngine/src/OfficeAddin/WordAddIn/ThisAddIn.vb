@@ -5,18 +5,19 @@ Imports LorviLin.Common.Enums
 Imports LorviLin.Common.Event
 Imports LorviLin.Common.Logging
 Imports LorviLin.Engine.Config.AccountSettings.EffectiveSettings
+Imports LorviLin.Engine.Config.LocalSettings
 Imports LorviLin.Engine.CrossAppMarshaling
 Imports LorviLin.Engine.OfficeAddin.ApplicationSpecificUpdater
+Imports LorviLin.Engine.Onboarding.Infra.EventSources
 Imports LorviLin.Engine.Tools.NinjectHelpers
-Imports LorviLin.Engine.TemplatesAndStyles.Infra.Event_Sources
 Imports LorviLin.Engine.Tools.ShortCuts
-Imports LorviLin.Engine.Word.ContextualMenu.Event.EventSources
+Imports LorviLin.Engine.Word.TextLinkHighlight
 
 Namespace OfficeAddin.WordAddIn
     ''' <summary>
     ''' The add-in Word loads. Office makes it with its Application, asks it for its ribbon, starts
     ''' it, and hands its automation object (WordMethods) to the other Office applications. At
-    ''' start it creates the Word engine and the event sources that follow the documents.
+    ''' start it creates the Word engine and starts the event sources that follow Word.
     ''' </summary>
     <ComVisible(True), ProgId("Jalbera.LorviLin.Word")>
     Public Class ThisAddIn
@@ -76,12 +77,15 @@ Namespace OfficeAddin.WordAddIn
             LorviLinAddIn.LorviLinAddInHelper.ShortCutsRepository = repository
         End Sub
 
-        ''' <summary>The document events go to the event sources, which hand them to the dispatcher's processors.</summary>
+        ''' <summary>
+        ''' Word's start, once one document is open, goes through the dispatcher to the text links'
+        ''' highlighting, switched on the first time.
+        ''' </summary>
         Public Sub SpecificAddInStartup() Implements ILorviLinAddIn.SpecificAddInStartup
-            Dim selectionChanged As New SelectionChangedEventSource(Application, EventDispatcher)
-            selectionChanged.Initialize()
-            Dim documentCreated As New DocumentCreatedEventSource(Application, EventDispatcher)
-            documentCreated.Initialize()
+            Dim textHighlight As New TextHighlightEventProcessor(EventDispatcher, New TextLinkHightlightService(Application), SystemState.Instance)
+            textHighlight.Initialize()
+            Dim wordStarted As New WordStartedEventSource(Application, EventDispatcher)
+            wordStarted.Initialize()
         End Sub
 
         Public Sub SpecificAddInShutdown() Implements ILorviLinAddIn.SpecificAddInShutdown
