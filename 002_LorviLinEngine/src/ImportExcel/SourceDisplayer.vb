@@ -117,7 +117,7 @@ Public Class SourceDisplayer
                 Else
                     ' From Office 2013 the handle comes from Word's active window. Older versions
                     ' go through the Office 2010 helper.
-                    If OfficeVersionHelper.GetMajorVersionNumber >= OfficeVersions.v2013 Then
+                    If OfficeVersionHelper.GetMajorVersionNumber >= Common.Enums.OfficeVersions.v2013 Then
                         Return New ManagedWindow(CType(Engine.Word.Application.ActiveWindow.BackwardCompatibleHwnd(), IntPtr))
                     Else
                         Return Engine.Word.GetOffice2010ManagedWindow(Nothing)

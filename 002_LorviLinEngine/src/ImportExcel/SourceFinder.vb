@@ -76,6 +76,16 @@ Namespace ImportExcel
       End If
     End Sub
 
+    ''' <summary>
+    ''' The first link of the Word selection; several shapes, or several inline shapes, selected at
+    ''' once are refused.
+    ''' </summary>
+    Private Function GetLinkInSelection(ByVal selection As MsWord.Selection) As ILorviLinLink
+      Dim shapes = Tools.ToolsWord.TryGetShapeRange(selection)
+      ThrowIfSeveralShapesSelected(If(shapes Is Nothing, 0, shapes.Count), selection.InlineShapes.Count)
+      Return New OfficeObjectsWrappers.WordSelectionWrapper(selection).GetSelectedLinks().FirstOrDefault()
+    End Function
+
     Private Sub LaunchSourceFinder(ByVal link As ILorviLinLink)
       Me.ThrowIfLinkIsNothing(link)
 

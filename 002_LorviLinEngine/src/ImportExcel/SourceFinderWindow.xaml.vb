@@ -107,11 +107,11 @@ Friend Class SourceFinderViewModel
 #End Region
 
     Friend Sub New(link As LorviLinLinkBase)
-        RefreshCommand = New ActionCommand(AddressOf RefreshButton_click, description:="Refresh Excel import sources")
-        OpenWorkbookCommand = New ActionCommand(AddressOf OpenWorkbook, description:="Open Workbook")
-        OnWindowClosingCommand = New ActionCommand(AddressOf OnWindowClosing, description:="Link Information OnWindowClosing")
-        CloseCommand = New ActionCommand(AddressOf SendClose, description:="Link Information Close")
-        CopySourcePathCommand = New ActionCommand(AddressOf CopySourcePath, description:="Link Information copy source path")
+        RefreshCommand = New ActionCommand(AddressOf RefreshButton_click, True, "Refresh Excel import sources")
+        OpenWorkbookCommand = New ActionCommand(AddressOf OpenWorkbook, True, "Open Workbook")
+        OnWindowClosingCommand = New ActionCommand(AddressOf OnWindowClosing, True, "Link Information OnWindowClosing")
+        CloseCommand = New ActionCommand(AddressOf SendClose, True, "Link Information Close")
+        CopySourcePathCommand = New ActionCommand(AddressOf CopySourcePath, True, "Link Information copy source path")
 
         _linkWrapper = New LorviLinLinkWrapper(link)
 

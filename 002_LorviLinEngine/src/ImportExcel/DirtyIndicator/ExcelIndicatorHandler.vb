@@ -55,13 +55,17 @@ Namespace ImportExcel.DirtyIndicator
             End Try
         End Sub
 
-        Public Shared Sub TryHideInSheet(activeSheet As Object)
+        ''' <summary>True when an indicator was shown and has been taken off the sheet.</summary>
+        Public Shared Function TryHideInSheet(activeSheet As Object) As Boolean
+            Dim wasActive = _isIndicatorActive
             Try
                 Hide(activeSheet)
+                Return wasActive
             Catch
                 ' do nothing
+                Return False
             End Try
-        End Sub
+        End Function
 
         Private Shared Sub Show(activeSheet As Object)
             Dim indicator = (New TFactory()).Build(activeSheet)

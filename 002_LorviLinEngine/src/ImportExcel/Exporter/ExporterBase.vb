@@ -306,7 +306,7 @@ Namespace ImportExcel.Exporter
 
             ' The chart-sheet test must come first. A chart sheet's chart has no ChartObject
             ' parent, so the CType would fail.
-            If Not IsChartInAChartSheet(actChart) AndAlso IsPartOfShapeGroup(CType(actChart.Parent, MsExcel.ChartObject)) Then
+            If Not IsChartInAChartSheet(actChart) AndAlso Tools.ToolsExcel.IsPartOfShapeGroup(CType(actChart.Parent, MsExcel.ChartObject)) Then
                 Common.Logging.Log.Info("Export : canceled because source chart is member of a group")
                 UserDialog.ShowMessageBox(Messages.Instance.ExcelWordPptLink.SelectUngroupedChartOrRange,
                                   Messages.Instance.Common.TitleActionImpossible,

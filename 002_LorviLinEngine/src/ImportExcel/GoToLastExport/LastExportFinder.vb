@@ -28,11 +28,11 @@ Namespace ImportExcel.GoToLastExport
         End Sub
 
         Public Shared Sub GoToLastExport(selectedChart As MsExcel.Chart)
-            Dim exportId = ExportID.GetChartID(selectedChart)
+            Dim exportId = ImportExcel.ExportID.GetChartID(selectedChart)
             GoToLastExport(exportId)
         End Sub
         Public Shared Sub GoToLastExport(selectedRange As MsExcel.Range)
-            Dim exportId = ExportID.GetRangeID(selectedRange)
+            Dim exportId = ImportExcel.ExportID.GetRangeID(selectedRange)
             GoToLastExport(exportId)
         End Sub
         ''' <summary>

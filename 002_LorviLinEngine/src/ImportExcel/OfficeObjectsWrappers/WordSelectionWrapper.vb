@@ -43,6 +43,27 @@ Namespace ImportExcel.OfficeObjectsWrappers
 
 #End Region
 
+        Public Sub New(selection As MsWord.Selection)
+            Me.Selection = selection
+            ExportDestination = ExportDestination.Word
+            ApplicationWrapper = New WordApplicationWrapper(selection.Application)
+            Shape = GetSelectedShape(selection)
+        End Sub
+
+        ''' <summary>
+        ''' The one picture the selection holds, which an export replaces: an inline one or a
+        ''' floating one; Nothing for any other selection.
+        ''' </summary>
+        Private Shared Function GetSelectedShape(selection As MsWord.Selection) As ExportedData.IExportedWordShape
+            Select Case selection.Type
+                Case MsWord.WdSelectionType.wdSelectionInlineShape
+                    If selection.InlineShapes.Count = 1 Then Return New ExportedWordInlineShape(selection.InlineShapes(1))
+                Case MsWord.WdSelectionType.wdSelectionShape
+                    Dim shapes = ToolsWord.TryGetShapeRange(selection)
+                    If shapes IsNot Nothing AndAlso shapes.Count = 1 Then Return New ExportedWordFreeShape(shapes(1))
+            End Select
+            Return Nothing
+        End Function
 
         ''' <summary>
         ''' Get links that are selected in the document
@@ -296,7 +317,7 @@ Namespace ImportExcel.OfficeObjectsWrappers
 
                 selectionRange.Collapse(MsWord.WdCollapseDirection.wdCollapseEnd)
 
-                If CBool(Selection(MsWord.WdInformation.wdWithInTable)) Then
+                If CBool(Selection.Information(MsWord.WdInformation.wdWithInTable)) Then
                     Return GetAvailableSpaceInTable()
                 ElseIf Shape IsNot Nothing Then
                     Return (Shape.Width, Shape.Height)

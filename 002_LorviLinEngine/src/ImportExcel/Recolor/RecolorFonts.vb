@@ -193,7 +193,7 @@ Namespace ImportExcel.Recolor
 
     Public Sub Dispose() Implements IDisposable.Dispose
       ' Test doubles that are not COM objects are not released.
-      If Config.EnvironmentDetector.IsRunningFromTests AndAlso Not Runtime.InteropServices.Marshal.IsComObject(Me.Cell) Then
+      If Common.Config.EnvironmentDetector.IsRunningFromTests AndAlso Not Runtime.InteropServices.Marshal.IsComObject(Me.Cell) Then
         Return
       End If
 

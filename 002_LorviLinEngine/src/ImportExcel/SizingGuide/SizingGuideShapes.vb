@@ -30,6 +30,20 @@ Namespace ImportExcel.SizingGuide
             End Try
         End Function
 
+        ''' <summary>
+        ''' Draws the guide at the given place and size: the frame (resized by the export ratio), the
+        ''' icon in its corner and the explanation below it, grouped as one shape named as a guide.
+        ''' </summary>
+        Public Shared Function Draw(shapes As MsExcel.Shapes, pictures As MsExcel.Pictures, left As Single, top As Single, width As Single, height As Single) As MsExcel.Shape
+            Dim mainShape = CreateMainShape(shapes, left, top, width, height)
+            Dim infoShape = CreateInfoShape(pictures, mainShape)
+            Dim explanationShape = CreateExplanationShape(shapes, mainShape)
+            Dim guide As MsExcel.Shape = shapes.Range(New String() {mainShape.Name, infoShape.Name, explanationShape.Name}).Group()
+            guide.Name = SizingGuideName
+            guide.Placement = MsExcel.XlPlacement.xlMove
+            Return guide
+        End Function
+
         Private Shared Function CreateInfoShape(pictures As MsExcel.Pictures, mainShape As MsExcel.Shape) As MsExcel.Picture
             Dim infoPicture As MsExcel.Picture = pictures.Insert(IconFileName)
             With infoPicture
@@ -55,7 +69,7 @@ Namespace ImportExcel.SizingGuide
 
             ApplyFontStyle(explanationShape)
 
-            SetText(explanationShape, Language.Messages.Instance.ExcelWordPptLink.SizingGuide.SizingGuideExplanation)
+            SetText(explanationShape, Common.Language.Messages.Instance.ExcelWordPptLink.SizingGuide.SizingGuideExplanation)
 
             ApplyBorder(explanationShape)
 

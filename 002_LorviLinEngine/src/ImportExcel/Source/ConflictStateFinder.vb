@@ -27,7 +27,7 @@ Public Class ConflictStateFinder
         ' different workbook than last time.
         If FileIsDifferentAndDateConflicts(result.PreferredSource) Then
             Log.Info("Date conflict detected")
-            result.UpdateResult = Source.UpdateResult.DateConflict
+            result.UpdateResult = ImportExcel.UpdateResult.DateConflict
         End If
         Return result
     End Function

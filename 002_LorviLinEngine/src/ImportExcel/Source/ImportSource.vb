@@ -421,7 +421,7 @@ Namespace ImportExcel.Source
                         Log.Info("calling PasteSpecial", , "PasteInWordAndResize")
                         ClipboardWrapper.ObsoleteRetryAction(
                             Sub()
-                                pastedWordRange.PasteSpecial(, , Word.WdOLEPlacement.wdInLine, , pasteType)
+                                pastedWordRange.PasteSpecial(, , MsWord.WdOLEPlacement.wdInLine, , pasteType)
                             End Sub)
 
                         ' The search range is widened to the whole cell; index stays 1, so the
@@ -452,7 +452,7 @@ Namespace ImportExcel.Source
                         Log.Info("calling PasteSpecial", , "PasteInWordAndResize")
                         ClipboardWrapper.ObsoleteRetryAction(
                             Sub()
-                                pastedWordRange.PasteSpecial(, , Word.WdOLEPlacement.wdInLine, , pasteType)
+                                pastedWordRange.PasteSpecial(, , MsWord.WdOLEPlacement.wdInLine, , pasteType)
                             End Sub)
                     End If
 
@@ -505,7 +505,7 @@ Namespace ImportExcel.Source
                     Log.Info("calling PasteSpecial", , "PasteInWordAndResize")
                     ClipboardWrapper.ObsoleteRetryAction(
                         Sub()
-                            destRange.PasteSpecial(, , Word.WdOLEPlacement.wdInLine, , pasteType)
+                            destRange.PasteSpecial(, , MsWord.WdOLEPlacement.wdInLine, , pasteType)
                         End Sub)
 
                     Log.Info("Try to retrieve pasted shape", , "PasteInWordAndResize")
@@ -562,7 +562,7 @@ Namespace ImportExcel.Source
                     Log.Info("calling PasteSpecial", , "PasteInWordAndResize")
                     ClipboardWrapper.ObsoleteRetryAction(
                         Sub()
-                            destRange.PasteSpecial(, , Word.WdOLEPlacement.wdFloatOverText, , pasteType)
+                            destRange.PasteSpecial(, , MsWord.WdOLEPlacement.wdFloatOverText, , pasteType)
                         End Sub)
 
                     Dim newDestInlineShape As MsWord.Shape = Nothing

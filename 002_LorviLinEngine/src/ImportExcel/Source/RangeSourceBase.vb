@@ -95,8 +95,8 @@ Namespace ImportExcel.Source
 
         ''' <summary>Deletes the workbook names that record this export.</summary>
         Public Overrides Sub UnrecordExport()
-            For Each name In Wb.Names.Cast(Of Name)().Where(Function(n) n.Name.Contains(SourceInfo.Uid)).ToList()
-                name.Delete()
+            For Each exportName In Wb.Names.Cast(Of Name)().Where(Function(n) n.Name.Contains(SourceInfo.Uid)).ToList()
+                exportName.Delete()
             Next
         End Sub
 

@@ -325,7 +325,7 @@ Public Class UpdateAllViewModel
 
         Dim userPromptService = NinjectHelpers.NinjectKernel.Get(Of UserPrompts.IUserPromptService)()
         Dim reply = userPromptService.Warn(New UserWarningParameters(Messages.Instance.Common.TitleWarning, Messages.Instance.ExcelWordPptLink.RemoveAllLorviLinLinks.WarningMessage))
-        If reply <> Message.UserChoices.Yes Then Return
+        If reply <> Message.UserChoices.Confirmation Then Return
 
         ' Always the active document, matching the condition in CanBreakAllLinks.
         Dim allLinks = _applicationWrapper.GetAllExportedDataFromActiveDocument()

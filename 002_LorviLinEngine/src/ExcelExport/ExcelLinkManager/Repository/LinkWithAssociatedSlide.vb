@@ -82,7 +82,7 @@ Namespace ExcelExport.ExcelLinkManager.Repository
             _NativeSlide = nativeSlide
             ' Nothing becomes an empty list, so PotentialSourcesInfo is never Nothing. An empty
             ' list means no source was found.
-            _PotentialSourcesInfo = If(potentialSourcesInfo, New List(Of SourceInfo).AsReadOnly())
+            _PotentialSourcesInfo = If(potentialSourcesInfo, (New List(Of SourceInfo)).AsReadOnly())
         End Sub
 
     End Class

@@ -23,8 +23,8 @@ Namespace ExcelExport.LorviLinLink.LinksBreaker
             ' Unlike BreakSelectedLinks, this does not check for an empty list, so a count of zero
             ' still prompts.
             Dim confirmation = GetUserConfirmation(links.Count)
-            ' Any answer other than Yes leaves the links untouched.
-            If confirmation <> Message.UserChoices.Yes Then Return
+            ' Any answer other than the confirmation leaves the links untouched.
+            If confirmation <> Message.UserChoices.Confirmation Then Return
             _decoratedLinksBreakerService.BreakLinks(links)
         End Sub
 
@@ -41,7 +41,7 @@ Namespace ExcelExport.LorviLinLink.LinksBreaker
             End If
 
             Dim confirmation = GetUserConfirmation(selectedLinks.Count)
-            If confirmation <> Message.UserChoices.Yes Then Return
+            If confirmation <> Message.UserChoices.Confirmation Then Return
 
             ' The list already fetched goes to the decorated BreakLinks, not BreakSelectedLinks.
             ' The links broken are exactly the ones counted in the prompt, and the selection is

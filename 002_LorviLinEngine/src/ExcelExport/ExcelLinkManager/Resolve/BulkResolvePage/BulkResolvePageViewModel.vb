@@ -182,7 +182,7 @@ Namespace ExcelExport.ExcelLinkManager.Resolve.BulkResolvePage
 #Region "PotentialSources"
 
         Private Function GetPotentialSourceViewModelsValidForEachLink() As List(Of PotentialSourceViewModel)
-            Dim potentialSources = _potentialSourceExtractor.Invoke(Links.Select(Function(linkViewModel) linkViewModel.Link.LorviLinLink).OfType(Of LorviLinLink.LorviLinLinkBase).ToList)
+            Dim potentialSources = _potentialSourceExtractor.Invoke(Links.Select(Function(linkViewModel) linkViewModel.Link.LorviLinLink).OfType(Of ImportExcel.LorviLinLink.LorviLinLinkBase).ToList)
             ' Pairs each link with potentialSources(i) by position, so the extractor's result must
             ' hold one entry per link, in the order of Links.
             Dim linkWithImportInfo = Links.SelectMany(Function(linkViewModel, i) ImportExcel.UpdateAll.SourceInfo.CreateImportSourceToSourceInfo(potentialSources(i), _timeExtractor.Invoke(linkViewModel.Link.LorviLinLink)).

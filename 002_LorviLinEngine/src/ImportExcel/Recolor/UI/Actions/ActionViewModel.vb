@@ -26,10 +26,10 @@ Public Class ActionViewModel
     Public Sub New(action As RecolorAction, index As Integer, EditAction As Action, DeleteAction As Action, moveUpAction As Action, moveDownAction As Action)
         ' Shown 1-based, so the rule at index 0 is displayed as "1".
         Me.Index = index + 1
-        Me._EditCommand = New ActionCommand(EditAction, True, "Recolor edit action")
-        Me._DeleteCommand = New ActionCommand(DeleteAction, True, "Recolor delete action")
-        Me._MoveUpCommand = New ActionCommand(moveUpAction, True, "Recolor move up action")
-        Me._MoveDownCommand = New ActionCommand(moveDownAction, True, "Recolor move down action")
+        Me._EditCommand = New ActionCommand(Sub(parameter) EditAction(), True, "Recolor edit action")
+        Me._DeleteCommand = New ActionCommand(Sub(parameter) DeleteAction(), True, "Recolor delete action")
+        Me._MoveUpCommand = New ActionCommand(Sub(parameter) moveUpAction(), True, "Recolor move up action")
+        Me._MoveDownCommand = New ActionCommand(Sub(parameter) moveDownAction(), True, "Recolor move down action")
 
         Dim actionDescr As New ActionDescriptor(LangManager.LorviLinUICulture)
         Dim descr = actionDescr.GetDescription(action)
