@@ -9,11 +9,12 @@ Imports LorviLin.Engine.ExcelToolbox.Helpers
 Imports LorviLin.Engine.ImportExcel.LorviLinLink
 Imports LorviLin.Engine.ImportExcel.OfficeObjectsWrappers
 Imports LorviLin.Engine.ImportExcel.Source
+Imports LorviLin.Engine.ImportExcel.Exporter
 Imports LorviLin.Engine.Tools
 Imports LorviLin.Engine.Tools.UI.UserPrompts
 Imports LorviLin.Stats.Tracking
 
-Namespace ImportExcel.Exporter
+Namespace ImportExcel
     ''' <summary>
     ''' Sends an Excel source to the selection of the active Word document: a cell as a text field,
     ''' anything else as a picture. Each destination check throws ImpossibleActionMessageException
