@@ -18,9 +18,9 @@ Namespace Excel.ExplorerPane.ViewModelServices
             _workbooks = workbooks
         End Sub
 
-        ''' <summary>Listens to Excel only while the pane (the sender) is visible, and catches up when it shows again.</summary>
-        Public Sub OnVisibilityChanged(sender As Object, e As EventArgs)
-            If CBool(CallByName(sender, "Visible", CallType.Get)) Then
+        ''' <summary>Listens to Excel only while the pane is visible, and catches up when it shows again.</summary>
+        Public Sub OnVisibilityChanged(visible As Boolean)
+            If visible Then
                 _application = Engine.Excel.Application
                 Resynchronize()
                 SelectActiveSheet()
