@@ -17,6 +17,8 @@ namespace Microsoft.Office.Interop.Word
         public Document Document { get; }
         public WdStoryType Type { get; }
         public string Text = "";
+        /// <summary>The ranges on this story, which an edit moves as Word does.</summary>
+        internal readonly List<WeakReference<Range>> Ranges = new List<WeakReference<Range>>();
     }
 
     public class Range : IEnumerable
@@ -31,7 +33,11 @@ namespace Microsoft.Office.Interop.Word
             this.story = story;
             this.start = Math.Max(0, Math.Min(start, story.Text.Length));
             this.end = Math.Max(this.start, Math.Min(end, story.Text.Length));
+            story.Ranges.Add(new WeakReference<Range>(this));
         }
+
+        /// <summary>Set when Find moved this range onto a hit: the next search starts after it.</summary>
+        internal bool IsFindHit;
 
         internal void Shift(Story edited, int after, int delta)
         {
@@ -64,7 +70,7 @@ namespace Microsoft.Office.Interop.Word
             set
             {
                 var text = value ?? "";
-                story.Document.Edit(story, start, end, text);
+                story.Document.Edit(story, start, end, text, this);
                 end = start + text.Length;
             }
         }
@@ -82,13 +88,13 @@ namespace Microsoft.Office.Interop.Word
 
         public void InsertAfter(string Text)
         {
-            story.Document.Edit(story, end, end, Text);
+            story.Document.Edit(story, end, end, Text, this);
             end += Text.Length;
         }
 
         public void InsertBefore(string Text)
         {
-            story.Document.Edit(story, start, start, Text);
+            story.Document.Edit(story, start, start, Text, this);
             end += Text.Length;
         }
 
@@ -102,7 +108,16 @@ namespace Microsoft.Office.Interop.Word
         {
             var stops = Cset?.ToString() ?? "";
             var before = end;
-            while (end < story.Text.Length && stops.IndexOf(story.Text[end]) < 0) end++;
+            var count = Count == null ? (int)WdConstants.wdForward : Convert.ToInt32(Count);
+            if (count < 0)
+            {
+                while (end > 0 && before - end < -count && stops.IndexOf(story.Text[end - 1]) < 0) end--;
+                if (start > end) start = end;
+            }
+            else
+            {
+                while (end < story.Text.Length && end - before < count && stops.IndexOf(story.Text[end]) < 0) end++;
+            }
             return end - before;
         }
 
@@ -285,7 +300,7 @@ namespace Microsoft.Office.Interop.Word
             if (MatchWholeWord != null) this.MatchWholeWord = Convert.ToBoolean(MatchWholeWord);
             var replace = Replace == null ? WdReplace.wdReplaceNone : (WdReplace)Convert.ToInt32(Replace);
             var comparison = this.MatchCase ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase;
-            var scope = range.Duplicate;
+            var scope = range.IsFindHit ? new Range(range.story, range.End, range.story.Text.Length) : range.Duplicate;
             var from = 0;
             Found = false;
             while (what.Length > 0)
@@ -294,12 +309,12 @@ namespace Microsoft.Office.Interop.Word
                 if (at >= 0 && this.MatchWholeWord && !IsWholeWord(scope.Text, at, what.Length)) { from = at + 1; continue; }
                 if (at < 0) break;
                 Found = true;
-                var hit = range.Document.Range(scope.Start + at, scope.Start + at + what.Length);
-                if (replace == WdReplace.wdReplaceNone) { range.SetRange(hit.Start, hit.End); return true; }
+                var hit = new Range(range.story, scope.Start + at, scope.Start + at + what.Length);
+                if (replace == WdReplace.wdReplaceNone) { range.SetRange(hit.Start, hit.End); range.IsFindHit = true; return true; }
                 var hitEnd = hit.Start + with.Length;
                 hit.Text = with;
                 if (replace == WdReplace.wdReplaceOne) { range.SetRange(hit.Start, hitEnd); return true; }
-                scope = range.Document.Range(scope.Start, Math.Max(scope.End, hitEnd));
+                scope = new Range(range.story, scope.Start, Math.Max(scope.End, hitEnd));
                 from = hitEnd - scope.Start;
             }
             return Found;

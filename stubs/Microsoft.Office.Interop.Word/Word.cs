@@ -259,16 +259,15 @@ namespace Microsoft.Office.Interop.Word
         public void UndoClear() { }
         public void PrintOut(object Background = null) => throw StandIn.Cannot("print");
 
-        /// <summary>Replaces [start, end) of a story, moving the bookmarks, fields, tables and shapes that lie after it.</summary>
-        internal void Edit(Story story, int start, int end, string text)
+        /// <summary>Replaces [start, end) of a story, moving every other range of the story (bookmarks, fields, tables, shapes included) that lies after it.</summary>
+        internal void Edit(Story story, int start, int end, string text, Range editor = null)
         {
             story.Text = story.Text.Substring(0, start) + text + story.Text.Substring(end);
             var delta = text.Length - (end - start);
             if (delta == 0) return;
-            foreach (var bookmark in Bookmarks) bookmark.Shift(story, end, delta);
-            foreach (var field in fields) field.Result.Shift(story, end, delta);
-            foreach (var table in tables) table.Anchor.Shift(story, end, delta);
-            foreach (var shape in inlineShapes) shape.Anchor.Shift(story, end, delta);
+            story.Ranges.RemoveAll(reference => !reference.TryGetTarget(out _));
+            foreach (var reference in story.Ranges.ToList())
+                if (reference.TryGetTarget(out var range) && range != editor) range.Shift(story, end, delta);
             Saved = false;
         }
     }
