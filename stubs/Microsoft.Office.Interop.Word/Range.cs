@@ -298,6 +298,8 @@ namespace Microsoft.Office.Interop.Word
             var with = (string)ReplaceWith ?? Replacement.Text;
             if (MatchCase != null) this.MatchCase = Convert.ToBoolean(MatchCase);
             if (MatchWholeWord != null) this.MatchWholeWord = Convert.ToBoolean(MatchWholeWord);
+            if (MatchWildcards != null) this.MatchWildcards = Convert.ToBoolean(MatchWildcards);
+            var pattern = this.MatchWildcards ? new System.Text.RegularExpressions.Regex(WildcardsToRegex(what)) : null;
             var replace = Replace == null ? WdReplace.wdReplaceNone : (WdReplace)Convert.ToInt32(Replace);
             var comparison = this.MatchCase ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase;
             var scope = range.IsFindHit ? new Range(range.story, range.End, range.story.Text.Length) : range.Duplicate;
@@ -305,11 +307,14 @@ namespace Microsoft.Office.Interop.Word
             Found = false;
             while (what.Length > 0)
             {
-                var at = scope.Text.IndexOf(what, from, comparison);
-                if (at >= 0 && this.MatchWholeWord && !IsWholeWord(scope.Text, at, what.Length)) { from = at + 1; continue; }
-                if (at < 0) break;
+                var match = pattern?.Match(scope.Text, Math.Min(from, scope.Text.Length));
+                var at = match == null ? scope.Text.IndexOf(what, from, comparison) : match.Success ? match.Index : -1;
+                var length = match == null ? what.Length : match.Length;
+                if (at >= 0 && this.MatchWholeWord && !IsWholeWord(scope.Text, at, length)) { from = at + 1; continue; }
+                if (at < 0 || (match != null && length == 0)) break;
                 Found = true;
-                var hit = new Range(range.story, scope.Start + at, scope.Start + at + what.Length);
+                var hit = new Range(range.story, scope.Start + at, scope.Start + at + length);
+                if (match != null) with = match.Result(System.Text.RegularExpressions.Regex.Replace((string)ReplaceWith ?? Replacement.Text, @"\\(\d)", "$$$1"));
                 if (replace == WdReplace.wdReplaceNone) { range.SetRange(hit.Start, hit.End); range.IsFindHit = true; return true; }
                 var hitEnd = hit.Start + with.Length;
                 hit.Text = with;
@@ -318,6 +323,44 @@ namespace Microsoft.Office.Interop.Word
                 from = hitEnd - scope.Start;
             }
             return Found;
+        }
+
+        /// <summary>
+        /// Word's wildcards as a .NET pattern: ? any character, * any run, @ one or more of the
+        /// previous, {n,m} or {n;m} counts, [!x] not x, &lt; and &gt; word start and end, ^s a non-breaking
+        /// space, \x the character x; parentheses group as in a regular expression.
+        /// </summary>
+        static string WildcardsToRegex(string wildcards)
+        {
+            var pattern = new System.Text.StringBuilder();
+            for (var i = 0; i < wildcards.Length; i++)
+            {
+                var c = wildcards[i];
+                switch (c)
+                {
+                    case '?': pattern.Append('.'); break;
+                    case '*': pattern.Append(".*?"); break;
+                    case '@': pattern.Append('+'); break;
+                    case '<': pattern.Append(@"\b(?=\w)"); break;
+                    case '>': pattern.Append(@"\b(?<=\w)"); break;
+                    case '(': case ')': pattern.Append(c); break;
+                    case '{':
+                        var last = wildcards.IndexOf('}', i + 1);
+                        pattern.Append('{').Append(wildcards.Substring(i + 1, last - i - 1).Replace(';', ',')).Append('}');
+                        i = last;
+                        break;
+                    case '[':
+                        var close = wildcards.IndexOf(']', i + 1);
+                        var set = wildcards.Substring(i + 1, close - i - 1).Replace("^s", "\u00A0").Replace(@"\", @"\\");
+                        pattern.Append('[').Append(set.StartsWith("!") ? "^" + set.Substring(1) : set).Append(']');
+                        i = close;
+                        break;
+                    case '^' when i + 1 < wildcards.Length && wildcards[i + 1] == 's': pattern.Append("\u00A0"); i++; break;
+                    case '\\' when i + 1 < wildcards.Length: pattern.Append(System.Text.RegularExpressions.Regex.Escape(wildcards[++i].ToString())); break;
+                    default: pattern.Append(System.Text.RegularExpressions.Regex.Escape(c.ToString())); break;
+                }
+            }
+            return pattern.ToString();
         }
 
         static bool IsWholeWord(string text, int at, int length) =>
