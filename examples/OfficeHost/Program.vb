@@ -43,13 +43,22 @@ Module Program
         If args.Length < 2 Then Return 0
         Dim before = host.Describe()
         Dim control = ribbonXml.Descendants().FirstOrDefault(Function(element) element.Attribute("id")?.Value = args(1))
-        If control IsNot Nothing Then
-            Console.WriteLine($"pressing {args(1)}")
-            Callback(ribbon, control.Attribute("onAction").Value).Invoke(ribbon, {New PressedRibbonControl(args(1))})
-        Else
-            Console.WriteLine($"calling the engine's {args(1)}")
-            Engine.Instance.GetType().GetMethod(args(1), Type.EmptyTypes).Invoke(Engine.Instance, Nothing)
-        End If
+        Try
+            If control IsNot Nothing Then
+                Console.WriteLine($"pressing {args(1)}")
+                Callback(ribbon, control.Attribute("onAction").Value).Invoke(ribbon, {New PressedRibbonControl(args(1))})
+            Else
+                Dim member = Engine.Instance.GetType().GetMethod(args(1), Type.EmptyTypes)
+                If member Is Nothing Then
+                    Console.WriteLine($"no control or engine member named {args(1)}")
+                    Return 2
+                End If
+                Console.WriteLine($"calling the engine's {args(1)}")
+                member.Invoke(Engine.Instance, Nothing)
+            End If
+        Catch ex As TargetInvocationException
+            Console.WriteLine($"{args(1)} failed: {ex.InnerException.Message}")
+        End Try
         PrintChanges(before, host.Describe())
         host.AddIn.OnShutdown()
         Return 0
@@ -118,7 +127,12 @@ Module Program
             Dim label = element.Attribute("label")?.Value
             Dim getLabel = element.Attribute("getLabel")?.Value
             If label Is Nothing AndAlso getLabel IsNot Nothing Then
-                label = CStr(Callback(ribbon, getLabel).Invoke(ribbon, {New PressedRibbonControl(id)}))
+                ' As Office does, a callback that fails leaves the label empty.
+                Try
+                    label = CStr(Callback(ribbon, getLabel).Invoke(ribbon, {New PressedRibbonControl(id)}))
+                Catch ex As TargetInvocationException
+                    label = ""
+                End Try
             End If
             Console.WriteLine($"{New String(" "c, Math.Max(0, depth) * 2)}{element.Name.LocalName} {id}: {label}")
         Next
