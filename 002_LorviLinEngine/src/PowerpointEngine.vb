@@ -1543,7 +1543,7 @@ Public Class PowerpointEngine
                 Return
             End If
 
-            Settings.EditDatabaseSettings()
+            PowerpointToolbox.Tombstone.Settings.Settings.EditDatabaseSettings()
         Catch ex As Exception
             HandleException(ex, "TryEditTombstoneDatabaseSettings")
         Finally
@@ -1712,7 +1712,7 @@ Public Class PowerpointEngine
 
             ' Runs after the slide-selected check only; the shapes to send are not checked
             ' here.
-            FreezeShapes.SendShapesToSlideMask()
+            FreezeShapes.FreezeSelectedShapes()
         Catch ex As Exception
             HandleException(ex, "TrySendShapesToSlideMask")
         Finally
