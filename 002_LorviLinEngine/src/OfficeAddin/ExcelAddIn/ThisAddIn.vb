@@ -29,8 +29,6 @@ Namespace OfficeAddin.ExcelAddIn
 
         Public Sub New(application As MsExcel.Application)
             _Application = application
-            AddHandler Startup, AddressOf ThisAddIn_Startup
-            AddHandler Shutdown, AddressOf ThisAddIn_Shutdown
         End Sub
 
         Private ReadOnly Property ILorviLinAddIn_CustomTaskPanes As CustomTaskPaneCollection Implements ILorviLinAddIn.CustomTaskPanes
@@ -39,7 +37,7 @@ Namespace OfficeAddin.ExcelAddIn
             End Get
         End Property
 
-        Private Sub ThisAddIn_Startup(sender As Object, e As EventArgs)
+        Private Sub ThisAddIn_Startup(sender As Object, e As EventArgs) Handles Me.Startup
             Log.Info("LorviLin for Excel starting")
             _Engine = DirectCast(CreateCodeEngine(), ExcelEngine)
             _OAuth2ServiceFactory = New OAuth2ServiceFactory(EffectiveSettings.Instance)
@@ -49,7 +47,7 @@ Namespace OfficeAddin.ExcelAddIn
             LorviLinAsyncUpdater.UpdateAsync()
         End Sub
 
-        Private Sub ThisAddIn_Shutdown(sender As Object, e As EventArgs)
+        Private Sub ThisAddIn_Shutdown(sender As Object, e As EventArgs) Handles Me.Shutdown
             SpecificAddInShutdown()
             Log.Info("LorviLin for Excel stopped")
         End Sub

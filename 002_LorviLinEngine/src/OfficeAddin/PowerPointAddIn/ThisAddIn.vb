@@ -30,8 +30,6 @@ Namespace OfficeAddin.PowerPointAddIn
 
         Public Sub New(application As MsPowerPoint.Application)
             _Application = application
-            AddHandler Startup, AddressOf ThisAddIn_Startup
-            AddHandler Shutdown, AddressOf ThisAddIn_Shutdown
         End Sub
 
         Private ReadOnly Property ILorviLinAddIn_CustomTaskPanes As CustomTaskPaneCollection Implements ILorviLinAddIn.CustomTaskPanes
@@ -40,7 +38,7 @@ Namespace OfficeAddin.PowerPointAddIn
             End Get
         End Property
 
-        Private Sub ThisAddIn_Startup(sender As Object, e As EventArgs)
+        Private Sub ThisAddIn_Startup(sender As Object, e As EventArgs) Handles Me.Startup
             Log.Info("LorviLin for PowerPoint starting")
             _Engine = DirectCast(CreateCodeEngine(), PowerpointEngine)
             _OAuth2ServiceFactory = New OAuth2ServiceFactory(EffectiveSettings.Instance)
@@ -50,7 +48,7 @@ Namespace OfficeAddin.PowerPointAddIn
             LorviLinAsyncUpdater.UpdateAsync()
         End Sub
 
-        Private Sub ThisAddIn_Shutdown(sender As Object, e As EventArgs)
+        Private Sub ThisAddIn_Shutdown(sender As Object, e As EventArgs) Handles Me.Shutdown
             SpecificAddInShutdown()
             Log.Info("LorviLin for PowerPoint stopped")
         End Sub

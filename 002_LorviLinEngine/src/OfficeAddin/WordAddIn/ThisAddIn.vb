@@ -33,8 +33,6 @@ Namespace OfficeAddin.WordAddIn
 
         Public Sub New(application As MsWord.Application)
             _Application = application
-            AddHandler Startup, AddressOf ThisAddIn_Startup
-            AddHandler Shutdown, AddressOf ThisAddIn_Shutdown
         End Sub
 
         Private ReadOnly Property ILorviLinAddIn_CustomTaskPanes As CustomTaskPaneCollection Implements ILorviLinAddIn.CustomTaskPanes
@@ -43,7 +41,7 @@ Namespace OfficeAddin.WordAddIn
             End Get
         End Property
 
-        Private Sub ThisAddIn_Startup(sender As Object, e As EventArgs)
+        Private Sub ThisAddIn_Startup(sender As Object, e As EventArgs) Handles Me.Startup
             Log.Info("LorviLin for Word starting")
             _Engine = DirectCast(CreateCodeEngine(), WordEngine)
             _OAuth2ServiceFactory = New OAuth2ServiceFactory(EffectiveSettings.Instance)
@@ -53,7 +51,7 @@ Namespace OfficeAddin.WordAddIn
             LorviLinAsyncUpdater.UpdateAsync()
         End Sub
 
-        Private Sub ThisAddIn_Shutdown(sender As Object, e As EventArgs)
+        Private Sub ThisAddIn_Shutdown(sender As Object, e As EventArgs) Handles Me.Shutdown
             SpecificAddInShutdown()
             Log.Info("LorviLin for Word stopped")
         End Sub
