@@ -66,9 +66,7 @@ Namespace OfficeAddin.ExcelAddIn
         End Function
 
         Public Sub InitializeShortCuts() Implements ILorviLinAddIn.InitializeShortCuts
-            Dim repository = NinjectKernel.Get(Of ShortCutsRepository)()
-            repository.InitializeApplicationShortCuts(SupportedApplications.Excel, New List(Of ShortCutItem)())
-            LorviLinAddIn.LorviLinAddInHelper.ShortCutsRepository = repository
+            LorviLinAddIn.LorviLinAddInHelper.InitializeShortCuts(SupportedApplications.Excel)
         End Sub
 
         ''' <summary>The engine formats the charts the user makes, as chart objects or chart sheets.</summary>

@@ -1,3 +1,5 @@
+Imports LorviLin.Common.Logging
+Imports LorviLin.Engine.Tools.NinjectHelpers
 Imports LorviLin.Engine.Tools.ShortCuts
 
 Namespace OfficeAddin.LorviLinAddIn
@@ -12,6 +14,22 @@ Namespace OfficeAddin.LorviLinAddIn
 
         ''' <summary>Set by the add-in once its shortcuts are initialized.</summary>
         Public Shared Property ShortCutsRepository As ShortCutsRepository
+
+        ''' <summary>
+        ''' Loads the host application's shortcuts (the user's, else the team's) and hooks the
+        ''' keyboard so they work. A machine without Windows' keyboard hook keeps the shortcuts
+        ''' listed but not pressed.
+        ''' </summary>
+        Public Shared Sub InitializeShortCuts(application As SupportedApplications)
+            Dim repository = NinjectKernel.Get(Of ShortCutsRepository)()
+            repository.InitializeApplicationShortCuts(application, New List(Of ShortCutItem)())
+            ShortCutsRepository = repository
+            Try
+                NinjectKernel.Get(Of ShortCutsHook)().Hook()
+            Catch ex As DllNotFoundException
+                Log.Warning("No keyboard hook on this machine: the shortcuts are not hooked", ex)
+            End Try
+        End Sub
 
         Public Shared Function GetLorviLinTabKeytip() As String
             Dim keytip = ShortCutsRepository?.CurrentApplicationShortCuts?.LorviLinTabKeytip

@@ -67,9 +67,7 @@ Namespace OfficeAddin.PowerPointAddIn
         End Function
 
         Public Sub InitializeShortCuts() Implements ILorviLinAddIn.InitializeShortCuts
-            Dim repository = NinjectKernel.Get(Of ShortCutsRepository)()
-            repository.InitializeApplicationShortCuts(SupportedApplications.PowerPoint, New List(Of ShortCutItem)())
-            LorviLinAddIn.LorviLinAddInHelper.ShortCutsRepository = repository
+            LorviLinAddIn.LorviLinAddInHelper.InitializeShortCuts(SupportedApplications.PowerPoint)
         End Sub
 
         ''' <summary>PowerPoint closes the add-in's panes once the last visible presentation is gone.</summary>

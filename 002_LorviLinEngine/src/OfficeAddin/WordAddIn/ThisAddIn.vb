@@ -70,9 +70,7 @@ Namespace OfficeAddin.WordAddIn
         End Function
 
         Public Sub InitializeShortCuts() Implements ILorviLinAddIn.InitializeShortCuts
-            Dim repository = NinjectKernel.Get(Of ShortCutsRepository)()
-            repository.InitializeApplicationShortCuts(SupportedApplications.Word, New List(Of ShortCutItem)())
-            LorviLinAddIn.LorviLinAddInHelper.ShortCutsRepository = repository
+            LorviLinAddIn.LorviLinAddInHelper.InitializeShortCuts(SupportedApplications.Word)
         End Sub
 
         ''' <summary>
