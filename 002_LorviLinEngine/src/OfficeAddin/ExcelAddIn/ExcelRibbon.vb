@@ -55,7 +55,7 @@ Namespace OfficeAddin.ExcelAddIn
                             <group id="LicenseGroup" getLabel="GetControlLabel" getVisible="NotIsAddinRegistered">
                                 <button id="GetLicenseButton" size="large" image="GetLicenseButton.Large" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="GetLicenseButton_Click"/>
                             </group>
-                            <group id="FormattingGroup" getLabel="GetControlLabel">
+                            <group id="FormattingGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="SmartFormatButton" image="SmartFormatButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SmartFormatButton_Click"/>
                                 <button id="FontCycleButton" image="FontCycleButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="FontCycleButton_Click"/>
                                 <gallery id="FontsGallery" image="FontsGallery" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" columns="1" getItemCount="FontsGallery_ItemCount" getItemImage="FontsGallery_ItemImage" getItemWidth="FontsGallery_ItemWidth" getItemHeight="FontsGallery_ItemHeight" invalidateContentOnDrop="true" onAction="FontsGallery_Click">
@@ -76,13 +76,13 @@ Namespace OfficeAddin.ExcelAddIn
                                 <gallery id="LineStylesGallery" image="LineStylesGallery" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" columns="1" getItemCount="LineStylesGallery_ItemCount" getItemImage="LineStylesGallery_ItemImage" getItemScreentip="LineStylesGallery_ItemScreentip" getItemWidth="LineStylesGallery_ItemWidth" getItemHeight="LineStylesGallery_ItemHeight" invalidateContentOnDrop="true" onAction="LineStylesGallery_Click">
                                 </gallery>
                             </group>
-                            <group id="FormatGroup" getLabel="GetControlLabel">
+                            <group id="FormatGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="RepeatLastCommandButton" image="RepeatLastCommandButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="RepeatLastCommandButton_Click"/>
                                 <button id="AutocolorButton" image="AutocolorButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="AutocolorButton_Click"/>
                                 <button id="UncolorButton" image="UncolorButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UncolorButton_Click"/>
                                 <button id="ThemeManagerButton" image="ThemeManagerButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ThemeManagerButton_Click"/>
                             </group>
-                            <group id="ModelingGroup" getLabel="GetControlLabel">
+                            <group id="ModelingGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="SmartTrackPrecedentsButton" image="SmartTrackPrecedentsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SmartTrackPrecedentsButton_Click"/>
                                 <button id="SmartTrackDependentsButton" image="SmartTrackDependentsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SmartTrackDependentsButton_Click"/>
                                 <button id="ExplorerPaneButton" image="ExplorerPaneButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ExplorerPaneButton_Click"/>
@@ -95,7 +95,7 @@ Namespace OfficeAddin.ExcelAddIn
                                 <button id="ChangeSignButton" image="ChangeSignButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ChangeSignButton_Click"/>
                                 <button id="UndoButton" image="UndoButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UndoButton_Click"/>
                             </group>
-                            <group id="CopyPasteGroup" getLabel="GetControlLabel">
+                            <group id="CopyPasteGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="PasteExactButton" image="PasteExactButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PasteExactButton_Click"/>
                                 <button id="PasteDuplicateButton" image="PasteDuplicateButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PasteDuplicateButton_Click"/>
                                 <button id="FastFillRightButton" image="FastFillRightButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="FastFillRightButton_Click"/>
@@ -103,7 +103,7 @@ Namespace OfficeAddin.ExcelAddIn
                                 <button id="PasteRowHeightButton" image="PasteRowHeightButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PasteRowHeightButton_Click"/>
                                 <button id="PasteNumberFormatButton" image="PasteNumberFormatButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PasteNumberFormatButton_Click"/>
                             </group>
-                            <group id="ChartsGroup" getLabel="GetControlLabel">
+                            <group id="ChartsGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="StackedWaterfallButton" image="StackedWaterfallButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="StackedWaterfallButton_Click"/>
                                 <button id="BridgeButton" image="BridgeButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="BridgeButton_Click"/>
                                 <button id="MarimekkoButton" image="MarimekkoButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="MarimekkoButton_Click"/>
@@ -114,16 +114,16 @@ Namespace OfficeAddin.ExcelAddIn
                                 <button id="ChartLabelDesignerButton" image="ChartLabelDesignerButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ChartLabelDesignerButton_Click"/>
                                 <button id="ChartHelpButton" image="ChartHelpButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ChartHelpButton_Click"/>
                             </group>
-                            <group id="ExportGroup" getLabel="GetControlLabel">
-                                <button id="PowerPointExportButton" image="PowerPointExportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PowerPointExportButton_Click"/>
-                                <button id="WordExportButton" image="WordExportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="WordExportButton_Click"/>
+                            <group id="ExportGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesExcelLink">
+                                <button id="PowerPointExportButton" image="PowerPointExportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PowerPointExportButton_Click" getSize="LargeIfExcelLinkStandalone"/>
+                                <button id="WordExportButton" image="WordExportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="WordExportButton_Click" getSize="LargeIfExcelLinkStandalone"/>
                                 <button id="AdvancedExportButton" image="AdvancedExportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="AdvancedExportButton_Click"/>
                                 <button id="GoToDestinationButton" image="GoToDestinationButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="GoToDestinationButton_Click"/>
                                 <button id="HighlightLinksButton" image="HighlightLinksButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="HighlightLinksButton_Click"/>
                                 <button id="SizingGuideButton" image="SizingGuideButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SizingGuideButton_Click"/>
                                 <button id="LinkInfoButton" image="LinkInfoButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="LinkInfoButton_Click"/>
                             </group>
-                            <group id="SendGroup" getLabel="GetControlLabel">
+                            <group id="SendGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="SmartPrintButton" image="SmartPrintButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SmartPrintButton_Click"/>
                                 <button id="SendSelectionInBodyButton" image="SendSelectionInBodyButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SendSelectionInBodyButton_Click"/>
                                 <button id="SendSheetsOrSelectionButton" image="SendSheetsOrSelectionButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SendSheetsOrSelectionButton_Click"/>

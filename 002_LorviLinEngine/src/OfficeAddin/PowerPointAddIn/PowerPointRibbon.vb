@@ -40,7 +40,7 @@ Namespace OfficeAddin.PowerPointAddIn
                             <group id="LicenseGroup" getLabel="GetControlLabel" getVisible="NotIsAddinRegistered">
                                 <button id="GetLicenseButton" size="large" image="GetLicenseButton.Large" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="GetLicenseButton_Click"/>
                             </group>
-                            <group id="ContentGroup" getLabel="GetControlLabel">
+                            <group id="ContentGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="LibraryButton" image="LibraryButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="LibraryButton_Click"/>
                                 <button id="SlideCheckButton" image="SlideCheckButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SlideCheckButton_Click"/>
                                 <button id="NewPresentationButton" image="NewPresentationButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="NewPresentationButton_Click"/>
@@ -48,8 +48,8 @@ Namespace OfficeAddin.PowerPointAddIn
                                 <button id="ApplyMasterFormatButton" image="ApplyMasterFormatButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ApplyMasterFormatButton_Click"/>
                                 <button id="AddFacingPageButton" image="AddFacingPageButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="AddFacingPageButton_Click"/>
                             </group>
-                            <group id="CustomGroup" getLabel="GetControlLabel"/>
-                            <group id="AgendaGroup" getLabel="GetControlLabel">
+                            <group id="CustomGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures"/>
+                            <group id="AgendaGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="InsertSectionButton" image="InsertSectionButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="InsertSectionButton_Click"/>
                                 <button id="InsertGlobalTocButton" image="InsertGlobalTocButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="InsertGlobalTocButton_Click"/>
                                 <button id="RefreshTocButton" image="RefreshTocButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="RefreshTocButton_Click"/>
@@ -58,7 +58,7 @@ Namespace OfficeAddin.PowerPointAddIn
                                 <button id="OutlineButton" image="OutlineButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="OutlineButton_Click"/>
                                 <button id="NewOutlineButton" image="NewOutlineButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="NewOutlineButton_Click"/>
                             </group>
-                            <group id="ShapesGroup" getLabel="GetControlLabel">
+                            <group id="ShapesGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="ArrangeButton" image="ArrangeButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ArrangeButton_Click"/>
                                 <button id="SpreadHeightButton" image="SpreadHeightButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SpreadHeightButton_Click"/>
                                 <button id="SpreadWidthButton" image="SpreadWidthButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SpreadWidthButton_Click"/>
@@ -67,14 +67,14 @@ Namespace OfficeAddin.PowerPointAddIn
                                 <button id="ToggleFontButton" image="ToggleFontButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ToggleFontButton_Click"/>
                                 <button id="CrossReferencingButton" image="CrossReferencingButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="CrossReferencingButton_Click"/>
                             </group>
-                            <group id="StudioGroup" getLabel="GetControlLabel">
+                            <group id="StudioGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="FreezeButton" image="FreezeButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="FreezeButton_Click"/>
                                 <button id="UnfreezeButton" image="UnfreezeButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UnfreezeButton_Click"/>
                                 <button id="UnlockSlideButton" image="UnlockSlideButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UnlockSlideButton_Click"/>
                                 <button id="SendShapesToSlideMaskButton" image="SendShapesToSlideMaskButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SendShapesToSlideMaskButton_Click"/>
                                 <button id="RestoreShapesIntoSlideButton" image="RestoreShapesIntoSlideButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="RestoreShapesIntoSlideButton_Click"/>
                             </group>
-                            <group id="ExcelDataGroup" getLabel="GetControlLabel">
+                            <group id="ExcelDataGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesExcelLink">
                                 <button id="UpdateButton" image="UpdateButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UpdateButton_Click"/>
                                 <button id="GoToSourceButton" image="GoToSourceButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="GoToSourceButton_Click"/>
                                 <button id="ContentUpdaterButton" image="ContentUpdaterButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ContentUpdaterButton_Click"/>
@@ -82,21 +82,21 @@ Namespace OfficeAddin.PowerPointAddIn
                                 <button id="ConvertFactSetLinksButton" image="ConvertFactSetLinksButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ConvertFactSetLinksButton_Click"/>
                                 <button id="DeleteFactSetConversionResultsButton" image="DeleteFactSetConversionResultsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="DeleteFactSetConversionResultsButton_Click"/>
                             </group>
-                            <group id="PowerBiGroup" getLabel="GetControlLabel">
+                            <group id="PowerBiGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesPowerBiLink">
                                 <button id="PowerBiImportButton" image="PowerBiImportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PowerBiImportButton_Click"/>
                                 <button id="PowerBiUpdateButton" image="PowerBiUpdateButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PowerBiUpdateButton_Click"/>
                             </group>
-                            <group id="TombstoneGroup" getLabel="GetControlLabel">
+                            <group id="TombstoneGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="TombstonePaneButton" image="TombstonePaneButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="TombstonePaneButton_Click"/>
                                 <button id="InsertTombstoneIntoDatabaseButton" image="InsertTombstoneIntoDatabaseButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="InsertTombstoneIntoDatabaseButton_Click"/>
                                 <button id="TombstoneDatabaseSettingsButton" image="TombstoneDatabaseSettingsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="TombstoneDatabaseSettingsButton_Click"/>
                             </group>
-                            <group id="FinalizeGroup" getLabel="GetControlLabel">
+                            <group id="FinalizeGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="PrintVersionButton" image="PrintVersionButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PrintVersionButton_Click"/>
                                 <button id="SendButton" image="SendButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SendButton_Click"/>
                                 <button id="FinalizeButton" image="FinalizeButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="FinalizeButton_Click"/>
                                 <button id="AnonymizeButton" image="AnonymizeButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="AnonymizeButton_Click"/>
-                                <button id="TranslateButton" image="TranslateButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="TranslateButton_Click"/>
+                                <button id="TranslateButton" image="TranslateButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="TranslateButton_Click" getVisible="UserIsFromPyramidAndHasEnabledTranslator"/>
                                 <button id="PresentationOptionsButton" image="PresentationOptionsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PresentationOptionsButton_Click"/>
                             </group>
                             <group id="HelpGroup" getLabel="GetControlLabel">

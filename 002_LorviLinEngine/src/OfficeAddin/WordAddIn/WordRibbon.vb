@@ -46,18 +46,18 @@ Namespace OfficeAddin.WordAddIn
                             <group id="LicenseGroup" getLabel="GetControlLabel" getVisible="NotIsAddinRegistered">
                                 <button id="GetLicenseButton" size="large" image="GetLicenseButton.Large" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" onAction="GetLicenseButton_Click"/>
                             </group>
-                            <group id="ContentGroup" getLabel="GetControlLabel">
+                            <group id="ContentGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesBrandingFeatures">
                                 <button id="TemplatesButton" image="TemplatesButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="TemplatesButton_Click"/>
                                 <button id="SmartCheckButton" image="SmartCheckButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="SmartCheckButton_Click"/>
                                 <button id="NumberToWordsButton" image="NumberToWordsButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="NumberToWordsButton_Click"/>
                             </group>
-                            <group id="ExcelDataGroup" getLabel="GetControlLabel">
+                            <group id="ExcelDataGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesExcelLink">
                                 <button id="UpdateButton" image="UpdateButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="UpdateButton_Click"/>
                                 <button id="GoToSourceButton" image="GoToSourceButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="GoToSourceButton_Click"/>
                                 <button id="ContentUpdaterButton" image="ContentUpdaterButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="ContentUpdaterButton_Click"/>
                                 <button id="FindTheSourceButton" image="FindTheSourceButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="FindTheSourceButton_Click"/>
                             </group>
-                            <group id="PowerBiGroup" getLabel="GetControlLabel">
+                            <group id="PowerBiGroup" getLabel="GetControlLabel" getVisible="LicenseIncludesPowerBiLink">
                                 <button id="PowerBiImportButton" image="PowerBiImportButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PowerBiImportButton_Click"/>
                                 <button id="PowerBiUpdateButton" image="PowerBiUpdateButton" getLabel="GetControlLabel" getScreentip="GetControlToolTip" getSupertip="GetControlSuperTip" getEnabled="IsAddinRegistered" onAction="PowerBiUpdateButton_Click"/>
                             </group>
