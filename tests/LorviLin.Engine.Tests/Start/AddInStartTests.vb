@@ -69,7 +69,9 @@ Namespace Start
             loaded.Ribbon.GetType().GetMethod(onAction).Invoke(loaded.Ribbon, {New PressedRibbonControl(control)})
 
             Assert.Equal(0, engineStarts)
-            Assert.False(CBool(loaded.Ribbon.GetType().GetMethod("IsAddinRegistered").Invoke(loaded.Ribbon, {New PressedRibbonControl(control)})))
+            Dim visible = Function(id As String) CBool(loaded.Ribbon.GetType().GetMethod(loaded.Xml.Descendants().First(Function(element) element.Attribute("id")?.Value = id).Attribute("getVisible").Value).Invoke(loaded.Ribbon, {New PressedRibbonControl(id)}))
+            Assert.True(visible("LicenseGroup"))
+            Assert.False(visible(loaded.Xml.Descendants().First(Function(element) element.Attribute("id")?.Value = control).Parent.Attribute("id").Value))
         End Sub
 
         <Fact>
