@@ -243,7 +243,7 @@ Public Class ExcelEngine
     End Sub
 
     Public Sub TryOperation(type As OperationType) Implements IExcelEngine.TryOperation
-        InvokeWithEngine(Sub() Call New RangeOperation(type, True, True).PerformOperationOnEntireSelection(Application.ActiveWindow.SelectedSheets, SelectedRange.AddressLocal), WorkbookChecks(True), featureName:=type.ToString())
+        InvokeWithEngine(Sub() Call New RangeOperation(type, UserSettings.Instance.ApplyExcelArithmeticOperationsToAllCells, True).PerformOperationOnEntireSelection(Application.ActiveWindow.SelectedSheets, SelectedRange.AddressLocal), WorkbookChecks(True), featureName:=type.ToString())
     End Sub
 
     Public Sub TryToUseIfError() Implements IExcelEngine.TryToUseIfError
