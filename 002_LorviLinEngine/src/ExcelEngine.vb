@@ -155,7 +155,7 @@ Public Class ExcelEngine
     ''' <summary>Writes, at the selection, a link to each other visible sheet, once the workbook has a file.</summary>
     Public Sub InsertToc(actionName As String, workbookSaveHelper As WorkbookSaveHelper) Implements IExcelEngine.InsertToc
         InvokeWithEngine(Sub()
-                             If Not workbookSaveHelper.AskUserToSaveIfNeeded(Application.ActiveWorkbook, Messages.Instance.Excel.LinkContextualMenu.SaveMessageBoxTitle, Messages.Instance.Excel.LinkContextualMenu.SaveMessageBoxBody, Messages.Instance.Common.SaveAndCreate) Then Return
+                             If Not workbookSaveHelper.AskUserToSaveIfNeeded(Application.ActiveWorkbook, Messages.Instance.Excel.Modeling.Toc.WorkbookMustBeSavedToInsertTocTitle, Messages.Instance.Excel.Modeling.Toc.WorkbookMustBeSavedToInsertTocBody, Messages.Instance.Common.Save) Then Return
                              TocInsertor.TryCreateInsertor(SelectedRange, UserSettings.Instance.SheetHeadingCellReference).Insert()
                          End Sub, WorkbookChecks(True), featureName:=actionName)
     End Sub
