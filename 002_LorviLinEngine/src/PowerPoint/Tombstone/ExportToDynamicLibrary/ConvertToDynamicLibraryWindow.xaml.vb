@@ -53,7 +53,7 @@ Partial Public Class ConvertToDynamicLibraryWindow
 
     Public Property DestinationFolder() As String
 
-    Public ReadOnly Property ErrorViewModel As New Engine.Tools.UI.WPF.MessageAreaViewModel
+    Public ReadOnly Property ErrorViewModel As New Tools.UI.WPF.MessageAreaViewModel
 
     ''' <summary>
     ''' The auto-property raises no change event, so it is raised by hand for the bound text box to
@@ -107,11 +107,11 @@ Partial Public Class ConvertToDynamicLibraryWindow
         Try
             Log.Info("Extract tombstones...")
             ' An empty filter list requests every tombstone in the database.
-            Dim tombstonesResult = Await _sqliteProvider.GetContentResultsAsync(New List(Of IFilter)())
+            Dim tombstonesResult = Await _sqliteProvider.GetContentResultsAsync(New List(Of IFilter)(), String.Empty)
 
             Log.Info($"{tombstonesResult.Results.Count} tombstones found in SQLite")
 
-            Dim tombstoneConverter As New Converter(tombstonesResult.Results, _fields, DestinationFolder, SelectedField, TopOffset, BottomOffset, _sqliteProvider, MsPowerPoint.Application.ActivePresentation)
+            Dim tombstoneConverter As New Converter(tombstonesResult.Results, _fields, DestinationFolder, SelectedField, TopOffset, BottomOffset, _sqliteProvider, Engine.PowerPoint.Application.ActivePresentation)
             ' True when a template base was prepared. It only changes the message below.
             Dim hasTemplateBase As Boolean = Await tombstoneConverter.RunAsync
 
@@ -132,7 +132,7 @@ Partial Public Class ConvertToDynamicLibraryWindow
                 ErrorNotifier.Notify($"Images could not be extracted for the following TS: {String.Join(", ", tombstoneConverter.FailedImageExtractions)}.{vbCrLf}You can try re-migrating the database or export the images manually.")
             End If
 
-            DestinationFolder.ToStructuredPath.ShowInExplorer()
+            DestinationFolder.ToStructuredPath.ShowInExplorer(True)
         Catch ex As Exception
             ' Any failure, including one from the converter, ends here. The user sees a generic
             ' message and the details go to the log.
