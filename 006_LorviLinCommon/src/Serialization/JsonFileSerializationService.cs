@@ -7,7 +7,7 @@ namespace LorviLin.Common.Serialization
     /// <summary>
     /// Reads and writes objects as indented UTF-8 JSON files.
     /// </summary>
-    public class JsonFileSerializationService
+    public class JsonFileSerializationService : IFileSerializationService
     {
         public T LoadFrom<T>(string filePath)
         {

@@ -112,7 +112,7 @@ Friend Class ShapeStyleCreator
     End Function
 
     Private Shared Function GetRuleSet(shapeStyleRepository As IShapeStyleRepository) As ITextValidationRuleSet
-        Dim forbiddenNamesFile As String = Config.FileSystem.PowerPointAdminStyles(True)
+        Dim forbiddenNamesFile As String = Global.LorviLin.Common.Config.FileSystem.PowerPointAdminStyles(True)
         Dim nameValidator = forbiddenNamesFile.GetNameValidator()
         Dim styles = shapeStyleRepository.GetStyles()
         Dim stylesNames = styles.Select(Function(ts) ts.Name).ToList()

@@ -104,7 +104,7 @@ Namespace PowerPoint.SlideConverter.Converters
     End Sub
 
     Private Function CreateAndOpenHiddenCopy() As Tuple(Of String, Presentation)
-      Dim tempFileName As String = Config.FileSystem.CreateTempFileInfo(".pptx", False).FullName
+      Dim tempFileName As String = Global.LorviLin.Common.Config.FileSystem.CreateTempFileInfo(".pptx", False).FullName
       Dim result As New Tuple(Of String, Presentation)(tempFileName, Nothing)
       Try
         Dim presentationCopy As Presentation = CreateAndOpenCopy(SourcePresentation, tempFileName)

@@ -14,7 +14,7 @@ Namespace PowerPoint.SlideConverter.Models
     <Serializable, SerializedIn("User configuration", Method.Xml, "")>
     Public Class MigrationOptions
         Private Shared _instance As MigrationOptions
-        Private Shared ReadOnly StorageFileFullName As String = Path.Combine(Config.FileSystem.PowerPointSlideMigrationUserDirectory.FullName,
+        Private Shared ReadOnly StorageFileFullName As String = Path.Combine(Global.LorviLin.Common.Config.FileSystem.PowerPointSlideMigrationUserDirectory.FullName,
                                                                              "Migration")
 
         Public Property DefaultLayoutConversions As DefaultLayoutConversions = New DefaultLayoutConversions()
