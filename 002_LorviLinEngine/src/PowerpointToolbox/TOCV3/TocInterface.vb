@@ -24,7 +24,7 @@ Public NotInheritable Class TocInterface
     Friend Shared Sub RefreshSlides()
         Dim slide As Microsoft.Office.Interop.PowerPoint.Slide = Nothing
         Try
-            Dim docWin As Microsoft.Office.Interop.PowerPoint.DocumentWindow = LorviLin.Engine.PowerPoint.Application.ActiveWindow
+            Dim docWin As Microsoft.Office.Interop.PowerPoint.DocumentWindow = Engine.PowerPoint.Application.ActiveWindow
             slide = ToolsPpt.GetDisplayedSlide(docWin)
             Dim controller As TocController = TocControllerProvider.GetActiveController(Nothing)
             controller.RefreshToc(False, True, True, True)
@@ -42,7 +42,7 @@ Public NotInheritable Class TocInterface
 
     Friend Shared Sub InsertGlobalTocSlide()
         Dim controller As TocController = TocControllerProvider.GetActiveController(Nothing)
-        Dim indexOneAfterFirstSelectedSlide As Integer = ToolsPpt.GetInsertionLocationAfterFirstSelectedSlide(LorviLin.Engine.PowerPoint.Application.ActiveWindow)
+        Dim indexOneAfterFirstSelectedSlide As Integer = ToolsPpt.GetInsertionLocationAfterFirstSelectedSlide(Engine.PowerPoint.Application.ActiveWindow)
         ' -1 means the current view gives no selected slide to insert after.
         If (indexOneAfterFirstSelectedSlide = -1) Then
             UserDialog.ShowMsgBox(Messages.PowerPoint.WrongPptView, MsgBoxStyle.MsgBoxSetForeground Or MsgBoxStyle.Exclamation, Messages.Instance.Common.TitleActionImpossible)
@@ -100,7 +100,7 @@ Public NotInheritable Class TocInterface
 
     Private Shared Sub SearchInsertLocation(ByRef insertLocation As Integer)
         If insertLocation = -1 Then
-            Dim docWin As Microsoft.Office.Interop.PowerPoint.DocumentWindow = LorviLin.Engine.PowerPoint.Application.ActiveWindow
+            Dim docWin As Microsoft.Office.Interop.PowerPoint.DocumentWindow = Engine.PowerPoint.Application.ActiveWindow
             insertLocation = ToolsPpt.GetInsertionLocationAfterFirstSelectedSlide(docWin)
             If insertLocation = -1 Then
                 UserDialog.ShowMsgBox(Messages.PowerPoint.WrongPptView, MsgBoxStyle.MsgBoxSetForeground Or MsgBoxStyle.Exclamation, Messages.Instance.Common.TitleActionImpossible)

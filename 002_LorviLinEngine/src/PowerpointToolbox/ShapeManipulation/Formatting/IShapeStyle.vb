@@ -6,6 +6,7 @@ Namespace PowerpointToolbox.ShapeManipulation.Formatting
     ''' A saved shape format with raw shape data, a thumbnail, a position and a team flag.
     ''' </summary>
     Public Interface IShapeStyle
+        Property Name As String
         ReadOnly Property FullName As String
 
         ReadOnly Property Thumbnail As Byte()

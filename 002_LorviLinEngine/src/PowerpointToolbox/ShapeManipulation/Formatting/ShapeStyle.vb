@@ -13,7 +13,7 @@ Namespace PowerpointToolbox.ShapeManipulation.Formatting
         Public Const ThumbnailWidth = 160
         Public Const ThumbnailHeight = 100
 
-        Public Property Name As String
+        Public Property Name As String Implements IShapeStyle.Name
         Public ReadOnly Property FullName As String Implements IShapeStyle.FullName
 
         Public ReadOnly Property IsTeamStyle As Boolean Implements IShapeStyle.IsTeamStyle

@@ -122,11 +122,11 @@ Public Class ShapeStylesPreviewRibbonEventHook
                         'User validates the style by clicking it
                         Log.Info($"{NameOf(ShapeStylesPreviewRibbonEventHook)}: user just clicked on the gallery item, validate the current preview and clear the storage shapes")
                         _previewStyleIsCurrentlyApplied = False
-                        Global.Engine.PowerPoint.DeleteShapeStylesStorageShapes()
+                        Global.LorviLin.Engine.Engine.PowerPoint.DeleteShapeStylesStorageShapes()
                     ElseIf _unappliedPreview AndAlso Not isPictureFocused Then
                         'then the user is closing the gallery
                         Log.Info($"{NameOf(ShapeStylesPreviewRibbonEventHook)}: user is closing the gallery")
-                        Global.Engine.PowerPoint.DeleteShapeStylesStorageShapes()
+                        Global.LorviLin.Engine.Engine.PowerPoint.DeleteShapeStylesStorageShapes()
                         _unappliedPreview = False
                     End If
                 End If
@@ -166,7 +166,7 @@ Public Class ShapeStylesPreviewRibbonEventHook
         If Not _previewStyleIsCurrentlyApplied AndAlso Not _unappliedPreview Then
             Log.Info($"{NameOf(ShapeStylesPreviewRibbonEventHook)}: Saving original styles")
 
-            Global.Engine.PowerPoint.SaveOriginalShapeStylesBeforePreview()
+            Global.LorviLin.Engine.Engine.PowerPoint.SaveOriginalShapeStylesBeforePreview()
         End If
 
     End Sub
@@ -190,7 +190,7 @@ Public Class ShapeStylesPreviewRibbonEventHook
         Try
             ' If the undo throws, the flags stay unchanged, so later events still treat the
             ' preview as applied.
-            Global.Engine.PowerPoint.UndoApplyShapeStyle()
+            Global.LorviLin.Engine.Engine.PowerPoint.UndoApplyShapeStyle()
 
             'We unapply the current preview so theoretically there is not preview to unapply
             _previewStyleIsCurrentlyApplied = False

@@ -48,7 +48,7 @@ Friend Class StorageShapeCache
     Private Shared Sub RestoreShapeSelectionIfNeeded()
         If TargetShapes Is Nothing Then Exit Sub
 
-        Dim docWin As DocumentWindow = Global.Engine.PowerPoint.Application.ActiveWindow
+        Dim docWin As DocumentWindow = Global.LorviLin.Engine.Engine.PowerPoint.Application.ActiveWindow
 
         Dim selection As Selection = docWin.Selection
         Dim shapesStillSelected As Boolean = selection.Type = PpSelectionType.ppSelectionShapes

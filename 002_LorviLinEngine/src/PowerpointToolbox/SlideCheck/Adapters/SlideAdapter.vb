@@ -112,7 +112,7 @@ Namespace PowerpointToolbox.SlideCheck.Adapters
         Private ReadOnly Property Rectangle As RectangleF Implements ISlideAdapter.Rectangle
             Get
                 ' Sized from page setup in points, e.g. a 960 x 540 page gives (0, 0, 960, 540).
-                If Not _rectangle.HasValue Then _rectangle = New RectangleF(0, 0, Presentation.PageSetup.SlideWidth, Presentation.PageSetup.SlideHeight)
+                If Not _rectangle.HasValue Then _rectangle = New RectangleF(0, 0, PresentationAdapter.PageSetup.SlideWidth, PresentationAdapter.PageSetup.SlideHeight)
                 Return _rectangle
             End Get
         End Property
@@ -132,7 +132,7 @@ Namespace PowerpointToolbox.SlideCheck.Adapters
             Get
                 ' The layout is read on the Office dispatcher, and the adapter is built once and
                 ' reused.
-                If _customLayout Is Nothing Then _customLayout = New CustomLayoutAdapter(OfficeDispatcher.Dispatch(Function() Slide.CustomLayout), Presentation)
+                If _customLayout Is Nothing Then _customLayout = New CustomLayoutAdapter(OfficeDispatcher.Dispatch(Function() Slide.CustomLayout), PresentationAdapter)
 
                 Return _customLayout
             End Get
@@ -141,7 +141,7 @@ Namespace PowerpointToolbox.SlideCheck.Adapters
         Private _master As IMasterAdapter
         Public ReadOnly Property Master As IMasterAdapter Implements ISlideAdapter.Master
             Get
-                If _master Is Nothing Then _master = New MasterAdapter(OfficeDispatcher.Dispatch(Function() Slide.Master), Presentation)
+                If _master Is Nothing Then _master = New MasterAdapter(OfficeDispatcher.Dispatch(Function() Slide.Master), PresentationAdapter)
 
                 Return _master
             End Get
