@@ -42,6 +42,26 @@ Namespace PowerpointToolbox
         End Sub
 
         <Fact>
+        Public Sub SplittingPutsEachGroupOfShapesOnItsOwnCopyOfTheSlideAtTheFirstGroupsPlaces()
+            Dim title = _slide.Shapes.AddTextbox(MsoTextOrientation.msoTextOrientationHorizontal, 20, 5, 400, 30)
+            title.TextFrame.TextRange.Text = "Title"
+            Dim shapes = AddScatteredShapes({(40.0F, 100.0F), (300.0F, 120.0F), (90.0F, 300.0F), (420.0F, 280.0F)})
+            Dim organizer = New DuplicateSlide.DuplicateSlideOrganizer(_slide, 2)
+
+            Dim proposals = organizer.ComputeSolutions(shapes, New Container(20, 60, 680, 460), ArrangeMarginModes.MarginsNone).ToList()
+            Assert.NotEmpty(proposals)
+            proposals.First().Apply(False, ArrangeMarginModes.MarginsNone)
+
+            Assert.Equal(2, _presentation.Slides.Count)
+            Dim firstPlaces = _slide.Shapes.Cast(Of Shape)().Where(Function(s) s IsNot title).Select(Function(s) (s.Left, s.Top)).OrderBy(Function(p) p).ToList()
+            Dim copy = _presentation.Slides(2)
+            Assert.Equal(3, copy.Shapes.Count)
+            Assert.Equal("Title", copy.Shapes(1).TextFrame.TextRange.Text)
+            Assert.Equal(firstPlaces, copy.Shapes.Cast(Of Shape)().Skip(1).Select(Function(s) (s.Left, s.Top)).OrderBy(Function(p) p).ToList())
+            Assert.Equal(3, _slide.Shapes.Count)
+        End Sub
+
+        <Fact>
         Public Sub NoShapesOrNoAreaGiveNoProposal()
             Dim shapes = AddScatteredShapes({(40.0F, 50.0F)})
 
