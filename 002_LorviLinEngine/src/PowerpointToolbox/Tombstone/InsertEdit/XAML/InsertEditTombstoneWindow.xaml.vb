@@ -12,6 +12,27 @@ Public Class InsertEditTombstoneWindow
 
     ReadOnly Property InsertEditVM As InsertEditTombstoneWindowViewModel
 
+    ''' <summary>
+    ''' Saving a new tombstone: every field starts empty.
+    ''' </summary>
+    Public Sub New()
+        _InsertEditVM = New InsertEditTombstoneWindowViewModel(AddressOf CenterVertically)
+        Initialize()
+    End Sub
+
+    ''' <summary>
+    ''' Editing a tombstone: its fields start from its metadata, and the shape can be replaced by
+    ''' the selection.
+    ''' </summary>
+    Public Sub New(tombstone As Global.LorviLin.ContentRepository.Tombstone.TombstoneModel.PreviewTombstone, shapeRange As Microsoft.Office.Interop.PowerPoint.ShapeRange)
+        _InsertEditVM = New InsertEditTombstoneWindowViewModel(AddressOf CenterVertically, tombstone.Metadata, shapeRange)
+        Initialize()
+    End Sub
+
+    Private Sub CenterVertically()
+        Top = (SystemParameters.WorkArea.Height - ActualHeight) / 2
+    End Sub
+
     Private Sub Initialize()
 
         InitializeComponent()
