@@ -17,6 +17,8 @@ namespace Microsoft.Office.Interop.Word
         public Document Document { get; }
         public WdStoryType Type { get; }
         public string Text = "";
+        /// <summary>The ranges on this story, which an edit moves as Word does.</summary>
+        internal readonly List<WeakReference<Range>> Ranges = new List<WeakReference<Range>>();
     }
 
     public class Range : IEnumerable
@@ -31,7 +33,11 @@ namespace Microsoft.Office.Interop.Word
             this.story = story;
             this.start = Math.Max(0, Math.Min(start, story.Text.Length));
             this.end = Math.Max(this.start, Math.Min(end, story.Text.Length));
+            story.Ranges.Add(new WeakReference<Range>(this));
         }
+
+        /// <summary>Set when Find moved this range onto a hit: the next search starts after it.</summary>
+        internal bool IsFindHit;
 
         internal void Shift(Story edited, int after, int delta)
         {
@@ -64,7 +70,7 @@ namespace Microsoft.Office.Interop.Word
             set
             {
                 var text = value ?? "";
-                story.Document.Edit(story, start, end, text);
+                story.Document.Edit(story, start, end, text, this);
                 end = start + text.Length;
             }
         }
@@ -82,13 +88,13 @@ namespace Microsoft.Office.Interop.Word
 
         public void InsertAfter(string Text)
         {
-            story.Document.Edit(story, end, end, Text);
+            story.Document.Edit(story, end, end, Text, this);
             end += Text.Length;
         }
 
         public void InsertBefore(string Text)
         {
-            story.Document.Edit(story, start, start, Text);
+            story.Document.Edit(story, start, start, Text, this);
             end += Text.Length;
         }
 
@@ -102,7 +108,16 @@ namespace Microsoft.Office.Interop.Word
         {
             var stops = Cset?.ToString() ?? "";
             var before = end;
-            while (end < story.Text.Length && stops.IndexOf(story.Text[end]) < 0) end++;
+            var count = Count == null ? (int)WdConstants.wdForward : Convert.ToInt32(Count);
+            if (count < 0)
+            {
+                while (end > 0 && before - end < -count && stops.IndexOf(story.Text[end - 1]) < 0) end--;
+                if (start > end) start = end;
+            }
+            else
+            {
+                while (end < story.Text.Length && end - before < count && stops.IndexOf(story.Text[end]) < 0) end++;
+            }
             return end - before;
         }
 
@@ -283,26 +298,69 @@ namespace Microsoft.Office.Interop.Word
             var with = (string)ReplaceWith ?? Replacement.Text;
             if (MatchCase != null) this.MatchCase = Convert.ToBoolean(MatchCase);
             if (MatchWholeWord != null) this.MatchWholeWord = Convert.ToBoolean(MatchWholeWord);
+            if (MatchWildcards != null) this.MatchWildcards = Convert.ToBoolean(MatchWildcards);
+            var pattern = this.MatchWildcards ? new System.Text.RegularExpressions.Regex(WildcardsToRegex(what)) : null;
             var replace = Replace == null ? WdReplace.wdReplaceNone : (WdReplace)Convert.ToInt32(Replace);
             var comparison = this.MatchCase ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase;
-            var scope = range.Duplicate;
+            var scope = range.IsFindHit ? new Range(range.story, range.End, range.story.Text.Length) : range.Duplicate;
             var from = 0;
             Found = false;
             while (what.Length > 0)
             {
-                var at = scope.Text.IndexOf(what, from, comparison);
-                if (at >= 0 && this.MatchWholeWord && !IsWholeWord(scope.Text, at, what.Length)) { from = at + 1; continue; }
-                if (at < 0) break;
+                var match = pattern?.Match(scope.Text, Math.Min(from, scope.Text.Length));
+                var at = match == null ? scope.Text.IndexOf(what, from, comparison) : match.Success ? match.Index : -1;
+                var length = match == null ? what.Length : match.Length;
+                if (at >= 0 && this.MatchWholeWord && !IsWholeWord(scope.Text, at, length)) { from = at + 1; continue; }
+                if (at < 0 || (match != null && length == 0)) break;
                 Found = true;
-                var hit = range.Document.Range(scope.Start + at, scope.Start + at + what.Length);
-                if (replace == WdReplace.wdReplaceNone) { range.SetRange(hit.Start, hit.End); return true; }
+                var hit = new Range(range.story, scope.Start + at, scope.Start + at + length);
+                if (match != null) with = match.Result(System.Text.RegularExpressions.Regex.Replace((string)ReplaceWith ?? Replacement.Text, @"\\(\d)", "$$$1"));
+                if (replace == WdReplace.wdReplaceNone) { range.SetRange(hit.Start, hit.End); range.IsFindHit = true; return true; }
                 var hitEnd = hit.Start + with.Length;
                 hit.Text = with;
                 if (replace == WdReplace.wdReplaceOne) { range.SetRange(hit.Start, hitEnd); return true; }
-                scope = range.Document.Range(scope.Start, Math.Max(scope.End, hitEnd));
+                scope = new Range(range.story, scope.Start, Math.Max(scope.End, hitEnd));
                 from = hitEnd - scope.Start;
             }
             return Found;
+        }
+
+        /// <summary>
+        /// Word's wildcards as a .NET pattern: ? any character, * any run, @ one or more of the
+        /// previous, {n,m} or {n;m} counts, [!x] not x, &lt; and &gt; word start and end, ^s a non-breaking
+        /// space, \x the character x; parentheses group as in a regular expression.
+        /// </summary>
+        static string WildcardsToRegex(string wildcards)
+        {
+            var pattern = new System.Text.StringBuilder();
+            for (var i = 0; i < wildcards.Length; i++)
+            {
+                var c = wildcards[i];
+                switch (c)
+                {
+                    case '?': pattern.Append('.'); break;
+                    case '*': pattern.Append(".*?"); break;
+                    case '@': pattern.Append('+'); break;
+                    case '<': pattern.Append(@"\b(?=\w)"); break;
+                    case '>': pattern.Append(@"\b(?<=\w)"); break;
+                    case '(': case ')': pattern.Append(c); break;
+                    case '{':
+                        var last = wildcards.IndexOf('}', i + 1);
+                        pattern.Append('{').Append(wildcards.Substring(i + 1, last - i - 1).Replace(';', ',')).Append('}');
+                        i = last;
+                        break;
+                    case '[':
+                        var close = wildcards.IndexOf(']', i + 1);
+                        var set = wildcards.Substring(i + 1, close - i - 1).Replace("^s", "\u00A0").Replace(@"\", @"\\");
+                        pattern.Append('[').Append(set.StartsWith("!") ? "^" + set.Substring(1) : set).Append(']');
+                        i = close;
+                        break;
+                    case '^' when i + 1 < wildcards.Length && wildcards[i + 1] == 's': pattern.Append("\u00A0"); i++; break;
+                    case '\\' when i + 1 < wildcards.Length: pattern.Append(System.Text.RegularExpressions.Regex.Escape(wildcards[++i].ToString())); break;
+                    default: pattern.Append(System.Text.RegularExpressions.Regex.Escape(c.ToString())); break;
+                }
+            }
+            return pattern.ToString();
         }
 
         static bool IsWholeWord(string text, int at, int length) =>
