@@ -2,9 +2,9 @@ Imports LorviLin.Engine.PowerpointToolbox.TOCV3
 
 Namespace PowerPoint.TOCV3.Operations
 ''' <summary>
-''' Agenda step that deletes the subsection divider slides left in the deck while subsections have
-''' no divider: the last one first, moving the agenda items that followed each deleted slide back
-''' by one. Its Label is Nothing.
+''' Agenda step that deletes the subsection divider slides left in the deck while the template
+''' gives subsections no divider at all: the last one first, moving the agenda items that followed
+''' each deleted slide back by one. Its Label is Nothing.
 ''' </summary>
 Public Class RemoveUnexpectedSubsectionDividers
     Implements IAgendaOperation
@@ -18,7 +18,7 @@ Public Class RemoveUnexpectedSubsectionDividers
     End Sub
 
     Public Sub Execute(uiDispatcher As Tools.Async.IThreadDispatcher, Optional statusDisplay As Tools.LorviLinTheme.Windows.WaitWindow.IStatusDisplay = Nothing) Implements IAgendaOperation.Execute
-        If _presentationAsTocItem.tocOptions.SubSectionsHaveSlide Then Return
+        If _presentationAsTocItem.tocOptions.SubSectionsCanHaveSlide Then Return
 
         Dim unexpectedDividers = _presentationAsTocItem.SubSectionsWithDivider.
             OrderByDescending(Function(kvp) kvp.Value.currentSlideIndex).ToList()
