@@ -381,6 +381,31 @@ namespace Microsoft.Office.Interop.Excel
             return true;
         }
 
+        /// <summary>Copies the top row of the range into its other rows (formulas as written: the stand-in shifts no reference).</summary>
+        public object FillDown()
+        {
+            var area = First;
+            var top = new Range(sheet, new[] { new Area(area.Top, area.Left, area.Top, area.Right) });
+            for (var row = area.Top + 1; row <= area.Bottom; row++) top.Copy(Single(row, area.Left));
+            return true;
+        }
+
+        /// <summary>Copies the left column of the range into its other columns, as FillDown does rows.</summary>
+        public object FillRight()
+        {
+            var area = First;
+            var left = new Range(sheet, new[] { new Area(area.Top, area.Left, area.Bottom, area.Left) });
+            for (var column = area.Left + 1; column <= area.Right; column++) left.Copy(Single(area.Top, column));
+            return true;
+        }
+
+        /// <summary>Rows or columns grouped in the outline: the stand-in keeps each cell's outline level.</summary>
+        public object Group(object Start = null, object End = null, object By = null, object Periods = null)
+        {
+            foreach (var (row, column) in Positions().ToList()) { var cell = Single(row, column); cell.Set("OutlineLevel", Convert.ToInt32(cell.Get("OutlineLevel", 1)) + 1); }
+            return true;
+        }
+
         public object Cut(object Destination = null)
         {
             Copy(Destination ?? throw StandIn.Cannot("cut to the clipboard"));
