@@ -91,7 +91,7 @@ Namespace ExcelToolbox.Charts.Waterfall
 				waterfall = CreateMinimalWaterfall(sourceData, hasTitle)
 			End If
 
-			ChartTypeMarker.MarkChart(waterfall, ChartType.OldStackedWaterfall, CStr(o.Cells(2, 1).value))
+			ChartTypeMarker.MarkChart(waterfall, Charting.ChartType.OldStackedWaterfall, CStr(o.Cells(2, 1).value))
 
 			Dim hiddenSerie As Series
 			Dim dummySerie As Series

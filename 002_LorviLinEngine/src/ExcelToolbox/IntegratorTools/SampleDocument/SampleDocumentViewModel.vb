@@ -170,7 +170,7 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
                     SampleDocumentCreator.Create(documentPath, style)
                 Catch ex As Exception
                     ' Errors go to the shared handler instead of propagating out of the command.
-                    Instance.HandleException(ex, "Excel Sample Document", True, Nothing)
+                    Engine.Instance.HandleException(ex, "Excel Sample Document", True, Nothing)
                 Finally
                     window.Close()
                 End Try

@@ -15,10 +15,10 @@ Namespace ExcelToolbox.Modeling.Autocolor
         Public Shared Property Autocolor As Boolean
             Get
                 ' The global switch is kept in the user settings, not in autocolor.xml.
-                Return Engine.Config.LocalSettings.UserSettings.Instance.Autocolor
+                Return Config.LocalSettings.UserSettings.Instance.Autocolor
             End Get
             Set(ByVal value As Boolean)
-                Engine.Config.LocalSettings.UserSettings.Instance.Autocolor = value
+                Config.LocalSettings.UserSettings.Instance.Autocolor = value
             End Set
         End Property
 
@@ -118,7 +118,7 @@ Namespace ExcelToolbox.Modeling.Autocolor
                     _instance = Load()
                     ' This runs only on the access that creates the instance. Later changes to
                     ' Autocolor do not pass through here.
-                    If IsExcel Then Excel.ToggleAutocolor(Autocolor)
+                    If Engine.IsExcel Then Engine.Excel.ToggleAutocolor(Autocolor)
                 End If
                 Return _instance
             End Get
