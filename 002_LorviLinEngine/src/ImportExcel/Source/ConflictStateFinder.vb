@@ -50,9 +50,9 @@ Public Class ConflictStateFinder
         Dim sourcesWithDatesEqualOrMoreRecent = GetSourcesWithDatesEqualOrMoreRecent(_potentialSources, _importedData.StoredSourceInformation.Id.StrLastExportDate)
 
         'Try to make the decision using the export date
-        Dim resolveConflictIfOnlyOneSourceWithDateEqualOrMoreRecent = ResolveConflictIfOnlyOneSourceWithDateEqualOrMoreRecent(sourcesWithDatesEqualOrMoreRecent)
+        Dim sourceWithDateEqualOrMoreRecent = ResolveConflictIfOnlyOneSourceWithDateEqualOrMoreRecent(sourcesWithDatesEqualOrMoreRecent)
         ' Exactly one qualifying candidate wins outright; none at all is a conflict.
-        If resolveConflictIfOnlyOneSourceWithDateEqualOrMoreRecent IsNot Nothing Then Return resolveConflictIfOnlyOneSourceWithDateEqualOrMoreRecent
+        If sourceWithDateEqualOrMoreRecent IsNot Nothing Then Return sourceWithDateEqualOrMoreRecent
 
         'Make a list of sources having a date equal to the date of the last import
         Dim sourcesWithExactSameDate = GetSourcesWithExactSameDate(_potentialSources, _importedData.StoredSourceInformation.Id.StrLastExportDate)

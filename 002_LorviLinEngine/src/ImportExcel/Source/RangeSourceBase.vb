@@ -101,6 +101,17 @@ Namespace ImportExcel.Source
         End Sub
 
         ''' <summary>A range hidden as a whole is shown again, so that its picture is not empty.</summary>
+        ''' <summary>True when every row (or every column) of the collection is hidden.</summary>
+        Friend Shared Function IsCollectionHidden(collection As Range) As Boolean
+            Dim hidden = collection.Hidden
+            Return TypeOf hidden Is Boolean AndAlso CBool(hidden)
+        End Function
+
+        ''' <summary>Shows the hidden rows and columns of the range, as a visible source needs them.</summary>
+        Friend Shared Sub ChangeVisibilitIfUserAgrees(range As Range)
+            Tools.Excel.RangeVisibilitySwitcher.EnsureVisibility(range, False)
+        End Sub
+
         Public Overrides Sub AskToMakeRangeVisibleIfNeeded()
             If IsRangeTotallyHidden Then Tools.Excel.RangeVisibilitySwitcher.EnsureVisibility(Rng, False)
         End Sub

@@ -84,7 +84,7 @@ Namespace Excel.MiseEnPage.ThemeManager
 
             Dim themeName As String = selectedTheme.Name
             Dim ruleSet As ITextValidationRuleSet = GetRuleSet(themeName)
-            Dim dialog = Tools.LorviLinTheme.Windows.Input.InputBox.CreateFrom(Messages.ExcelThemeManager.RenameWindowTitle, Messages.ExcelThemeManager.EnterNewName, ruleSet, themeName, 0, Nothing)
+            Dim dialog = Global.LorviLin.Engine.Tools.LorviLinTheme.Windows.Input.InputBox.CreateFrom(Messages.ExcelThemeManager.RenameWindowTitle, Messages.ExcelThemeManager.EnterNewName, ruleSet, themeName, 0, Nothing)
             dialog.SaferShowDialogWithOwner(Nothing)
             Dim newName As String = dialog.Input
             ' A cancelled dialog or an unchanged name skips renaming, saving and tracking.
@@ -136,7 +136,7 @@ Namespace Excel.MiseEnPage.ThemeManager
 
             ' Nothing excludes no name, so every existing theme name is rejected.
             Dim themeRule As ITextValidationRuleSet = GetRuleSet(Nothing)
-            Dim dialog = Tools.LorviLinTheme.Windows.Input.InputBox.CreateFrom(Messages.ExcelThemeManager.DuplicateTheme, Messages.ExcelThemeManager.EnterNewName, themeRule, Messages.ExcelThemeManager.DefaultNewThemeName, 0, Nothing)
+            Dim dialog = Global.LorviLin.Engine.Tools.LorviLinTheme.Windows.Input.InputBox.CreateFrom(Messages.ExcelThemeManager.DuplicateTheme, Messages.ExcelThemeManager.EnterNewName, themeRule, Messages.ExcelThemeManager.DefaultNewThemeName, 0, Nothing)
             dialog.SaferShowDialogWithOwner(Nothing)
             Dim newName As String = dialog.Input
             ' On cancel the manager stays open. It closes only once a name is accepted.
@@ -148,7 +148,7 @@ Namespace Excel.MiseEnPage.ThemeManager
         Private Shared Function ConfirmDeletion(themeName As String) As Boolean
 
             Dim content As String = String.Format(Messages.ExcelThemeManager.ConfirmThemeDeletionDetails, themeName)
-            Dim userPromptService As IUserPromptService = Tools.NinjectHelpers.NinjectKernel.Get(Of IUserPromptService)()
+            Dim userPromptService As IUserPromptService = Global.LorviLin.Engine.Tools.NinjectHelpers.NinjectKernel.Get(Of IUserPromptService)()
             Dim userChoice As Message.UserChoices = userPromptService.Warn(New UserWarningParameters(Messages.ExcelThemeManager.ConfirmThemeDeletionWindowTitle, content).WithCustomConfirmButtonText(Messages.Common2.Ok).WithCancelAsDefaultButton(True))
             ' Cancel is the default button, and only an explicit confirmation deletes the theme.
             Return userChoice = Message.UserChoices.Confirmation

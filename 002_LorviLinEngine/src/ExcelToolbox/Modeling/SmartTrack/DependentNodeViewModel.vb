@@ -58,7 +58,7 @@ Public Class DependentNodeViewModel
                         Sub()
                             LoadGrandChildren()
                         End Sub,
-                        False)
+                        False, "SmartTrack - Load grandchildren")
                 End Sub,
                 System.Windows.Threading.DispatcherPriority.Background).FireAndForget()
         'Do it in Background with a lower priority

@@ -15,7 +15,7 @@ Namespace ExcelExport.ExcelLinkManager.Filters.FilterViewModels
 
         Private _isSelected As Boolean
 
-        Public Property IsSelected As Boolean
+        Public Property IsSelected As Boolean Implements IFilterViewModel.IsSelected
             Get
                 Return _isSelected
             End Get
@@ -31,10 +31,10 @@ Namespace ExcelExport.ExcelLinkManager.Filters.FilterViewModels
         Public Property IsExpanded As Boolean Implements IBasicTreeViewItemViewModel.IsExpanded
         Public Property Children As IEnumerable Implements IBasicTreeViewItemViewModel.Children
 
-        Public MustOverride ReadOnly Property Name As String
-        Public MustOverride Function GetFilter() As IFilter
-        Public MustOverride Function GetId() As String
-        Public MustOverride Function CompareTo(obj As Object) As Integer
+        Public MustOverride ReadOnly Property Name As String Implements IFilterViewModel.Name
+        Public MustOverride Function GetFilter() As IFilter Implements IFilterViewModel.GetFilter
+        Public MustOverride Function GetId() As String Implements IFilterViewModel.GetId
+        Public MustOverride Function CompareTo(obj As Object) As Integer Implements IComparable.CompareTo
 
         Protected Sub New()
             ' Starts empty, so tree views bound to Children see a leaf instead of a null
@@ -45,11 +45,11 @@ Namespace ExcelExport.ExcelLinkManager.Filters.FilterViewModels
         ''' <summary>
         ''' Filters tied to slides override this to drop entries whose slides were deleted.
         ''' </summary>
-        Public Overridable Function IsStillValid() As Boolean
+        Public Overridable Function IsStillValid() As Boolean Implements IFilterViewModel.IsStillValid
             Return True
         End Function
 
-        Public Overridable Sub UpdateVisibility(searchText As String)
+        Public Overridable Sub UpdateVisibility(searchText As String) Implements IFilterViewModel.UpdateVisibility
             ' A null or empty search shows every entry. Matching ignores case under the current
             ' culture.
             IsVisible = String.IsNullOrEmpty(searchText) OrElse Name.ContainsWithStringComparison(searchText, StringComparison.CurrentCultureIgnoreCase)
