@@ -369,6 +369,8 @@ namespace Microsoft.Office.Interop.PowerPoint
     public class AnimationSettings
     {
         public MsoTriState Animate { get; set; } = MsoTriState.msoFalse;
+        public MsoTriState AnimateBackground { get; set; } = MsoTriState.msoFalse;
+        public MsoTriState AnimateTextInReverse { get; set; } = MsoTriState.msoFalse;
         public PpEntryEffect EntryEffect { get; set; } = PpEntryEffect.ppEffectNone;
         public PpAdvanceMode AdvanceMode { get; set; } = PpAdvanceMode.ppAdvanceOnClick;
         public PpAfterEffect AfterEffect { get; set; } = PpAfterEffect.ppAfterEffectNothing;
