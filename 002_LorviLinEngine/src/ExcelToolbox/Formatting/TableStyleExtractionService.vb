@@ -67,8 +67,8 @@ Namespace ExcelToolbox.Formatting
             style.SmartFormatActions(TableStyle.SmartFormatItems.ThirdLine) = LineOf(table.Rows(3))
             style.SmartFormatActions(TableStyle.SmartFormatItems.OtherLines) = LineOf(table.Rows(4))
             style.SmartFormatActions(TableStyle.SmartFormatItems.lastLine) = LineOf(table.Rows(lastRow))
-            style.SmartFormatActions(TableStyle.SmartFormatItems.FirstColumn) = New List(Of RngFormatItem) From {New RngColumnWidth(table.Columns(1))}
-            style.SmartFormatActions(TableStyle.SmartFormatItems.OtherColumns) = New List(Of RngFormatItem) From {New RngColumnWidth(table.Columns(2)), New RngNumFormat(table.Cells(4, 2))}
+            style.SmartFormatActions(TableStyle.SmartFormatItems.FirstColumn) = New List(Of RngFormatItem) From {New RngColumnWidth(CType(table.Columns(1), Microsoft.Office.Interop.Excel.Range))}
+            style.SmartFormatActions(TableStyle.SmartFormatItems.OtherColumns) = New List(Of RngFormatItem) From {New RngColumnWidth(CType(table.Columns(2), Microsoft.Office.Interop.Excel.Range)), New RngNumFormat(CType(table.Cells(4, 2), Microsoft.Office.Interop.Excel.Range))}
         End Sub
 
         Private Shared Function LineOf(row As Range) As List(Of RngFormatItem)

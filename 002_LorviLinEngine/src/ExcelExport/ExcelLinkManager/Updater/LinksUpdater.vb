@@ -114,7 +114,7 @@ Public Class LinksUpdater
 
 	Private Sub ExecuteWithWaitWindow(asyncAction As Func(Of IStatusDisplay, IThreadDispatcher, Task))
 		Dim asyncWaitWindowViewModel = New AsyncWaitWindowViewModel(ExcelCommonMessages.ExcelLinkManager.StartUpdatingLinks, String.Empty)
-		Dim asyncWaitWindowAction = New AsyncWaitWindowAction(asyncAction, asyncWaitWindowViewModel, _threadDispatcher)
+		Dim asyncWaitWindowAction = New AsyncWaitWindowAction(AddressOf asyncAction.Invoke, asyncWaitWindowViewModel, _threadDispatcher)
 		Dim asyncWaitWindow = New AsyncWaitWindow(asyncWaitWindowViewModel, asyncWaitWindowAction, Engine.Instance)
 		asyncWaitWindow.ShowTransitoryDialog(ErrorHandling.UseDefaultErrorWindow)
 	End Sub

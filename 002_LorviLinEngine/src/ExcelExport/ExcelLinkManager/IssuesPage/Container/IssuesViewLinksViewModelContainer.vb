@@ -38,7 +38,7 @@ Namespace ExcelExport.ExcelLinkManager.IssuesPage.Container
         ''' Only raises AskClearFilter. The listener is expected to call Filter with a new filter,
         ''' because this container never resets _activeFilter itself.
         ''' </summary>
-        Public ReadOnly Property ClearFilterCommand As Windows.Input.ICommand = New ActionCommand(New Action(Sub() RaiseEvent AskClearFilter()), True, "Issues view links container asks to clear filters") Implements ILinksViewModelContainer.ClearFilterCommand
+        Public ReadOnly Property ClearFilterCommand As Windows.Input.ICommand = New ActionCommand(Sub(parameter) RaiseEvent AskClearFilter(), True, "Issues view links container asks to clear filters") Implements ILinksViewModelContainer.ClearFilterCommand
 
         Public ReadOnly Property ViewType As ViewType = ViewType.Issues Implements ILinksViewModelContainer.ViewType
 
