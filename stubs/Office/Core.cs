@@ -366,6 +366,21 @@ namespace Microsoft.Office.Core
 
     public class FileDialogSelectedItems : StandInCollection<string> { }
 
+    /// <summary>A file type offered by a file dialog: its description and its extensions.</summary>
+    public class FileDialogFilter
+    {
+        public string Description { get; set; }
+        public string Extensions { get; set; }
+    }
+
+    public class FileDialogFilters : StandInCollection<FileDialogFilter>
+    {
+        public FileDialogFilter Add(string Description, string Extensions, object Position = null)
+        {
+            return Keep(new FileDialogFilter { Description = Description, Extensions = Extensions });
+        }
+    }
+
     /// <summary>A file dialog asks a person: a host without a screen cannot show one.</summary>
     public class FileDialog
     {
@@ -375,6 +390,7 @@ namespace Microsoft.Office.Core
         public bool AllowMultiSelect { get; set; }
         public string ButtonName { get; set; }
         public FileDialogSelectedItems SelectedItems { get; } = new FileDialogSelectedItems();
+        public FileDialogFilters Filters { get; } = new FileDialogFilters();
         public int Show() => throw StandIn.Cannot("show a file dialog");
         public void Execute() { }
     }

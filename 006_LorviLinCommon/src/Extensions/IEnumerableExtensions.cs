@@ -81,5 +81,13 @@ namespace LorviLin.Common.Extensions
             var seen = new HashSet<TKey>();
             return items.Where(item => seen.Add(keySelector(item)));
         }
+
+        /// <summary>
+        /// Sorts by the key, from the greatest when descending.
+        /// </summary>
+        public static IOrderedEnumerable<T> OrderBy<T, TKey>(this IEnumerable<T> source, Func<T, TKey> keySelector, bool descending)
+        {
+            return descending ? source.OrderByDescending(keySelector) : source.OrderBy(keySelector);
+        }
     }
 }

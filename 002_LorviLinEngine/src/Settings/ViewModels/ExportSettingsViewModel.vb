@@ -135,7 +135,7 @@ Namespace Settings.ViewModels
         Public ReadOnly Property AddRecolorActionCommand() As ICommand
             Get
                 If _addRecolorActionCommand Is Nothing Then
-                    _addRecolorActionCommand = New ActionCommand(AddressOf AddRecolorAction, canExecute:=True, loggerContext:="Settings export add recolor")
+                    _addRecolorActionCommand = New ActionCommand(Sub(parameter) AddRecolorAction(), True, "Settings export add recolor")
                 End If
 
                 Return _addRecolorActionCommand

@@ -55,9 +55,9 @@ Namespace Settings.ViewModels
                 ' English and French UI cultures get their own statistics page. Any other culture
                 ' falls back to the home address.
                 Dim lorvilinUICulture = LangManager.LorviLinUICulture.ToString
-                If lorvilinUICulture = SupportedLanguages.en.ToLanguageString Then
+                If lorvilinUICulture = SupportedLanguages.English.ToLanguageString Then
                     Return EndPoints.StatisticsUsageEnglishAddress
-                ElseIf lorvilinUICulture = SupportedLanguages.fr.ToLanguageString Then
+                ElseIf lorvilinUICulture = SupportedLanguages.French.ToLanguageString Then
                     Return EndPoints.StatisticsUsageFrenchAddress
                 End If
                 Return EndPoints.StatisticsUsageHomeAddress
@@ -70,7 +70,7 @@ Namespace Settings.ViewModels
         ''' </summary>
         Public ReadOnly Property OpenWebsiteCommand As ICommand = New ActionCommand(New Action(Of Object)(AddressOf OpenWebsite), True, "Settings misc open website")
 
-        Public ReadOnly Property SwapSourceAndTargetLanguagesCommand As ICommand = New ActionCommand(New Action(AddressOf SwapSourceAndTargetLanguages), True, "Swap source and target languages")
+        Public ReadOnly Property SwapSourceAndTargetLanguagesCommand As ICommand = New ActionCommand(Sub(parameter) SwapSourceAndTargetLanguages(), True, "Swap source and target languages")
 
         ''' <summary>
         ''' Deepl authentication Key that user defined

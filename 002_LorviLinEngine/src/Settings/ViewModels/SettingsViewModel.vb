@@ -15,6 +15,7 @@ Imports LorviLin.Engine.Excel
 Imports LorviLin.Engine.LibraryV2.UI.Settings
 Imports LorviLin.Engine.PowerPoint.AddinExplorerPane.ViewModels
 Imports LorviLin.Engine.PowerPoint.Templates.Repositories
+Imports LorviLin.Engine.PowerPoint.Templates.UI
 Imports LorviLin.Engine.PowerPoint.Templates.UI.Publish
 Imports LorviLin.Engine.PowerpointToolbox.Print
 Imports LorviLin.Engine.Settings.Languages
@@ -81,7 +82,7 @@ Namespace Settings.ViewModels
 
             ' PrintTabViewModel reads the active presentation when it is built, so the print tab
             ' is offered only in PowerPoint with at least one window open.
-            _IsPrintTabVisible = IsPowerPoint AndAlso Engine.PowerPoint.Application.Windows.Count <> 0
+            _IsPrintTabVisible = Engine.IsPowerPoint AndAlso Engine.PowerPoint.Application.Windows.Count <> 0
             ' The AI tab is shown to integrators, or in preview mode when UserIsFromPyramid holds.
             _IsAiPaneTabVisible = FeatureManager.GetInstance().IsIntegrator() OrElse (SystemState.Instance.IsPreviewMode AndAlso FeatureManager.UserIsFromPyramid())
 
@@ -103,7 +104,7 @@ Namespace Settings.ViewModels
             _MiscTabViewModel = New MiscTabViewModel(currentEffectiveSettings, currentUserSettings)
             _PreviewTabViewModel = New PreviewTabViewModel
 
-            _IsSlideConverterTabVisible = IsPowerPoint
+            _IsSlideConverterTabVisible = Engine.IsPowerPoint
             If IsSlideConverterTabVisible Then
                 _SlideConverterTabViewModel = New SlideConverterTabViewModel
             End If

@@ -2,6 +2,7 @@ Imports System.Diagnostics.CodeAnalysis
 Imports LorviLin.Common.Language
 Imports LorviLin.Engine.Config
 Imports LorviLin.Engine.Config.LocalSettings
+Imports LorviLin.Engine.PowerPoint.SlideConverter
 Imports LorviLin.Engine.PowerPoint.SlideConverter.MigrationOperations
 Imports LorviLin.Stats.Tracking
 

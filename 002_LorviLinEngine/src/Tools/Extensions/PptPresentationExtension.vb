@@ -88,5 +88,13 @@ Namespace Tools.Extensions
             presentation.Close()
             If Runtime.InteropServices.Marshal.IsComObject(presentation) Then Runtime.InteropServices.Marshal.ReleaseComObject(presentation)
         End Sub
+        ''' <summary>
+        ''' True when PowerPoint 2016 or later holds the presentation in its read-only mode (opened
+        ''' read-only or marked final), where nothing can be edited.
+        ''' </summary>
+        <Runtime.CompilerServices.Extension()>
+        Public Function CannotBeEditedIn2016(presentation As Presentation) As Boolean
+            Return CInt(Val(presentation.Application.Version)) >= OfficeVersionHelper.EOfficeVersion.Office2016 AndAlso presentation.IsProtected()
+        End Function
     End Module
 End Namespace
