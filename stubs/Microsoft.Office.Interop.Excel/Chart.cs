@@ -432,12 +432,12 @@ namespace Microsoft.Office.Interop.Excel
         public int MarkerForegroundColor { get; set; }
         public XlColorIndex MarkerForegroundColorIndex { get; set; } = XlColorIndex.xlColorIndexAutomatic;
         public ChartFormat Format { get; } = new ChartFormat();
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public Interior Interior { get; } = new Interior();
         public ChartFillFormat Fill { get; } = new ChartFillFormat();
         public ErrorBars ErrorBars { get; } = new ErrorBars();
         public LeaderLines LeaderLines { get; } = new LeaderLines();
-        readonly DataLabels dataLabels = new DataLabels();
+        DataLabels dataLabels;
 
         public object Values
         {
@@ -452,7 +452,7 @@ namespace Microsoft.Office.Interop.Excel
         }
 
         public object Points(object Index = null) => Index == null ? new Points(points) : (object)points[Convert.ToInt32(Index) - 1];
-        public object DataLabels(object Index = null) => Index == null ? dataLabels : (object)points[Convert.ToInt32(Index) - 1].DataLabel;
+        public object DataLabels(object Index = null) => Index == null ? dataLabels ?? (dataLabels = new DataLabels(points)) : (object)points[Convert.ToInt32(Index) - 1].DataLabel;
         public object ApplyDataLabels(object Type = null, object LegendKey = null, object AutoText = null, object HasLeaderLines = null) { HasDataLabels = true; return true; }
 
         public object ErrorBar(XlErrorBarDirection Direction, XlErrorBarInclude Include, XlErrorBarType Type, object Amount = null, object MinusValues = null)
@@ -466,8 +466,10 @@ namespace Microsoft.Office.Interop.Excel
     }
 
     public class ChartFillFormat : FillFormat { public void OneColorGradient(int Style, int Variant, float Degree) => Type = MsoFillType.msoFillGradient; }
-    public class ErrorBars { public Border Border { get; } = new Border(); public XlEndStyleCap EndStyle { get; set; } = XlEndStyleCap.xlCap; public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
-    public class LeaderLines { public Border Border { get; } = new Border(); public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
+    public class Trendline { public Border Border { get; } = new BorderModel(); public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
+    public class DropLines { public Border Border { get; } = new BorderModel(); public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
+    public class ErrorBars { public Border Border { get; } = new BorderModel(); public XlEndStyleCap EndStyle { get; set; } = XlEndStyleCap.xlCap; public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
+    public class LeaderLines { public Border Border { get; } = new BorderModel(); public ChartFormat Format { get; } = new ChartFormat(); public void Delete() { } }
 
     public class Points : IEnumerable
     {
@@ -485,7 +487,7 @@ namespace Microsoft.Office.Interop.Excel
         public object Parent => Owner;
         public bool HasDataLabel { get; set; }
         public DataLabel DataLabel { get; } = new DataLabel();
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public Interior Interior { get; } = new Interior();
         public ChartFillFormat Fill { get; } = new ChartFillFormat();
         public ChartFormat Format { get; } = new ChartFormat();
@@ -508,7 +510,7 @@ namespace Microsoft.Office.Interop.Excel
     public abstract class ChartElement
     {
         protected ChartElement() { Font = new Font { Parent = this }; }
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public Interior Interior { get; } = new Interior();
         public ChartFillFormat Fill { get; } = new ChartFillFormat();
         public Font Font { get; }
@@ -533,8 +535,14 @@ namespace Microsoft.Office.Interop.Excel
         public object Delete() => true;
     }
 
-    public class DataLabels : ChartElement
+    /// <summary>The data labels of a series: their shared format, and each point's label in turn.</summary>
+    public class DataLabels : ChartElement, IEnumerable
     {
+        readonly List<Point> points = new List<Point>();
+        internal DataLabels(List<Point> points) { this.points = points; }
+        public DataLabels() { }
+        public int Count => points.Count;
+        public IEnumerator GetEnumerator() => points.Select(point => point.DataLabel).ToList().GetEnumerator();
         public object Position { get; set; } = (int)XlDataLabelPosition.xlLabelPositionBestFit;
         public bool NumberFormatLinked { get; set; } = true;
         public object NumberFormat { get; set; } = "General";
@@ -549,6 +557,7 @@ namespace Microsoft.Office.Interop.Excel
         public string Text { get; set; } = "";
         public string Formula { get; set; } = "";
         public string Caption { get => Text; set => Text = value; }
+        public XlChartElementPosition Position { get; set; } = XlChartElementPosition.xlChartElementPositionAutomatic;
         public object Delete() => true;
     }
 
@@ -614,7 +623,7 @@ namespace Microsoft.Office.Interop.Excel
         public double CrossesAt { get; set; }
         public bool HasDisplayUnitLabel { get; set; }
         public DisplayUnitLabel DisplayUnitLabel { get; } = new DisplayUnitLabel();
-        public Border Border { get; } = new Border();
+        public Border Border { get; } = new BorderModel();
         public ChartFormat Format { get; } = new ChartFormat();
         public double Left { get; set; }
         public double Top { get; set; }

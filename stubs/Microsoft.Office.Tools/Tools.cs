@@ -108,6 +108,33 @@ namespace Microsoft.Office.Tools
         public IRibbonExtensibility GetRibbonExtensibility() => CreateRibbonExtensibilityObject();
         public object GetAutomationObject() => RequestComAddInAutomationService();
 
+        /// <summary>
+        /// What the host does once it has loaded the add-in: lists it, connected, among its COM add-ins
+        /// under its ProgID, with the automation object the add-in hands out as the entry's Object.
+        /// </summary>
+        public COMAddIn ConnectTo(COMAddIns hostAddIns, string progId) =>
+            hostAddIns.Keep(new COMAddIn { ProgId = progId, Connect = true, Object = GetAutomationObject() });
+
         public void Dispose() => CustomTaskPanes.Dispose();
+    }
+
+    /// <summary>What Office hands a ribbon callback: the control the user pressed, with its id and tag.</summary>
+    public class PressedRibbonControl : IRibbonControl
+    {
+        public PressedRibbonControl(string id, string tag = null, object context = null) { Id = id; Tag = tag; Context = context; }
+        public string Id { get; }
+        public string Tag { get; }
+        public object Context { get; }
+    }
+
+    /// <summary>The loaded ribbon Office hands to the ribbon's onLoad: it keeps what the add-in asks to redraw.</summary>
+    public class LoadedRibbonUI : IRibbonUI
+    {
+        public List<string> Invalidated { get; } = new List<string>();
+        public string ActivatedTab { get; private set; }
+        public void Invalidate() => Invalidated.Add("*");
+        public void InvalidateControl(string ControlID) => Invalidated.Add(ControlID);
+        public void InvalidateControlMso(string ControlID) => Invalidated.Add(ControlID);
+        public void ActivateTab(string ControlID) => ActivatedTab = ControlID;
     }
 }
