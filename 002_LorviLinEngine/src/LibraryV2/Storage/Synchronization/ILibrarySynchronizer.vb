@@ -16,6 +16,8 @@ Namespace LibraryV2.Storage.Synchronization
         Event IsSynchronizingChanged()
         Event TagsUpdated()
         ReadOnly Property CurrentOperation As String
+        ReadOnly Property IsSynchronizingMultipleLibraryRoot As Boolean
+        ReadOnly Property IsSynchronizingSingleLibraryRoot As Boolean
         Function CreateSynchronizationPoster() As ISynchronizationPoster
 
         ''' <summary>

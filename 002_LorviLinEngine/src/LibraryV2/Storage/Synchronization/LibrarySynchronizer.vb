@@ -26,7 +26,7 @@ Namespace LibraryV2.Storage.Synchronization
         End Property
 
         Private _isSynchronizingMultipleLibraryRoot As Boolean
-        Public Property IsSynchronizingMultipleLibraryRoot As Boolean
+        Public Property IsSynchronizingMultipleLibraryRoot As Boolean Implements ILibrarySynchronizer.IsSynchronizingMultipleLibraryRoot
             Get
                 Return _isSynchronizingMultipleLibraryRoot
             End Get
@@ -47,7 +47,7 @@ Namespace LibraryV2.Storage.Synchronization
         Public Property UpdateTreeCallback As System.Action(Of List(Of ICachedStorageUnit), List(Of ICachedStorageUnit)) Implements ILibrarySynchronizer.UpdateTreeCallback
 
         Private _isSynchronizingSingleLibraryRoot As Boolean
-        Public Property IsSynchronizingSingleLibraryRoot As Boolean
+        Public Property IsSynchronizingSingleLibraryRoot As Boolean Implements ILibrarySynchronizer.IsSynchronizingSingleLibraryRoot
             Get
                 Return _isSynchronizingSingleLibraryRoot
             End Get
