@@ -23,8 +23,10 @@ namespace Microsoft.Office.Interop.PowerPoint
     public delegate void EApplication_WindowDeactivateEventHandler(Presentation Pres, DocumentWindow Wn);
     public delegate void EApplication_SlideShowBeginEventHandler(SlideShowWindow Wn);
     public delegate void EApplication_PresentationCloseEventHandler(Presentation Pres);
+    public delegate void EApplication_PresentationBeforeCloseEventHandler(Presentation Pres, ref bool Cancel);
     public delegate void EApplication_PresentationCloseFinalEventHandler(Presentation Pres);
     public delegate void EApplication_PresentationSaveEventHandler(Presentation Pres);
+    public delegate void EApplication_PresentationBeforeSaveEventHandler(Presentation Pres, ref bool Cancel);
     public delegate void EApplication_PresentationOpenEventHandler(Presentation Pres);
     public delegate void EApplication_AfterNewPresentationEventHandler(Presentation Pres);
     public delegate void EApplication_SlideSelectionChangedEventHandler(SlideRange SldRange);
@@ -72,14 +74,18 @@ namespace Microsoft.Office.Interop.PowerPoint
         public event EApplication_WindowDeactivateEventHandler WindowDeactivate;
         public event EApplication_SlideShowBeginEventHandler SlideShowBegin;
         public event EApplication_PresentationCloseEventHandler PresentationClose;
+        public event EApplication_PresentationBeforeCloseEventHandler PresentationBeforeClose;
         /// <summary>Raised once a presentation really closes, after PresentationClose and while it is still in Presentations.</summary>
         public event EApplication_PresentationCloseFinalEventHandler PresentationCloseFinal;
         public event EApplication_PresentationSaveEventHandler PresentationSave;
+        /// <summary>Never raised: the stand-in writes no presentation file.</summary>
+        public event EApplication_PresentationBeforeSaveEventHandler PresentationBeforeSave;
         public event EApplication_PresentationOpenEventHandler PresentationOpen;
         public event EApplication_AfterNewPresentationEventHandler AfterNewPresentation;
         public event EApplication_SlideSelectionChangedEventHandler SlideSelectionChanged;
 
         internal void OnNewPresentation(Presentation presentation) => AfterNewPresentation?.Invoke(presentation);
+        internal bool OnPresentationBeforeClose(Presentation presentation) { var cancel = false; PresentationBeforeClose?.Invoke(presentation, ref cancel); return cancel; }
         internal void OnPresentationClose(Presentation presentation) { PresentationClose?.Invoke(presentation); PresentationCloseFinal?.Invoke(presentation); }
         internal void OnPresentationSave(Presentation presentation) => PresentationSave?.Invoke(presentation);
         internal void OnPresentationOpen(Presentation presentation) => PresentationOpen?.Invoke(presentation);
@@ -146,6 +152,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public string Path { get; private set; } = "";
         public string FullName => Path.Length == 0 ? Name : System.IO.Path.Combine(Path, Name);
         public Slides Slides { get; }
+        public SlideShowSettings SlideShowSettings { get; } = new SlideShowSettings();
         public Designs Designs { get; }
         public Master SlideMaster => Designs[1].SlideMaster;
         public Master TitleMaster => null;
@@ -180,6 +187,7 @@ namespace Microsoft.Office.Interop.PowerPoint
         public void Close()
         {
             if (Closed) return;
+            if (Application.OnPresentationBeforeClose(this)) return;
             Application.OnPresentationClose(this);
             Closed = true;
             foreach (var window in Windows.ToList()) Application.Windows.Forget(window);
@@ -524,6 +532,15 @@ namespace Microsoft.Office.Interop.PowerPoint
         }
 
         public void ApplyTemplate(string FileName) => throw StandIn.Cannot("read the template " + FileName);
+    }
+
+    /// <summary>Which slides a slide show runs; running one needs a screen, which the stand-in lacks.</summary>
+    public class SlideShowSettings
+    {
+        public PpSlideShowRangeType RangeType { get; set; } = PpSlideShowRangeType.ppShowAll;
+        public int StartingSlide { get; set; } = 1;
+        public int EndingSlide { get; set; } = 1;
+        public SlideShowWindow Run() => throw StandIn.Cannot("run a slide show");
     }
 
     public class SlideShowTransition { public MsoTriState Hidden { get; set; } = MsoTriState.msoFalse; public PpEntryEffect EntryEffect { get; set; } = PpEntryEffect.ppEffectNone; public PpAdvanceMode AdvanceMode { get; set; } = PpAdvanceMode.ppAdvanceOnClick; }
