@@ -2,9 +2,9 @@ Namespace PowerpointToolbox.TOCV3.UI.Navigation
     Public Class ItemPropertiesUpdater
 
         Private ReadOnly _properties As TocItemProperties
-        Private ReadOnly _item As Engine.Tools.UI.CustomTreeView.Item
+        Private ReadOnly _item As Tools.UI.CustomTreeView.Item
 
-        Public Sub New(ByVal properties As TocItemProperties, ByVal item As Engine.Tools.UI.CustomTreeView.Item)
+        Public Sub New(ByVal properties As TocItemProperties, ByVal item As Tools.UI.CustomTreeView.Item)
             _properties = properties
             _item = item
         End Sub
