@@ -31,7 +31,7 @@ Public Class TocTreeController
     Private ReadOnly _renameAction As MenuItem
     Private ReadOnly _tocItemProperties As New TocItemProperties
 
-    Public Sub New(rootItem As Item, tree As bg)
+    Public Sub New(rootItem As Item, tree As Tools.UI.CustomTreeView.LorviLinTree)
         MyBase.New(rootItem, tree)
         tree.CanDrag = True
 

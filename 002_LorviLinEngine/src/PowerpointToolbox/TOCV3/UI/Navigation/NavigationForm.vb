@@ -86,7 +86,7 @@ Namespace PowerpointToolbox.TOCV3.UI.Navigation
             ' Generate the Task Pane (as described here : http://msdn.microsoft.com/en-us/library/dd605301(v=office.12).aspx )
             If MyCustomTaskPaneCollection Is Nothing Then
                 'Add an UserControl that will be associated to the CustomTaskPane
-                Dim treeView As New CustomTreeView.CustomTreeViewControl(False)
+                Dim treeView As New CustomTreeView.LorviLinTree(False)
                 WPFHost.Child = treeView
 
                 MyCustomTaskPaneCollection = New CustomTaskPaneCollectionWrapper(Engine.PowerPoint.Application, customPanes, Me, TaskPaneTitle)
@@ -102,7 +102,7 @@ Namespace PowerpointToolbox.TOCV3.UI.Navigation
                 ' This root holds one child per open presentation; other code casts every child to
                 ' PresentationAsTocItem.
                 _rootItem = New Section(0, 0)
-                _tocTreeController = New TocTreeController(_rootItem, DirectCast(MyCustomTaskPaneCollection.HostedWpfControl, CustomTreeView.CustomTreeViewControl))
+                _tocTreeController = New TocTreeController(_rootItem, DirectCast(MyCustomTaskPaneCollection.HostedWpfControl, CustomTreeView.LorviLinTree))
             End If
 
             ' forceRefresh skips both the same-presentation check and the engine-running check.
