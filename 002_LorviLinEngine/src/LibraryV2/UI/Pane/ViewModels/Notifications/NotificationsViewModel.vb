@@ -46,7 +46,7 @@ Namespace LibraryV2.UI.Pane.ViewModels.Notifications
 
         Public ReadOnly Property UnreadCount As Integer
             Get
-                Return Notifications.Count(Function(notification) Not notification.IsRead)
+                Return Notifications.Where(Function(notification) Not notification.IsRead).Count()
             End Get
         End Property
 
