@@ -88,7 +88,7 @@ Public Class ChartObjectSource
         End If
 
         Dim ws As MsExcel.Worksheet = p
-        Return New Tools.OfficeWrapper.Sheet.SheetWrapper(ws)
+        Return New SheetWrapper(ws)
     End Function
 
     Public Overrides Sub CopyData(pictureAppearance As MsExcel.XlPictureAppearance)
