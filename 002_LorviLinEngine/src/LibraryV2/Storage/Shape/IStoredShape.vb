@@ -16,6 +16,11 @@ Namespace LibraryV2.Storage.Shape
         ReadOnly Property DataFileName As String
 
         ''' <summary>
+        ''' The clipboard data of the shape; filled from the cache by FillShapeData.
+        ''' </summary>
+        Property ShapeData As Byte()
+
+        ''' <summary>
         ''' This is a nullable pair of Singles. Nothing means no position is stored.
         ''' </summary>
         Property PositionRelativeToSlide As Nullable(Of (Single, Single))

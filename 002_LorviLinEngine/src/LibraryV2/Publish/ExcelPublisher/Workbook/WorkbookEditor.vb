@@ -19,7 +19,7 @@ Friend Class WorkbookEditor
 
     Private ReadOnly _nameValidator As INameValidator
 
-    Public Sub New(storageUnitName As String, directoryPath As Helpers.StructuredPath)
+    Public Sub New(storageUnitName As String, directoryPath As Common.Helpers.StructuredPath)
         MyBase.New(storageUnitName, directoryPath)
         _nameValidator = directoryPath.GetNameValidator
     End Sub

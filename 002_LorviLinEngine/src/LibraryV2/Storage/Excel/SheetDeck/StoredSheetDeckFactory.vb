@@ -31,8 +31,8 @@ Namespace LibraryV2.Storage.Excel.SheetDeck
             ' sheets A (visible), B (hidden) and C (visible) and a start of 1, A gets 1 and C gets
             ' 2.
             Dim index = firstSheetIndex
-            For Each sheet In sheets.WorksheetsAndCharts.Where(Function(sh) sh.Visible = MsExcel.XlSheetVisibility.xlSheetVisible)
-                storedSheets.Add(Build(sheet, index, firstSheetIndex))
+            For Each visibleSheet In sheets.WorksheetsAndCharts.Where(Function(sh) sh.Visible = MsExcel.XlSheetVisibility.xlSheetVisible)
+                storedSheets.Add(Build(visibleSheet, index, firstSheetIndex))
                 index += 1
             Next
 
@@ -43,11 +43,11 @@ Namespace LibraryV2.Storage.Excel.SheetDeck
             Dim sheetDecks As New List(Of IStoredSheetDeck)
 
             Dim index = firstSheetIndex
-            For Each sheet In sheets.WorksheetsAndCharts.Where(Function(sh) sh.Visible = MsExcel.XlSheetVisibility.xlSheetVisible)
+            For Each visibleSheet In sheets.WorksheetsAndCharts.Where(Function(sh) sh.Visible = MsExcel.XlSheetVisibility.xlSheetVisible)
                 ' Each sheet becomes its own one-sheet deck named after the sheet. The index still
                 ' runs across all sheets, so the thumbnail limit applies to the decks together.
-                Dim storedSheets = New List(Of IStoredSheet) From {Build(sheet, index, firstSheetIndex)}
-                sheetDecks.Add(New StoredSheetDeck(storedSheets, Guid.NewGuid.ToString(), sheet.Name, New Tags()))
+                Dim storedSheets = New List(Of IStoredSheet) From {Build(visibleSheet, index, firstSheetIndex)}
+                sheetDecks.Add(New StoredSheetDeck(storedSheets, Guid.NewGuid.ToString(), visibleSheet.Name, New Tags()))
                 index += 1
             Next
 
