@@ -30,6 +30,13 @@ Public Class StackedWaterfallContextualMenuWindow
 
 #Region "Construction"
 
+	''' <summary>The stacking options of the chart, placed above its top right corner once shown.</summary>
+	Public Sub New(chart As Microsoft.Office.Interop.Excel.Chart)
+		DataContext = New StackedWaterfallContextualMenuViewModel(chart)
+		InitializeComponent()
+		AddHandler Loaded, Sub(sender, e) SetPosition()
+	End Sub
+
 	Public Overloads Sub Show()
 		MyBase.Show()
 
