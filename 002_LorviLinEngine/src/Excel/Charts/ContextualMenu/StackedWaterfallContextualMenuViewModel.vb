@@ -106,7 +106,7 @@ Public Class StackedWaterfallContextualMenuViewModel
 		' option is written.
 		ChartWindow.Activate()
 		switchOption.Invoke()
-		Global.Engine.Instance.DoEvents(True)
+		Global.LorviLin.Engine.Engine.Instance.DoEvents(True)
 	End Sub
 
 #End Region

@@ -32,7 +32,7 @@ Namespace Excel.MiseEnPage.GalleryBorder
 
         Public Sub Update()
 
-            CType(Global.Engine.Excel, IEngine).InvokeWithEngine(
+            CType(Global.LorviLin.Engine.Engine.Excel, IEngine).InvokeWithEngine(
                 Sub()
                     ' Cleared before refilling so repeated updates don't append duplicate items.
                     _borders.Clear()

@@ -84,7 +84,7 @@ Namespace ExcelToolbox.Charts.Waterfall
             ElseIf Markers.ChartTypeMarker.IsOldStackedWaterfall(chart) Then
                 options = New StackedWaterfallOptions() With {.ConsolidatePillars = False, .ConsolidateVariations = False}
             ElseIf Markers.ChartTypeMarker.IsStackedWaterfall(chart) Then
-                options = Engine.Excel.Charts.Waterfall.StackedWaterfall.GetOptions(chart)
+                options = StackedWaterfall.GetOptions(chart)
             Else
                 ' Reached when the chart has a stacked marker but neither specific one; it exits
                 ' without a message.

@@ -115,7 +115,7 @@ Class EmbeddedDataSourceManager
 		' This covers the header, data and footer rows across every column added so far.
 		Dim LastCell = _sheet.Cells(_lastRowNumber, _firstAvailableColumnIndex - 1)
 
-		Return Global.Engine.Excel.Application.Range(TopLeftCell, LastCell)
+		Return Global.LorviLin.Engine.Engine.Excel.Application.Range(TopLeftCell, LastCell)
 	End Function
 
 
