@@ -75,9 +75,9 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.UI
     Public Class SettingsViewModel
         Implements INotifyPropertyChanged
 
-        Private ReadOnly _paneViewModel As ArrangeOldViewModel
+        Private ReadOnly _paneViewModel As ArrangeViewModel
 
-        Public Sub New(pane As ArrangeOldViewModel)
+        Public Sub New(pane As ArrangeViewModel)
             _paneViewModel = pane
             ' Backing fields are set directly so the setters do not call into the pane during
             ' construction.
@@ -238,7 +238,7 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.UI
             ' refreshed solution is similar.
             Dim selectedSolutionViewModel = _paneViewModel.SelectedSolutionViewModel
             _paneViewModel.TriggerAutoRefresh()
-            Dim correspondingRefreshedSolutionVm As SolutionOldViewModel = _paneViewModel.Solutions.FirstOrDefault(Function(s) s.Solution.IsSimilar(selectedSolutionViewModel?.Solution))
+            Dim correspondingRefreshedSolutionVm As SolutionViewModel = _paneViewModel.Solutions.FirstOrDefault(Function(s) s.Solution.IsSimilar(selectedSolutionViewModel?.Solution))
             _paneViewModel.SelectAndApplySolution(correspondingRefreshedSolutionVm)
         End Sub
 

@@ -5,13 +5,13 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.UI
     <System.Reflection.Obfuscation(Exclude:=True, Feature:="default")>
     Public Class ContainerViewModel
         Implements System.ComponentModel.INotifyPropertyChanged
-        Private ReadOnly _paneViewModel As ArrangeOldViewModel
+        Private ReadOnly _paneViewModel As ArrangeViewModel
         Private ReadOnly _refreshSolutionAction As Action
         ''' <summary>
         ''' refreshSolutionAction must not be Nothing if IsSelected is ever set to True, because the
         ''' setter invokes it directly.
         ''' </summary>
-        Public Sub New(paneViewModel As ArrangeOldViewModel, rect As Container, refreshSolutionAction As Action)
+        Public Sub New(paneViewModel As ArrangeViewModel, rect As Container, refreshSolutionAction As Action)
             _paneViewModel = paneViewModel
             Me.Container = rect
             _refreshSolutionAction = refreshSolutionAction
@@ -43,9 +43,9 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.UI
         Public ReadOnly Property BorderBackground() As System.Windows.Media.Brush
             Get
                 If Me._isSelected Then
-                    Return ArrangeOldViewModel.SelectedBrush
+                    Return ArrangeViewModel.SelectedBrush
                 Else
-                    Return ArrangeOldViewModel.TransparentBrush
+                    Return ArrangeViewModel.TransparentBrush
                 End If
             End Get
         End Property

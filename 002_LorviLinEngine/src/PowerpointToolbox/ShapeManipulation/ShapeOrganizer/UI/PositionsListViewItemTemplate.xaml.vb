@@ -10,9 +10,9 @@ Namespace PowerpointToolbox.ShapeManipulation.ShapeOrganizer.UI
             ' Clicks on other senders, or on items bound to other data, are ignored.
             If sender Is Nothing OrElse Not TypeOf sender Is ListBoxItem Then Return
             Dim senderAsListBoxItem = CType(sender, ListBoxItem)
-            If senderAsListBoxItem.DataContext Is Nothing OrElse Not TypeOf senderAsListBoxItem.DataContext Is SolutionOldViewModel Then Return
-            Dim senderDataContextVm = CType(senderAsListBoxItem.DataContext, SolutionOldViewModel)
-            senderDataContextVm.OnClick()
+            If senderAsListBoxItem.DataContext Is Nothing OrElse Not TypeOf senderAsListBoxItem.DataContext Is SolutionViewModel Then Return
+            Dim senderDataContextVm = CType(senderAsListBoxItem.DataContext, SolutionViewModel)
+            senderDataContextVm.ApplySolution()
         End Sub
     End Class
 End Namespace
