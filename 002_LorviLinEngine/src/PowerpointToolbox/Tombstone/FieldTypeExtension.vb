@@ -38,7 +38,7 @@ Public Module FieldTypeExtension
                 Return Messages.PowerPoint.Tombstone.FieldType.Double
             Case FieldType.ConstrainedText
                 Return Messages.PowerPoint.Tombstone.FieldType.ConstrainedText
-            Case FieldType.Image
+            Case FieldType.ImagePath
                 Return Messages.PowerPoint.Tombstone.FieldType.Image
             Case Else
                 Throw New ComponentModel.InvalidEnumArgumentException(NameOf(value), CInt(value), GetType(FieldType))
