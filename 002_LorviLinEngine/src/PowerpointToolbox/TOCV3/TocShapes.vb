@@ -163,7 +163,7 @@ Namespace PowerpointToolbox.TOCV3
                 Catch
                     ReplaceWholeDesign(destinationDesigns, destinationDesign, sourceDesign)
                 End Try
-            Catch ex As UpsException
+            Catch ex As TocException
                 Throw
             Catch ex As Exception
                 Log.Fatal("Copying tocShapes accross presentation : failure, storage master not found in the source presentation :" & sourcePres.Name, ex)
