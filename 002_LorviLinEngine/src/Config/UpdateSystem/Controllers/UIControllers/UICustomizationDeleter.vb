@@ -52,8 +52,8 @@ Namespace Config.UpdateSystem.Controllers.UIControllers
                 Dim userChoice As UserChoices = promptService.Warn(New UserWarningParameters(
                             Messages.Instance.CustomizationExchange.ConfirmDeletionTitle,
                             deleteMessage).WithCustomConfirmButtonText(Messages.Instance.Common.Delete))
-                ' Any choice other than Ok cancels the deletion, including dismissing the prompt.
-                If userChoice <> UserChoices.Ok Then
+                ' Any choice other than confirming cancels the deletion, including dismissing the prompt.
+                If userChoice <> UserChoices.Confirmation Then
                     Return
                 End If
                 DeleteWithWaitForm()

@@ -12,7 +12,7 @@ Public Class MessageBoxViewModel
             ' With no choice recorded (e.g. the window closed without a button), Cancel is
             ' reported if its button is visible, otherwise Alternative.
             If Not _userChoice.HasValue Then
-                Return If(CancelButtonViewModel.IsVisible, UserChoices.Cancel, UserChoices.Alternative)
+                Return If(CancelButtonViewModel.IsVisible, UserChoices.Cancellation, UserChoices.Alternative)
             End If
 
             Return _userChoice.Value
