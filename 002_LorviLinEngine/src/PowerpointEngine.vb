@@ -2287,7 +2287,7 @@ Public Class PowerpointEngine
             ' Key and source and target languages are read from the user settings at call
             ' time, so settings changes apply on the next run.
             Dim translator = New TextTranslatorWebAdapterFree(settings.TranslatorKey, settings.TranslatorSourceLanguage, settings.TranslatorTargetLanguage, True)
-            Dim replacer = New TextReplacer(translator)
+            Dim replacer = New Global.LorviLin.Engine.PowerPoint.Translator.TextReplacer(translator)
             Dim waitWindow = New WithWaitWindow(replacer, settings)
 
             ' TryGetActiveWindow may yield Nothing; the ?. operator then gives Nothing instead
