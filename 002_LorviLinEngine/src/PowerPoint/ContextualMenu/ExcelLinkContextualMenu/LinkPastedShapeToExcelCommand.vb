@@ -58,9 +58,9 @@ Namespace PowerPoint.ContextualMenu.ExcelLinkContextualMenu
 
                     Dim savedOrIgnored = _excelClipboardReader.SaveWorkbook()
 
-                    ' The link runs only when the save result is SavedOrOverWritten. A declined
+                    ' The link runs only when the workbook was saved (Ok). A declined
                     ' prompt or any other result ends silently.
-                    If savedOrIgnored <> SavingResult.SavedOrOverWritten Then Exit Sub
+                    If savedOrIgnored <> IExcelClipboardReader.SaveResult.Ok Then Exit Sub
 
                     _linkPastedShapeToExcelAction.Invoke()
 
