@@ -57,11 +57,11 @@ Namespace Library
             Dim after As New Tags(New Tag("Sales"), New Tag("Q1"))
             Dim changes = Tags.ComputeChanges(before, after)
 
-            Assert.Equal(New Tags(New Tag("Q1")), changes.TagsAdded)
-            Assert.Equal(New Tags(New Tag("2024")), changes.TagsRemoved)
+            Assert.True(New Tags(New Tag("Q1")).Equals(changes.TagsAdded))
+            Assert.True(New Tags(New Tag("2024")).Equals(changes.TagsRemoved))
             ' Applied to an item holding the old tags plus its own, the changes keep its own tag.
             Dim itemTags = New Tags(New Tag("Sales"), New Tag("2024"), New Tag("Own")).Add(changes.TagsAdded).Remove(changes.TagsRemoved)
-            Assert.Equal(New Tags(New Tag("Sales"), New Tag("Q1"), New Tag("Own")), itemTags)
+            Assert.True(New Tags(New Tag("Sales"), New Tag("Q1"), New Tag("Own")).Equals(itemTags))
         End Sub
 
         <Fact>

@@ -1,7 +1,10 @@
 Imports LorviLin.Common.Extensions
 
 Namespace LibraryV2.Storage.StoredContent
+    <Newtonsoft.Json.JsonObject>
     Public Class Tags
+        Implements IEnumerable(Of Tag)
+
         Private Const Separator As Char = ";"c
         ''' <summary>
         ''' Set semantics: duplicate tags collapse to one, and order is not kept.
@@ -87,6 +90,13 @@ Namespace LibraryV2.Storage.StoredContent
         Public Function Remove(ByVal tagsAdded As Tags) As Tags
             Tags.ExceptWith(tagsAdded.Tags)
             Return Me
+        End Function
+        Public Function GetEnumerator() As IEnumerator(Of Tag) Implements IEnumerable(Of Tag).GetEnumerator
+            Return Tags.GetEnumerator()
+        End Function
+
+        Private Function GetNonGenericEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
         End Function
     End Class
 End Namespace

@@ -187,7 +187,7 @@ Public Class FiltersMenuViewModel
         If filtersTags Is Nothing Then
             Return True
         End If
-        Dim itemTags = cachedItem.StoredItem.Tags.Contained
+        Dim itemTags = cachedItem.StoredItem.Tags.Tags
         ' Tags combine with AND: the item must carry every selected tag. An empty selection passes
         ' every item.
         Return filtersTags.Select(Function(t) t.Tag).All(Function(tagFilter) itemTags.Contains(tagFilter))

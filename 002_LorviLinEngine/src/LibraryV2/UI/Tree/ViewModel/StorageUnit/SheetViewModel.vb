@@ -26,7 +26,7 @@ Namespace LibraryV2.UI.Tree.ViewModel.StorageUnit
         End Sub
 
         Private Async Function AddAsync() As Task
-            Dim addedItem = Await New Publish.ExcelPublisher.SheetDeckEditor(CachedStorageUnit.NameWithoutExtension, CachedStorageUnit.ParentFolderPath, False).AddAsync(CachedStorageUnit)
+            Dim addedItem = Await New Publish.ExcelPublisher.Sheet.SheetDeckEditor(CachedStorageUnit.NameWithoutExtension, CachedStorageUnit.ParentFolderPath, False).AddAsync(CachedStorageUnit)
             ' The editor returns Nothing when nothing was added.
             If addedItem IsNot Nothing Then
                 LastPublishAction.RecordActionOnItem(addedItem.Id, CachedStorageUnit.DistantPath, True)
