@@ -11,15 +11,15 @@ Namespace Tools.Excel.FormulaAnalysis
         Private Const NotFollowedByAName As String = "(?![\w(])"
         Private Const Cell As String = "\$?[A-Za-z]{1,3}\$?\d+"
         Private Const Area As String = "(?:" & Cell & "(?::" & Cell & ")?|\$?[A-Za-z]{1,3}:\$?[A-Za-z]{1,3}|\$?\d+:\$?\d+)"
-        Private Const QuotedPrefix As String = "'(?<path>[^'\[]*?)(?:\[(?<book>[^\]]+)\])?(?<left>[^':!]+)(?::(?<right>[^'!]+))?'!"
+        Private Const QuotedPrefix As String = "'(?:(?<path>[^'\[]*)\[(?<book>[^\]]+)\](?<left>[^'!]+)|(?<left>[^':!]+)(?::(?<right>[^'!]+))?)'!"
         Private Const PlainPrefix As String = "(?:\[(?<book>[^\]]+)\])?(?<left>[A-Za-z_][\w.]*)(?::(?<right>[A-Za-z_][\w.]*))?!"
 
         ''' <summary>
-        ''' One cell, such as $B$2; the groups ColumnAbsoluteIndicator and RowAbsoluteIndicator hold
-        ''' its $ markers.
+        ''' One cell, such as $B$2, also at either end of a range; the groups
+        ''' ColumnAbsoluteIndicator and RowAbsoluteIndicator hold its $ markers.
         ''' </summary>
         Public ReadOnly Property SingleCellRegex As New Regex(
-            NotInsideAName & "(?<ColumnAbsoluteIndicator>\$)?[A-Za-z]{1,3}(?<RowAbsoluteIndicator>\$)?\d+" & NotFollowedByAName)
+            "(?<![\w.$])(?<ColumnAbsoluteIndicator>\$)?[A-Za-z]{1,3}(?<RowAbsoluteIndicator>\$)?\d+" & NotFollowedByAName)
 
         ''' <summary>
         ''' A reference with its optional prefix; the groups path, book, left and right hold the
