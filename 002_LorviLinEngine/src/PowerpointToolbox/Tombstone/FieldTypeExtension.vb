@@ -11,6 +11,7 @@ Public Module FieldTypeExtension
         FieldType.LibraryBaseShape,
         FieldType.ShapesLink}
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ToExportedString(value As FieldType) As String
         ' "G" gives the member name, so FieldType.Date becomes "Date". A value with no named
         ' member gives its number.
@@ -20,10 +21,12 @@ Public Module FieldTypeExtension
     ''' <summary>
     ''' Define which types of property we want to display in lists
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function IsDisplayable(fieldType As FieldType) As Boolean
         Return Not HiddenTypes.Contains(fieldType)
     End Function
 
+    <System.Runtime.CompilerServices.Extension()>
     Public Function ToUIString(value As FieldType) As String
         ' Hidden types and any new enum member without a case here throw. A new displayable member
         ' needs a case, or enumerating GetFieldTypesWithUiNames will throw.
