@@ -2,6 +2,7 @@ Imports LorviLin.Common.Extensions
 Imports LorviLin.Engine.PowerPoint.ShapeManipulation.TableStyles.Styles.Serializable
 Imports LorviLin.Engine.PowerPoint.ShapeManipulation.TableStyles.ShapeInserter
 Imports LorviLin.Engine.Tools.ThumbnailCreation
+Imports LorviLin.Engine.Tools.Extensions
 Imports LorviLin.Engine.Tools.Extensions.PowerPoint
 
 Namespace PowerPoint.ShapeManipulation.TableStyles.Creators
