@@ -1,7 +1,7 @@
 Namespace OfficeAddin.TemplatesAndStylesChange
     ''' <summary>
-    ''' Something that changes templates or styles (a template list, a style library, a template
-    ''' editor) and signals those changes through its handler.
+    ''' An object whose changes to templates or styles are signalled through the change handler it
+    ''' holds (the template list, the style library, a template being edited).
     ''' </summary>
     Public Interface ITriggersTemplatesAndStylesChange
         ReadOnly Property TemplatesAndStylesChangeHandler As ITemplatesAndStylesChangeHandler
