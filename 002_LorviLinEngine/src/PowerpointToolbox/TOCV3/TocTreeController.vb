@@ -684,7 +684,7 @@ Public Class TocTreeController
     Private Shared Sub MoveSubItems(ByRef previousItem As TocItem, ByVal tocItems As List(Of TocItem))
         ' A With block evaluates its expression once, so reassigning previousItem inside the loop
         ' does not change the collection being walked.
-        With previousItem.Children
+        With previousItem
             For Each child As TocItem In .Children
                 tocItems.Remove(child)
                 tocItems.Insert(tocItems.IndexOf(previousItem) + 1, child)
