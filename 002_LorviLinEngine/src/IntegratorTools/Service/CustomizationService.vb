@@ -124,13 +124,13 @@ Namespace IntegratorTools.Service
                 Return GetActiveBranchInfo(ConfigFolder.Parent.FullName).DisplayName
 
             Catch ex As RepositoryManagement.RepositoryManagerNotFoundException
-                Log.Error("Git path not found", ex)
+                Common.Logging.Log.Error("Git path not found", ex)
                 Return Messages.Instance.Customization.GitNotInstalled
             Catch ex As RepositoryManagement.NotInRepositoryException
-                Log.Error("Not a valid Git repository", ex)
+                Common.Logging.Log.Error("Not a valid Git repository", ex)
                 Return Messages.Instance.Customization.NotAGitRepository
             Catch ex As Exception
-                Log.Error("Couldn't determine the current account name, trying to get raw branch name", ex)
+                Common.Logging.Log.Error("Couldn't determine the current account name, trying to get raw branch name", ex)
                 Return TryGetRawBranchName()
             End Try
         End Function
@@ -144,7 +144,7 @@ Namespace IntegratorTools.Service
             Try
                 Return GitHelper.GetCurrentBranchName(ConfigFolder.Parent.FullName)
             Catch ex As Exception
-                Log.Error("Couldn't get branch name", ex)
+                Common.Logging.Log.Error("Couldn't get branch name", ex)
                 Return Messages.Instance.Customization.ReadBranchNameError
             End Try
         End Function

@@ -38,9 +38,9 @@ Namespace IntegratorTools.ViewModels
         End Property
         Private ReadOnly Property AreChangesResolved As Boolean
             Get
-                ' With no pending changes any choice counts as resolved. With changes, anything
-                ' but Cancel allows a switch.
-                Return Not HasChanges OrElse _saveChanges <> SaveDiscardChoice.Cancel
+                ' With no pending changes any choice counts as resolved. With changes, a switch needs
+                ' a choice to save or discard them.
+                Return Not HasChanges OrElse _saveChanges <> SaveDiscardChoice.NoChoice
             End Get
         End Property
         Public Property CommitMessage As String
