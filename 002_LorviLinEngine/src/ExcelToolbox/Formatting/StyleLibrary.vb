@@ -389,7 +389,7 @@ Namespace ExcelToolbox.Formatting
                 ' than LineStyleList.
                 For i As Integer = 0 To ActiveStyle.LineStyleList.Count - 1
                     styleLine = CType(ActiveStyle.LineStyleList(i), LineStyle)
-                    bmp = CreateBitmap(styleLine.Picture)
+                    bmp = CreateBitmap(Path.Combine(FileSystem.ExcelTableStylesFolder(True), styleLine.PictureName))
                     StyleThumbnails.Add(bmp)
                     StyleScreenTips.Add(styleLine.Name)
                     StyleSuperTips.Add(styleLine.SuperTip)

@@ -15,6 +15,7 @@ Namespace Tools.Extensions
         ''' Method which can be used to check the chart availability.
         ''' Ugly, but I haven't found a better way to prevent code breaking when the same broken files are opened.
         ''' </summary>
+        <Extension>
         <DebuggerNonUserCode>
         Friend Function IsChartShapesAvailable(chart As MsExcel.Chart) As Boolean
             ' Reading Shapes is the whole probe. Any exception from that read counts as
