@@ -1,3 +1,4 @@
+Imports LorviLin.Engine.Tools.Extensions
 Namespace ImportExcel.FactSetMigration
 ''' <summary>
 ''' One result per processed shape. Only a success keeps a copy of the original image, and every

@@ -47,7 +47,7 @@ Public Class StackedWaterfallContextualMenuWindow
 
 	Private Sub FocusOnOwner()
 		Dim ParentHandle = New IntPtr(ViewModel.Chart.Application.Hwnd)
-		SetOwner(Me, ParentHandle)
+		Me.SetOwner(ParentHandle)
 		NativeAPI.SetFocus(ParentHandle)
 	End Sub
 

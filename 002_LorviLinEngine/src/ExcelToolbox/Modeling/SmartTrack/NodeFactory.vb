@@ -1,5 +1,6 @@
 Imports Microsoft.Office.Interop.Excel
 Imports LorviLin.Engine.Tools.Excel.FormulaAnalysis
+Imports LorviLin.Engine.Tools.Extensions
 
 Namespace ExcelToolbox.Modeling.SmartTrack
 
