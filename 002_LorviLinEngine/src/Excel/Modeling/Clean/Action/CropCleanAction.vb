@@ -296,7 +296,7 @@ Namespace Excel.Modeling.Clean.Action
                 Return leftBound
             End If
 
-            Dim index = CInt(Math.Floor((rightBound + leftBound) / 2))
+            Dim index = CInt(System.Math.Floor((rightBound + leftBound) / 2))
             Dim cell = cells(index)
 
             ' A cell in exactly the target column is kept. Only later columns fall to the right.
