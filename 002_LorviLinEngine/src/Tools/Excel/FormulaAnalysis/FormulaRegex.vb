@@ -1,70 +1,52 @@
 Imports System.Text.RegularExpressions
 
 Namespace Tools.Excel.FormulaAnalysis
-
     ''' <summary>
-    ''' The parts of one formula: its precedents (the references and names it reads) and its blocks
-    ''' (the function calls inside it, each of which can be evaluated on its own). Text constants are
-    ''' skipped. A function call that is the whole formula is not a block.
+    ''' The parts of one formula: the references it takes values from (its precedents) and its
+    ''' blocks, the function calls that can be evaluated on their own. Text between double quotes
+    ''' is never read as a reference or a call.
     ''' </summary>
     Public Class FormulaRegex
-
         Private Shared ReadOnly Builder As New FormulaRegexBuilder()
-        Private Shared ReadOnly NotNames As String() = {"TRUE", "FALSE", "VRAI", "FAUX"}
+        Private Shared ReadOnly StringLiteral As New Regex("""(?:[^""]|"""")*""")
+        Private Shared ReadOnly FunctionName As New Regex("(?<![\w.])[A-Za-z_][\w.]*\(")
 
-        Public ReadOnly Property PrecedentsFormulaParts As New List(Of PrecedentFormulaPart)
-        Public ReadOnly Property Blocks As New List(Of BlockFormulaPart)
+        Public ReadOnly Property PrecedentsFormulaParts As List(Of PrecedentFormulaPart)
+        Public ReadOnly Property Blocks As List(Of BlockFormulaPart)
 
         Public Sub New(formula As String)
-            If String.IsNullOrEmpty(formula) Then Return
-            ' Text constants are blanked out with spaces so that positions stay those of the formula.
-            Dim masked As String = Builder.StringConstantRegex.Replace(formula, Function(m) New String(" "c, m.Length))
-            FindPrecedents(formula, masked)
-            FindBlocks(formula, masked)
+            Dim text = If(formula, String.Empty)
+            ' Literals are blanked out, keeping every position in the formula where it was.
+            Dim searched = StringLiteral.Replace(text, Function(m) New String(" "c, m.Length))
+            PrecedentsFormulaParts = Builder.ReferenceRegex.Matches(searched).Cast(Of Match).
+                Select(Function(m) New PrecedentFormulaPart(m.Index, text.Substring(m.Index, m.Length),
+                                                             NothingIfEmpty(m.Groups("book").Value), NothingIfEmpty(m.Groups("path").Value),
+                                                             NothingIfEmpty(If(m.Groups("right").Success, m.Groups("left").Value, Nothing)),
+                                                             NothingIfEmpty(m.Groups("right").Value))).ToList()
+            Blocks = FunctionName.Matches(searched).Cast(Of Match).
+                Select(Function(m) ToBlock(text, searched, m)).
+                Where(Function(block) block IsNot Nothing).ToList()
         End Sub
 
-        Private Sub FindPrecedents(formula As String, masked As String)
-            For Each m As Match In Builder.PrecedentRegex.Matches(masked)
-                If m.Groups("name").Success AndAlso NotNames.Contains(m.Groups("name").Value.ToUpperInvariant()) Then Continue For
-                Dim left As String = Unquote(m.Groups("left").Value)
-                Dim right As String = Unquote(m.Groups("right").Value)
-                Dim threeDLeft As String = If(m.Groups("right").Success, left, Nothing)
-                Dim threeDRight As String = If(m.Groups("right").Success, right, Nothing)
-                PrecedentsFormulaParts.Add(New PrecedentFormulaPart(m.Index, formula.Substring(m.Index, m.Length),
-                                                                    m.Groups("book").Value, m.Groups("path").Value, threeDLeft, threeDRight))
+        ''' <summary>
+        ''' The call from its name to its closing parenthesis, or Nothing when it is not closed.
+        ''' </summary>
+        Private Shared Function ToBlock(text As String, searched As String, name As Match) As BlockFormulaPart
+            Dim openingIndex = name.Index + name.Length - 1
+            Dim depth = 0
+            For index = openingIndex To searched.Length - 1
+                If searched(index) = "("c Then depth += 1
+                If searched(index) = ")"c Then depth -= 1
+                If depth = 0 Then
+                    Return New BlockFormulaPart(name.Index, text.Substring(name.Index, index - name.Index + 1),
+                                                text.Substring(openingIndex + 1, index - openingIndex - 1))
+                End If
             Next
-        End Sub
-
-        Private Sub FindBlocks(formula As String, masked As String)
-            Dim bodyStart As Integer = If(masked.StartsWith("="), 1, 0)
-            Dim position As Integer = bodyStart
-            Do
-                Dim m As Match = Builder.FunctionStartRegex.Match(masked, position)
-                If Not m.Success Then Exit Do
-                Dim closing As Integer = FindClosingParenthesis(masked, m.Index + m.Length)
-                If closing < 0 Then Exit Do
-                Dim text As String = formula.Substring(m.Index, closing - m.Index + 1)
-                Dim inside As String = formula.Substring(m.Index + m.Length, closing - m.Index - m.Length)
-                Dim isWholeFormula As Boolean = m.Index = bodyStart AndAlso masked.Substring(closing + 1).Trim().Length = 0
-                If Not isWholeFormula Then Blocks.Add(New BlockFormulaPart(m.Index, text, inside))
-                position = closing + 1
-            Loop
-        End Sub
-
-        Private Shared Function FindClosingParenthesis(masked As String, start As Integer) As Integer
-            Dim depth As Integer = 1
-            For i As Integer = start To masked.Length - 1
-                If masked(i) = "("c Then depth += 1
-                If masked(i) = ")"c Then depth -= 1
-                If depth = 0 Then Return i
-            Next
-            Return -1
+            Return Nothing
         End Function
 
-        Private Shared Function Unquote(sheetName As String) As String
-            Return sheetName.Replace("''", "'")
+        Private Shared Function NothingIfEmpty(value As String) As String
+            Return If(String.IsNullOrEmpty(value), Nothing, value)
         End Function
-
     End Class
-
 End Namespace

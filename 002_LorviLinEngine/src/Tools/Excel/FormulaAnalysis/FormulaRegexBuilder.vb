@@ -1,36 +1,31 @@
 Imports System.Text.RegularExpressions
 
 Namespace Tools.Excel.FormulaAnalysis
-
     ''' <summary>
-    ''' The regular expressions that find references in an Excel formula (A1 style, localized or not).
+    ''' The patterns that find references in an A1 formula: a single cell with its $ markers, and a
+    ''' whole reference with its book, path and sheet (or 3-D sheet span) in front of a cell, a
+    ''' range, whole columns or whole rows.
     ''' </summary>
     Public Class FormulaRegexBuilder
-
-        Private Const CellPattern As String = "(?<ColumnAbsoluteIndicator>\$?)(?<Column>[A-Za-z]{1,3})(?<RowAbsoluteIndicator>\$?)(?<Row>\d+)"
-        Private Const NotBefore As String = "(?<![A-Za-z0-9_.$'\]\\])"
-        Private Const NotAfter As String = "(?![A-Za-z0-9_.(!\[])"
-
-        ''' <summary>One cell address (A1, $A1, A$1, $A$1), with the $ markers in their own groups.</summary>
-        Public ReadOnly Property SingleCellRegex As New Regex(NotBefore & CellPattern & NotAfter)
+        Private Const NotInsideAName As String = "(?<![\w.$\]!:'])"
+        Private Const NotFollowedByAName As String = "(?![\w(])"
+        Private Const Cell As String = "\$?[A-Za-z]{1,3}\$?\d+"
+        Private Const Area As String = "(?:" & Cell & "(?::" & Cell & ")?|\$?[A-Za-z]{1,3}:\$?[A-Za-z]{1,3}|\$?\d+:\$?\d+)"
+        Private Const QuotedPrefix As String = "'(?<path>[^'\[]*?)(?:\[(?<book>[^\]]+)\])?(?<left>[^':!]+)(?::(?<right>[^'!]+))?'!"
+        Private Const PlainPrefix As String = "(?:\[(?<book>[^\]]+)\])?(?<left>[A-Za-z_][\w.]*)(?::(?<right>[A-Za-z_][\w.]*))?!"
 
         ''' <summary>
-        ''' A reference: an optional sheet prefix ('C:\path\[Book.xlsx]Sheet 1'!, [Book.xlsx]Sheet1!, Sheet1:Sheet3!)
-        ''' followed by a cell, a range, whole columns or whole rows; or a defined name.
+        ''' One cell, such as $B$2; the groups ColumnAbsoluteIndicator and RowAbsoluteIndicator hold
+        ''' its $ markers.
         ''' </summary>
-        Public ReadOnly Property PrecedentRegex As New Regex(
-            NotBefore &
-            "(?:(?:'(?<path>[^'\[\]]*\\)?(?:\[(?<book>[^\]]+)\])?(?<left>(?:[^'\[\]:!]|'')+)(?::(?<right>(?:[^'\[\]:!]|'')+))?'" &
-            "|(?:\[(?<book>[^\]]+)\])?(?<left>[A-Za-z_][\w.]*)(?::(?<right>[A-Za-z_][\w.]*))?)!)?" &
-            "(?<address>\$?[A-Za-z]{1,3}\$?\d+(?::\$?[A-Za-z]{1,3}\$?\d+)?|\$?[A-Za-z]{1,3}:\$?[A-Za-z]{1,3}|\$?\d+:\$?\d+" &
-            "|(?<name>[A-Za-z_\\][\w.]*))" & NotAfter)
+        Public ReadOnly Property SingleCellRegex As New Regex(
+            NotInsideAName & "(?<ColumnAbsoluteIndicator>\$)?[A-Za-z]{1,3}(?<RowAbsoluteIndicator>\$)?\d+" & NotFollowedByAName)
 
-        ''' <summary>The start of a function call: its name and the opening parenthesis.</summary>
-        Public ReadOnly Property FunctionStartRegex As New Regex("(?<![A-Za-z0-9_.$])[A-Za-z_][\w.]*\(")
-
-        ''' <summary>A text constant between double quotes ("" stands for one quote inside).</summary>
-        Public ReadOnly Property StringConstantRegex As New Regex("""(?:[^""]|"""")*""")
-
+        ''' <summary>
+        ''' A reference with its optional prefix; the groups path, book, left and right hold the
+        ''' parts of the prefix.
+        ''' </summary>
+        Public ReadOnly Property ReferenceRegex As New Regex(
+            NotInsideAName & "(?:" & QuotedPrefix & "|" & PlainPrefix & ")?" & Area & NotFollowedByAName)
     End Class
-
 End Namespace

@@ -1,87 +1,80 @@
 Imports Microsoft.Office.Interop.Excel
 
 Namespace Tools.Excel.FormulaAnalysis
-
     ''' <summary>
-    ''' A reference read by a formula, with the sheet that holds the formula.
+    ''' A reference of a formula to the cells it takes values from, with the sheet and range it
+    ''' names. A reference to a closed workbook (one written with its path), a 3-D reference or a
+    ''' defined name has no range.
     ''' </summary>
     Public Class Precedent
         Inherits FormulaPart
 
-        Private ReadOnly _part As PrecedentFormulaPart
-        Private _range As Range
-        Private _rangeLookedUp As Boolean
+        Private ReadOnly _formulaPart As PrecedentFormulaPart
 
+        ''' <summary>
+        ''' The sheet the reference points into; the formula's own sheet when it names none or when
+        ''' the sheet cannot be reached.
+        ''' </summary>
         Public ReadOnly Property ParentWorksheet As Worksheet
 
-        Public Sub New(cellSheet As Worksheet, part As PrecedentFormulaPart)
-            MyBase.New(part.PositionInFomula, part.TextInFormula)
-            ParentWorksheet = cellSheet
-            _part = part
+        Public ReadOnly Property Range As Range
+
+        Public Sub New(cellSheet As Worksheet, formulaPart As PrecedentFormulaPart)
+            MyBase.New(formulaPart.PositionInFomula, formulaPart.TextInFormula)
+            _formulaPart = formulaPart
+            ParentWorksheet = If(GetSheet(cellSheet, formulaPart), cellSheet)
+            If Not IsInClosedWorkbook AndAlso formulaPart.ThreeDRight Is Nothing Then Range = TryGetRange(ParentWorksheet, formulaPart.TextInFormula)
         End Sub
-
-        Public ReadOnly Property ThreeDLeft As String
-            Get
-                Return _part.ThreeDLeft
-            End Get
-        End Property
-
-        Public ReadOnly Property ThreeDRight As String
-            Get
-                Return _part.ThreeDRight
-            End Get
-        End Property
-
-        ''' <summary>The path and name of the referenced workbook; empty for the formula's own workbook.</summary>
-        Public ReadOnly Property WbFullname As String
-            Get
-                Return _part.WbFullName
-            End Get
-        End Property
 
         Public ReadOnly Property IsInClosedWorkbook As Boolean
             Get
-                Return _part.WbIsClosed
+                Return _formulaPart.WbIsClosed
+            End Get
+        End Property
+
+        Public ReadOnly Property WbFullname As String
+            Get
+                Return _formulaPart.WbFullName
             End Get
         End Property
 
         Public ReadOnly Property WbFullnameIfClosed As String
             Get
-                Return If(IsInClosedWorkbook, _part.WbFullName, Nothing)
+                Return If(IsInClosedWorkbook, WbFullname, Nothing)
             End Get
         End Property
 
-        ''' <summary>
-        ''' The referenced range, or Nothing for a reference into a closed workbook, a 3-D reference or
-        ''' one that does not resolve.
-        ''' </summary>
-        Public ReadOnly Property Range As Range
+        Public ReadOnly Property ThreeDLeft As String
             Get
-                If Not _rangeLookedUp Then
-                    _rangeLookedUp = True
-                    _range = LookUpRange()
-                End If
-                Return _range
+                Return _formulaPart.ThreeDLeft
             End Get
         End Property
 
-        Private Function LookUpRange() As Range
-            If IsInClosedWorkbook OrElse Not String.IsNullOrEmpty(ThreeDLeft) Then Return Nothing
+        Public ReadOnly Property ThreeDRight As String
+            Get
+                Return _formulaPart.ThreeDRight
+            End Get
+        End Property
+
+        Private Shared Function GetSheet(cellSheet As Worksheet, formulaPart As PrecedentFormulaPart) As Worksheet
+            Dim address = formulaPart.TextInFormula
+            If formulaPart.WbIsClosed OrElse formulaPart.ThreeDRight IsNot Nothing OrElse Not address.Contains("!") Then Return Nothing
             Try
-                Dim separator As Integer = TextInFormula.LastIndexOf("!"c)
-                If separator < 0 Then Return ParentWorksheet.Range(TextInFormula)
-                Dim address As String = TextInFormula.Substring(separator + 1)
-                Dim prefix As String = TextInFormula.Substring(0, separator).Trim("'"c)
-                Dim sheetName As String = prefix.Substring(prefix.LastIndexOf("]"c) + 1).Replace("''", "'")
-                Dim workbook As Workbook = If(_part.ContainsBookName,
-                                              ParentWorksheet.Application.Workbooks(_part.Bookname),
-                                              CType(ParentWorksheet.Parent, Workbook))
-                Return CType(workbook.Worksheets(sheetName), Worksheet).Range(address)
-            Catch
+                Dim workbook As Workbook = If(formulaPart.ContainsBookName, cellSheet.Application.Workbooks(formulaPart.Bookname), CType(cellSheet.Parent, Workbook))
+                Dim sheetName = address.Substring(0, address.LastIndexOf("!"c)).Trim("'"c)
+                sheetName = sheetName.Substring(sheetName.LastIndexOf("]"c) + 1)
+                Return CType(workbook.Worksheets(sheetName), Worksheet)
+            Catch ex As Exception
                 Return Nothing
             End Try
         End Function
 
+        Private Shared Function TryGetRange(sheet As Worksheet, address As String) As Range
+            Try
+                Return sheet.Range(address.Substring(address.LastIndexOf("!"c) + 1))
+            Catch ex As Exception
+                Return Nothing
+            End Try
+        End Function
     End Class
-
 End Namespace
