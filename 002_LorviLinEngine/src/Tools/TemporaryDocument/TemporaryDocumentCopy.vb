@@ -8,7 +8,7 @@ Namespace Tools.TemporaryDocument
     ''' disposed.
     ''' </summary>
     Public Class TemporaryDocumentCopy
-        Inherits TemporaryFile
+        Inherits TemporaryDocumentFile
 
         Public ReadOnly Property Document As Document
 

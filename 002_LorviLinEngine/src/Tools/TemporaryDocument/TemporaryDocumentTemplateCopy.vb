@@ -8,7 +8,7 @@ Namespace Tools.TemporaryDocument
     ''' saved first), with the extension of the document's own file; deleted when disposed.
     ''' </summary>
     Public Class TemporaryDocumentTemplateCopy
-        Inherits TemporaryFile
+        Inherits TemporaryDocumentFile
 
         Public ReadOnly Property FileExtension As String
 

@@ -9,7 +9,7 @@ Namespace Tools.TemporaryDocument
     ''' when disposed.
     ''' </summary>
     Public Class TemporaryPresentation
-        Inherits TemporaryFile
+        Inherits TemporaryDocumentFile
 
         Private Shared ReadOnly OpenCopies As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 

@@ -8,7 +8,7 @@ Namespace Tools.TemporaryDocument
     ''' deleted when disposed.
     ''' </summary>
     Public Class TemporaryWorkbookCopy
-        Inherits TemporaryFile
+        Inherits TemporaryDocumentFile
 
         Private _workbook As Workbook
 

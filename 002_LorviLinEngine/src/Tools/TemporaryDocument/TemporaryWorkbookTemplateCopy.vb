@@ -8,7 +8,7 @@ Namespace Tools.TemporaryDocument
     ''' workbook's own file (the workbook itself keeps its file); deleted when disposed.
     ''' </summary>
     Public Class TemporaryWorkbookTemplateCopy
-        Inherits TemporaryFile
+        Inherits TemporaryDocumentFile
 
         Public Sub New(sourceWorkbook As Workbook)
             MyBase.New(ExtensionOf(sourceWorkbook))

@@ -6,7 +6,7 @@ Namespace Tools.TemporaryDocument
     ''' A file of its own in the user's temporary folder, deleted when disposed. The temporary
     ''' documents below open such a file, so that the original is never changed.
     ''' </summary>
-    Public MustInherit Class TemporaryFile
+    Public MustInherit Class TemporaryDocumentFile
         Implements IDisposable
 
         Private Shared ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "LorviLin", "TemporaryDocuments")
