@@ -16,7 +16,7 @@ Public MustInherit Class BaseShape
     ''' <summary>
     ''' The shape's tag under a key; Nothing when it has none.
     ''' </summary>
-    Default Public MustOverride Property Tags(key As String) As String
+    Default Public MustOverride Property Tags(key As String) As String Implements OfficeShape.IShape.Tags
     ''' <summary>
     ''' Creates a thumbnail of the shape's range
     ''' </summary>

@@ -37,6 +37,10 @@ Namespace Tools.NinjectHelpers
             Bind(Of Global.LorviLin.Engine.PowerPoint.TOCV3.IPresentationAsTocItemProvider)().To(Of Global.LorviLin.Engine.PowerPoint.TOCV3.PresentationAsTocItemProvider)()
             Bind(Of Global.LorviLin.Engine.PowerPoint.ShapeManipulation.Locker.ILockedSlideWatermarker)().To(Of Global.LorviLin.Engine.PowerPoint.ShapeManipulation.Locker.LockedSlideWatermarker)()
             Bind(Of Global.LorviLin.Engine.ExcelExport.HideTextExports.Manager.IHideTextExportsManager)().To(Of Global.LorviLin.Engine.ExcelExport.HideTextExports.Manager.HideTextExportsManager)().InSingletonScope()
+            Bind(Of Global.LorviLin.Engine.Config.LocalSettings.ISystemState)().ToMethod(Function(context) Global.LorviLin.Engine.Config.LocalSettings.SystemState.Instance)
+            Bind(Of Global.LorviLin.Engine.LibraryV2.Storage.LocalCache.ILocalCache)().ToMethod(Function(context) New Global.LorviLin.Engine.LibraryV2.Storage.LocalCache.LocalCache(New Global.LorviLin.Engine.Config.LocalSettings.LocalContentManager().GetLibraryCacheDirectory(Global.LorviLin.Common.OfficeAppTypeFinder.CurrentAppType))).InSingletonScope()
+            Bind(Of Global.LorviLin.Engine.LibraryV2.Settings.ILibraryRootsController)().To(Of Global.LorviLin.Engine.LibraryV2.Settings.LibraryRootsController)().InSingletonScope()
+            Bind(Of Global.LorviLin.Engine.LibraryV2.Storage.Synchronization.ISyncSystem)().To(Of Global.LorviLin.Engine.LibraryV2.Storage.Synchronization.SyncSystem)().InSingletonScope()
         End Sub
     End Class
 End Namespace

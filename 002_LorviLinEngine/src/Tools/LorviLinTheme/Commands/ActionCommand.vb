@@ -96,7 +96,7 @@ Friend Class EngineActionCommand
     Private ReadOnly _checklist As IEngineCheckList
     Private ReadOnly _actionCommandName As String
 
-    Public Sub New(action As Action(Of Object), actionName As String, checklist As IEngineCheckList, disableExcelAlerts As Boolean)
+    Public Sub New(action As Action(Of Object), actionName As String, checklist As IEngineCheckList, Optional disableExcelAlerts As Boolean = False)
         MyBase.New(GetModifiedAction(action, disableExcelAlerts), False, "ActionCommand")
         Me._actionName = actionName
         Me._checklist = checklist

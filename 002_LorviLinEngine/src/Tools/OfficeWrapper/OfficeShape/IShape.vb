@@ -17,6 +17,8 @@ Public Interface IShape
 
     Property ShapeFormat As IShapeFormat
 
+    Default Property Tags(key As String) As String
+
     Function CreateThumbnail() As String
 
     ''' <summary>

@@ -13,7 +13,7 @@ Namespace Tools.OfficeWrapper.OfficeShape
     Partial Public Class PowerPointShape
         Inherits BaseShape
 
-        Private ReadOnly Property UnderlyingShape As MsPowerPoint.Shape
+        Friend ReadOnly Property UnderlyingShape As MsPowerPoint.Shape
 
         ''' <summary>
         ''' slideIndex is stored as GroupIndex as given; the format wrapper is built over the same
