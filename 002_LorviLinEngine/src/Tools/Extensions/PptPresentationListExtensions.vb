@@ -85,5 +85,31 @@ Namespace Tools.Extensions
             Return False
         End Function
 
+        <Extension>
+        Public Function DesignsExceptToc(presentation As Presentation) As List(Of Design)
+            Return presentation.DesignsList().Where(Function(design) Not IsTocDesign(design)).ToList()
+        End Function
+
+        ''' <summary>
+        ''' The design of that name, or Nothing when the presentation has none.
+        ''' </summary>
+        <Extension>
+        Public Function TryGetDesignByName(presentation As Presentation, designName As String) As Design
+            Return presentation.DesignsList().FirstOrDefault(Function(design) design.Name = designName)
+        End Function
+
+        <Extension>
+        Public Function LastLayoutOfFirstMaster(presentation As Presentation) As CustomLayout
+            Return presentation.Designs(1).SlideMaster.LayoutsList().Last()
+        End Function
+
+        ''' <summary>
+        ''' The shapes of every slide, slide after slide.
+        ''' </summary>
+        <Extension>
+        Public Function SlidesShapeList(presentation As Presentation) As List(Of Shape)
+            Return presentation.SlideList().SelectMany(Function(slide) slide.ShapeList()).ToList()
+        End Function
+
     End Module
 End Namespace

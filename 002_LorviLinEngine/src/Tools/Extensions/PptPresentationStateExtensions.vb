@@ -54,5 +54,17 @@ Namespace Tools.Extensions
             TocControllerProvider.GetActiveController(presentation).DeleteAllReminders()
         End Sub
 
+        ''' <summary>
+        ''' False once the presentation has been closed: reading it then fails.
+        ''' </summary>
+        <Extension>
+        Public Function StillExists(presentation As Presentation) As Boolean
+            Try
+                Return presentation.FullName IsNot Nothing
+            Catch ex As Exception
+                Return False
+            End Try
+        End Function
+
     End Module
 End Namespace

@@ -169,5 +169,77 @@ Namespace Tools.Extensions
             textRange.Characters(index + 1, textToHighlight.Length).Font.Highlight.RGB = RGB(255, 255, 0)
         End Sub
 
+        <Extension>
+        Public Function HasVisibleFill(shape As Shape) As Boolean?
+            Try
+                Return shape.Fill.Visible = MsoTriState.msoTrue
+            Catch ex As Exception
+                Return Nothing
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' The rotation of the shape in degrees, or 0 when it cannot be read.
+        ''' </summary>
+        <Extension>
+        Public Function TryGetRotation(shape As Shape) As Single
+            Try
+                Return shape.Rotation
+            Catch ex As Exception
+                Return 0
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' The outline of the shape, or Nothing for a shape that has none.
+        ''' </summary>
+        <Extension>
+        Public Function TryGetShapeLine(shape As Shape) As LineFormat
+            Try
+                Return shape.Line
+            Catch ex As Exception
+                Return Nothing
+            End Try
+        End Function
+
+        <Extension>
+        Public Function GetTableOrNothing(shape As Shape) As Table
+            If shape.HasTable <> MsoTriState.msoTrue Then Return Nothing
+            Return shape.Table
+        End Function
+
+        <Extension>
+        Public Function IsBodyPlaceHolder(shape As Shape) As Boolean
+            Return shape.IsPlaceholderOfType({PpPlaceholderType.ppPlaceholderBody})
+        End Function
+
+        ''' <summary>
+        ''' The presentation the shape belongs to, whether it lies on a slide, a layout or a master.
+        ''' </summary>
+        <Extension>
+        Public Function ParentPresentation(shape As Shape) As Presentation
+            Dim parent As Object = shape.Parent
+            While parent IsNot Nothing AndAlso TypeOf parent IsNot Presentation
+                parent = parent.Parent
+            End While
+            Return DirectCast(parent, Presentation)
+        End Function
+
+        ''' <summary>
+        ''' Puts the top left corner of the shape at (<paramref name="left"/>, <paramref name="top"/>).
+        ''' </summary>
+        <Extension>
+        Public Sub Move(shape As Shape, left As Single, top As Single)
+            shape.Left = left
+            shape.Top = top
+        End Sub
+
+        <Extension>
+        Public Sub CenterInSlide(shape As Shape)
+            With shape.ParentPresentation().PageSetup
+                shape.Move((.SlideWidth - shape.Width) / 2, (.SlideHeight - shape.Height) / 2)
+            End With
+        End Sub
+
     End Module
 End Namespace

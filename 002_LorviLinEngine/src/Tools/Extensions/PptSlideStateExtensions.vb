@@ -1,4 +1,5 @@
 Imports System.Runtime.CompilerServices
+Imports System.Threading.Tasks
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.PowerPoint
 Imports LorviLin.Engine.PowerpointToolbox
@@ -89,6 +90,14 @@ Namespace Tools.Extensions
                                                                        slide.Copy()
                                                                        Return destinationSlides.Paste(destinationIndex)
                                                                    End Function)
+        End Function
+
+        <Extension>
+        Public Async Function CopyPasteFunctionToSlidesAsync(slide As Slide, destinationSlides As Slides, destinationIndex As Integer) As Task(Of SlideRange)
+            Return Await ClipboardAPI.ClipboardWrapper.CopyPasteFunctionAsync(Function()
+                                                                                  slide.Copy()
+                                                                                  Return destinationSlides.Paste(destinationIndex)
+                                                                              End Function)
         End Function
 
     End Module
