@@ -194,7 +194,7 @@ Namespace Tools.Extensions
         ''' The outline of the shape, or Nothing for a shape that has none.
         ''' </summary>
         <Extension>
-        Public Function TryGetShapeLine(shape As Shape) As LineFormat
+        Public Function TryGetShapeLine(shape As Shape) As Microsoft.Office.Interop.PowerPoint.LineFormat
             Try
                 Return shape.Line
             Catch ex As Exception

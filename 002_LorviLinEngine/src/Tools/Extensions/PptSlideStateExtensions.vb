@@ -2,6 +2,7 @@ Imports System.Runtime.CompilerServices
 Imports System.Threading.Tasks
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.PowerPoint
+Imports LorviLin.Common.Extensions
 Imports LorviLin.Engine.PowerpointToolbox
 Imports LorviLin.Engine.LibraryV2.Insert.Slides
 Imports LorviLin.Engine.Tools.WindowsAPI
@@ -98,6 +99,19 @@ Namespace Tools.Extensions
                                                                                   slide.Copy()
                                                                                   Return destinationSlides.Paste(destinationIndex)
                                                                               End Function)
+        End Function
+
+        ''' <summary>
+        ''' The comments of the slide as a list, so that they can be deleted while going through it.
+        ''' </summary>
+        <Extension>
+        Public Function CommentList(slide As Slide) As List(Of Comment)
+            Return slide.Comments.Cast(Of Comment)().ToList()
+        End Function
+
+        <Extension>
+        Public Function GetTitleShapes(slide As Slide) As List(Of Shape)
+            Return slide.ShapeList().Where(Function(shape) shape.IsTitlePlaceholder()).ToList()
         End Function
 
     End Module
