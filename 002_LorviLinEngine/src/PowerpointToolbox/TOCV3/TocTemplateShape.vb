@@ -117,7 +117,7 @@ Public Class TocTemplateShape
 #Region "Public methods : Shape loading and unloading and clear"
 
     Public Function FoundInCustomLayout(cl As MsPowerPoint.CustomLayout) As Boolean
-        Dim sh = cl.Shapes.ToList.GetShapeListFromTag(TocTemplateShape.IDTagKey, Me._ID)
+        Dim sh = ToolsPpt.GetShapeListFromTag(cl.Shapes.ToList, TocTemplateShape.IDTagKey, Me._ID)
         Return (sh IsNot Nothing AndAlso sh.Count > 0)
     End Function
 
@@ -203,7 +203,7 @@ Public Class TocTemplateShape
     Public Sub LoadTemplateShape()
         If _shapeData Is Nothing Then
             Dim cl = Me.GetCustomLayout()
-            Dim sh = cl.Shapes.ToList.GetShapeListFromTag(TocTemplateShape.IDTagKey, _ID)
+            Dim sh = ToolsPpt.GetShapeListFromTag(cl.Shapes.ToList, TocTemplateShape.IDTagKey, _ID)
             ' The first shape with a matching ID tag is used; none at all is a fatal error.
             If sh Is Nothing OrElse sh.Count = 0 Then
                 Log.Fatal("Toc shape : toctemplateshape " & _ID & " of type " & _type & " is not found.")
@@ -223,7 +223,7 @@ Public Class TocTemplateShape
             ' Loaded lazily on first read and kept until UnloadTemplate.
             If Me._shapeData Is Nothing Then
                 Dim cl = Me.GetCustomLayout()
-                Dim sh = cl.Shapes.ToList.GetShapeListFromTag(TocTemplateShape.IDTagKey, _ID)
+                Dim sh = ToolsPpt.GetShapeListFromTag(cl.Shapes.ToList, TocTemplateShape.IDTagKey, _ID)
                 If sh Is Nothing OrElse sh.Count = 0 Then
                     Log.Fatal("Toc shape : toctemplateshape " & _ID & " of type " & _type & " is not found.")
                     Throw New TocException(TocMessages.TocSystemUnexpectedBehavior)
@@ -365,7 +365,7 @@ Public Class TocTemplateShape
 
     Private Function PasteShapeFallBack(shapes As MsPowerPoint.Shapes) As MsPowerPoint.ShapeRange
         Dim cl = Me.GetCustomLayout()
-        Dim sh = cl.Shapes.ToList.GetShapeListFromTag(TocTemplateShape.IDTagKey, _ID)
+        Dim sh = ToolsPpt.GetShapeListFromTag(cl.Shapes.ToList, TocTemplateShape.IDTagKey, _ID)
         If sh Is Nothing OrElse sh.Count = 0 Then
             Log.Fatal("Toc shape : toctemplateshape " & _ID & " of type " & _type & " is not found.")
             Throw New TocException(TocMessages.TocSystemUnexpectedBehavior)
@@ -409,7 +409,7 @@ Public Class TocTemplateShape
             ' it from the clipboard.
             Call ClipboardWrapper.ObsoleteRetryAction(Sub() newShape.Copy())
             Dim old_rge As MsPowerPoint.Shapes = Me.GetCustomLayout().Shapes
-            Dim sh = old_rge.ToList.GetShapeListFromTag(TocTemplateShape.IDTagKey, _ID)
+            Dim sh = ToolsPpt.GetShapeListFromTag(old_rge.ToList, TocTemplateShape.IDTagKey, _ID)
             If sh Is Nothing OrElse sh.Count = 0 Then
                 ' Only a Reminder template may be missing from the layout; any other type stops
                 ' here.
@@ -497,7 +497,7 @@ Public Class TocTemplateShape
 
     Public Function GetLayoutShape() As MsPowerPoint.Shape
         Dim rge As MsPowerPoint.Shapes = Me.GetCustomLayout().Shapes
-        Dim sh = rge.ToList.GetShapeListFromTag(TocTemplateShape.IDTagKey, Me._ID)
+        Dim sh = ToolsPpt.GetShapeListFromTag(rge.ToList, TocTemplateShape.IDTagKey, Me._ID)
         If sh Is Nothing OrElse Not sh.Any Then
             Log.Fatal("Toc shape : toctemplateshape " & _ID & " of type " & _type & " is not found.")
             Throw New TocException(TocMessages.TocSystemUnexpectedBehavior)

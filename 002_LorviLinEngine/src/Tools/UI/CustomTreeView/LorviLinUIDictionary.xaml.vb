@@ -9,7 +9,7 @@ Partial Public Class LorviLinUIDictionary
 
     ''' <summary>
     ''' Finds the TreeViewItem whose template holds this border and reports its header view model to
-    ''' the enclosing ExplorerTreeControl. Any exception is swallowed so hover tracking cannot break
+    ''' the enclosing LorviLinTree. Any exception is swallowed so hover tracking cannot break
     ''' the tree.
     ''' </summary>
     Public Sub TreeViewItem_MouseLeave(sender As Object, e As Input.MouseEventArgs)
@@ -18,7 +18,7 @@ Partial Public Class LorviLinUIDictionary
             If border IsNot Nothing Then
                 Dim item = TryCast(border.TemplatedParent, TreeViewItem)
 
-                Dim explorerUserControl = item.FindAncestor(Of ExplorerTreeControl)()
+                Dim explorerUserControl = item.FindAncestor(Of LorviLinTree)()
                 If explorerUserControl IsNot Nothing Then
                     explorerUserControl.MouseLeft(CType(item.Header, ItemViewModel))
                 End If
@@ -35,7 +35,7 @@ Partial Public Class LorviLinUIDictionary
             If border IsNot Nothing Then
                 Dim item = TryCast(border.TemplatedParent, TreeViewItem)
 
-                Dim explorerUserControl = item.FindAncestor(Of ExplorerTreeControl)()
+                Dim explorerUserControl = item.FindAncestor(Of LorviLinTree)()
                 explorerUserControl.MouseEntered(CType(item.Header, ItemViewModel))
             End If
         Catch
@@ -86,7 +86,7 @@ Partial Public Class LorviLinUIDictionary
                     itemViewModel.DisplayedName = CType(sender, Controls.TextBox).Text
                 End If
 
-                Dim cell As ExplorerTreeControl = CType(sender, DependencyObject).FindAncestor(Of ExplorerTreeControl)()
+                Dim cell As LorviLinTree = CType(sender, DependencyObject).FindAncestor(Of LorviLinTree)()
                 cell.SignalEditComplete(itemViewModel)
                 ' IsEditing is cleared last. The IsEditing check above then makes any later call a
                 ' no-op, such as the focus loss after Escape, so reset text is never saved.

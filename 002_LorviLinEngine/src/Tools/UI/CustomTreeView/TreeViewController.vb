@@ -10,11 +10,53 @@ Namespace Tools.UI.CustomTreeView
 
 		Private _itemList As Dictionary(Of Item, ItemViewModel) = New Dictionary(Of Item, ItemViewModel)
 		Private _itemListFilterMode As Dictionary(Of Item, ItemViewModel) = New Dictionary(Of Item, ItemViewModel)
-		Friend WithEvents Tree As WPF.TreeViewControl
+		Friend WithEvents Tree As LorviLinTree
 
 		Protected MustOverride Sub UI_TreeMouseEnter(sender As Object, e As System.Windows.Input.MouseEventArgs)
 
-		Public Sub New(ByRef rootItem As Item, Tree As WPF.TreeViewControl)
+		' Handlers of the tree's events; a subclass overrides those it reacts to.
+		Protected Overridable Sub UI_OnDelete(ByRef sender As ItemViewModel)
+		End Sub
+
+		Protected Overridable Sub UI_BeforeEdit(ByRef sender As ItemViewModel)
+		End Sub
+
+		Protected Overridable Sub UI_AfterEdit(ByRef sender As ItemViewModel)
+		End Sub
+
+		Protected Overridable Sub UI_BeforeDrag(ByRef sender As ItemViewModel)
+		End Sub
+
+		Protected Overridable Sub UI_AfterDrag(ByRef sourceIt As ItemViewModel, ByRef destIt As ItemViewModel)
+		End Sub
+
+		Protected Overridable Sub UI_DragOver(ByRef item As ItemViewModel, ByRef itemOver As ItemViewModel, after As Boolean)
+		End Sub
+
+		Protected Overridable Sub UI_DoubleClick(ByRef sender As ItemViewModel)
+		End Sub
+
+		Protected Overridable Sub UI_MouseEnter(ByRef sender As ItemViewModel)
+		End Sub
+
+		Protected Overridable Sub UI_MouseLeave(ByRef sender As ItemViewModel)
+		End Sub
+
+		Protected Overridable Sub UI_ContextMenuClick(ByRef action As System.Windows.Controls.MenuItem, ByRef sender As ItemViewModel)
+		End Sub
+
+		' Styles and context menu of a view model created for an item.
+		Protected Overridable Sub InitializeViewModelProperties(ByRef sender As ItemViewModel)
+		End Sub
+
+		Public Overridable Sub ViewModelPropertiesInitFilter(ByRef sender As ItemViewModel)
+		End Sub
+
+		' Display of an item whose name is empty.
+		Protected Overridable Sub HandleEmptyVMNames(ByRef sender As ItemViewModel)
+		End Sub
+
+		Public Sub New(ByRef rootItem As Item, Tree As LorviLinTree)
 			Me.Tree = Tree
 			Me.RootNode = rootItem
 
