@@ -182,6 +182,12 @@ namespace Microsoft.Office.Interop.Excel
         public void EndConnect(Shape ConnectedShape, int ConnectionSite) { EndConnectedShape = ConnectedShape; EndConnected = MsoTriState.msoTrue; }
     }
 
+    // Several drawing objects selected together on a sheet.
+    public class DrawingObjects : StandInCollection<Shape>
+    {
+        internal DrawingObjects(IEnumerable<Shape> shapes) { items.AddRange(shapes); }
+    }
+
     public class ShapeRange : StandInCollection<Shape>
     {
         internal ShapeRange(IEnumerable<Shape> shapes) { items.AddRange(shapes); }

@@ -281,10 +281,11 @@ namespace Microsoft.Office.Interop.Excel
         public Chart ActiveChart => ActiveSheet as Chart;
 
         [IndexerName("Colors")]
-        public object this[object Index]
+        // Without an index, the whole 56-entry palette is read or written as an array.
+        public object this[object Index = null]
         {
-            get => colors.TryGetValue(Convert.ToInt32(Index), out var color) ? color : 0xFFFFFF;
-            set => colors[Convert.ToInt32(Index)] = Convert.ToInt32(value);
+            get => Index == null ? (object)Enumerable.Range(1, 56).Select(i => this[i]).ToArray() : colors.TryGetValue(Convert.ToInt32(Index), out var color) ? color : 0xFFFFFF;
+            set { if (Index == null) { var palette = (Array)value; for (int i = 0; i < palette.Length; i++) this[i + 1] = palette.GetValue(i); } else colors[Convert.ToInt32(Index)] = Convert.ToInt32(value); }
         }
 
         public Window NewWindow()

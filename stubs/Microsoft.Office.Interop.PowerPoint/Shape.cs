@@ -286,8 +286,8 @@ namespace Microsoft.Office.Interop.PowerPoint
 
     public class FillFormat
     {
-        public ColorFormat ForeColor { get; } = new ColorFormat();
-        public ColorFormat BackColor { get; } = new ColorFormat();
+        public ColorFormat ForeColor { get; set; } = new ColorFormat();
+        public ColorFormat BackColor { get; set; } = new ColorFormat();
         public MsoTriState Visible { get; set; } = MsoTriState.msoTrue;
         public float Transparency { get; set; }
         public MsoFillType Type { get; set; } = MsoFillType.msoFillSolid;

@@ -273,7 +273,10 @@ namespace Microsoft.Office.Interop.Word
     }
 
     public class Rectangle { public int Left { get; set; } public int Top { get; set; } public int Width { get; set; } public int Height { get; set; } }
-    public class CoAuthoring { public List<string> Authors { get; } = new List<string>(); public bool Locks => false; public bool PendingUpdates => false; public bool CanShare => false; public bool CanMerge => false; }
+    // A lock held on a range of a co-authored document, and who holds it.
+    public class CoAuthLock { public CoAuthor Owner { get; set; } public Range Range { get; set; } }
+    public class CoAuthor { public string Name { get; set; } public bool IsMe { get; set; } }
+    public class CoAuthoring { public List<string> Authors { get; } = new List<string>(); public ArrayList Locks { get; } = new ArrayList(); public bool PendingUpdates => false; public bool CanShare => false; public bool CanMerge => false; }
     public class Revision { public Range Range { get; internal set; } public WdRevisionType Type { get; internal set; } public void Accept() { } public void Reject() { } }
     public class Revisions : StandInCollection<Revision> { public void AcceptAll() { } public void RejectAll() { } }
 

@@ -699,7 +699,7 @@ Namespace Tools
 			End If
 
 			Dim shapeList = shape.GroupItems.ToList
-			Return shapeList.Any(Of Shape)(Function(subShape As Shape)
+			Return shapeList.Any(Function(subShape As Shape)
 											   Return subShape.IsTable
 										   End Function)
 		End Function
@@ -718,7 +718,7 @@ Namespace Tools
 					ChangeShapesLanguage(lang, shR.ToList)
 				Else
 					ChangeSlidesLanguage(lang, sliR)
-					If Engine.Config.LocalSettings.UserSettings.Instance.ApplyLanguageToMaster Then
+					If Config.LocalSettings.UserSettings.Instance.ApplyLanguageToMaster Then
 						Dim pptMasters = pres.Application.ActivePresentation.MastersList(False)
 						ChangeMasterSlidesLanguage(pptMasters, lang)
 					End If
@@ -830,7 +830,7 @@ Namespace Tools
 						' the thumbnails come back in that order.
 						Dim layoutsOrdered = (From l In layoutsStringOrdered Select layouts.Single(Function(ll) l = ll.FullName)).ToList
 						Dim i = 0
-						For Each layout In layoutsOrdered
+						For Each layout As CustomLayout In layoutsOrdered
 							i += 1
 							' The limit is checked after incrementing and before adding, so at
 							' most limit - 1 layouts are rendered: with the default of 100, that
@@ -917,7 +917,7 @@ Namespace Tools
 
 			Private Shared Function GetPlaceholdersRectangles(layout As Microsoft.Office.Interop.PowerPoint.CustomLayout) As System.Drawing.Rectangle()
 				Dim shapes = layout.Shapes
-				Dim placeholders = shapes.PlaceholderList
+				Dim placeholders = layout.PlaceholdersList
 				Dim placeholdersRectangles = New List(Of System.Drawing.Rectangle)
 				For Each placeholder In placeholders
 					' Placeholder bounds are kept in slide points, rounded to whole numbers.

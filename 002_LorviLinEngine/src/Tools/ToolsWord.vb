@@ -117,7 +117,7 @@ Namespace Tools
         Public Shared Function GetOtherAuthorsOnDocument(doc As MsWord.Document) As ICollection(Of String)
             ' A set, so an author holding several locks is listed once.
             Dim otherAuthorsOnDocument As New HashSet(Of String)
-            For Each lock In doc.CoAuthoring.Locks
+            For Each lock As Object In doc.CoAuthoring.Locks
                 ' lock is Object here, so Owner.IsMe is read late-bound and converted with CBool.
                 If Not CBool(lock.Owner.IsMe) Then
                     otherAuthorsOnDocument.Add(lock.Owner.Name)
@@ -130,7 +130,7 @@ Namespace Tools
             Dim otherAuthorsLockingRangeOrShapes As New HashSet(Of String)
             ' With neither a range nor shapes, the locks are not read at all.
             If rng Is Nothing AndAlso shRng Is Nothing Then Return otherAuthorsLockingRangeOrShapes
-            For Each lock In doc.CoAuthoring.Locks
+            For Each lock As Object In doc.CoAuthoring.Locks
                 If Not rng Is Nothing AndAlso RangesIntersect(lock.Range, rng) AndAlso Not CBool(lock.Owner.IsMe) Then
                     otherAuthorsLockingRangeOrShapes.Add(lock.Owner.Name)
                 End If
@@ -204,6 +204,21 @@ Namespace Tools
                     rngStory = rngStory.NextStoryRange
                 End While
             Next
+        End Sub
+
+        ''' <summary>
+        ''' Hands each field of the shape's text to act; a group hands on those of its members.
+        ''' </summary>
+        Private Shared Sub LoopOnShapeFields(shape As MsWord.Shape, act As Action(Of MsWord.Field))
+            If shape.Type = Microsoft.Office.Core.MsoShapeType.msoGroup Then
+                For Each member As MsWord.Shape In shape.GroupItems
+                    LoopOnShapeFields(member, act)
+                Next
+            ElseIf shape.TextFrame.HasText Then
+                For Each objField As MsWord.Field In shape.TextFrame.TextRange.Fields
+                    act.Invoke(objField)
+                Next
+            End If
         End Sub
 
         Public Shared Function RangeStoryTypeIsHeaderOrFooter(type As MsWord.WdStoryType) As Boolean

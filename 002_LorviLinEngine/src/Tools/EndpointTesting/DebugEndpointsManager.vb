@@ -57,5 +57,21 @@ Partial Public Class DebugEndpointsManager
                                    End Sub)
     End Sub
 
+    ''' <summary>
+    ''' Warns when an endpoint setting differs from the defaults declared above.
+    ''' </summary>
+    Private Shared Sub SetWarningForEndpoints()
+        Dim warnings As New List(Of String)
+        If LocalSettings.UserSettings.Instance.TargetEnvironment <> DefaultTargetEnvironment Then warnings.Add($"TargetEnvironment = {LocalSettings.UserSettings.Instance.TargetEnvironment}")
+        If Config.AccountSettings.EffectiveSettings.EffectiveSettings.Instance.DeactivateUsageStats <> DefaultDeactivateStats Then warnings.Add($"DeactivateUsageStats = {Not DefaultDeactivateStats}")
+        If LocalSettings.UserSettings.Instance.DownloadAccountSettings <> DefaultDownloadAccountSettings Then warnings.Add($"DownloadAccountSettings = {Not DefaultDownloadAccountSettings}")
+        If LocalSettings.UserSettings.Instance.DoNotCheckLicenseServer <> DefaultDoNotCheckLicenseServer Then warnings.Add($"DoNotCheckLicenseServer = {Not DefaultDoNotCheckLicenseServer}")
+        If warnings.Count = 0 Then Return
+
+        Dim message = "Endpoint settings differ from the defaults:" & vbCrLf & String.Join(vbCrLf, warnings)
+        Log.Warning(message)
+        Common.UserDialog.ShowMsgBox(message, MsgBoxStyle.Exclamation)
+    End Sub
+
 End Class
 End Namespace

@@ -69,12 +69,12 @@ Public Class LotusToolBox
 		objNotesSession.CONVERTMIME = True
 
 
-		NaR(objNotesSession)
-		NaR(objNotesDatabase)
-		NaR(objMailDoc)
-		NaR(objRtParent)
-		NaR(objRtChild)
-		NaR(objStream)
+		ToolsPpt.NaR(objNotesSession)
+		ToolsPpt.NaR(objNotesDatabase)
+		ToolsPpt.NaR(objMailDoc)
+		ToolsPpt.NaR(objRtParent)
+		ToolsPpt.NaR(objRtChild)
+		ToolsPpt.NaR(objStream)
 	End Sub
 
 	Public Shared Sub PopMailAndPaste(ByVal rngOrChart As Object, ByVal pictureAppearance As MsExcel.XlPictureAppearance)
@@ -132,9 +132,9 @@ Public Class LotusToolBox
 		'if happen on top layer:
 		WindowsAPI.NativeAPI.TrySetForeGroundWindow(Process.GetCurrentProcess().Handle)
 
-		NaR(objNotesSession)
-		NaR(objNotesDatabase)
-		NaR(objMailDoc)
+		ToolsPpt.NaR(objNotesSession)
+		ToolsPpt.NaR(objNotesDatabase)
+		ToolsPpt.NaR(objMailDoc)
 	End Sub
 
 	Public Shared Sub PopWithAttachments(ByVal sendto As String, ByVal subject As String, filePaths As List(Of String))
@@ -184,10 +184,10 @@ Public Class LotusToolBox
 		objWorkspace = CreateObject("Notes.NotesUIWorkspace")
 		objWorkspace.EditDocument("True", objMailDoc)
 
-		NaR(objNotesSession)
-		NaR(objNotesDatabase)
-		NaR(objMailDoc)
-		NaR(objRT)
+		ToolsPpt.NaR(objNotesSession)
+		ToolsPpt.NaR(objNotesDatabase)
+		ToolsPpt.NaR(objMailDoc)
+		ToolsPpt.NaR(objRT)
 	End Sub
 
 

@@ -40,7 +40,7 @@ Public Class ClipboardSerializer
 
     Private Shared Function ReadFirstAvailable(formats As String()) As (MemoryStream, String)
         ' Formats are tried in the order given, and the first one with usable data wins.
-        For Each format In formats
+        For Each format As String In formats
             Dim mem = CType(Clipboard.GetData(format), MemoryStream)
             If IsMemoryStreamValid(mem) Then
                 Return (mem, format)
