@@ -500,6 +500,19 @@ namespace Microsoft.Office.Interop.Excel
             });
         }
 
+        // Item(Index, IndexLocal, RefersTo): the first argument given (not Missing) finds the name.
+        [IndexerName("Item")]
+        public Name this[object Index, object IndexLocal, object RefersTo = null]
+        {
+            get
+            {
+                bool given(object argument) => argument != null && !(argument is System.Reflection.Missing);
+                if (given(Index)) return this[Index];
+                if (given(IndexLocal)) return this[IndexLocal];
+                return items.FirstOrDefault(name => Equals(name.RefersTo, RefersTo)) ?? throw new COMException("The item was not found in the collection.", unchecked((int)0x80020009));
+            }
+        }
+
         internal void Forget(Name name) => items.Remove(name);
         protected override string NameOf(Name item) => item.Name;
     }

@@ -36,7 +36,7 @@ Public Class BestAppearanceBugDetector
         ' An unknown app type counts as not being in Best Appearance.
         If officeAppType Is Nothing Then Return False
 
-        Return Config.RegistryLocations.DisplayModeIsBestAppearance(officeAppType.Value)
+        Return Common.Config.RegistryLocations.DisplayModeIsBestAppearance(officeAppType.Value)
 
     End Function
 

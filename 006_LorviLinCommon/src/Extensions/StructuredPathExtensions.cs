@@ -19,6 +19,14 @@ namespace LorviLin.Common.Extensions
             return new FileSystemPath(fileOrFolder.FullName);
         }
 
+        /// <summary>
+        /// The path as a UrlLikePath: itself when it is one, else a UrlLikePath of the same text.
+        /// </summary>
+        public static UrlLikePath AsUrlLikePath(this StructuredPath path)
+        {
+            return path as UrlLikePath ?? new UrlLikePath(path.PathAsString);
+        }
+
         public static UrlLikePath ToUrlLikePath(this Uri uri)
         {
             return new UrlLikePath(uri.AbsoluteUri);

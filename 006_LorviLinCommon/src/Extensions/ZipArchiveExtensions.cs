@@ -21,6 +21,28 @@ namespace LorviLin.Common.Extensions
         }
 
         /// <summary>
+        /// A new entry holding the file's content; an entry of that name already in the archive stops it.
+        /// </summary>
+        public static ZipArchiveEntry CreateEntryFromFileOrThrow(this ZipArchive archive, string sourceFileName, string entryName, CompressionLevel compressionLevel)
+        {
+            var entry = archive.CreateEntryOrThrow(entryName, compressionLevel);
+            using (var source = File.OpenRead(sourceFileName))
+            using (var destination = entry.Open())
+            {
+                source.CopyTo(destination);
+            }
+            return entry;
+        }
+
+        /// <summary>
+        /// The names of the files the archive holds, without their folders; folder entries are left out.
+        /// </summary>
+        public static IList<string> GetFileNames(this ZipArchive archive)
+        {
+            return archive.Entries.Where(entry => entry.Name.Length > 0).Select(entry => entry.Name).ToList();
+        }
+
+        /// <summary>
         /// Adds every file of the folder and its subfolders under entryPrefix, with '/' between folders,
         /// but those whose name matches one of the excluded patterns (regular expressions). With
         /// readOpenedFiles, files that another program holds open (logs, open documents) are read too.

@@ -12,7 +12,6 @@ Imports LorviLin.Engine.Tools.UI.WPF
 Imports LorviLin.Engine.IntegratorTools.Service.GitSourceTreeService
 Imports LorviLin.Common.RepositoryManagement
 Imports LorviLin.Common.Tools
-Imports Interop
 
 Namespace IntegratorTools.Controller
     ''' <summary>

@@ -98,7 +98,7 @@ retry_move:
 
 		Private Shared Sub SafeCheckNumberOfFiles(destinationDirectoryName As String, archive As ZipArchive)
 			Try
-				If (EffectiveSettings.EffectiveSettings.Instance.FeatureToggles.HasFlag(Settings.FeatureToggles.DisableUnpackCheck)) Then
+				If (EffectiveSettings.EffectiveSettings.Instance.FeatureToggles.HasFlag(Config.AccountSettings.Settings.FeatureToggles.DisableUnpackCheck)) Then
 					Log.Info("Bypassing check of unzipped files number due to feature toggle")
 					Return
 				End If

@@ -77,7 +77,7 @@ Namespace Tools.AutoUpdate
         Private Shared Function UpdaterIsRunning() As Boolean
             ' Matches by process name only, so any process with that name blocks the swap,
             ' whatever its path.
-            Return Process.GetProcessesByName(Config.FileSystem.UpdaterFileName).Length > 0
+            Return Process.GetProcessesByName(Common.Config.FileSystem.UpdaterFileName).Length > 0
         End Function
 
         Private Shared Sub DoLog(message As String, Optional ex As Exception = Nothing)

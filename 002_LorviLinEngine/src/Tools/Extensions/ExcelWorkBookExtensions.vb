@@ -205,7 +205,7 @@ Namespace Tools.Extensions
                 wb.Close(XlSaveAction.xlDoNotSaveChanges)
             Else
                 ' Overwrite current document (works using temp copy)
-                Dim tempPath As String = Config.FileSystem.CreateTempFileInfo("", False).FullName
+                Dim tempPath As String = Common.Config.FileSystem.CreateTempFileInfo("", False).FullName
                 Dim targetPath As String = wb.FullName
                 wb.SaveAs(tempPath) ' unlock doc file
                 wb.Close(XlSaveAction.xlDoNotSaveChanges)
@@ -293,7 +293,7 @@ Namespace Tools.Extensions
             Try
                 name = If(name, workbook.Name)
                 ' The dialog starts on the desktop, defaulting to the workbook's current name.
-                Dim initialFullName As String = Path.Combine(Config.FileSystem.DesktopPath, name)
+                Dim initialFullName As String = Path.Combine(Common.Config.FileSystem.DesktopPath, name)
                 ' False covers both cancel and any failure, after logging and a message box. True
                 ' only when SaveAs completed.
                 If Not workbook.SaveWorkbookAsUsingFileDialog(initialFullName, Messages.Instance.Excel.SaveBeforeContinue) Then Return False
