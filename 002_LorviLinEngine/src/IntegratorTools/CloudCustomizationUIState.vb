@@ -8,5 +8,8 @@ Namespace IntegratorTools
         Exists
         DoesNotExist
         HasError
+        BlockingError
+        PerformingSwitch
+        UpdateAccountAddInAvailable
     End Enum
 End Namespace

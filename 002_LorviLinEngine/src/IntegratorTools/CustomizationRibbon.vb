@@ -335,7 +335,7 @@ Public Class CustomizationRibbon
         Dim updater As New Tools.AutoUpdate.WebUpdate.WebUpdate(version, file, Tools.AutoUpdate.WebUpdate.UpdateChannel.Production, New UpdateRestrictionInformations() With {.UpdateRestriction = UpdateRestriction.None})
         ' The download and forced install run on the thread pool rather than on the calling
         ' thread.
-        Await Task.Run(Sub() AutoUpdaterRepository.UpdateForcerInstance.DownloadAndForceInstallOf(updater))
+        Await Task.Run(Sub() AutoUpdaterRepository.UpdateForcerInstance.DownloadAndForceInstallOf(updater, Nothing))
     End Function
 End Class
 End Namespace

@@ -130,7 +130,7 @@ Partial Public Class CloudAccountManagementViewModel
         Else
             ErrorMessageViewModel.UpdateMessage(exception.Message, MessageType.Failure, Nothing)
         End If
-        CurrentUIState = If(isBlocking, CloudCustomizationUIState.BlockingError, CloudCustomizationUIState.Error)
+        CurrentUIState = If(isBlocking, CloudCustomizationUIState.BlockingError, CloudCustomizationUIState.HasError)
     End Sub
 
     Private Async Function InitializeAsync() As Task

@@ -90,6 +90,13 @@ Namespace Tools.LorviLinTheme.Windows.Popup
             End Try
         End Sub
 
+        ''' <summary>
+        ''' The popup is hidden when the Office window loses the focus.
+        ''' </summary>
+        Private Sub AddWindowDeactivateHandler()
+            OfficeWrapper.OfficeApplication.OfficeApplicationFactory.GetCurrentApplication().AddWindowDeactivateHandler(Sub(document, window) HidePopup())
+        End Sub
+
         Private Sub HidePopup()
             _popup?.Hide()
         End Sub
