@@ -69,6 +69,15 @@ Public Class GetAddressForm
         Me._oRefEditControl.ShowParentForm()
     End Sub
 
+    'PRI.SUB SinkEvents: Sink to apps events, SelectionChange writing each selected address
+    Private Sub SinkEvents()
+
+        Me._eventDelSheetSelectionChange = New Microsoft.Office.Interop.Excel.AppEvents_SheetSelectionChangeEventHandler(AddressOf SelectionChange)
+        Dim applyEventInfo = New ComAwareEventInfo(GetType(Microsoft.Office.Interop.Excel.AppEvents_Event), "SheetSelectionChange")
+        applyEventInfo.AddEventHandler(Me._appXls, Me._eventDelSheetSelectionChange)
+
+    End Sub
+
     'PRI.SUB UnSinkEvents: Unsink from apps events
     Private Sub UnSinkEvents()
 
