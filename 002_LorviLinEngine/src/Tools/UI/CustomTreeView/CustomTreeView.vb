@@ -10,6 +10,14 @@ Namespace Tools.UI.CustomTreeView
 <System.Reflection.Obfuscation(Exclude:=True)>
 Public Interface Item
 
+  Property SlideId() As Integer
+
+  Property Name() As String
+
+  Property Children() As List(Of Item)
+
+  ReadOnly Property UID() As String
+
   Property Thumbnail() As String
 
   Property Picture() As String
