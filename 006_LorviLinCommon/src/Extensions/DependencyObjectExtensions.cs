@@ -9,7 +9,7 @@ namespace LorviLin.Common.Extensions
         /// <summary>
         /// The nearest element of type T up the visual tree (the element itself first when includeSelf), or null.
         /// </summary>
-        public static T FindAncestor<T>(this DependencyObject element, bool includeSelf) where T : DependencyObject
+        public static T FindAncestor<T>(this DependencyObject element, bool includeSelf = false) where T : DependencyObject
         {
             var current = includeSelf ? element : Parent(element);
             while (current != null && !(current is T))
