@@ -281,10 +281,11 @@ namespace Microsoft.Office.Interop.Excel
         public Chart ActiveChart => ActiveSheet as Chart;
 
         [IndexerName("Colors")]
-        public object this[object Index]
+        // Without an index, the whole 56-entry palette is read or written as an array.
+        public object this[object Index = null]
         {
-            get => colors.TryGetValue(Convert.ToInt32(Index), out var color) ? color : 0xFFFFFF;
-            set => colors[Convert.ToInt32(Index)] = Convert.ToInt32(value);
+            get => Index == null ? (object)Enumerable.Range(1, 56).Select(i => this[i]).ToArray() : colors.TryGetValue(Convert.ToInt32(Index), out var color) ? color : 0xFFFFFF;
+            set { if (Index == null) { var palette = (Array)value; for (int i = 0; i < palette.Length; i++) this[i + 1] = palette.GetValue(i); } else colors[Convert.ToInt32(Index)] = Convert.ToInt32(value); }
         }
 
         public Window NewWindow()
@@ -497,6 +498,19 @@ namespace Microsoft.Office.Interop.Excel
                 RefersTo = refersTo is Range range ? "=" + range.Worksheet.Name + "!" + range.get_Address() : refersTo?.ToString(),
                 Visible = Visible == null || Convert.ToBoolean(Visible)
             });
+        }
+
+        // Item(Index, IndexLocal, RefersTo): the first argument given (not Missing) finds the name.
+        [IndexerName("Item")]
+        public Name this[object Index, object IndexLocal, object RefersTo = null]
+        {
+            get
+            {
+                bool given(object argument) => argument != null && !(argument is System.Reflection.Missing);
+                if (given(Index)) return this[Index];
+                if (given(IndexLocal)) return this[IndexLocal];
+                return items.FirstOrDefault(name => Equals(name.RefersTo, RefersTo)) ?? throw new COMException("The item was not found in the collection.", unchecked((int)0x80020009));
+            }
         }
 
         internal void Forget(Name name) => items.Remove(name);
