@@ -9,15 +9,3 @@ namespace LorviLin.Common.Extensions
             value ?? defaultValue;
     }
 }
-
-namespace LorviLin.Common.Extensions
-{
-    public static class NullableExtension
-    {
-        /// <summary>
-        /// True when there is a value and it equals the one given.
-        /// </summary>
-        public static bool Is<T>(this T? value, T expected) where T : struct =>
-            value.HasValue && value.Value.Equals(expected);
-    }
-}
