@@ -255,4 +255,15 @@ Namespace LibraryV2.Insert.Slides
             Return hashCode * 397
         End Function
     End Class
+
+    Friend Module LibrarySlideTagExtensions
+        ''' <summary>
+        ''' Reads a tag value written with Boolean.ToString; a missing or unreadable tag is False.
+        ''' </summary>
+        <Extension>
+        Function ToBoolean(tagValue As String) As Boolean
+            Dim result As Boolean
+            Return Boolean.TryParse(tagValue, result) AndAlso result
+        End Function
+    End Module
 End Namespace

@@ -22,6 +22,7 @@ Imports LorviLin.Engine.LibraryV2.UI.Pane
 Imports LorviLin.Engine.Settings.ViewModels
 Imports LorviLin.Engine.Tools
 Imports LorviLin.Engine.Tools.Licensing
+Imports LorviLin.Engine.Tools.NinjectHelpers
 Imports LorviLin.Engine.Tools.UI.UserPrompts
 Imports LorviLin.Engine.Tools.LorviLinTheme.Commands
 Imports LorviLin.Engine.Tools.LorviLinTheme.Windows.Information
@@ -210,8 +211,8 @@ Namespace LibraryV2.UI.Settings
             Dim folderBrowser = New LocalPathBrowser()
             Return New LibraryRootViewModel( _
                 libraryRoot:=libraryRoot, _
-                libraryRootsViewModel:=Me, _
-                folderBrowser:=folderBrowser)
+                librarySettingsViewModel:=Me, _
+                singleFolderBrowser:=folderBrowser)
         End Function
 
         Private Sub LogOut()

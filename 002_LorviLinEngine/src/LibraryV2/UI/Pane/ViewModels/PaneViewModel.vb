@@ -81,9 +81,9 @@ Namespace LibraryV2.UI.Pane.ViewModels
         Public Property Visible As Boolean
         Public ReadOnly Property OpenLibrarySettings As ICommand
         Public ReadOnly Property ShowMostSelectedItemsCommand As ICommand = New ActionCommand(Sub() ShowOrHideMostSelectedItems(), Function() CanShowMostSelectedItems, 
-                   Name:="Library Pane show most selected items")
+                   handleExceptions:=True, featureName:="Library Pane show most selected items")
         Public ReadOnly Property HideMostSelectedItemsCommand As ICommand = New ActionCommand(AddressOf HideMostSelectedItems, 
-                   Name:="Library Pane hide most selected items")
+                   handleExceptions:=True, featureName:="Library Pane hide most selected items")
         Public Property CanShowMostSelectedItems As Boolean = True
 
         ''' <summary>
@@ -119,7 +119,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
             OpenLibrarySettings = New ActionCommand(Sub()
                                                         Dim settingsViewModel = settingsViewModelFactory.Create()
                                                         Engine.Instance.DisplaySettings(settingsViewModel, SettingsTab.Library)
-                                                    End Sub, Name:="Library Pane display settings")
+                                                    End Sub, handleExceptions:=True, featureName:="Library Pane display settings")
 
             SuggestionsViewModel = New SuggestionsViewModel(AddressOf GetCachedItem, Nothing, attachedPopupWindowDisplayer)
             LinkedSlidesAsDeckViewModel = New LinkedSlidesAsDeckViewModel()
@@ -154,7 +154,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
             OpenLibrarySettings = New ActionCommand(Sub()
                                                         Dim settingsViewModel = _settingsViewModelFactory.Create()
                                                         Engine.Instance.DisplaySettings(settingsViewModel, SettingsTab.Library)
-                                                    End Sub, Name:="Library Pane display settings")
+                                                    End Sub, handleExceptions:=True, featureName:="Library Pane display settings")
             _MostSelectedItems = New MostSelectedItemsViewModel()
             SuggestionsViewModel = New SuggestionsViewModel(AddressOf GetCachedItem, syncSystem.LibrarySynchronizer, attachedPopupWindowDisplayer)
             LinkedSlidesAsDeckViewModel = New LinkedSlidesAsDeckViewModel()
