@@ -45,6 +45,14 @@ namespace LorviLin.Common.Extensions
         }
 
         /// <summary>
+        /// The distinct items, in an observable set.
+        /// </summary>
+        public static LorviLin.Common.Wpf.ObservableSet<T> ToObservableSet<T>(this IEnumerable<T> items)
+        {
+            return new LorviLin.Common.Wpf.ObservableSet<T>(new HashSet<T>(items));
+        }
+
+        /// <summary>
         /// The items by key, each key with its items in their order.
         /// </summary>
         public static Dictionary<TKey, List<T>> ToDictionaryGroup<T, TKey>(this IEnumerable<T> items, Func<T, TKey> keySelector)

@@ -142,7 +142,7 @@ Public Class ResultsViewModel
         Return items.Except(itemsOfTypeToExclude).ToList()
     End Function
 
-    Private Shared Function GetItemsWithCorrespondingTags(items As List(Of ItemViewModel), tagsFilter As IEnumerable(Of TagViewModel)) As List(Of ItemViewModel)
+    Private Shared Function GetItemsWithCorrespondingTags(items As List(Of ItemViewModel), tagsFilter As IEnumerable(Of Filters.TagViewModel)) As List(Of ItemViewModel)
         If tagsFilter Is Nothing Then
             Return items
         End If

@@ -186,7 +186,7 @@ Partial Public Class AttachedPopupWindow
 
     Private Function CursorIsInTheWindow(cursorPosition As Point) As Boolean
         ' Screen-pixel rectangle, the same space as Cursor.Position.
-        Dim bounds As Drawing.Rectangle = Tools.WindowsAPI.NativeApiWrapper.GetWindowRectangle(Me.GetWindowHandle()).ToDrawingRect
+        Dim bounds As System.Drawing.Rectangle = Tools.WindowsAPI.NativeApiWrapper.GetWindowRectangle(Me.GetWindowHandle()).ToDrawingRect
         Return cursorPosition.IsInRectangle(bounds)
     End Function
 
@@ -194,17 +194,17 @@ Partial Public Class AttachedPopupWindow
         Return cursorPosition.IsInRectangle(GetPaneBottomRectangle)
     End Function
 
-    Private Function GetPaneBottomRectangle() As Drawing.Rectangle
+    Private Function GetPaneBottomRectangle() As System.Drawing.Rectangle
         ' Requires the pane's first control to be an ElementHost, or the cast throws.
         Dim child As UIElement = (CType(_pane.Controls(0), ElementHost).Child)
         ' Only a bottom bar that is visible together with all its ancestors is considered.
         Dim bottomPane As PaneBottom = child.FindVisualChildren(Of PaneBottom).FirstOrDefault(Function(pb) pb.IsElementAndUpperHierarchyVisible)
         If bottomPane Is Nothing Then
-            Return Drawing.Rectangle.Empty
+            Return System.Drawing.Rectangle.Empty
         End If
 
-        Dim topLeft As Drawing.Point = bottomPane.PointToScreen(New Windows.Point(0D, 0D)).ToDrawingPoint
-        Return New Drawing.Rectangle(topLeft.X, topLeft.Y, bottomPane.ActualWidth, bottomPane.ActualHeight)
+        Dim topLeft As System.Drawing.Point = bottomPane.PointToScreen(New Windows.Point(0D, 0D)).ToDrawingPoint
+        Return New System.Drawing.Rectangle(topLeft.X, topLeft.Y, bottomPane.ActualWidth, bottomPane.ActualHeight)
     End Function
 End Class
 End Namespace

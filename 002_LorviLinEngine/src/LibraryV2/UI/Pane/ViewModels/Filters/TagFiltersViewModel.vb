@@ -17,6 +17,14 @@ Namespace LibraryV2.UI.Pane.ViewModels.Filters
 
         Public Event FiltersChanged()
 
+        ''' <summary>
+        ''' Each tag gets an unchecked view model, watched like the ones UpdateTags adds later.
+        ''' </summary>
+        Public Sub New(tags As IEnumerable(Of Tag))
+            MyBase.New(tags.Select(Function(tag) New TagViewModel(tag)).ToList())
+            AddHandlers(AllItems)
+        End Sub
+
         Public Property FilteredListItems As IEnumerable(Of TagViewModel)
 
         ''' <summary>

@@ -69,11 +69,12 @@ Public Class PowerpointSlideDeckItemViewModel
     End Property
 
     ''' <summary>
-    ''' The same checks guard editing and publishing suggestions: a beta slide is allowed, an empty
-    ''' presentation is refused, and a slide must be selected.
+    ''' The same checks guard editing and publishing suggestions: an empty presentation is
+    ''' refused, and a slide must be selected.
     ''' </summary>
-    Protected Overrides ReadOnly Property EditChecks As IEngineCheckList = New PowerpointEngineCheckList(allowBetaSlide:=True, allowEmptyPresentation:=False) With
+    Protected Overrides ReadOnly Property EditChecks As IEngineCheckList = New PowerpointEngineCheckList(True, False) With
         {
+            .CheckForNonEmptyPresentation = True,
             .CheckForSlideSelected = True
         }
 
@@ -102,7 +103,7 @@ Public Class PowerpointSlideDeckItemViewModel
                     inserter.Insert()
                     StatsTracker.TrackSingleAction(LorviLinActions.PPT_LibInsertSlideFromDeck)
                 End Sub,
-                $"Partially insert {GetStoredItemFullNameAndId()}", Nothing).PrecededBy(AddressOf CloseContextMenu)
+                $"Partially insert {GetStoredItemFullNameAndId()}", Nothing, False).PrecededBy(AddressOf CloseContextMenu)
         End Get
     End Property
 
@@ -356,7 +357,7 @@ Public Class PowerpointSlideDeckItemViewModel
     Private Shared Function ItemHasSingleSlide(linkedItemInCache As ICache(Of IStoredSlideDeck)) As Boolean
         ' Any Nothing along this chain gives a null Boolean?, and only a real True counts as a
         ' single slide.
-        Return (linkedItemInCache?.StoredItem?.IsSingleSlide()).[Is](True)
+        Return If(linkedItemInCache?.StoredItem?.IsSingleSlide(), False)
     End Function
 
     Private Shared Function GetSubItemThumbnail(storedItem As ICache(Of IStoredSlideDeck)) As Byte()
