@@ -8,7 +8,7 @@ Public Class CachedItemMetadata: Implements IMetadata
 	Public Sub New(cachedShape As ICache(Of IStoredItem))
 		' When tracking is off, this is an empty array rather than Nothing, so consumers can still
 		' enumerate it.
-		If Engine.Config.AccountSettings.EffectiveSettings.EffectiveSettings.Instance.TrackLibraryMetadata Then
+		If LorviLin.Engine.Config.AccountSettings.EffectiveSettings.EffectiveSettings.Instance.TrackLibraryMetadata Then
 			_Metadata = New String() {cachedShape.GetStoredItemMetadata()}
 		Else
 			_Metadata = New String() {}

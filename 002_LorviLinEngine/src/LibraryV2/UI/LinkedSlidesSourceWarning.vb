@@ -1,5 +1,6 @@
 Imports LorviLin.Common.Language.Messages.LibraryV2.LinkedSlideSourceOperation
 Imports LorviLin.Engine.Tools
+Imports LorviLin.Engine.Tools.NinjectHelpers
 Imports LorviLin.Engine.Tools.UI.UserPrompts
 Imports LorviLin.Engine.Tools.UI.UserPrompts.Warnings
 Imports LorviLin.Engine.Tools.LorviLinTheme.Windows.Message

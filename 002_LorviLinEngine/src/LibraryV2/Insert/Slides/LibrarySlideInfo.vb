@@ -256,14 +256,23 @@ Namespace LibraryV2.Insert.Slides
         End Function
     End Class
 
-    Friend Module LibrarySlideTagExtensions
+    Public Module LibrarySlideTagExtensions
         ''' <summary>
         ''' Reads a tag value written with Boolean.ToString; a missing or unreadable tag is False.
         ''' </summary>
         <Extension>
-        Function ToBoolean(tagValue As String) As Boolean
+        Friend Function ToBoolean(tagValue As String) As Boolean
             Dim result As Boolean
             Return Boolean.TryParse(tagValue, result) AndAlso result
+        End Function
+
+        ''' <summary>
+        ''' Whether the slide came from the library as an individual slide, read from its plain
+        ''' (unprefixed) tags.
+        ''' </summary>
+        <Extension>
+        Public Function IsIndividualSlideFromLibrary(slide As Slide) As Boolean
+            Return LibrarySlideInfo.IsIndividualSlideFromLibrary(slide, String.Empty)
         End Function
     End Module
 End Namespace

@@ -2,6 +2,7 @@ Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.Word
 Imports LorviLin.Common.Config
 Imports LorviLin.Common.Helpers
+Imports LorviLin.Common.Language
 Imports LorviLin.Common.Language.Messages
 Imports LorviLin.Engine.LibraryV2.Publish.Documents
 Imports LorviLin.Engine.LibraryV2.Publish.Thumbnail

@@ -46,7 +46,7 @@ Namespace LibraryV2.Storage.LocalCache
 
             ' The root is rebuilt from the unexpanded path recorded for the file, with an empty
             ' name and a relative path type.
-            LibraryRoot = Engine.LibraryV2.LibraryRoots.LibraryRootFactory.Build(String.Empty, distantFileInformation.LibraryRootUnexpandedPath, Common.SharePoint.DocumentLibrary.PathType.Relative)
+            LibraryRoot = LorviLin.Engine.LibraryV2.LibraryRoots.LibraryRootFactory.Build(String.Empty, distantFileInformation.LibraryRootUnexpandedPath, Common.SharePoint.DocumentLibrary.PathType.Relative)
         End Sub
 
         Public Sub Update(newModificationDate As DateTime) Implements ICachedStorageUnit.Update

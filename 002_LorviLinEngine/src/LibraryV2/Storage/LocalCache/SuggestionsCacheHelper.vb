@@ -21,7 +21,7 @@ Namespace LibraryV2.Storage.LocalCache
         End Sub
 
         Public Shared Function Build() As SuggestionsCacheHelper
-            Return New SuggestionsCacheHelper(Engine.Tools.NinjectHelpers.NinjectKernel.Get(Of ILocalCache))
+            Return New SuggestionsCacheHelper(LorviLin.Engine.Tools.NinjectHelpers.NinjectKernel.Get(Of ILocalCache))
         End Function
 
         Public Function GetSuggestions(originalItemId As String) As IEnumerable(Of ICache(Of IStoredSuggestionSlideDeck))

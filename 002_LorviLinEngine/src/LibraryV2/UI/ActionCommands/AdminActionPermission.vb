@@ -3,6 +3,7 @@ Imports LorviLin.Common.Language.Messages.LibraryV2
 Imports LorviLin.Engine.LibraryV2.UI.Pane
 Imports LorviLin.Engine.LibraryV2.Storage.LocalCache
 Imports LorviLin.Engine.Tools
+Imports LorviLin.Engine.Tools.NinjectHelpers
 Imports LorviLin.Engine.Tools.LorviLinTheme.Windows.Information
 Imports LibraryUiMessages = LorviLin.Common.Language.Messages.LibraryV2.UI
 

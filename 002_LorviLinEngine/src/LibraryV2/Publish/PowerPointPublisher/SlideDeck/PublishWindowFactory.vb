@@ -1,4 +1,5 @@
 Imports System.Collections.Generic
+Imports LorviLin.Engine.LibraryV2.Insert.Slides
 Imports System.Linq
 Imports System.Threading.Tasks
 Imports LorviLin.Common.Helpers

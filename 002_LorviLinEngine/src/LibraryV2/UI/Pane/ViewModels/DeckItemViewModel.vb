@@ -188,7 +188,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
             ' Indexes here come from enumerating the sub items. Whether a thumbnail counts as
             ' defined still depends on SubItemsCount, not on how many sub items there actually
             ' are.
-            Return New ThumbnailViewModel(Me.IndexIsValid(index), data)
+            Return New ThumbnailViewModel(Me.IndexIsValid(index), data, False, False, False, False)
         End Function
 
         ''' <remarks>

@@ -1,4 +1,5 @@
 Imports Microsoft.Office.Interop
+Imports LorviLin.Engine.LibraryV2.Insert.Slides
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 Imports LorviLin.Common.Language.Messages.LibraryV2.Publish.PublishWindow
 Imports LorviLin.Common.Wpf

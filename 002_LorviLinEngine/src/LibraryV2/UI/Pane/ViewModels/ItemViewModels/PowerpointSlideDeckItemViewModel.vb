@@ -357,7 +357,7 @@ Public Class PowerpointSlideDeckItemViewModel
     Private Shared Function ItemHasSingleSlide(linkedItemInCache As ICache(Of IStoredSlideDeck)) As Boolean
         ' Any Nothing along this chain gives a null Boolean?, and only a real True counts as a
         ' single slide.
-        Return If(linkedItemInCache?.StoredItem?.IsSingleSlide(), False)
+        Return (linkedItemInCache?.StoredItem?.IsSingleSlide()).[Is](True)
     End Function
 
     Private Shared Function GetSubItemThumbnail(storedItem As ICache(Of IStoredSlideDeck)) As Byte()
