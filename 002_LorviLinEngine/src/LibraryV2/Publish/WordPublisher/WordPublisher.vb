@@ -107,6 +107,18 @@ Namespace LibraryV2.Publish.WordPublisher
             Return storedRange
         End Function
 
+        ''' <summary>
+        ''' Deletes the range's bookmarked content from the document and drops the range from
+        ''' StoredItems.
+        ''' </summary>
+        Public Sub DeleteRange(storedRange As Storage.StoredContent.IStoredItem)
+            Dim bookmarkName = DirectCast(storedRange, Storage.Word.Document.IStoredRange).BookmarkName
+            If Document.Bookmarks.Exists(bookmarkName) Then
+                Document.Bookmarks(bookmarkName).Range.Delete()
+            End If
+            StoredItems.RemoveAll(Function(item) item.Id = storedRange.Id)
+        End Sub
+
         Public Async Function ReplaceRangeAsync(selection As Microsoft.Office.Interop.Word.Selection, oldStoredRange As Storage.Word.Document.IStoredRange) As Task
             ' Id, name and tags are read before DeleteRange because that call removes the old
             ' range.

@@ -102,7 +102,7 @@ Namespace LibraryV2.Publish.Publisher.Conflict
 
         Private Function GetTempFileFoundMessage() As String
             Return String.Format(Messages.LibraryV2.Publish.TempFileFoundRestartPane, _distantFile.Name, GetLastEditorMessage(_tempFile),
-             _tempFile.ModificationDate.ReadableTimeAgoFrom(Date.UtcNow), _tempFile.FullName)
+             _tempFile.ModificationDate.ReadableDateAgoFrom(Date.UtcNow), _tempFile.FullName)
         End Function
 
         Private Function GetOverwriteWarningMessage() As String
@@ -110,13 +110,13 @@ Namespace LibraryV2.Publish.Publisher.Conflict
             ' queried again here.
             Dim localContent = GetLocalContent()
             Return String.Format(Messages.LibraryV2.Publish.WarningBeforeOverwriteMessage, localContent.Name,
-             GetEditorOrYou(localContent.LastEditor), localContent.ModificationDate.ReadableTimeAgoFrom(Date.UtcNow))
+             GetEditorOrYou(localContent.LastEditor), localContent.ModificationDate.ReadableDateAgoFrom(Date.UtcNow))
         End Function
 
         Private Function GetCacheOutOfDateMessage() As String
             Return String.Format(Messages.LibraryV2.Publish.CacheOutOfDateRestartPane, _distantFile.Name,
                                  GetLastEditorMessage(_distantFile),
-                                 _distantFile.ModificationDate.ReadableTimeAgoFrom(Date.UtcNow))
+                                 _distantFile.ModificationDate.ReadableDateAgoFrom(Date.UtcNow))
         End Function
 
         Private Function GetOldTemporaryFileFoundLogMessage() As String

@@ -1,3 +1,5 @@
+Imports LorviLin.Common.Exceptions
+Imports LorviLin.Common.Language
 Imports LorviLin.Common.Helpers
 Imports LorviLin.Engine.LibraryV2.Publish.Publisher
 Imports LorviLin.Engine.LibraryV2.Storage.DistantUnits
@@ -50,6 +52,17 @@ Namespace LibraryV2.Publish.ShapePublisher.Word
             _window = window
             _shapeRange = shapeRange
         End Sub
+
+        ''' <summary>
+        ''' One wrapper per shape of the selection; an empty selection is refused.
+        ''' </summary>
+        Public Function GetSelectedShapesOrThrow() As List(Of IShapeWrapper)
+            If _shapeRange Is Nothing OrElse Not _shapeRange.Cast(Of Microsoft.Office.Interop.Word.Shape).Any() Then
+                Throw New ImpossibleActionMessageException(Messages.PowerPoint.ShapeMustBeSelected)
+            End If
+            Return _shapeRange.Cast(Of Microsoft.Office.Interop.Word.Shape).
+                Select(Function(shape) DirectCast(BuildShapeWrapper(shape), IShapeWrapper)).ToList()
+        End Function
 
         Private Function BuildShapeWrapper(shape As Microsoft.Office.Interop.Word.Shape) As WordShapeWrapper
             'Copy action to clipboard adapted to Word
