@@ -16,12 +16,12 @@ Namespace LibraryV2.Insert.Slides
         Private ReadOnly _cachedSlideDeck As ICache(Of IStoredSlideDeck)
         Private ReadOnly _newPresentation As MsPowerPoint.Presentation
         Private ReadOnly _subsectionMarkersRemover As ISubsectionMarkersRemover
-        Private ReadOnly _userInsertItemExtraStat As Tracking.LorviLinActions
+        Private ReadOnly _userInsertItemExtraStat As Stats.Tracking.LorviLinActions
 
         Public Sub New(ByVal cachedSlideDeck As ICache(Of IStoredSlideDeck),
                        ByVal newPresentation As MsPowerPoint.Presentation,
                        ByVal subsectionMarkersRemover As ISubsectionMarkersRemover,
-                       Optional ByVal userInsertItemExtraStat As Tracking.LorviLinActions = 0)
+                       Optional ByVal userInsertItemExtraStat As Stats.Tracking.LorviLinActions = 0)
             _cachedSlideDeck = cachedSlideDeck
             _newPresentation = newPresentation
             _subsectionMarkersRemover = subsectionMarkersRemover
@@ -154,10 +154,10 @@ Namespace LibraryV2.Insert.Slides
             Dim allInsertedSlides As List(Of MsPowerPoint.Slide) = _newPresentation.Slides.ToList
             ' Counts every slide present after the linked slide update, not only the original deck
             ' slides.
-            Helpers.SlidesDynamicLibraryItemsHelper.SendStatsCountingDynamicLibraryItems(allInsertedSlides, Tracking.LorviLinActions.slidesAccess)
+            Helpers.SlidesDynamicLibraryItemsHelper.SendStatsCountingDynamicLibraryItems(allInsertedSlides, Stats.Tracking.LorviLinActions.slidesAccess)
 
             ' Track additional "action" stat (like the Catalog)
-            Tracking.StatsTracker.TrackSingleAction(_userInsertItemExtraStat)
+            Stats.Tracking.StatsTracker.TrackSingleAction(_userInsertItemExtraStat)
         End Function
     End Class
 End Namespace

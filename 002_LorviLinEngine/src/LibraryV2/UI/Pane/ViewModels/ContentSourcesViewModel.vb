@@ -178,7 +178,7 @@ Namespace LibraryV2.UI.Pane.ViewModels
                 .Mail = currentUserInfo.Mail,
                 .MachineCode = currentUserInfo.CodeMachine
             }
-            Dim contentProviderFactory = ContentProviderFactory.CreateFromContentSource(contentSource)
+            Dim contentProviderFactory = LorviLin.ContentRepository.Tombstone.Services.ContentProviderFactory.CreateFromContentSource(contentSource)
 
             Return contentProviderFactory.Build(OptionSystem.IsAdminOrIntegrator, userIdentificationInfo)
         End Function

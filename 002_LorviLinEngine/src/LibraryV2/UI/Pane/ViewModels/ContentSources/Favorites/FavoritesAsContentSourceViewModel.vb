@@ -10,6 +10,7 @@ Imports LorviLin.Engine.LibraryV2.Suggestions
 Imports LorviLin.Engine.LibraryV2.UI.Pane.Models
 Imports LorviLin.Engine.LibraryV2.UI.Pane.Tools
 Imports LorviLin.Engine.LibraryV2.UI.Pane.Views
+Imports LorviLin.Engine.Tools.LorviLinTheme.Commands
 Imports LorviLin.Engine.Tools.LorviLinTheme.Windows.Popup
 Imports LorviLin.Stats.Tracking
 
@@ -23,6 +24,19 @@ Partial Public Class FavoritesAsContentSourceViewModel
     Private ReadOnly _paneViewModel As PaneViewModel
     Public Property GoToLibraryCommand As ICommand
     Private Property UpdateOngoing As Boolean
+
+    Public Const FavoritesName As String = "Favorites"
+
+    ''' <summary>
+    ''' The favorites tab starts unselected; its items open their popups through the pane host.
+    ''' </summary>
+    Public Sub New(paneHost As LorviLin.Engine.Tools.UI.IPaneHost, localCache As ILocalCache, favorites As IFavorites)
+        MyBase.New(FavoritesName, ContentSourceType.Favorites, False, paneHost)
+        _localCache = localCache
+        _favorites = favorites
+        _attachedPopupWindowDisplayer = New AttachedPopupWindowDisplayer(paneHost)
+        GoToLibraryCommand = New ActionCommand(Sub(o) GoToLibrary(), True, "Library Pane favorites go to library")
+    End Sub
 
     Protected Overrides Sub OnLeavingTab()
     End Sub
