@@ -180,7 +180,7 @@ Namespace LibraryV2.Insert.Shapes
                     ' ignoring case, and throws if there is none.
                     Dim imageEntry As ZipArchiveEntry = entries.FirstOrDefault(Function(entry) imageExtensions.Any(Function(imageExtension) entry.Name.EndsWith("." & imageExtension, StringComparison.OrdinalIgnoreCase)))
                     If imageEntry Is Nothing Then Throw New Exception("Could not find image in shape file")
-                    Dim createTempFileInfo As FileInfo = Config.FileSystem.CreateTempFileInfo("", False)
+                    Dim createTempFileInfo As FileInfo = LorviLin.Common.Config.FileSystem.CreateTempFileInfo("", False)
                     Dim destinationFileName As String = createTempFileInfo.ToStructuredPath().PathAsString
                     imageEntry.ExtractToFile(destinationFileName, True)
                     Return createTempFileInfo
