@@ -71,8 +71,8 @@ Public Class NotificationSender
             Return
         End If
 
-        Dim viewModel = New Engine.Tools.LorviLinTheme.Windows.Information.InformationViewModel(Common.Language.Messages.LibraryV2.UI.NotificationConfirm, NotificationIconName, Common.Language.Messages.Common2.Ok, True, False, Nothing)
-        Dim view = New Engine.Tools.LorviLinTheme.Windows.Information.InformationWindow(viewModel)
+        Dim viewModel = New Tools.LorviLinTheme.Windows.Information.InformationViewModel(Common.Language.Messages.LibraryV2.UI.NotificationConfirm, NotificationIconName, Common.Language.Messages.Common2.Ok, True, False, Nothing)
+        Dim view = New Tools.LorviLinTheme.Windows.Information.InformationWindow(viewModel)
 
         view.SaferShowDialogWithOwner(Common.Language.Messages.LibraryV2.UI.NotificationConfirm)
 

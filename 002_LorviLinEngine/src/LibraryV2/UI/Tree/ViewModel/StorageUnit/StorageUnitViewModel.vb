@@ -63,7 +63,7 @@ Namespace LibraryV2.UI.Tree.ViewModel.StorageUnit
 
         Public ReadOnly Property ShowInCacheCommand As Object
             Get
-                Dim storedFolder = CachedStorageUnit.LocalFolder.ToStructuredPath()
+                Dim storedFolder = Tools.Extensions.FileSystemInfoExtension.ToStructuredPath(CachedStorageUnit.LocalFolder)
                 Return ExplorerCommandFactory.CreateShowInCacheCommand(True, storedFolder)
             End Get
         End Property
