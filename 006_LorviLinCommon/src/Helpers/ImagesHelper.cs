@@ -35,6 +35,23 @@ namespace LorviLin.Common.Helpers
         }
 
         /// <summary>
+        /// A picture from a file or pack URI, as a GDI+ image that can be drawn on.
+        /// </summary>
+        public static Image LoadImage(string uri)
+        {
+            var encoder = new PngBitmapEncoder();
+            encoder.Frames.Add(BitmapFrame.Create(LoadBitmapImage(uri)));
+            using (var stream = new MemoryStream())
+            {
+                encoder.Save(stream);
+                using (var image = Image.FromStream(stream))
+                {
+                    return new Bitmap(image);
+                }
+            }
+        }
+
+        /// <summary>
         /// The largest part of the picture, around its centre, whose width and height have the ratio
         /// width / height.
         /// </summary>

@@ -6,6 +6,8 @@ Namespace LibraryV2.Publish.Extraction
 	''' </summary>
 	Friend Interface IExtractedItem(Of T As IStoredItem)
 
+		ReadOnly Property StoredItem As T
+
 		Sub ApplyMetadata(distantStorageUnitPath As String)
 
 	End Interface

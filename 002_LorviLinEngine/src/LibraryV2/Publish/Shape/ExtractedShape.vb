@@ -10,7 +10,7 @@ Namespace LibraryV2.Publish.Shape
         Implements Publish.Extraction.IExtractedItem(Of IPowerpointStoredShape)
         Private ReadOnly _shape As MsPowerPoint.Shape
 
-        Public ReadOnly Property StoredItem As IPowerpointStoredShape
+        Public ReadOnly Property StoredItem As IPowerpointStoredShape Implements Publish.Extraction.IExtractedItem(Of IPowerpointStoredShape).StoredItem
 
         Public Sub New(shape As MsPowerPoint.Shape, storedShape As IPowerpointStoredShape)
             _shape = shape

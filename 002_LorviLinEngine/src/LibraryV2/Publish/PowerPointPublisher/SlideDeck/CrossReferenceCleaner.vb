@@ -4,6 +4,7 @@ Imports LorviLin.Common.Extensions
 Imports LorviLin.Common.Language
 Imports LorviLin.Engine.PowerPoint.CrossReferencing.Common.Interfaces
 Imports LorviLin.Engine.PowerPoint.CrossReferencing.Common.Wrappers
+Imports LorviLin.Engine.PowerPoint.CrossReferencing.Update
 Imports Microsoft.Office.Interop.PowerPoint
 Imports Microsoft.VisualBasic
 
@@ -42,7 +43,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck
         End Function
 
         Private Shared Function GetCrossReferencesToClean(presentation As Presentation, indexesOfSlidesToClean As ICollection(Of Integer)) As IList(Of ICrossReference)
-            Dim presentationWrapper As New PresentationWrapper(presentation)
+            Dim presentationWrapper As New PresentationCrossReferences(presentation)
             ' A cross-reference is kept when the index of the slide holding it is in the set.
             Return presentationWrapper.CrossReferences.Where(Function(cr) indexesOfSlidesToClean.Contains(cr.ParentSlideIndex)).ToList()
         End Function

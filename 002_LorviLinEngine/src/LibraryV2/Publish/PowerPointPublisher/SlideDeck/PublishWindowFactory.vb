@@ -1,5 +1,4 @@
 Imports System.Collections.Generic
-Imports LorviLin.Engine.LibraryV2.Insert.Slides
 Imports System.Linq
 Imports System.Threading.Tasks
 Imports LorviLin.Common.Helpers

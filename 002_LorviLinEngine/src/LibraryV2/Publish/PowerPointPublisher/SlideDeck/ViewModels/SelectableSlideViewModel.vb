@@ -1,9 +1,8 @@
 Imports Microsoft.Office.Interop
-Imports LorviLin.Engine.LibraryV2.Insert.Slides
 Imports PowerPoint = Microsoft.Office.Interop.PowerPoint
 Imports LorviLin.Common.Language.Messages.LibraryV2.Publish.PublishWindow
 Imports LorviLin.Common.Wpf
-Imports LorviLin.Engine.Tools.Extensions.PptSlideExtensions
+Imports LorviLin.Engine.Tools.Extensions
 
 Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck.ViewModels
 
