@@ -91,6 +91,22 @@ namespace LorviLin.Common.Extensions
         }
 
         /// <summary>
+        /// The keys held by more than one item, each once.
+        /// </summary>
+        public static List<TKey> GetDuplicateKeys<T, TKey>(this IEnumerable<T> items, Func<T, TKey> keySelector)
+        {
+            return items.GroupBy(keySelector).Where(group => group.Count() > 1).Select(group => group.Key).ToList();
+        }
+
+        /// <summary>
+        /// The items as one line of text, separated by commas, for the logs.
+        /// </summary>
+        public static string Dump<T>(this IEnumerable<T> items)
+        {
+            return string.Join(", ", items);
+        }
+
+        /// <summary>
         /// Sorts by the key, from the greatest when descending.
         /// </summary>
         public static IOrderedEnumerable<T> OrderBy<T, TKey>(this IEnumerable<T> source, Func<T, TKey> keySelector, bool descending)

@@ -21,7 +21,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck
             Dim app = Engine.PowerPoint.Application
             Dim presentation = app.ActivePresentation()
             ' This is Nothing when no slides are active. It is handed to the base class as is.
-            Dim range = app.GetActiveSlidesOrNothing()
+            Dim range = ToolsPpt.GetActiveSlidesOrNothing(app)
 
             Return New IndividualSlidesPublisher(presentation, range, publishDirectoryPath, New SlideTagger, subsectionMarkersRemover)
         End Function

@@ -22,7 +22,7 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck
             Dim app = Engine.PowerPoint.Application
             Dim presentation = app.ActivePresentation()
             ' This is Nothing when no slides are active. It is passed on unchanged.
-            Dim range As SlideRange = presentation.Application.GetActiveSlidesOrNothing()
+            Dim range As SlideRange = ToolsPpt.GetActiveSlidesOrNothing(presentation.Application)
 
             Return New SlideDeckPublisher(presentation, range, publishDirectoryPath, slideTagger, subsectionMarkersRemover)
         End Function
