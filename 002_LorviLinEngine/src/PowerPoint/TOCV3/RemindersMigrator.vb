@@ -1,4 +1,5 @@
 Imports LorviLin.Common.Helpers
+Imports LorviLin.Common.Extensions
 Imports LorviLin.Engine.PowerpointToolbox.TOCV3
 Imports LorviLin.Engine.Tools.Extensions
 

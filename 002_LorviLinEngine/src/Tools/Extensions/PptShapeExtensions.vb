@@ -2,6 +2,7 @@ Imports System.Runtime.CompilerServices
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop.PowerPoint
 Imports LorviLin.Common.Logging
+Imports LorviLin.Engine.Tools.WindowsAPI
 
 Namespace Tools.Extensions
     ''' <summary>
@@ -120,6 +121,15 @@ Namespace Tools.Extensions
         Public Function InnerShapes(shape As Shape) As IEnumerable(Of Shape)
             If shape.IsGroupShape() Then Return shape.GroupItems.Cast(Of Shape)()
             Return New Shape() {shape}
+        End Function
+
+        ''' <summary>Copies the shape and pastes it into <paramref name="destinationShapes"/>; returns the pasted range.</summary>
+        <Extension>
+        Public Function CopyPasteFunctionToShapes(shape As Shape, destinationShapes As Shapes) As ShapeRange
+            Return ClipboardAPI.ClipboardWrapper.CopyPasteFunction(Function()
+                                                                       shape.Copy()
+                                                                       Return destinationShapes.Paste()
+                                                                   End Function)
         End Function
 
     End Module

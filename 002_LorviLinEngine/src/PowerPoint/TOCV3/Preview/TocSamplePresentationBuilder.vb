@@ -66,7 +66,7 @@ Namespace PowerPoint.TOCV3.Preview
 
 			' Above Office 2013 the refresh runs on the hidden presentation. On older versions the
 			' presentation is given a window for the refresh and is hidden again afterwards.
-			If OfficeVersionHelper.GetMajorVersionNumber() > OfficeVersionNumber.Office2013 Then
+			If OfficeVersionHelper.GetMajorVersionNumber() > OfficeVersionHelper.EOfficeVersion.Office2013 Then
 				_tocSystem.PerformMinimalTocRefreshWithoutDoEvents()
 			Else
 				RefreshTocOnUnhiddenPresentation(newTemporaryPresentation)

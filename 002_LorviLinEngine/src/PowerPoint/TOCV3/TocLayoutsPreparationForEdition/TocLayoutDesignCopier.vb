@@ -51,7 +51,7 @@ Namespace PowerPoint.TOCV3.TocLayoutsPreparationForEdition
             ' Nothing when the presentation holds no agenda design; that value is passed on to
             ' ReplaceButKeepLayoutsAndShapes as is.
             Dim firstTocDesign = presentation.TocDesigns().FirstOrDefault()
-            Dim designTheme = DesignTheme.CreateFromTocLayout(tocLayout, presentation)
+            Dim designTheme = Helpers.OperationsOnMastersAndLayouts.DesignTheme.CreateFromTocLayout(tocLayout, presentation)
             designTheme.ReplaceButKeepLayoutsAndShapes(firstTocDesign)
         End Sub
 
