@@ -81,14 +81,16 @@ Namespace Tools.Extensions
         End Function
 
         ''' <summary>
-        ''' Names the shape; a name PowerPoint refuses is logged and the old name stays.
+        ''' Names the shape; a name PowerPoint refuses is logged and the fallback name, if given, is
+        ''' tried instead, else the old name stays.
         ''' </summary>
         <Extension>
-        Public Sub SaferSetName(shape As Shape, name As String)
+        Public Sub SaferSetName(shape As Shape, name As String, Optional fallbackName As String = Nothing)
             Try
                 shape.Name = name
             Catch ex As Exception
                 Log.Warning($"Could not name the shape '{name}'", ex)
+                If fallbackName IsNot Nothing Then shape.SaferSetName(fallbackName)
             End Try
         End Sub
 

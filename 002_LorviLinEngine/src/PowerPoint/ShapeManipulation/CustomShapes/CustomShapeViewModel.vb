@@ -39,11 +39,11 @@ Namespace PowerPoint.ShapeManipulation.CustomShapes
             End Get
         End Property
 
-        Public ReadOnly Property InsertCustomShapeCommand As ICommand = New ActionCommand(AddressOf Insert, enabled:=True, description:="Insert selected custom shape")
+        Public ReadOnly Property InsertCustomShapeCommand As ICommand = New ActionCommand(AddressOf Insert, handleExceptions:=True, featureName:="Insert selected custom shape")
 
-        Public ReadOnly Property RenameCommand As ICommand = New ActionCommand(AddressOf Rename, enabled:=True, description:="Rename selected custom shape")
+        Public ReadOnly Property RenameCommand As ICommand = New ActionCommand(AddressOf Rename, handleExceptions:=True, featureName:="Rename selected custom shape")
 
-        Public ReadOnly Property DeleteCommand As ICommand = New ActionCommand(AddressOf Delete, enabled:=True, description:="Delete selected custom shape")
+        Public ReadOnly Property DeleteCommand As ICommand = New ActionCommand(AddressOf Delete, handleExceptions:=True, featureName:="Delete selected custom shape")
 
         ''' <summary>
         ''' The admin flag is read again at every comparison, so the order follows the current

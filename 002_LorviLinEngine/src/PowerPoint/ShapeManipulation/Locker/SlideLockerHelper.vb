@@ -10,7 +10,7 @@ Namespace PowerPoint.ShapeManipulation.Locker
 
         Public Shared Function AskUserForOutputFilePath(ByVal fileName As String) As String
             ' Save As file dialog
-            Dim msoFileDialog = Application.FileDialog(Microsoft.Office.Core.MsoFileDialogType.msoFileDialogSaveAs)
+            Dim msoFileDialog = Engine.PowerPoint.Application.FileDialog(Microsoft.Office.Core.MsoFileDialogType.msoFileDialogSaveAs)
             ' The suggested name is the original name plus the suffix, so "Deck" is offered as
             ' "Deck_locked".
             msoFileDialog.InitialFileName = String.Format("{0}{1}", fileName, LockedSuffix)

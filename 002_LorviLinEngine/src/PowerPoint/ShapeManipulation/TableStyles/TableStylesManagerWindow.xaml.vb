@@ -74,7 +74,7 @@ Namespace PowerPoint.ShapeManipulation.TableStyles
             NotifyPropertyChanged("TableStyleViewModels")
         End Sub
 
-        Public Property OnWindowClosingCommand As ICommand = New Tools.LorviLinTheme.Commands.ActionCommand(New Action(AddressOf OnWindowClosing), True, "Template Manager OnWindowClosing")
+        Public Property OnWindowClosingCommand As ICommand = New Tools.LorviLinTheme.Commands.ActionCommand(AddressOf OnWindowClosing, True, "Template Manager OnWindowClosing")
 
         Private Sub OnWindowClosing()
             ' PowerPoint is told that table styles are out of date only when the service reported

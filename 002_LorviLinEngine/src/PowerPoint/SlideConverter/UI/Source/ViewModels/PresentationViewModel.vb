@@ -93,7 +93,7 @@ Public Class PresentationViewModel
         _slideMigrationDestinationPaneService = slideMigrationDestinationPaneService
         _slideMigrationService = slideMigrationService
         ' Checklist definition
-        Dim checklist As New PowerpointEngineCheckList With {.CheckForSlideSelected = True}
+        Dim checklist As New PowerpointEngineCheckList(True, False) With {.CheckForSlideSelected = True}
         _MigrateCommand = New EngineActionCommand(Sub()
                                                       ' Tracked before Migrate runs, so the action is
                                                       ' counted even if the migration then fails.
