@@ -121,7 +121,7 @@ Public Class RangeContentSource
             Return InsertTableInSlide(firstSelectedSlide, selectedShape.Top, selectedShape.Left)
         Else
             Dim result = InsertTableInSlide(firstSelectedSlide)
-            result.CenterShapeInSlide()
+            result.CenterInSlide()
             Return result
         End If
     End Function

@@ -1,4 +1,5 @@
 Imports LorviLin.Common.Wpf
+Imports LorviLin.Common.Logging
 Imports LorviLin.Engine.ImportExcel.LorviLinLink
 Imports LorviLin.Engine.Tools.LorviLinTheme.Windows
 Imports LorviLin.Engine.ImportExcel.UpdateAll
@@ -14,6 +15,7 @@ Namespace ImportExcel
         Private _index As Integer
         Private _isSelected As Boolean
         Private _updateResultMessage As String = "-"
+        Private _sectionNumber As String
 
         Public Property Link As LorviLinLinkBase
         Public Property Result As UpdateResultDetail
@@ -70,5 +72,31 @@ Namespace ImportExcel
             If onlyUpdateState AndAlso result.Result = UpdateResult.Ok Then Return
             UpdateResultMessage = result.UserFriendlyTextShort
         End Sub
+
+        ''' <summary>
+        ''' The page or slide that holds the link in its destination, read once the window shows.
+        ''' </summary>
+        Public Property SectionNumber As String
+            Get
+                Return _sectionNumber
+            End Get
+            Set(value As String)
+                _sectionNumber = value
+                NotifyPropertyChanged()
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Reads the link's page number, which Word computes slowly, yielding first so the window
+        ''' stays responsive; a destination that can't be read leaves the number empty.
+        ''' </summary>
+        Public Async Function TrySetSectionNumberAsync() As Task
+            Await Task.Yield()
+            Try
+                SectionNumber = Link.PageNumber
+            Catch ex As Exception
+                Log.Error($"Unexpected exception in {NameOf(TrySetSectionNumberAsync)}", ex)
+            End Try
+        End Function
     End Class
 End Namespace
