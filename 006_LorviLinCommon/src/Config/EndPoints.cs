@@ -64,6 +64,8 @@ namespace LorviLin.Common.Config
         public static string AccountSettings(string accountId) => PortalPublicApiDomain + $"/integrator/accounts/{Escape(accountId)}/settings";
         public static string AllAccountsAndClientsEndPoint() => PortalPublicApiDomain + "/integrator/accounts-and-clients";
         public static string CustomizationCloudReadListEndpoint() => PortalPublicApiDomain + "/customizations/list";
+        public static string CustomizationCloudAccessEndpoint(string clientId, string accountId) =>
+            PortalPublicApiDomain + $"/customizations/access?client={Escape(clientId)}&account={Escape(accountId)}";
         public static string SetupGenerationEndPoint() => PortalPublicApiDomain + "/setup/generate";
         public static string GetSetupQueueSize(string licenseAuthToken) => PortalPublicApiDomain + $"/setup/queue?token={Escape(licenseAuthToken)}";
         public static string BrandfetchUrl => PortalPublicApiDomain + "/providers/logodatabase";

@@ -36,6 +36,20 @@ Namespace ImportExcel.GoToLastExport
             End Try
         End Sub
 
+        ''' <summary>
+        ''' Activates the open document with this full name and selects the latest link with the uid.
+        ''' Errors are logged rather than raised.
+        ''' </summary>
+        Public Shared Sub GoToLastExportInWord(documents As MsWord.Documents, fullName As String, uid As String)
+            Try
+                Dim document As MsWord.Document = documents.Cast(Of MsWord.Document)().First(Function(d) d.FullName = fullName)
+                document.Activate()
+                FocusInDocument(document, uid)
+            Catch ex As Exception
+                Logging.Log.[Error](String.Format("Failed to activate document {0}", fullName), ex)
+            End Try
+        End Sub
+
         Private Shared Sub TryReleasePresentation(presentation As MsPowerPoint.Presentation)
             Try
                 If presentation IsNot Nothing Then
