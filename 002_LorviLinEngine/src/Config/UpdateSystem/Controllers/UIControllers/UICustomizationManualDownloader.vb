@@ -89,7 +89,7 @@ Namespace Config.UpdateSystem.Controllers.UIControllers
             Dim threadDispatcher As New ThreadDispatcher(Engine.Instance.MainThreadDispatcher)
             Dim waitWindowAction As New WaitWindow.AsyncWaitWindowAction(toDo, viewModel, threadDispatcher)
             Dim waitWindow As New WaitWindow.AsyncWaitWindow(viewModel, waitWindowAction, Engine.Instance)
-            waitWindow.ShowTransitoryDialog(WaitWindow.ErrorHandling.UseDefaultErrorWindow)
+            waitWindow.ShowTransitoryDialog(Global.LorviLin.Engine.Tools.LorviLinTheme.Windows.WaitWindow.ErrorHandling.UseDefaultErrorWindow)
             Return isDownloaded
         End Function
 
