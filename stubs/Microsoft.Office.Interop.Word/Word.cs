@@ -343,7 +343,8 @@ namespace Microsoft.Office.Interop.Word
         internal Application Owner => Application;
         public Selection Selection { get; internal set; }
         public View View { get; } = new View();
-        public string Caption => Document.Name;
+        string caption;
+        public string Caption { get => caption ?? Document.Name; set => caption = value; }
         public int Hwnd { get; } = nextHwnd++;
         public int Left { get; set; }
         public int Top { get; set; }

@@ -55,7 +55,7 @@ namespace Microsoft.Office.Core
         msoEmbeddedOLEObject = 7, msoFormControl = 8, msoLine = 9, msoLinkedOLEObject = 10, msoLinkedPicture = 11,
         msoOLEControlObject = 12, msoPicture = 13, msoPlaceholder = 14, msoTextEffect = 15, msoMedia = 16, msoTextBox = 17,
         msoScriptAnchor = 18, msoTable = 19, msoCanvas = 20, msoDiagram = 21, msoInk = 22, msoInkComment = 23, msoSmartArt = 24,
-        msoSlicer = 25, msoWebVideo = 26
+        msoSlicer = 25, msoWebVideo = 26, msoGraphic = 28, msoLinkedGraphic = 29
     }
 
     public enum MsoAutoShapeType

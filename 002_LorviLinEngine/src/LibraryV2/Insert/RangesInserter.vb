@@ -47,6 +47,10 @@ Partial Friend Class RangesInserter: Implements IItemsInserter
 		NinjectKernel.[Get](Of IInsertionsCounter)().IncrementCounter(cachedRange.StoredItem)
 	End Sub
 
+	Private Shared Function GetRange(cachedRange As ICache(Of IStoredRange), document As Microsoft.Office.Interop.Word.Document) As Microsoft.Office.Interop.Word.Range
+		Return document.Bookmarks(cachedRange.StoredItem.BookmarkName).Range
+	End Function
+
 	Private Shared Sub TryCopyPaste(cachedRange As ICache(Of IStoredRange), sourceRange As Microsoft.Office.Interop.Word.Range,
 	                                destinationRange As Microsoft.Office.Interop.Word.Range)
 		Try

@@ -74,7 +74,7 @@ Namespace LibraryV2.Insert.Slides
         Private Shared Function CurrentOfficeVersionHasReuseSlidesPaneAutomaticDisplay() As Boolean
 
             ' Versions before Office 2016 never open the pane on their own.
-            If OfficeVersionHelper.GetMajorVersionNumber() < OfficeVersion.Office2016 Then
+            If OfficeVersionHelper.GetMajorVersionNumber() < OfficeVersionHelper.OfficeVersion.V2016 Then
                 Return False
             End If
 

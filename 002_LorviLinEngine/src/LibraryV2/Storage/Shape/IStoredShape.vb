@@ -1,6 +1,7 @@
 Imports LorviLin.Common.Attributes
 Imports LorviLin.Engine.LibraryV2.Storage.LocalCache
 Imports LorviLin.Engine.LibraryV2.Storage.StoredContent
+Imports LorviLin.Engine.Tools.WindowsAPI.ClipboardAPI.Serialization
 
 Namespace LibraryV2.Storage.Shape
 
@@ -34,6 +35,11 @@ Namespace LibraryV2.Storage.Shape
         ''' Like ExcelImportInfo, this is kept as a plain string in the stored JSON.
         ''' </summary>
         Property PowerBiMetadata As String
+
+        ''' <summary>
+        ''' The clipboard format kind of ShapeData.
+        ''' </summary>
+        Property Type As ShapeSerializer.SupportedTypes
 
     End Interface
 

@@ -33,7 +33,7 @@ Namespace LibraryV2.Storage.Shape
         <Newtonsoft.Json.JsonIgnore>
         Public Property ShapeData As Byte() Implements IStoredShape.ShapeData
 
-        Public Property Type As ShapeSerializer.SupportedTypes
+        Public Property Type As ShapeSerializer.SupportedTypes Implements IStoredShape.Type
 
         ''' <summary>
         ''' Named after the item's id, so two shapes of one storage unit never share an entry.

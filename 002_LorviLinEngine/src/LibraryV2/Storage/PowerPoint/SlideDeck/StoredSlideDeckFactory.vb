@@ -2,6 +2,7 @@ Imports LorviLin.Engine.LibraryV2.Insert.Slides
 Imports LorviLin.Engine.LibraryV2.Publish.Thumbnail
 Imports LorviLin.Engine.LibraryV2.Storage.PowerPoint.Slide
 Imports LorviLin.Engine.LibraryV2.Storage.StoredContent
+Imports LorviLin.Engine.Tools.Extensions
 Imports LorviLin.Engine.Tools.Extensions.PptSlideExtensions
 
 Namespace LibraryV2.Storage.PowerPoint.SlideDeck
