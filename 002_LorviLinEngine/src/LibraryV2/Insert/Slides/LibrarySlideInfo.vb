@@ -255,24 +255,4 @@ Namespace LibraryV2.Insert.Slides
             Return hashCode * 397
         End Function
     End Class
-
-    Public Module LibrarySlideTagExtensions
-        ''' <summary>
-        ''' Reads a tag value written with Boolean.ToString; a missing or unreadable tag is False.
-        ''' </summary>
-        <Extension>
-        Friend Function ToBoolean(tagValue As String) As Boolean
-            Dim result As Boolean
-            Return Boolean.TryParse(tagValue, result) AndAlso result
-        End Function
-
-        ''' <summary>
-        ''' Whether the slide came from the library as an individual slide, read from its plain
-        ''' (unprefixed) tags.
-        ''' </summary>
-        <Extension>
-        Public Function IsIndividualSlideFromLibrary(slide As Slide) As Boolean
-            Return LibrarySlideInfo.IsIndividualSlideFromLibrary(slide, String.Empty)
-        End Function
-    End Module
 End Namespace
