@@ -1,0 +1,88 @@
+Imports Microsoft.Office.Interop.PowerPoint
+Imports LorviLin.Common.Extensions
+Imports LorviLin.Engine.Config.LocalSettings
+Imports LorviLin.Engine.ExcelExport.ExcelLinkManager.Repository
+Imports LorviLin.Engine.ExcelExport.ExcelLinkManager.Resolve.BulkResolvePage
+Imports LorviLin.Engine.ExcelExport.HideTextExports.Manager
+Imports LorviLin.Engine.ExcelExport.LorviLinLink.LinksBreaker
+Imports LorviLin.Engine.ImportExcel
+Imports LorviLin.Engine.ImportExcel.HideTextExports
+Imports LorviLin.Engine.ImportExcel.Source
+Imports LorviLin.Engine.PowerPoint
+Imports LorviLin.Engine.Tools
+Imports LorviLin.Engine.Tools.Async
+Imports LorviLin.Engine.Tools.UI.UserPrompts
+
+Namespace ExcelExport.ExcelLinkManager
+    ''' <summary>
+    ''' Builds the view model of one link manager pane for the active presentation, over the
+    ''' services shared by all panes.
+    ''' </summary>
+    Public Class ExcelLinkManagerBuilder
+        Private ReadOnly _application As Application
+        Private ReadOnly _dispatcher As IThreadDispatcher
+        Private ReadOnly _hideTextExportsManager As IHideTextExportsManager
+        Private ReadOnly _presentationViewTypeWatcher As IPresentationViewTypeWatcher
+        Private ReadOnly _userPromptService As IUserPromptService
+        Private ReadOnly _linksBreakerService As ILinksBreakerService
+        Private ReadOnly _linkUpdatesNotifier As Updater.LinkUpdatesNotifier
+        Private ReadOnly _openedExcelLinkManagers As OpenedExcelLinkManagers
+        Private _unhidePowerPointTextExport As Boolean
+
+        Public Sub New(application As Application,
+                       dispatcher As IThreadDispatcher,
+                       hideTextExportsManager As IHideTextExportsManager,
+                       presentationViewTypeWatcher As IPresentationViewTypeWatcher,
+                       userPromptService As IUserPromptService,
+                       linksBreakerService As ILinksBreakerService,
+                       linkUpdatesNotifier As Updater.LinkUpdatesNotifier,
+                       openedExcelLinkManagers As OpenedExcelLinkManagers)
+            _application = application
+            _dispatcher = dispatcher
+            _hideTextExportsManager = hideTextExportsManager
+            _presentationViewTypeWatcher = presentationViewTypeWatcher
+            _userPromptService = userPromptService
+            _linksBreakerService = linksBreakerService
+            _linkUpdatesNotifier = linkUpdatesNotifier
+            _openedExcelLinkManagers = openedExcelLinkManagers
+        End Sub
+
+        ''' <summary>
+        ''' The hidden text exports of the presentation are shown again when the pane is built.
+        ''' </summary>
+        Public Function UnhidePowerPointTextExport() As ExcelLinkManagerBuilder
+            _unhidePowerPointTextExport = True
+            Return Me
+        End Function
+
+        Public Function Build() As ExcelLinkManagerViewModel
+            Dim presentation As Presentation = _application.ActivePresentation
+            If _unhidePowerPointTextExport Then _hideTextExportsManager.Unhide(New PresentationWrapper(presentation))
+
+            Dim cachingLinkRepository As New CachingLinkRepository(New PresentationExtractor(presentation, _dispatcher))
+            Dim refreshCommand As New RefreshLinkRepositoryCommand(cachingLinkRepository)
+            Dim linksUpdater As New Updater.LinksUpdater(cachingLinkRepository, _dispatcher, Engine.PowerPoint)
+            Dim createNoLinksPage As Func(Of IExcelLinkManagerNavigationService, IPageViewModel) = Function(navigation) New NoLinksPageViewModel(refreshCommand)
+            Dim createBulkResolvePage As Func(Of IEnumerable(Of LinkWithAssociatedSlide), IExcelLinkManagerNavigationService, IPageViewModel) =
+                Function(links, navigation) New BulkResolvePageViewModel(links.ToList(), linksUpdater, cachingLinkRepository, navigation, _dispatcher,
+                                                                         Function(lorviLinLinks) WorkbookParser.GetPotentialSourcesMultiple(ExcelAppFinder.GetExcelObjects(), lorviLinLinks),
+                                                                         Function(link) ExportID.GetTimeFromString(link.StoredSourceInformation.Id.StrLastExportDate).ToLocalTime())
+
+            ' The update, issues and single resolve pages fall back on the pages that exist.
+            Dim navigationService As New ExcelLinkManagerNavigationService(
+                createNoLinksPage,
+                createNoLinksPage,
+                createNoLinksPage,
+                Function(link, navigation) createBulkResolvePage.Invoke({link}, navigation),
+                createBulkResolvePage,
+                cachingLinkRepository)
+            navigationService.Init()
+
+            Dim viewModel As New ExcelLinkManagerViewModel(_application, cachingLinkRepository, UserSettings.Instance, _presentationViewTypeWatcher,
+                                                          presentation, navigationService, _openedExcelLinkManagers)
+            ' Not awaited; the view model hears of the end through the repository's Loaded event.
+            cachingLinkRepository.LoadAsync().FireAndForget(Nothing)
+            Return viewModel
+        End Function
+    End Class
+End Namespace
