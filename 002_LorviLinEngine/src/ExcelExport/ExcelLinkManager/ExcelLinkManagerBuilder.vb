@@ -1,3 +1,4 @@
+Imports System.Threading.Tasks
 Imports Microsoft.Office.Interop.PowerPoint
 Imports LorviLin.Common.Extensions
 Imports LorviLin.Engine.Config.LocalSettings
@@ -28,6 +29,8 @@ Namespace ExcelExport.ExcelLinkManager
         Private ReadOnly _linkUpdatesNotifier As Updater.LinkUpdatesNotifier
         Private ReadOnly _openedExcelLinkManagers As OpenedExcelLinkManagers
         Private _unhidePowerPointTextExport As Boolean
+        Private _existingUpdates As List(Of LinkInformation)
+        Private _issueViewActive As Boolean
 
         Public Sub New(application As Application,
                        dispatcher As IThreadDispatcher,
@@ -52,6 +55,22 @@ Namespace ExcelExport.ExcelLinkManager
         ''' </summary>
         Public Function UnhidePowerPointTextExport() As ExcelLinkManagerBuilder
             _unhidePowerPointTextExport = True
+            Return Me
+        End Function
+
+        ''' <summary>
+        ''' The results of an update run outside the pane are shown on the loaded links.
+        ''' </summary>
+        Public Function WithExistingUpdates(existingUpdates As List(Of LinkInformation)) As ExcelLinkManagerBuilder
+            _existingUpdates = existingUpdates
+            Return Me
+        End Function
+
+        ''' <summary>
+        ''' The pane opens on the issues once the links are loaded.
+        ''' </summary>
+        Public Function WithIssueViewActive() As ExcelLinkManagerBuilder
+            _issueViewActive = True
             Return Me
         End Function
 
@@ -81,8 +100,14 @@ Namespace ExcelExport.ExcelLinkManager
             Dim viewModel As New ExcelLinkManagerViewModel(_application, cachingLinkRepository, UserSettings.Instance, _presentationViewTypeWatcher,
                                                           presentation, navigationService, _openedExcelLinkManagers)
             ' Not awaited; the view model hears of the end through the repository's Loaded event.
-            cachingLinkRepository.LoadAsync().FireAndForget(Nothing)
+            LoadAsync(cachingLinkRepository, navigationService).FireAndForget(Nothing)
             Return viewModel
+        End Function
+
+        Private Async Function LoadAsync(cachingLinkRepository As ICachingLinkRepository, navigationService As IExcelLinkManagerNavigationService) As Task
+            Await cachingLinkRepository.LoadAsync()
+            If _existingUpdates IsNot Nothing Then Await cachingLinkRepository.SetLinkInformation(_existingUpdates)
+            If _issueViewActive Then navigationService.NavigateToIssuePage()
         End Function
     End Class
 End Namespace
