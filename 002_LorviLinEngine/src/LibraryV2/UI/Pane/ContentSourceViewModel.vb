@@ -4,6 +4,7 @@ Imports LorviLin.ContentRepository.Tombstone.Services
 Imports LorviLin.Engine.LibraryV2.SavedSearches
 Imports LorviLin.Engine.LibraryV2.UI.Pane.ViewModels.ContentSources
 Imports LorviLin.Engine.LibraryV2.UI.Pane.ViewModels.ContentSources.FilteringPreference
+Imports LorviLin.Engine.LibraryV2.UI.Pane.ViewModels.ContentSources.Filters
 Imports LorviLin.Engine.PowerpointToolbox.ShapeManipulation.ShapeOrganizer.UI
 Imports LorviLin.Engine.Tools.UI
 Imports LorviLin.Engine.Tools.UI.WPF
@@ -26,7 +27,7 @@ Namespace LibraryV2.UI.Pane
 
             ' The filters the user chose to show for this source are shown again.
             Dim filterSelections = If(filterPreferenceRepository.Read(source.Url).Value, New List(Of FilterSelectionPreference))
-            ContentSourceFiltersViewModel = New ContentSourceFiltersViewModel(contentProviderService, Sub() UpdateResultsAsync().FireAndForget(), New MessageAreaViewModel, Nothing, New PreferenceSensitiveFilterViewModelFactory(Nothing, filterSelections), savedSearchService)
+            ContentSourceFiltersViewModel = New ContentSourceFiltersViewModel(contentProviderService, Sub() UpdateResultsAsync().FireAndForget(), New MessageAreaViewModel, Nothing, New PreferenceSensitiveFilterViewModelFactory(New SettableFilterViewModelFactory, filterSelections), savedSearchService)
             ContentItemsViewModel = New ContentItemsViewModel(Nothing)
         End Sub
 
