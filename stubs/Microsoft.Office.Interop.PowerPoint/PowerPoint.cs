@@ -508,8 +508,17 @@ namespace Microsoft.Office.Interop.PowerPoint
         public int SlideNumber => SlideIndex + Owner.PageSetup.FirstSlideNumber - 1;
         public Comments Comments { get; } = new Comments();
         public MsoTriState HasNotesPage => MsoTriState.msoTrue;
-        public SlideRange NotesPage => new SlideRange(new[] { notes ?? (notes = new Slide(Owner, CustomLayout, 0) { Name = "Notes" }) });
+        public SlideRange NotesPage => new SlideRange(new[] { notes ?? (notes = NewNotesPage()) });
         Slide notes;
+
+        /// <summary>A notes page: a placeholder standing for the slide's image, then the body placeholder that keeps the notes' text.</summary>
+        Slide NewNotesPage()
+        {
+            var page = new Slide(Owner, CustomLayout, 0) { Name = "Notes" };
+            page.Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderPicture, 40, 40, 400, 225);
+            page.Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderBody, 40, 300, 400, 300);
+            return page;
+        }
         public MsoTriState Hidden { get => SlideShowTransition.Hidden; set => SlideShowTransition.Hidden = value; }
         public SlideShowTransition SlideShowTransition { get; } = new SlideShowTransition();
         public TimeLine TimeLine { get; } = new TimeLine();
