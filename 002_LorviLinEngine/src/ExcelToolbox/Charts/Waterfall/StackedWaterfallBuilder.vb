@@ -97,8 +97,9 @@ Namespace ExcelToolbox.Charts.Waterfall
                 container.PillarForCagrArrowRange.Cells(r).Formula = If(r = 1, $"={combined}", $"=IF(ABS({combined}-{before})<{Tolerance},{combined},"""")")
                 container.CurrentTotalRange.Cells(r).Formula = $"=IF({isVariation},{before}+{combined},{combined})"
                 ' The invisible base lifts a variation to the running total before it, less its
-                ' decreases, so its segments stack upward from there.
-                container.GapColumnRange.Cells(r).Formula = $"=IF({isVariation},{before}+{address(container.NegativeDataSumRange, r)},0)"
+                ' decreases (or, consolidated, less the whole decrease), so its bar stacks upward
+                ' from there.
+                container.GapColumnRange.Cells(r).Formula = $"=IF({isVariation},{before}+{container.IfConsolidateVariationsFormula($"MIN({combined},0)", address(container.NegativeDataSumRange, r))},0)"
                 container.PillarColumnRange.Cells(r).Formula = $"=IF({isVariation},0,{container.IfConsolidatePillarsFormula(combined, 0)})"
                 container.VariationRanges.PositiveAboveColumn.Cells(r).Formula = $"=IF({isVariation},{container.IfConsolidateVariationsFormula($"MAX({combined},0)", 0)},0)"
                 container.VariationRanges.NegativeAboveColumn.Cells(r).Formula = $"=IF({isVariation},{container.IfConsolidateVariationsFormula($"MAX(-{combined},0)", 0)},0)"
@@ -106,7 +107,7 @@ Namespace ExcelToolbox.Charts.Waterfall
                     Dim value = address(dataColumns(i), r)
                     segmentColumns(i).Cells(r).Formula = $"=IF({isVariation},{container.IfConsolidateVariationsFormula(0, $"ABS({value})")},{container.IfConsolidatePillarsFormula(0, value)})"
                 Next
-                container.TotalLabelPositionsAboveBarRange.Cells(r).Formula = $"=IF({isVariation},{before},0)+{address(container.PositiveDataSumRange, r)}"
+                container.TotalLabelPositionsAboveBarRange.Cells(r).Formula = $"=IF({isVariation},{before}+{container.IfConsolidateVariationsFormula($"MAX({combined},0)", address(container.PositiveDataSumRange, r))},{address(container.PositiveDataSumRange, r)})"
                 container.TotalLabelDataAboveBarRange.Cells(r).Formula = $"={combined}"
             Next
             container.CombinedDataRange.Worksheet.Calculate()
