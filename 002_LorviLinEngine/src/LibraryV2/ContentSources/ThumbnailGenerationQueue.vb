@@ -83,7 +83,7 @@ Namespace LibraryV2.ContentSources
                 ' Cancellation is checked only between items; an item already started always
                 ' finishes.
                 If cancelToken.IsCancellationRequested Then
-                    Log.Info($"{NameOf(ThumbnailGenerationQueue)}: generation task was canceled")
+                    Log.Info($"{NameOf(ThumbnailGenerationQueue(Of T))}: generation task was canceled")
                     Exit Do
                 End If
 

@@ -6,6 +6,7 @@ Imports LorviLin.Common.Language
 Imports LorviLin.Common.Logging
 Imports LorviLin.Common.Wpf
 Imports LorviLin.ContentRepository.Tombstone
+Imports LorviLin.ContentRepository.Tombstone.Connectors
 Imports LorviLin.Engine.LibraryV2.UI.Pane.ViewModels.ContentSources.Filters
 Imports LorviLin.Engine.PowerPoint.Tombstone.Pane.ViewModels.Filters
 Imports LorviLin.Engine.Tools.UI.WPF
@@ -86,16 +87,16 @@ Public Class ContentSourceFiltersViewModel
 
 	Public Property FilterViewModels As List(Of ISettableFilterViewModel) = New List(Of ISettableFilterViewModel)()
 
-	Public ReadOnly Property SaveSearchCommand As ICommand = New ActionCommand(AddressOf SaveSearch, blockInputUntilCompleted:=True, "Content source save search")
-	Public ReadOnly Property ClearSearchCommand As ICommand = New ActionCommand(AddressOf ClearSearch, blockInputUntilCompleted:=True, "Content source clear search")
+	Public ReadOnly Property SaveSearchCommand As ICommand = New ActionCommand(AddressOf SaveSearch, handleExceptions:=True, "Content source save search")
+	Public ReadOnly Property ClearSearchCommand As ICommand = New ActionCommand(AddressOf ClearSearch, handleExceptions:=True, "Content source clear search")
 
 	Public ReadOnly Property ApplyFiltersCommand As ICommand = New ActionCommand(Sub()
 																					 StatsTracker.TrackSingleAction(LorviLinActions.FilterDateApplied)
 																					 ApplyFilters()
-																				 End Sub, blockInputUntilCompleted:=True, "Apply filters")
+																				 End Sub, handleExceptions:=True, "Apply filters")
 
-	Public ReadOnly Property UpdateSelectedFiltersCommand As ICommand = New ActionCommand(AddressOf UpdateSelectedFilters, blockInputUntilCompleted:=True, "Content sources update selected filters")
-	Public ReadOnly Property ClearSearchBarCommand As ICommand = New ActionCommand(AddressOf ClearSearchBar, blockInputUntilCompleted:=True, "Content Source clear search bar")
+	Public ReadOnly Property UpdateSelectedFiltersCommand As ICommand = New ActionCommand(AddressOf UpdateSelectedFilters, handleExceptions:=True, "Content sources update selected filters")
+	Public ReadOnly Property ClearSearchBarCommand As ICommand = New ActionCommand(AddressOf ClearSearchBar, handleExceptions:=True, "Content Source clear search bar")
 
 	Private _textSearch As String
 	Private _appliedSearch As SavedSearch
@@ -124,7 +125,7 @@ Public Class ContentSourceFiltersViewModel
 	End Property
 
 	Private Function ShouldShowStoredItems() As Boolean
-		Return String.IsNullOrEmpty(_textSearch) AndAlso _contentProviderService.Features.HasFlag(DataSourceFeatures.Store)
+		Return String.IsNullOrEmpty(_textSearch) AndAlso _contentProviderService.Features.HasFlag(DataSourceFeatures.StoreSelection)
 	End Function
 
 	Public Property AppliedSearch As SavedSearch
@@ -371,7 +372,7 @@ Public Class ContentSourceFiltersViewModel
 
 			Log.Info($"{NameOf(ContentSourceFiltersViewModel)}: Filters retrieved!")
 			Me.FilterViewModels = Me.Filters _
-				.Where(Function(filter As IFilter) filter.Field.Type <> FieldType.Unknown AndAlso filter.Field.Type <> FieldType.Timestamp) _
+				.Where(Function(filter As IFilter) filter.Field.Type <> FieldType.Unsupported) _
 				.Select(AddressOf _filterViewModelFactory.CreateFilterViewModel) _
 				.ToList()
 
