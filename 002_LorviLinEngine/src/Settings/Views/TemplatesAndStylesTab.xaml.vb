@@ -1,7 +1,6 @@
 Imports System.Windows.Controls
 
 Namespace Settings.Views
-    <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
     Partial Public Class TemplatesAndStylesTab
         Inherits UserControl
 

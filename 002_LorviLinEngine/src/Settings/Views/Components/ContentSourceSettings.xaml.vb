@@ -4,7 +4,6 @@ Imports System.Windows.Controls
 Imports System.Windows
 
 Namespace Settings.Views.Components
-    <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
     Partial Public Class ContentSourceSettings
         Inherits ItemsControl
 

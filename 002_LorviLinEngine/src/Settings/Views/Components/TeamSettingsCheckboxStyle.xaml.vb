@@ -1,5 +1,4 @@
 Namespace Settings.Views.Components
-    <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
     Partial Public Class TeamSettingsCheckboxStyle
         Inherits System.Windows.ResourceDictionary
 
