@@ -99,7 +99,7 @@ Partial Class PrepareWaitForm
 
     Friend WithEvents labelTitle As Label
     Friend WithEvents PrepareActionsTableLayout As TableLayoutPanel
-    Friend WithEvents OkCancelButton As Engine.Tools.UI.CustomControls.LorviLinButton
+    Friend WithEvents OkCancelButton As LorviLin.Engine.Tools.UI.CustomControls.LorviLinButton
     Friend WithEvents LogoLorviLin As PictureBox
     Friend WithEvents PrepareProgressBar As ProgressBar
     Friend WithEvents WhiteRectangle As PictureBox

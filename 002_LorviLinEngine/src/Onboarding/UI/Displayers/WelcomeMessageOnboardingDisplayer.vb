@@ -14,7 +14,7 @@ Namespace Onboarding.UI.Displayers
         End Sub
 
         Public Sub Display(onboarding As IOnboarding) Implements IOnboardingDisplayer.Display
-            Dim welcomeWindowViewModel As New Engine.Onboarding.ViewModel.WelcomeWindowViewModel(_eventDispatcher)
+            Dim welcomeWindowViewModel As New LorviLin.Engine.Onboarding.ViewModel.WelcomeWindowViewModel(_eventDispatcher)
             Dim welcomeWindow As New WelcomeWindow(welcomeWindowViewModel)
             ' Marking happens only after this call returns. If showing throws, the onboarding
             ' stays unmarked and can be shown again.
