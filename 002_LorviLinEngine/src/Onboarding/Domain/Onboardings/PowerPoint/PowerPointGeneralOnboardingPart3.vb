@@ -1,24 +1,12 @@
 Imports LorviLin.Engine.Tools.Licensing
 
 Namespace Onboarding.Domain.Onboardings.PowerPoint
-    ''' <summary>
-    ''' A later step of the general PowerPoint tour, shown when the step before it is completed. The tour's flag
-    ''' was cleared by its first step, so only the licence decides.
-    ''' </summary>
+    ''' <summary>A later step of the general PowerPoint tour.</summary>
     Public Class PowerPointGeneralOnboardingPart3
-        Implements IOnboarding
-
-        Private ReadOnly _featureManager As IFeatureManager
+        Inherits LicensedOnboardingStep
 
         Public Sub New(featureManager As IFeatureManager)
-            _featureManager = featureManager
-        End Sub
-
-        Public Function HasToBeShown() As Boolean Implements IOnboarding.HasToBeShown
-            Return _featureManager.HasLicenseAndIsActivated()
-        End Function
-
-        Public Sub MarkAsShown() Implements IOnboarding.MarkAsShown
+            MyBase.New(featureManager)
         End Sub
     End Class
 End Namespace
