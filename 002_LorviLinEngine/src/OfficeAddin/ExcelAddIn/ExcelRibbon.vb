@@ -1,4 +1,3 @@
-Imports System.Resources
 Imports System.Xml.Linq
 Imports Microsoft.Office.Core
 Imports LorviLin.Engine.Excel.Commands
@@ -15,36 +14,21 @@ Imports LorviLin.Engine.ExcelToolbox.Helpers
 Imports LorviLin.Engine.ExcelToolbox.Operation
 Imports LorviLin.Engine.ImportExcel
 Imports LorviLin.Engine.OfficeAddin.RibbonViewModels
-Imports LorviLin.Engine.PowerPoint.Templates.UI
 Imports LorviLin.Engine.Tools.NinjectHelpers
 Imports LorviLin.Engine.Tools.UI.UserPrompts
 Imports LorviLin.Stats.Tracking
 
 Namespace OfficeAddin.ExcelAddIn
     ''' <summary>
-    ''' The Excel ribbon Office asks the add-in for: its XML, adapted by LorviLinRibbon to the
-    ''' licence and the Office version, and a callback for each of its controls. Each job's button
-    ''' calls the engine member that starts the job, and only once the ribbon is activated (a
-    ''' licence found); before that a press does nothing.
+    ''' The Excel ribbon (see LorviLinHostRibbon): its XML and a callback for each of its controls.
     ''' </summary>
     <Runtime.InteropServices.ComVisible(True)>
     Public Class ExcelRibbon
-        Inherits LorviLinRibbon
-        Implements IRibbonExtensibility, IRibbonUpdater
-
-        Private ReadOnly _addIn As ILorviLinAddIn
+        Inherits LorviLinHostRibbon
 
         Public Sub New(addIn As ILorviLinAddIn)
-            _addIn = addIn
-            ResourceMan = New ResourceManager("LorviLin.Engine.RibbonLabels", GetType(LorviLinRibbon).Assembly)
-            IconProviderFactory = New IconProviders.IconProviderFactory(ResourceMan)
+            MyBase.New(addIn, RibbonXml)
         End Sub
-
-        Protected Overrides ReadOnly Property LorviLinAddIn As ILorviLinAddIn
-            Get
-                Return _addIn
-            End Get
-        End Property
 
         ''' <summary>The ribbon XML before LorviLinRibbon adapts it.</summary>
         Public Shared ReadOnly Property RibbonXml As XElement =
@@ -156,14 +140,6 @@ Namespace OfficeAddin.ExcelAddIn
                     </tabs>
                 </ribbon>
             </customUI>
-
-        Public Function GetCustomUI(ribbonID As String) As String Implements IRibbonExtensibility.GetCustomUI
-            Return EditRibbonXMLDynamically(RibbonXml.ToString())
-        End Function
-
-        Protected Overrides Sub RemoveNonExistingControls(ribbonDocument As XDocument)
-            RemoveControlsWithoutCallback(ribbonDocument)
-        End Sub
 
         ''' <summary>The galleries' previews are made again at their next showing.</summary>
         Protected Overrides Sub ClearFormattingPreviewCaches()
@@ -359,31 +335,6 @@ Namespace OfficeAddin.ExcelAddIn
 
 #End Region
 
-        ''' <summary>
-        ''' The ribbon is enabled when a licence is found, unless asked to disable; the controls then
-        ''' re-read their state.
-        ''' </summary>
-        Public Overrides Sub UpdateEnabling(forceDisable As Boolean)
-            If Not forceDisable AndAlso Tools.Licensing.LicensingSystem.HasLicenseAndIsActivated() Then
-                ActivateRibbon()
-            Else
-                DeactivateRibbon()
-            End If
-        End Sub
-
-        Private Sub TryUpdateEnabling(forceDisable As Boolean) Implements IRibbonUpdater.TryUpdateEnabling
-            UpdateEnabling(forceDisable)
-        End Sub
-
-        ''' <summary>The Settings button's view model, made at the first click (its factory comes from the kernel).</summary>
-        Private ReadOnly Property SettingsViewModel As SettingsButtonViewModel
-            Get
-                If _settingsViewModel Is Nothing Then _settingsViewModel = New SettingsButtonViewModel(IconProviderFactory, NinjectKernel.Get(Of SettingsViewModelFactory)())
-                Return _settingsViewModel
-            End Get
-        End Property
-        Private _settingsViewModel As SettingsButtonViewModel
-
 
 
         Public Sub RepeatLastCommandButton_Click(control As IRibbonControl)
@@ -544,10 +495,6 @@ Namespace OfficeAddin.ExcelAddIn
 
         Public Sub SendSheetsOrSelectionButton_Click(control As IRibbonControl)
             If IsRibbonActivated Then Engine.Excel.TrySendSheetsOrSelection()
-        End Sub
-
-        Public Sub SettingsButton_Click(control As IRibbonControl)
-            If IsRibbonActivated Then SettingsViewModel.SettingsButton_Click()
         End Sub
 
         Public Sub AnonymizeButton_Click(control As IRibbonControl)

@@ -1,4 +1,3 @@
-Imports System.Resources
 Imports System.Xml.Linq
 Imports Microsoft.Office.Core
 Imports LorviLin.Engine.OfficeAddin.RibbonViewModels
@@ -7,29 +6,15 @@ Imports LorviLin.Engine.Tools.NinjectHelpers
 
 Namespace OfficeAddin.PowerPointAddIn
     ''' <summary>
-    ''' The PowerPoint ribbon Office asks the add-in for: its XML, adapted by LorviLinRibbon to the
-    ''' licence and the Office version, and a callback for each of its controls. Each job's button
-    ''' calls the engine member that starts the job, and only once the ribbon is activated (a
-    ''' licence found); before that a press does nothing.
+    ''' The PowerPoint ribbon (see LorviLinHostRibbon): its XML and a callback for each of its controls.
     ''' </summary>
     <Runtime.InteropServices.ComVisible(True)>
     Public Class PowerPointRibbon
-        Inherits LorviLinRibbon
-        Implements IRibbonExtensibility, IRibbonUpdater
-
-        Private ReadOnly _addIn As ILorviLinAddIn
+        Inherits LorviLinHostRibbon
 
         Public Sub New(addIn As ILorviLinAddIn)
-            _addIn = addIn
-            ResourceMan = New ResourceManager("LorviLin.Engine.RibbonLabels", GetType(LorviLinRibbon).Assembly)
-            IconProviderFactory = New IconProviders.IconProviderFactory(ResourceMan)
+            MyBase.New(addIn, RibbonXml)
         End Sub
-
-        Protected Overrides ReadOnly Property LorviLinAddIn As ILorviLinAddIn
-            Get
-                Return _addIn
-            End Get
-        End Property
 
         ''' <summary>The ribbon XML before LorviLinRibbon adapts it.</summary>
         Public Shared ReadOnly Property RibbonXml As XElement =
@@ -133,14 +118,6 @@ Namespace OfficeAddin.PowerPointAddIn
                 </ribbon>
             </customUI>
 
-        Public Function GetCustomUI(ribbonID As String) As String Implements IRibbonExtensibility.GetCustomUI
-            Return EditRibbonXMLDynamically(RibbonXml.ToString())
-        End Function
-
-        Protected Overrides Sub RemoveNonExistingControls(ribbonDocument As XDocument)
-            RemoveControlsWithoutCallback(ribbonDocument)
-        End Sub
-
         Private ReadOnly _contentSourceControls As New List(Of RibbonControl)
 
         ''' <summary>A large button for each content source shown in the ribbon, in the content sources' group.</summary>
@@ -167,35 +144,6 @@ Namespace OfficeAddin.PowerPointAddIn
         Public Function LicenseIncludesDynamicLibraries(control As IRibbonControl) As Boolean
             Return RibbonActivatedAndLicenseIncludes(Tools.Licensing.Features.DynamicLibraries)
         End Function
-
-        ''' <summary>No formatting previews are cached by this ribbon.</summary>
-        Protected Overrides Sub ClearFormattingPreviewCaches()
-        End Sub
-
-        ''' <summary>
-        ''' The ribbon is enabled when a licence is found, unless asked to disable; the controls then
-        ''' re-read their state.
-        ''' </summary>
-        Public Overrides Sub UpdateEnabling(forceDisable As Boolean)
-            If Not forceDisable AndAlso Tools.Licensing.LicensingSystem.HasLicenseAndIsActivated() Then
-                ActivateRibbon()
-            Else
-                DeactivateRibbon()
-            End If
-        End Sub
-
-        Private Sub TryUpdateEnabling(forceDisable As Boolean) Implements IRibbonUpdater.TryUpdateEnabling
-            UpdateEnabling(forceDisable)
-        End Sub
-
-        ''' <summary>The Settings button's view model, made at the first click (its factory comes from the kernel).</summary>
-        Private ReadOnly Property SettingsViewModel As SettingsButtonViewModel
-            Get
-                If _settingsViewModel Is Nothing Then _settingsViewModel = New SettingsButtonViewModel(IconProviderFactory, NinjectKernel.Get(Of SettingsViewModelFactory)())
-                Return _settingsViewModel
-            End Get
-        End Property
-        Private _settingsViewModel As SettingsButtonViewModel
 
         ''' <summary>The Library button's view model, made at the first click (its factory comes from the kernel).</summary>
         Private ReadOnly Property LibraryViewModel As LibraryButtonViewModel
@@ -372,10 +320,6 @@ Namespace OfficeAddin.PowerPointAddIn
 
         Public Sub PresentationOptionsButton_Click(control As IRibbonControl)
             If IsRibbonActivated Then Engine.PowerPoint.OpenPresentationOptionsPane()
-        End Sub
-
-        Public Sub SettingsButton_Click(control As IRibbonControl)
-            If IsRibbonActivated Then SettingsViewModel.SettingsButton_Click()
         End Sub
 
         Public Sub ChangeColorButton_Click(control As IRibbonControl)
