@@ -187,5 +187,11 @@ Namespace Tools.WindowsAPI
                                                   <[Out], MarshalAs(UnmanagedType.LPArray, SizeParamIndex:=2)> rgvarChildren As Object(),
                                                   ByRef pcObtained As Integer) As Integer
         End Function
+
+        <DllImport("oleacc.dll")>
+        Public Shared Function AccessibleObjectFromEvent(hwnd As IntPtr, dwObjectID As UInteger, dwChildID As UInteger,
+                                                         <MarshalAs(UnmanagedType.Interface)> ByRef ppacc As Object,
+                                                         ByRef pvarChild As Object) As Integer
+        End Function
     End Class
 End Namespace

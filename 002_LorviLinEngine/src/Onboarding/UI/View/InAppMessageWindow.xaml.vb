@@ -81,7 +81,7 @@ Namespace Onboarding.UI.View
             ' The handler is removed straight away, so this runs on the first render only.
             RemoveHandler ContentRendered, AddressOf OnContentWithVideoRendered
 
-            Dim element As MediaElement = FindVisualChildren(Of MediaElement)(Me).FirstOrDefault()
+            Dim element As MediaElement = DependencyObjectExtensions.FindVisualChildren(Of MediaElement)(Me).FirstOrDefault()
 
             ' Without a MediaElement the window stays at zero size and the storyboard never
             ' starts.

@@ -27,7 +27,7 @@ Namespace Tools.LorviLinTheme.Behaviors
             Dim activeWindowHandle As IntPtr = LorviLinWindow.GetActiveWindowHandle()
             AssociatedObject.SetOwner(activeWindowHandle)
             Dim fitRect = NinjectKernel.Get(Of IWindowRectangleService)().GetWindowRectangle(activeWindowHandle)
-            AssociatedObject.FitToPositionAndSizeOf(fitRect)
+            AssociatedObject.FitSizeToRectangle(fitRect)
         End Sub
     End Class
 End Namespace

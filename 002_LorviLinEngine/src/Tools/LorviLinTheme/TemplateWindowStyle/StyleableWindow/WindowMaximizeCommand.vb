@@ -13,9 +13,9 @@ Public Class WindowMaximizeCommand
     End Sub
 
     Private Shared Sub MaximizeWindow(parameter As Object)
-        Dim w = TryCast(parameter, Windows.Window)
+        Dim w = TryCast(parameter, System.Windows.Window)
         If w Is Nothing Then Return
-        w.WindowState = If(w.WindowState = Windows.WindowState.Maximized, Windows.WindowState.Normal, Windows.WindowState.Maximized)
+        w.WindowState = If(w.WindowState = System.Windows.WindowState.Maximized, System.Windows.WindowState.Normal, System.Windows.WindowState.Maximized)
     End Sub
 End Class
 
@@ -26,9 +26,9 @@ Public Class WindowMinimizeCommand
     End Sub
 
     Private Shared Sub MinimizeWindow(parameter As Object)
-        Dim w = TryCast(parameter, Windows.Window)
+        Dim w = TryCast(parameter, System.Windows.Window)
         If w Is Nothing Then Return
-        w.WindowState = Windows.WindowState.Minimized
+        w.WindowState = System.Windows.WindowState.Minimized
     End Sub
 End Class
 
@@ -39,7 +39,7 @@ Public Class WindowCloseCommand
     End Sub
 
     Private Shared Sub CloseWindow(parameter As Object)
-        Dim w = TryCast(parameter, Windows.Window)
+        Dim w = TryCast(parameter, System.Windows.Window)
         If w Is Nothing Then Return
         Dim dataContext = w.DataContext
         ' A view model implementing IClosingWindow closes the window itself, and w.Close is

@@ -8,6 +8,11 @@ Namespace Tools.UI.WPF.DragDrop
 Public Interface IDragAndDroppable(Of TUIView As System.Windows.Controls.ItemsControl, TSource, TDestination)
 
   ''' <summary>
+  ''' The control the drag starts from and the mouse positions are taken in.
+  ''' </summary>
+  ReadOnly Property InputElement As TUIView
+
+  ''' <summary>
   ''' Resolves the drop target from the element under the pointer.
   ''' </summary>
   Function GetNearestDestination(originalSource As UIElement) As TDestination
