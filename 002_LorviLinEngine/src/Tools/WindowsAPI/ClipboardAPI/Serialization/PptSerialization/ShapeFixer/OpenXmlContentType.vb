@@ -1,5 +1,6 @@
 Imports System.Xml.Linq
 Imports LorviLin.Common.Helpers
+Imports LorviLin.Common.Network.WebRequest
 
 
 Namespace Tools.WindowsAPI.ClipboardAPI.Serialization.PptSerialization.ShapeFixer
