@@ -162,7 +162,7 @@ Namespace ExcelToolbox.Formatting
         ''' </summary>
         Friend Sub BuildFromPageSetup(pageSetup As MsExcel.PageSetup, filename As String)
 
-            Dim filenameWorkbook = System.IO.Path.Combine(Config.FileSystem.Temp, System.IO.Path.GetRandomFileName() + ".xlsm")
+            Dim filenameWorkbook = System.IO.Path.Combine(Common.Config.FileSystem.Temp, System.IO.Path.GetRandomFileName() + ".xlsm")
             Dim workbook As MsExcel.Workbook = pageSetup.Parent.parent
             System.IO.File.Copy(workbook.FullName, filenameWorkbook)
 

@@ -42,6 +42,15 @@ Public Class InputsValidation
         Return nameValidator.Validate(fileName, FileError)
     End Function
 
+    ''' <summary>
+    ''' Checks the name and the destination both, so that both errors can be shown at once.
+    ''' </summary>
+    Public Function ValidateSampleDocumentInputs(fileNameWithoutExtension As String, folderPath As String, extension As String) As Boolean
+        Dim fileNameIsValid = ValidateFileName(fileNameWithoutExtension)
+        Dim pathIsValid = GetPathIsValid(folderPath.ToStructuredPath(), fileNameWithoutExtension & extension)
+        Return fileNameIsValid AndAlso pathIsValid
+    End Function
+
 
     Private Function GetPathIsValid(folderPath As StructuredPath, fileNameWithExtension As String) As Boolean
         Return AreSegmentsValid(folderPath) AndAlso

@@ -17,7 +17,7 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
     Public Class SampleDocumentViewModel
         Inherits Common.Wpf.NotifyPropertyChangedBase
 
-        Private ReadOnly _inputsValidation As InputsValidation
+        Private ReadOnly _inputsValidation As PowerPoint.Finalization.InputsValidation
         Private ReadOnly _workbook As MsExcel.Workbook
         Private ReadOnly _singleFolderBrowser As ISingleFolderBrowser
 
@@ -114,7 +114,7 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
             ' is first looked up when generating.
             ThrowIfModelFileDoesNotExist()
             _workbook = Engine.Excel.Application.ActiveWorkbook
-            _inputsValidation = New InputsValidation
+            _inputsValidation = New PowerPoint.Finalization.InputsValidation
 
             ' Set through the field so construction raises no change notification. A workbook
             ' named "Budget.xlsx" gives "Budget_Ref_Doc".
@@ -184,8 +184,8 @@ Namespace ExcelToolbox.IntegratorTools.SampleDocument
 
         Private Function GetTemplatePath() As String
             Dim fileName As String = GetTemplateFileName()
-            Dim folder As String = Config.FileSystem.BinariesFolder
-            Return Helpers.PathHelper.Combine(folder, fileName)
+            Dim folder As String = Common.Config.FileSystem.BinariesFolder
+            Return Common.Helpers.PathHelper.Combine(folder, fileName)
         End Function
 
         Private Function GetTemplateFileName() As String

@@ -46,7 +46,7 @@ Public Class PrepareSettings
 
     Private Shared ReadOnly Property StorageFilePath As String
         Get
-            Return $"{Config.FileSystem.ExcelCustomization(True)}\clean.xml"
+            Return $"{Common.Config.FileSystem.ExcelCustomization(True)}\clean.xml"
         End Get
     End Property
 

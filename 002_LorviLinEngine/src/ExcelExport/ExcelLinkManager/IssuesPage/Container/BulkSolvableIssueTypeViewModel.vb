@@ -43,7 +43,7 @@ Namespace ExcelExport.ExcelLinkManager.IssuesPage.Container
             Me._activeFilter = activeFilter
             ' Children is a live-sorting view over ObservableChildren, so the tree is changed only
             ' through ObservableChildren.
-            Me.Children = ObservableChildren.GetDefaultLiveSortingCollectionViewFrom
+            Me.Children = CollectionViewHelper.GetDefaultLiveSortingCollectionViewFrom(ObservableChildren)
             ' Any add or remove in the tree refreshes the link counter.
             AddHandler ObservableChildren.CollectionChanged, (Sub() UpdateCounter())
         End Sub

@@ -56,7 +56,7 @@ Namespace ExcelExport.ExcelLinkManager.IssuesPage.Container
                           End Sub)
             ' The view is built after the initial adds, and it stays bound to LinkViewModels, so
             ' later adds and removes show up in Children.
-            _Children = LinkViewModels.GetDefaultLiveSortingCollectionViewFrom(Of LinkViewModel)()
+            _Children = CollectionViewHelper.GetDefaultLiveSortingCollectionViewFrom(LinkViewModels)
         End Sub
 
 #End Region
