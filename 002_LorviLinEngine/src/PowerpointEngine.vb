@@ -1395,7 +1395,7 @@ Public Class PowerpointEngine
         ' active, the presentation still exists and it is not temporary. Because of the
         ' OrElse, a failed precondition never starts the engine, and so never needs a matching
         ' StopEngine.
-        If Not (FeatureManager.GetInstance().IsFeatureActive(Features.SlideCheck) AndAlso presentation.StillExists() AndAlso Not presentation.IsTemporaryPresentation()) OrElse Not PowerPointEngineStateManager.StartEngine() Then
+        If Not (FeatureManager.GetInstance().IsFeatureActive(Features.Branding) AndAlso presentation.StillExists() AndAlso Not presentation.IsTemporaryPresentation()) OrElse Not PowerPointEngineStateManager.StartEngine() Then
             Return
         End If
 

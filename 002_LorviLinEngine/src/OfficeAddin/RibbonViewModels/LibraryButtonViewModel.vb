@@ -48,8 +48,8 @@ Public Class LibraryButtonViewModel
     ''' Called when a user click the Logos button in the ribbon
     ''' </summary>
     Public Sub LibraryV2Button_Click()
-        ' Clicks are ignored while the access feature is inactive.
-        If Not FeatureManager.GetInstance().IsFeatureActive(Features.AccessFeatures) Then Return
+        ' Clicks are ignored while the branding features, which the library belongs to, are inactive.
+        If Not FeatureManager.GetInstance().IsFeatureActive(Features.Branding) Then Return
 
         ' The button toggles: show the pane when not pressed, otherwise hide it and hand focus
         ' back to PowerPoint.

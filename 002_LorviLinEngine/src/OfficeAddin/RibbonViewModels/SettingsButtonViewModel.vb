@@ -71,11 +71,11 @@ Public Class SettingsButtonViewModel
     ''' </summary>
     Public Sub SettingsButton_Click()
         ' With the hotspot on, the window opens on Templates and Styles to show why the badge
-        ' appeared.
+        ' appeared; otherwise on its first tab, About.
         Dim tabToShow As SettingsTab? =
                 If(ShowTemplatesAndStylesHotspot,
                    SettingsTab.TemplatesAndStyles,
-                   SettingsTab.Settings)
+                   SettingsTab.About)
         ' Cleared before opening the window, so the ribbon drops the badge.
         ShowTemplatesAndStylesHotspot = False
 

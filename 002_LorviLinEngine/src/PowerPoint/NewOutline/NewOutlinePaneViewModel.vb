@@ -15,7 +15,7 @@ Namespace PowerPoint.NewOutline
         ''' handlers are never removed.
         ''' </summary>
         Public Sub New(tocProvider As ITocProvider)
-            Engine.Instance.Application.AddEventOnPresentationActivated(AddressOf Refresh)
+            AddHandler Engine.PowerPoint.Application.WindowActivate, Sub(presentation, window) Refresh()
 
             _Outline = New Global.LorviLin.Engine.NewOutline.NewOutlineViewModel(tocProvider)
 

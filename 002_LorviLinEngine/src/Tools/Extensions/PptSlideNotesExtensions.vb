@@ -19,5 +19,18 @@ Namespace Tools.Extensions
             Next
             Return String.Empty
         End Function
+
+        ''' <summary>
+        ''' Empties the body placeholder of the slide's notes page, when the slide has a notes page.
+        ''' </summary>
+        <Extension>
+        Public Sub CleanNoteTextIfExists(slide As Slide)
+            If slide.HasNotesPage <> Microsoft.Office.Core.MsoTriState.msoTrue Then Return
+            For Each placeholder As Shape In slide.NotesPage.Shapes.Placeholders
+                If placeholder.PlaceholderFormat.Type = PpPlaceholderType.ppPlaceholderBody Then
+                    placeholder.TextFrame.TextRange.Text = String.Empty
+                End If
+            Next
+        End Sub
     End Module
 End Namespace

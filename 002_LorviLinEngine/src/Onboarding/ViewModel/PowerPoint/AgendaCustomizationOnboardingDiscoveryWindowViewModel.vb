@@ -35,7 +35,7 @@ Namespace Onboarding.ViewModel.PowerPoint
         Private Sub OpenPresentationOptionsPane()
             ' Nothing names no tab, unlike the footnote tip, which passes the tab title. The tip
             ' closes only after the pane call returns; if the call throws, the tip stays open.
-            LorviLin.Engine.PowerPoint.OpenPresentationOptionsPane(Nothing)
+            Engine.PowerPoint.OpenPresentationOptionsPane(Nothing)
             CloseCommand.Execute(Nothing)
         End Sub
 

@@ -37,7 +37,7 @@ Namespace PowerPoint.ContextualMenu.TableStylesContextualMenu
         Public Function CanCreateContextualMenu(selection As Selection) As Boolean Implements IContextualMenuFactory.CanCreateContextualMenu
             ' Order matters: IsStyleApplied calls Single, so it must stay after
             ' IsExactlyOneWholeTableSelected in this AndAlso chain.
-            Return FeatureManager.GetInstance().IsFeatureActive(Features.TableStyles) _
+            Return FeatureManager.GetInstance().IsFeatureActive(Features.Branding) _
                    AndAlso UserSettings.Instance.ShowTableStylesContextMenu _
                    AndAlso _tableStyleRepository.GetStyles().Any() _
                    AndAlso IsExactlyOneWholeTableSelected(selection) _

@@ -50,8 +50,9 @@ Public Class PaneViewModel
         Preview = CreatePreviewViewModel(_crossReferenceProvider)
         InsertViewModel = New InsertViewModel(_crossReferenceProvider)
 
-        ' The handler is never removed, so this pane stays reachable from PresentationManager.
-        AddHandler Engine.PowerPoint.EventsManager.PresentationManager.Deactivated, Sub() Refresh()
+        ' Refreshed each time a presentation window is deactivated. The handler is never removed,
+        ' so this pane stays reachable from the PowerPoint application.
+        AddHandler Engine.PowerPoint.Application.WindowDeactivate, Sub(presentation, window) Refresh()
     End Sub
 
     Private Shared Function CreatePreviewViewModel(crossReferenceProvider As ICrossReferenceProvider) As PreviewViewModel

@@ -47,7 +47,7 @@ Namespace Onboarding.ViewModel.PowerPoint.Footnotes
         Private Sub OpenFootnoteTabInAgendaOptionsPane()
             ' The footnote tab title is passed so the pane opens on that tab. The tip closes only
             ' after this call returns, and it stays open if the call throws.
-            LorviLin.Engine.PowerPoint.OpenPresentationOptionsPane(Global.LorviLin.Common.Language.Messages.Instance.Footnote.Tab.Title)
+            Engine.PowerPoint.OpenPresentationOptionsPane(Global.LorviLin.Common.Language.Messages.Instance.Footnote.Tab.Title)
             CloseCommand.Execute(Nothing)
         End Sub
     End Class
