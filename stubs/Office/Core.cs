@@ -379,6 +379,7 @@ namespace Microsoft.Office.Core
         {
             return Keep(new FileDialogFilter { Description = Description, Extensions = Extensions });
         }
+        public void Clear() => items.Clear();
     }
 
     /// <summary>A file dialog asks a person: a host without a screen cannot show one.</summary>

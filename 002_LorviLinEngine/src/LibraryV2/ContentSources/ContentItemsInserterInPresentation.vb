@@ -97,7 +97,7 @@ Namespace LibraryV2.ContentSources
                 Dim insertedShapes = Await (New TombstoneInserter(slide, shapesToInsert.ToList(), _itemGenerators, Function(db As String) _contentItemTemplate, onePerSlide, _targetContainerSizeAndPosition)).InsertShapesAsync(Engine.Instance.MainThreadDispatcher)
                 insertedShapes.ForEach(Sub(shape) shape.Line.Visible = False.ToMsoTriState)
 
-                If (_contentProviderService.Features.HasFlag(DataSourceFeatures.CanResize)) Then insertedShapes = ArrangedShapeSolutionFinder.HarmonizeShapesSize(insertedShapes)
+                If (_contentProviderService.Features.HasFlag(Connectors.DataSourceFeatures.CanResize)) Then insertedShapes = ArrangedShapeSolutionFinder.HarmonizeShapesSize(insertedShapes)
 
                 ' This runs after harmonizing, so fitting works on the harmonized sizes.
                 insertedShapes = ProcessShapesForSelectedContainer(insertedShapes)
@@ -117,7 +117,7 @@ Namespace LibraryV2.ContentSources
             ' Without a target area, the shapes keep their inserted size and position.
             If _targetContainerSizeAndPosition Is Nothing Then Return shapes
 
-            Dim targetContainer = Container.CreateContainerFromShapeSizeAndPosition(_targetContainerSizeAndPosition, "", "")
+            Dim targetContainer = New Container(_targetContainerSizeAndPosition.Left, _targetContainerSizeAndPosition.Top, _targetContainerSizeAndPosition.Width, _targetContainerSizeAndPosition.Height)
 
             Try
                 Dim shapesManipulator = New ArrangedShapeSolutionFinder(shapes, targetContainer, New PowerpointToolbox.ShapeManipulation.ShapeOrganizer.Model.ShapeOrganizer())

@@ -126,7 +126,7 @@ Namespace LibraryV2.ContentSources
         Private Async Function SaveAndRefreshAsync(templateToSave As IContentTemplate) As Task
             ' The save is passed in as a delegate so the wrapper decides when it runs and what
             ' happens around it.
-            Await _asyncModifyTemplates(Async Function() Await SaveAsync(templateToSave))
+            Await _asyncModifyTemplates(Function() SaveAsync(templateToSave))
         End Function
 
         Private Async Function SaveAsync(templateToSave As IContentTemplate) As Task

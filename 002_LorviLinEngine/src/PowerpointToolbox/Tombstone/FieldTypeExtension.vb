@@ -7,9 +7,9 @@ Public Module FieldTypeExtension
     ''' GetFieldTypesWithUiNames.
     ''' </summary>
     Private ReadOnly HiddenTypes As New HashSet(Of FieldType) From {
-        FieldType.Thumbnail,
-        FieldType.LibraryBaseShape,
-        FieldType.ShapesLink}
+        FieldType.ConstrainedTextList,
+        FieldType.Unsupported,
+        FieldType.Id}
 
     <System.Runtime.CompilerServices.Extension()>
     Public Function ToExportedString(value As FieldType) As String

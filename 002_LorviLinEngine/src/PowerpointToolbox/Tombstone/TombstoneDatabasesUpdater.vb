@@ -29,7 +29,7 @@ Class TombstoneDatabasesUpdater
         Try
             Dim sourceFolder As IFolder = GetSourceFolder(database)
             Dim sourceConfigFile As IFile = sourceFolder?.EnumerateFiles(ConfigFileSearchPattern).
-                FirstOrDefault(Function(f) f.Name = Engine.Tombstone.Constants.TombstoneDBConfigFilename)
+                FirstOrDefault(Function(f) f.Name = Constants.TombstoneDBConfigFilename)
             ' With no source folder or no matching file, nothing is copied and any existing local
             ' config is kept.
             If sourceConfigFile Is Nothing Then
@@ -37,7 +37,7 @@ Class TombstoneDatabasesUpdater
             End If
 
             Dim localConfigFilePath As String = Path.Combine(database.PathToParentFolderLocally,
-                Engine.Tombstone.Constants.TombstoneDBConfigFilename)
+                Constants.TombstoneDBConfigFilename)
             ' The old local copy is removed first so the copied file replaces it.
             FileDeleter.SaferDelete(localConfigFilePath)
             sourceConfigFile.CopyTo(localConfigFilePath)

@@ -25,7 +25,7 @@ Partial Public Class ConvertToDynamicLibraryWindow
     ''' Only these field types, plus the ID field, can name the exported images. See the filter in
     ''' the constructor.
     ''' </summary>
-    Private Shared ReadOnly SupportedTypesForImageName As FieldType() = {FieldType.String, FieldType.ShortText, FieldType.Number}
+    Private Shared ReadOnly SupportedTypesForImageName As FieldType() = {FieldType.Text, FieldType.ConstrainedText, FieldType.Double}
 
     ''' <summary>
     ''' Matches any character other than a digit or dot, so typed text containing one is rejected.

@@ -9,7 +9,7 @@ Friend Class SerializedField
 
     ''' <summary>
     ''' Name and FriendlyName both take the friendly name, so the schema carries the display name
-    ''' twice. Type is stored as the enum member name, e.g. FieldType.ShortText gives "ShortText".
+    ''' twice. Type is stored as the enum member name, e.g. FieldType.Text gives "Text".
     ''' </summary>
     Public Sub New(friendlyName As String,
                    isFilterable As Boolean,

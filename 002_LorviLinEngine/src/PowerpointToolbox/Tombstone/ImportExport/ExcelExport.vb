@@ -159,7 +159,7 @@ Namespace PowerpointToolbox.Tombstone.ImportExport
                 Case FieldType.Date
                     ' The date format follows the UI language at export time.
                     column.NumberFormat = If(LangManager.IsInFrench, FrenchDateExcelFormat, DefaultDateExcelFormat)
-                Case FieldType.NumericDouble
+                Case FieldType.Double
                     column.NumberFormat = DoubleExcelFormat
                 Case Else
             End Select

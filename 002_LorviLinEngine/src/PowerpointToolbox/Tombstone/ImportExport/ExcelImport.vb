@@ -231,16 +231,16 @@ Namespace PowerpointToolbox.Tombstone.ImportExport
                 Case FieldType.Boolean
                     value = GetValidBooleanOrThrow(value)
 
-                Case FieldType.[DateTime]
+                Case FieldType.Date
                     value = GetValidDateOrThrow(value)
 
-                Case FieldType.Numeric
+                Case FieldType.Double
                     value = GetValidDoubleOrThrow(value)
 
-                Case FieldType.String, FieldType.Text
+                Case FieldType.ConstrainedText, FieldType.Text
                     value = value.ToString()
 
-                Case FieldType.Path
+                Case FieldType.ImagePath
                     value = GetValidPathOrThrow(value)
 
                 Case Else
@@ -251,7 +251,7 @@ Namespace PowerpointToolbox.Tombstone.ImportExport
         Private Shared Function HasFilledDynamicType(fieldType As FieldType, value As Object) As Boolean
             ' Checked after Validate, so a whitespace-only path has already become Nothing and
             ' does not count.
-            Return (fieldType = FieldType.Path) AndAlso (value IsNot Nothing)
+            Return (fieldType = FieldType.ImagePath) AndAlso (value IsNot Nothing)
         End Function
 
         Private Shared Function GetValidPathOrThrow(value As Object) As String

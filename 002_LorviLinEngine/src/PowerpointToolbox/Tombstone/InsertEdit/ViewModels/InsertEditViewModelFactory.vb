@@ -28,13 +28,13 @@ Namespace PowerpointToolbox.Tombstone.InsertEdit.ViewModels
                     Return New ConstrainedTextViewModel(fieldName, fieldFriendlyName, values, isRequired, isEditable, isVisible, allowAdd, validationListener, DirectCast(initialValue, String), noDefaultValue)
                 Case FieldType.Date
                     Return New DateViewModel(fieldName, fieldFriendlyName, isRequired, isEditable, isVisible, validationListener, DirectCast(initialValue, Date?))
-                Case FieldType.Number
+                Case FieldType.Double
                     Return New NumberViewModel(fieldName, fieldFriendlyName, isRequired, isEditable, isVisible, validationListener, ConvertToDouble(initialValue))
                 Case FieldType.Text
                     Return New TextViewModel(fieldName, fieldFriendlyName, isRequired, isEditable, isVisible, validationListener, DirectCast(initialValue, String))
                 ' Dynamic fields cannot be entered in this dialog, so the error is logged and
                 ' raised as ErrorMessageException.
-                Case FieldType.Dynamic
+                Case FieldType.ImagePath
                     Log.Error("Cannot add or edit tombstone with a dynamic field.")
                     Throw New ErrorMessageException("Cannot add or edit tombstone with a dynamic field.")
                 Case Else

@@ -8,9 +8,10 @@ Namespace PowerpointToolbox.Tombstone.Pane.ViewModels
 		Inherits NotifyPropertyChangedBase
 
 		''' <summary>
-		''' Country and User fields are never offered as sort fields.
+		''' Fields holding lists or unsupported values, which the sorter cannot compare, are never
+		''' offered as sort fields.
 		''' </summary>
-		Private Shared ReadOnly FieldTypesToExclude As New List(Of FieldType) From {FieldType.Country, FieldType.User}
+		Private Shared ReadOnly FieldTypesToExclude As New List(Of FieldType) From {FieldType.ConstrainedTextList, FieldType.Unsupported}
 
 		Private ReadOnly _onSort As Action
 
@@ -107,6 +108,21 @@ Namespace PowerpointToolbox.Tombstone.Pane.ViewModels
 			' The flag is cleared even when no sort ran, so the next Update sorts only after a new
 			' change.
 			_valueChanged = False
+		End Sub
+
+		''' <summary>
+		''' Counts the selected results, for SelectedCount.
+		''' </summary>
+		Friend Property CountSelected As Func(Of Integer) = Function() 0
+
+		Public ReadOnly Property SelectedCount As Integer
+			Get
+				Return CountSelected.Invoke()
+			End Get
+		End Property
+
+		Public Sub UpdateCount()
+			NotifyPropertyChanged("SelectedCount")
 		End Sub
 
 		Public Sub UpdateAvailableFilters(filters As List(Of IFilter))
