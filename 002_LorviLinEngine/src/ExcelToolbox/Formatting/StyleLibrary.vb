@@ -608,7 +608,7 @@ Namespace ExcelToolbox.Formatting
             Dim themes As List(Of TableStyle) = themeDTOs.Select(Function(DTO) DTO.ToTableStyle()).ToList()
             Dim themeNames As New List(Of String)
 
-            For Each theme In themes
+            For Each theme As TableStyle In themes
                 ' Duplicate names get a numeric suffix in input order, e.g. "A", "A", "A" become
                 ' "A", "A (1)", "A (2)".
                 Dim availableName As String = GetAvailableName(theme.Name, themeNames)

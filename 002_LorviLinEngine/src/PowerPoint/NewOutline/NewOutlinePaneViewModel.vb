@@ -11,15 +11,13 @@ Namespace PowerPoint.NewOutline
         Inherits NotifyPropertyChangedBase
 
         ''' <summary>
-        ''' Activating a presentation and toggling hidden items both refresh the outline. These
-        ''' handlers are never removed.
+        ''' Activating a presentation refreshes the outline (nothing in the suite shows or toggles hidden
+        ''' items, so the outline has no such toggle to follow). The handler is never removed.
         ''' </summary>
         Public Sub New(tocProvider As ITocProvider)
             AddHandler Engine.PowerPoint.Application.WindowActivate, Sub(presentation, window) Refresh()
 
             _Outline = New Global.LorviLin.Engine.NewOutline.NewOutlineViewModel(tocProvider)
-
-            AddHandler _Outline.TocVNext.ToggleShowHiddenItems, AddressOf Refresh
         End Sub
         Public ReadOnly Property Outline As OutlineViewModel
         ''' <summary>

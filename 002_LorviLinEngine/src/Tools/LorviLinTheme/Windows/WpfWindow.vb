@@ -24,7 +24,7 @@ Public Class WpfWindow
         End If
     End Sub
 
-    Protected Sub New()
+    Public Sub New()
         Me.New(True)
     End Sub
 
