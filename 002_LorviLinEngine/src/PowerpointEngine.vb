@@ -118,8 +118,18 @@ Public Class PowerpointEngine
             Return Engine.PowerPoint.Application.ActiveWindow
         End Get
     End Property
-    Private ReadOnly Property SourceFinder As SourceFinder
+    ''' <summary>The window displayer and the source finder, made at their first use (they show windows).</summary>
     Private ReadOnly Property ModalWindowDisplayer As IModalWindowDisplayer
+        Get
+            Return NinjectKernel.Get(Of IModalWindowDisplayer)()
+        End Get
+    End Property
+    Private ReadOnly _sourceFinder As New Lazy(Of SourceFinder)(Function() New SourceFinder(ModalWindowDisplayer))
+    Private ReadOnly Property SourceFinder As SourceFinder
+        Get
+            Return _sourceFinder.Value
+        End Get
+    End Property
 
     Private ReadOnly _slideLocker As SlideLocker
 
@@ -134,8 +144,6 @@ Public Class PowerpointEngine
         Me.Application = application
         _FriendlyName = "PowerPoint"
         _LogPrefix = "[PowerpointEngine]"
-        _ModalWindowDisplayer = NinjectKernel.Get(Of IModalWindowDisplayer)()
-        _SourceFinder = New SourceFinder(_ModalWindowDisplayer)
         _slideLocker = New SlideLocker()
         Engine.PowerPoint = Me
 

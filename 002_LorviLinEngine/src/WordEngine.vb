@@ -47,12 +47,12 @@ Public Class WordEngine
         End Get
     End Property
 
-    Private ReadOnly _sourceFinder As SourceFinder
+    ''' <summary>The source finder, made at its first use (it shows windows).</summary>
+    Private ReadOnly _sourceFinder As New Lazy(Of SourceFinder)(Function() New SourceFinder(NinjectKernel.Get(Of IModalWindowDisplayer)()))
 
     Public Sub New(application As MsWord.Application, customTaskPanes As CustomTaskPaneCollection)
         MyBase.New(customTaskPanes, New WordEngineStateManager())
         Me.Application = application
-        _sourceFinder = New SourceFinder(NinjectKernel.Get(Of IModalWindowDisplayer)())
         Engine.Word = Me
     End Sub
 
@@ -95,7 +95,7 @@ Public Class WordEngine
 
     Public Sub TryGoToSourceIfUnique() Implements IWordEngine.TryGoToSourceIfUnique
         RunJob("Go To Source", New WordEngineCheckList(True),
-               Sub() _sourceFinder.DisplaySourceIfUniqueOrLaunchSourceFinder(Application.Selection))
+               Sub() _sourceFinder.Value.DisplaySourceIfUniqueOrLaunchSourceFinder(Application.Selection))
     End Sub
 
     Public Sub TryLaunchContentUpdater() Implements IWordEngine.TryLaunchContentUpdater
@@ -104,7 +104,7 @@ Public Class WordEngine
     End Sub
 
     Public Sub TryLaunchFindTheSourceForm() Implements IWordEngine.TryLaunchFindTheSourceForm
-        RunJob("Find The Source", New WordEngineCheckList(True), Sub() _sourceFinder.LaunchSourceFinder(Application.Selection))
+        RunJob("Find The Source", New WordEngineCheckList(True), Sub() _sourceFinder.Value.LaunchSourceFinder(Application.Selection))
     End Sub
 
     Public Sub TryloadTemplateEditionForm(autoDocIntegratorPaneManager As WordPanePerWindowWrapper(Of AutoFillIntegratorForm), autoDocUserPaneManager As WordPanePerWindowWrapper(Of AutoFillUserForm)) Implements IWordEngine.TryloadTemplateEditionForm
@@ -116,7 +116,7 @@ Public Class WordEngine
 
     Public Sub TryToUpdateData() Implements IWordEngine.TryToUpdateData
         RunJob("Update Excel Import", New WordEngineCheckList(True),
-               Sub() Call New WordSelectionWrapper(Application.Selection).UpdateSelectionAndDisplayResult(_sourceFinder))
+               Sub() Call New WordSelectionWrapper(Application.Selection).UpdateSelectionAndDisplayResult(_sourceFinder.Value))
     End Sub
 
     ''' <summary>The selected number is written in words, in the currency and language the user chose.</summary>

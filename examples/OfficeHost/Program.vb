@@ -29,6 +29,8 @@ Module Program
             Return 2
         End If
 
+        ' What the installer leaves: the add-in's manifest in the registry, naming its binaries (this folder).
+        Microsoft.Win32.Registry.SetValue(LorviLin.Common.Config.SharedRegistryLocations.SettingsStorageKeyPath(), LorviLin.Common.Config.SharedRegistryLocations.ManifestRegistryValueName, $"file:///{AppDomain.CurrentDomain.BaseDirectory}Jalbera.LorviLin.Excel.vsto|vstolocal")
         ' The add-in's servers are those of this machine.
         LorviLin.Engine.Config.LocalSettings.UserSettings.Instance.TargetEnvironment = LorviLin.Common.Config.TargetEnvironment.Local
 

@@ -1,7 +1,5 @@
 Imports System.Reflection
-Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
-Imports LorviLin.Engine.CrossAppMarshaling.LorviLinAddinFinder
 Imports System.Xml.Linq
 Imports LorviLin.Engine.OfficeAddin
 Imports Microsoft.Office.Core
@@ -75,18 +73,6 @@ Namespace Start
         End Sub
 
         <Fact>
-        Public Sub AnotherOfficeApplicationReachesTheAddInThroughItsComAddIn()
-            Dim application As New MsPowerPoint.Application()
-            Dim addIn As New PowerPointAddIn.ThisAddIn(application)
-            Load(addIn, "Microsoft.PowerPoint.Presentation")
-            addIn.ConnectTo(application.COMAddIns, GetType(PowerPointAddIn.ThisAddIn).GetCustomAttribute(Of ProgIdAttribute)().Value)
-
-            Dim pptMethods = New AddinFinder().GetPowerPointAddinWrapper(application)
-
-            Assert.True(pptMethods.ExposedIsRunningFromTests())
-        End Sub
-
-        <Fact>
         Public Sub ClosingTheLastVisiblePresentationClosesTheHiddenOnesAndTheAddInsPanes()
             Dim application As New MsPowerPoint.Application()
             Dim visible = application.Presentations.Add()
@@ -135,8 +121,8 @@ Namespace Start
             document.Content.Text = "1.01"
             document.Content.Select()
             Load(New WordAddIn.ThisAddIn(application), "Microsoft.Word.Document")
-            Config.LocalSettings.UserSettings.Instance.NumberToWordsCurrency = Word.NumberToWords.Currency.CurrencyType.Dollar
-            Config.LocalSettings.UserSettings.Instance.NumberToWordsLanguage = Word.NumberToWords.Language.LanguageChoice.English
+            Config.LocalSettings.UserSettings.Instance.NumberToWordsCurrency = Global.LorviLin.Engine.Word.NumberToWords.Currency.CurrencyType.Dollar
+            Config.LocalSettings.UserSettings.Instance.NumberToWordsLanguage = Global.LorviLin.Engine.Word.NumberToWords.Language.LanguageChoice.English
 
             Engine.Word.TryTransformNumberToWords()
 

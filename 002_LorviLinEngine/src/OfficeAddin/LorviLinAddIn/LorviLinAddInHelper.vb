@@ -18,7 +18,7 @@ Namespace OfficeAddin.LorviLinAddIn
         ''' <summary>
         ''' Loads the host application's shortcuts (the user's, else the team's) and hooks the
         ''' keyboard so they work. A machine without Windows' keyboard hook keeps the shortcuts
-        ''' listed but not pressed.
+        ''' listed but not pressed (the hook's library or entry point is missing).
         ''' </summary>
         Public Shared Sub InitializeShortCuts(application As SupportedApplications)
             Dim repository = NinjectKernel.Get(Of ShortCutsRepository)()
@@ -26,7 +26,7 @@ Namespace OfficeAddin.LorviLinAddIn
             ShortCutsRepository = repository
             Try
                 NinjectKernel.Get(Of ShortCutsHook)().Hook()
-            Catch ex As DllNotFoundException
+            Catch ex As TypeLoadException
                 Log.Warning("No keyboard hook on this machine: the shortcuts are not hooked", ex)
             End Try
         End Sub

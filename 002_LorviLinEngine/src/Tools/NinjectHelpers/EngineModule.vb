@@ -29,7 +29,7 @@ Namespace Tools.NinjectHelpers
             Bind(Of IEventDispatcher)().To(Of EventDispatcher)().InSingletonScope()
             Bind(Of IHttpClientWrapper)().To(Of HttpClientWrapper)()
             Bind(Of IAddinFinder)().To(Of AddinFinder)()
-            Bind(Of Global.LorviLin.Engine.Config.AccountSettings.EffectiveSettings.IEffectiveSettings)().ToMethod(Function(context) Global.LorviLin.Engine.Config.AccountSettings.EffectiveSettings.EffectiveSettings.Instance)
+            Bind(Of Global.LorviLin.Engine.Config.AccountSettings.EffectiveSettings.IEffectiveSettings)().ToMethod(Function(context) Global.LorviLin.Engine.Config.AccountSettings.EffectiveSettings.EffectiveSettingsFactory.TryBuild()).InSingletonScope()
             Bind(Of ICustomizationRetrievalService)().To(Of CustomizationRetrievalService)()
             Bind(Of Global.LorviLin.Engine.LibraryV2.Publish.ITemplateChecker)().To(Of Global.LorviLin.Engine.LibraryV2.Publish.TemplateChecker)()
             Bind(Of Global.LorviLin.Engine.LibraryV2.UI.ActionCommands.IAdminActionPermission)().To(Of Global.LorviLin.Engine.LibraryV2.UI.ActionCommands.AdminActionPermission)()
