@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Windows.Forms
 Imports System.Xml.Linq
 Imports LorviLin.Engine.OfficeAddin
 Imports Microsoft.Office.Core
@@ -79,7 +78,7 @@ Namespace Start
             application.Presentations.Add(MsoTriState.msoFalse)
             Dim addIn As New PowerPointAddIn.ThisAddIn(application)
             Load(addIn, "Microsoft.PowerPoint.Presentation")
-            addIn.CustomTaskPanes.Add(New UserControl(), "LorviLin")
+            addIn.CustomTaskPanes.Add(Nothing, "LorviLin") ' a pane without its control: WinForms controls are not disposed from a test thread here
 
             visible.Close()
 

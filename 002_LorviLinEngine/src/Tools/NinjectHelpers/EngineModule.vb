@@ -4,7 +4,6 @@ Imports LorviLin.Common.Network.WebRequest
 Imports LorviLin.Engine.Config.UpdateSystem
 Imports LorviLin.Engine.CrossAppMarshaling.LorviLinAddinFinder
 Imports LorviLin.Engine.Onboarding.UI.Helpers
-Imports LorviLin.Engine.Tools.AutoUpdate.Certificates
 Imports LorviLin.Engine.Tools.LorviLinTheme.Windows
 Imports LorviLin.Engine.Tools.UI.UserPrompts
 Imports LorviLin.Engine.Tools.UI.WPF.Toasters
@@ -20,8 +19,6 @@ Namespace Tools.NinjectHelpers
         Public Overrides Sub Load()
             Bind(Of IUserPromptService)().To(Of UserPromptService)().InSingletonScope()
             Bind(Of IModalWindowDisplayer)().To(Of ModalWindowDisplayer)().InSingletonScope()
-            Bind(Of ILorviLinCertificateFinder)().To(Of LorviLinCertificateFinder)()
-            Bind(Of IAutoUpdateCertificateFinder)().To(Of AutoUpdateCertificateFinder)()
             Bind(Of PowerpointToolbox.Anonymizing.IReporter)().To(Of PowerpointToolbox.Anonymizing.MsgBoxReporter)()
             Bind(Of LorviLin.Common.IAsyncHelper)().To(Of Async.AsyncHelper)()
             Bind(Of IToasterDisplayer)().To(Of ToasterDisplayer)().InSingletonScope()

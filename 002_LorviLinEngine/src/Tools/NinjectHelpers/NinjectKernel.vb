@@ -4,12 +4,12 @@ Imports LorviLin.Engine.Tools.ShortCuts
 
 Namespace Tools.NinjectHelpers
     ''' <summary>
-    ''' The engine's shared container. Built on first use with the engine, licensing and shortcut
-    ''' modules; every caller resolves its services through Get.
+    ''' The engine's shared container. Built on first use with the engine, licensing, shortcut and
+    ''' auto-update modules; every caller resolves its services through Get.
     ''' </summary>
     Public Module NinjectKernel
         Private ReadOnly LazyKernel As New Lazy(Of IKernel)(
-            Function() New StandardKernel(New EngineModule(), New LicensingModule(), New ShortcutsModule()))
+            Function() New StandardKernel(New EngineModule(), New LicensingModule(), New ShortcutsModule(), New AutoUpdate.AutoUpdateModule()))
 
         Public ReadOnly Property Kernel As IKernel
             Get
