@@ -34,35 +34,43 @@ Module Program
         ' The add-in's servers are those of this machine.
         LorviLin.Engine.Config.LocalSettings.UserSettings.Instance.TargetEnvironment = LorviLin.Common.Config.TargetEnvironment.Local
 
+        ' Office's UI thread: what the add-in posts to it runs when its messages are pumped.
+        Threading.SynchronizationContext.SetSynchronizationContext(New Windows.Forms.WindowsFormsSynchronizationContext())
         ' What VSTO does: the ribbon object first, its XML, then startup and the ribbon's onLoad.
         Dim ribbon = host.AddIn.GetRibbonExtensibility()
         Dim ribbonXml = XDocument.Parse(ribbon.GetCustomUI(host.RibbonId))
         host.AddIn.OnStartup()
         host.AddIn.ConnectTo(host.ComAddIns, host.AddIn.GetType().GetCustomAttribute(Of Runtime.InteropServices.ProgIdAttribute)().Value)
         Callback(ribbon, ribbonXml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
+        ' The background update the add-in's start left on the UI thread.
+        Windows.Forms.Application.DoEvents()
         PrintRibbon(ribbon, ribbonXml)
+        Dim result = If(args.Length >= 2, Press(host, ribbon, ribbonXml, args(1)), 0)
+        host.AddIn.OnShutdown()
+        Return result
+    End Function
 
-        If args.Length < 2 Then Return 0
+    ''' <summary>Presses the control named, or calls the engine member named instead, and prints what changed.</summary>
+    Private Function Press(host As Host, ribbon As IRibbonExtensibility, ribbonXml As XDocument, name As String) As Integer
         Dim before = host.Describe()
-        Dim control = ribbonXml.Descendants().FirstOrDefault(Function(element) element.Attribute("id")?.Value = args(1))
+        Dim control = ribbonXml.Descendants().FirstOrDefault(Function(element) element.Attribute("id")?.Value = name)
         Try
             If control IsNot Nothing Then
-                Console.WriteLine($"pressing {args(1)}")
-                Callback(ribbon, control.Attribute("onAction").Value).Invoke(ribbon, {New PressedRibbonControl(args(1))})
+                Console.WriteLine($"pressing {name}")
+                Callback(ribbon, control.Attribute("onAction").Value).Invoke(ribbon, {New PressedRibbonControl(name)})
             Else
-                Dim member = Engine.Instance.GetType().GetMethod(args(1), Type.EmptyTypes)
+                Dim member = Engine.Instance.GetType().GetMethod(name, Type.EmptyTypes)
                 If member Is Nothing Then
-                    Console.WriteLine($"no control or engine member named {args(1)}")
+                    Console.WriteLine($"no control or engine member named {name}")
                     Return 2
                 End If
-                Console.WriteLine($"calling the engine's {args(1)}")
+                Console.WriteLine($"calling the engine's {name}")
                 member.Invoke(Engine.Instance, Nothing)
             End If
         Catch ex As TargetInvocationException
-            Console.WriteLine($"{args(1)} failed: {ex.InnerException.Message}")
+            Console.WriteLine($"{name} failed: {ex.InnerException.Message}")
         End Try
         PrintChanges(before, host.Describe())
-        host.AddIn.OnShutdown()
         Return 0
     End Function
 

@@ -1003,6 +1003,22 @@ Namespace ImportExcel
 
 #Region "Warn user before close"
 
+        ''' <summary>
+        ''' Follows Excel's workbooks from the add-in's start: a workbook an export changed is tagged,
+        ''' the tag is dropped when it is opened or saved, and closing it while tagged warns the user.
+        ''' </summary>
+        Friend Shared Sub AddWorkbookHandlers(application As MsExcel.Application)
+            AddHandler application.WorkbookOpen, AddressOf WorkbookOpenHandler
+            AddHandler application.WorkbookBeforeSave, AddressOf WorkbookBeforeSaveHandler
+            AddHandler application.WorkbookBeforeClose, AddressOf TryToWarnUserBeforeClose
+        End Sub
+
+        Friend Shared Sub RemoveWorkbookHandlers(application As MsExcel.Application)
+            RemoveHandler application.WorkbookOpen, AddressOf WorkbookOpenHandler
+            RemoveHandler application.WorkbookBeforeSave, AddressOf WorkbookBeforeSaveHandler
+            RemoveHandler application.WorkbookBeforeClose, AddressOf TryToWarnUserBeforeClose
+        End Sub
+
         Private Shared Sub TryToWarnUserBeforeClose(wb As Microsoft.Office.Interop.Excel.Workbook, ByRef cancel As Boolean)
             If Not NeedToWarnUser(wb) Then
                 Return

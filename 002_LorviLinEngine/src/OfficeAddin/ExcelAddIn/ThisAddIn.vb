@@ -1,12 +1,14 @@
 Imports System.Runtime.InteropServices
 Imports LorviLin.Engine.Tools.ShortCuts
 Imports LorviLin.Engine.CrossAppMarshaling
+Imports LorviLin.Engine.ImportExcel
 Imports LorviLin.Engine.OfficeAddin.LorviLinAddIn
 
 Namespace OfficeAddin.ExcelAddIn
     ''' <summary>
     ''' The add-in Excel loads (see LorviLinAddInBase). It hands its automation object (ExcelMethods)
-    ''' to the other Office applications; its engine hears of the workbooks' new charts and sheets.
+    ''' to the other Office applications; its engine hears of the workbooks' new charts and sheets, and the
+    ''' Excel links of the workbooks' opening, saving and closing.
     ''' </summary>
     <ComVisible(True), ProgId("Jalbera.LorviLin.Excel")>
     Public Class ThisAddIn
@@ -32,11 +34,13 @@ Namespace OfficeAddin.ExcelAddIn
         Public Overrides Sub SpecificAddInStartup()
             AddHandler Application.WorkbookNewChart, AddressOf Engine.OnWorkbookNewChart
             AddHandler Application.WorkbookNewSheet, AddressOf Engine.OnWorkbookNewSheet
+            ExportID.AddWorkbookHandlers(Application)
         End Sub
 
         Public Overrides Sub SpecificAddInShutdown()
             RemoveHandler Application.WorkbookNewChart, AddressOf Engine.OnWorkbookNewChart
             RemoveHandler Application.WorkbookNewSheet, AddressOf Engine.OnWorkbookNewSheet
+            ExportID.RemoveWorkbookHandlers(Application)
         End Sub
     End Class
 End Namespace
