@@ -2,6 +2,7 @@ Imports System.Xml.Linq
 Imports Microsoft.Office.Core
 Imports LorviLin.Engine.OfficeAddin.RibbonViewModels
 Imports LorviLin.Engine.PowerPoint.Templates.UI
+Imports LorviLin.Engine.SearchBar
 Imports LorviLin.Engine.Tools.NinjectHelpers
 
 Namespace OfficeAddin.PowerPointAddIn
@@ -12,8 +13,10 @@ Namespace OfficeAddin.PowerPointAddIn
     Public Class PowerPointRibbon
         Inherits LorviLinHostRibbon
 
+        ''' <summary>The search bar (Ctrl+Space) offers the features bound in the kernel: here the Library's Logos Finder.</summary>
         Public Sub New(addIn As ILorviLinAddIn)
             MyBase.New(addIn, RibbonXml)
+            NinjectKernel.Kernel.Rebind(Of ISearchFeature)().ToMethod(Function(context) LibraryViewModel)
         End Sub
 
         ''' <summary>The ribbon XML before LorviLinRibbon adapts it.</summary>

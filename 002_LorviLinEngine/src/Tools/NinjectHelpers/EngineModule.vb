@@ -38,6 +38,7 @@ Namespace Tools.NinjectHelpers
             Bind(Of Global.LorviLin.Engine.LibraryV2.Storage.LocalCache.ILocalCache)().ToMethod(Function(context) New Global.LorviLin.Engine.LibraryV2.Storage.LocalCache.LocalCache(New Global.LorviLin.Engine.Config.LocalSettings.LocalContentManager().GetLibraryCacheDirectory(Global.LorviLin.Common.OfficeAppTypeFinder.CurrentAppType))).InSingletonScope()
             Bind(Of Global.LorviLin.Engine.LibraryV2.Settings.ILibraryRootsController)().To(Of Global.LorviLin.Engine.LibraryV2.Settings.LibraryRootsController)().InSingletonScope()
             Bind(Of Global.LorviLin.Engine.PowerPoint.Templates.Repositories.ILibraryRootsToTemplateFolderMappingHelper)().To(Of Global.LorviLin.Engine.PowerPoint.Templates.Repositories.LibraryRootsToTemplateFolderMappingHelper)()
+            Bind(Of Async.IThreadDispatcher)().ToMethod(Function(context) New Async.ThreadDispatcher(Engine.Instance.MainThreadDispatcher))
             Bind(Of Global.LorviLin.Engine.LibraryV2.Storage.Synchronization.ISyncSystem)().To(Of Global.LorviLin.Engine.LibraryV2.Storage.Synchronization.SyncSystem)().InSingletonScope()
         End Sub
     End Class
