@@ -8,10 +8,7 @@ Namespace Tools
     Public Module Com
         ''' <summary>Collects the wrappers nothing holds any more, twice, so finalized ones are freed too.</summary>
         Public Sub GarbageCollect()
-            GC.Collect()
-            GC.WaitForPendingFinalizers()
-            GC.Collect()
-            GC.WaitForPendingFinalizers()
+            CrossAppMarshaling.GarbageCollection.GarbageCollect()
         End Sub
 
         ''' <summary>Releases each COM wrapper given; Nothing and objects that are not COM wrappers are skipped.</summary>

@@ -5,45 +5,60 @@ Imports LorviLin.Stats.Tracking
 
 Namespace PowerBiV2.Service.PowerPoint
     ''' <summary>
-    ''' The usage statistics of Power BI links in PowerPoint.
+    ''' The usage statistics of Power BI links in PowerPoint: the actions named with the PPT prefix
+    ''' (Word's provider gives the same actions with its own prefix).
     ''' </summary>
     Public Class StatNameProvider
         Implements IStatNameProvider
 
+        Private ReadOnly _applicationPrefix As String
+
+        Public Sub New()
+            Me.New("PPT")
+        End Sub
+
+        Protected Sub New(applicationPrefix As String)
+            _applicationPrefix = applicationPrefix
+        End Sub
+
+        Private Function Action(name As String) As LorviLinActions
+            Return DirectCast([Enum].Parse(GetType(LorviLinActions), _applicationPrefix & name), LorviLinActions)
+        End Function
+
         Public Function GetImportStat(type As LinkType) As LorviLinActions? Implements IStatNameProvider.GetImportStat
             Select Case type
                 Case LinkType.Visual
-                    Return LorviLinActions.PPTExportSingleVisualPBI
+                    Return Action("ExportSingleVisualPBI")
                 Case LinkType.Page
-                    Return LorviLinActions.PPTExportPagePBI
+                    Return Action("ExportPagePBI")
                 Case Else
                     Return Nothing
             End Select
         End Function
 
         Public Function GetImportLanguageStat() As LorviLinActions Implements IStatNameProvider.GetImportLanguageStat
-            Return LorviLinActions.PPTImportPBIotherLanguage
+            Return Action("ImportPBIotherLanguage")
         End Function
 
         Public Function GetUpdateStat() As LorviLinActions Implements IStatNameProvider.GetUpdateStat
-            Return LorviLinActions.PPTUpdatePbiVisual
+            Return Action("UpdatePbiVisual")
         End Function
 
         Public Function GetEditSlicerStat(slicerType As SlicerType) As LorviLinActions? Implements IStatNameProvider.GetEditSlicerStat
             Select Case slicerType
                 Case SlicerType.Basic
-                    Return LorviLinActions.PPTEditandUpdateBasicSlicerPBI
+                    Return Action("EditandUpdateBasicSlicerPBI")
                 Case SlicerType.DateInterval
-                    Return LorviLinActions.PPTEditandUpdateDateSlicerPBI
+                    Return Action("EditandUpdateDateSlicerPBI")
                 Case SlicerType.Hierarchical
-                    Return LorviLinActions.PPTEditandUpdateHierachicalSlicerPBI
+                    Return Action("EditandUpdateHierachicalSlicerPBI")
                 Case Else
                     Return Nothing
             End Select
         End Function
 
         Public Function GetRefreshStat() As LorviLinActions Implements IStatNameProvider.GetRefreshStat
-            Return LorviLinActions.PPTImportRefreshPBIreport
+            Return Action("ImportRefreshPBIreport")
         End Function
     End Class
 End Namespace

@@ -1,8 +1,6 @@
 Imports System.Windows.Input
 Imports LorviLin.Common.Language
 Imports LorviLin.Engine.LibraryV2.Storage.LocalCache
-Imports LorviLin.Engine.LibraryV2.UI.ActionCommands
-Imports LorviLin.Engine.LibraryV2.UI.Pane.ViewModels
 Imports LorviLin.Engine.LibraryV2.UI.Tree.ViewModel.Folder
 
 Namespace LibraryV2.UI.Tree.ViewModel.StorageUnit
@@ -17,20 +15,12 @@ Namespace LibraryV2.UI.Tree.ViewModel.StorageUnit
 
         Public Overrides ReadOnly Property AddCommand As ICommand
             Get
-                Return New AdminCommand(AddressOf AddAsync, "Add text", UserIsAdmin, Nothing, Nothing)
+                Return AddThroughEditorCommand("Add text", Nothing, Function() New Publish.WordPublisher.Range.RangeEditor(CachedStorageUnit.NameWithoutExtension, CachedStorageUnit.ParentFolderPath))
             End Get
         End Property
 
         Public Sub New(fileNameWithExtension As String, cachedStorageUnit As ICachedStorageUnit, parent As FolderViewModel)
             MyBase.New(fileNameWithExtension, cachedStorageUnit, parent)
         End Sub
-
-        Private Async Function AddAsync() As Task
-            Dim addedItem = Await New Publish.WordPublisher.Range.RangeEditor(CachedStorageUnit.NameWithoutExtension, CachedStorageUnit.ParentFolderPath).AddAsync(CachedStorageUnit)
-            ' The editor returns Nothing when nothing was added.
-            If addedItem IsNot Nothing Then
-                LastPublishAction.RecordActionOnItem(addedItem.Id, CachedStorageUnit.DistantPath, True)
-            End If
-        End Function
     End Class
 End Namespace

@@ -51,6 +51,17 @@ Namespace LibraryV2.UI.Tree.ViewModel.StorageUnit
 
         Public MustOverride ReadOnly Property AddCommand As ICommand
 
+        ''' <summary>
+        ''' The admin command that adds the selection to this unit through the editor it makes, and
+        ''' records the added item for selection; the editor returns Nothing when nothing was added.
+        ''' </summary>
+        Protected Function AddThroughEditorCommand(actionName As String, checklist As IEngineCheckList, createEditor As Func(Of Publish.Edition.IStorageUnitEditor)) As ICommand
+            Return New AdminCommand(Async Function()
+                                        Dim addedItem = Await createEditor().AddAsync(CachedStorageUnit)
+                                        If addedItem IsNot Nothing Then LastPublishAction.RecordActionOnItem(addedItem.Id, CachedStorageUnit.DistantPath, True)
+                                    End Function, actionName, UserIsAdmin, checklist, Nothing)
+        End Function
+
         Public Overridable ReadOnly Property IsAddVisible As Boolean = True
 
         Public ReadOnly Property CachedStorageUnit As ICachedStorageUnit
