@@ -1,5 +1,3 @@
-Imports System.Runtime.InteropServices
-
 Namespace Tools.WindowsAPI
     ''' <summary>
     ''' Screen positions in WPF units: device pixels divided by the display scaling (1.5 at 144 dpi).
@@ -26,12 +24,8 @@ Namespace Tools.WindowsAPI
 
         ''' <summary>The window's bounds on the screen, in WPF units.</summary>
         Public Shared Function GetRectangle(window As ManagedWindow) As RectangleF
-            Dim bounds As NativeAPI.RECT
-            If Not GetWindowRect(window.Handle, bounds) Then
-                Throw New ComponentModel.Win32Exception(Marshal.GetLastWin32Error())
-            End If
-            Return New RectangleF(bounds.left / XScaling, bounds.top / YScaling,
-                                  (bounds.right - bounds.left) / XScaling, (bounds.bottom - bounds.top) / YScaling)
+            Dim bounds = NativeApiWrapper.GetWindowRectangle(window.Handle)
+            Return New RectangleF(bounds.X / XScaling, bounds.Y / YScaling, bounds.Width / XScaling, bounds.Height / YScaling)
         End Function
 
         Private Shared Function ReadScaling() As PointF
@@ -43,10 +37,6 @@ Namespace Tools.WindowsAPI
                 ' No display: no scaling.
                 Return New PointF(1.0F, 1.0F)
             End Try
-        End Function
-
-        <DllImport("user32.dll", SetLastError:=True)>
-        Private Shared Function GetWindowRect(hWnd As IntPtr, ByRef lpRect As NativeAPI.RECT) As Boolean
         End Function
     End Class
 End Namespace
