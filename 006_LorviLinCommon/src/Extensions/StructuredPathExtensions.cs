@@ -1,5 +1,4 @@
 using System;
-using System.IO;
 using LorviLin.Common.Helpers;
 
 namespace LorviLin.Common.Extensions
@@ -12,11 +11,6 @@ namespace LorviLin.Common.Extensions
         public static StructuredPath ToStructuredPath(this string path)
         {
             return PathHelper.IsHttpOrHttps(path) ? (StructuredPath)new UrlLikePath(path) : new FileSystemPath(path);
-        }
-
-        public static StructuredPath ToStructuredPath(this FileSystemInfo fileOrFolder)
-        {
-            return new FileSystemPath(fileOrFolder.FullName);
         }
 
         /// <summary>

@@ -246,7 +246,7 @@ Namespace Config.UpdateSystem
         End Sub
 
         Private Shared Sub EmptyLibraryCacheFolder(libraryCacheFolderName As String)
-            Dim libraryCacheFolder As String = StructuredPathExtensions.ToStructuredPath(FileSystem.ExistingCacheTemplatesFolder).Combine(libraryCacheFolderName).PathAsString
+            Dim libraryCacheFolder As String = FileSystem.ExistingCacheTemplatesFolder.ToStructuredPath().Combine(libraryCacheFolderName).PathAsString
 
             Dim cacheFolder As New LocalFolder(libraryCacheFolder)
             cacheFolder.DeleteContent()

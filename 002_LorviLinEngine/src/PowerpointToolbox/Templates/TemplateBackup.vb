@@ -263,8 +263,8 @@ Namespace PowerpointToolbox.Templates
             ' recycled; otherwise only Backup is. General\Foo holding only Backup sends Foo, while
             ' General\Bar holding a .potx and Backup sends Bar\Backup.
             Dim templateDirInfo = If(subDirInfos.Count() = 1 AndAlso Not templateDirectory.EnumerateFiles().Any(),
-                                     FileSystemInfoExtension.ToStructuredPath(templateDirectory).PathAsString,
-                                     FileSystemInfoExtension.ToStructuredPath(backupDirInfo).PathAsString)
+                                     templateDirectory.ToStructuredPath.PathAsString,
+                                     backupDirInfo.ToStructuredPath.PathAsString)
             Dim pathInRecycleBin = BackendControllers.InstallFolderRecycleBin.BackupFolder(templateDirInfo, False)
             Return New DeletedBackupInfo(pathInRecycleBin, templateDirInfo)
         End Function

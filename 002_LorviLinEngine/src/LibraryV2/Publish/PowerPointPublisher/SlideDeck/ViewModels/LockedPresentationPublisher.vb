@@ -85,12 +85,12 @@ Namespace LibraryV2.Publish.PowerPointPublisher.SlideDeck.ViewModels
             ' The file is deleted so only its path is kept for the locker to write the locked copy
             ' to.
             lockedTempFileInfo.TrySaferDelete()
-            slideLocker.SetLockedSlidesState(_presentation, _slideRange, FileSystemInfoExtension.ToStructuredPath(lockedTempFileInfo).PathAsString, True)
+            slideLocker.SetLockedSlidesState(_presentation, _slideRange, lockedTempFileInfo.ToStructuredPath.PathAsString, True)
             Return lockedTempFileInfo
         End Function
 
         Public Async Function PublishAsync() As Task(Of IDistantStorageUnit) Implements IPublisherWithParameters.PublishAsync
-            Dim lockedPres As Microsoft.Office.Interop.PowerPoint.Presentation = Engine.PowerPoint.Application.Presentations.Open(FileSystemInfoExtension.ToStructuredPath(LockedFile).PathAsString, MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriStateExtensions.ToMsoTriState(False))
+            Dim lockedPres As Microsoft.Office.Interop.PowerPoint.Presentation = Engine.PowerPoint.Application.Presentations.Open(LockedFile.ToStructuredPath.PathAsString, MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriStateExtensions.ToMsoTriState(False))
             ' Every slide of the locked copy is published, since it holds only what the locker
             ' saved from the selection.
             Dim slideRangeToPublish As Microsoft.Office.Interop.PowerPoint.SlideRange = lockedPres.Slides.Range()

@@ -74,7 +74,7 @@ Namespace LibraryV2.UI.Tree.ViewModel.StorageUnit
 
         Public ReadOnly Property ShowInCacheCommand As Object
             Get
-                Dim storedFolder = Tools.Extensions.FileSystemInfoExtension.ToStructuredPath(CachedStorageUnit.LocalFolder)
+                Dim storedFolder = CachedStorageUnit.LocalFolder.ToStructuredPath()
                 Return ExplorerCommandFactory.CreateShowInCacheCommand(True, storedFolder)
             End Get
         End Property
