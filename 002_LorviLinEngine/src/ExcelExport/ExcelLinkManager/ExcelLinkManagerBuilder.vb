@@ -17,16 +17,14 @@ Imports LorviLin.Engine.Tools.UI.UserPrompts
 Namespace ExcelExport.ExcelLinkManager
     ''' <summary>
     ''' Builds the view model of one link manager pane for the active presentation, over the
-    ''' services shared by all panes.
+    ''' services shared by all panes (the pages built here need no prompt, links breaker or update
+    ''' notifier, which the command hands on).
     ''' </summary>
     Public Class ExcelLinkManagerBuilder
         Private ReadOnly _application As Application
         Private ReadOnly _dispatcher As IThreadDispatcher
         Private ReadOnly _hideTextExportsManager As IHideTextExportsManager
         Private ReadOnly _presentationViewTypeWatcher As IPresentationViewTypeWatcher
-        Private ReadOnly _userPromptService As IUserPromptService
-        Private ReadOnly _linksBreakerService As ILinksBreakerService
-        Private ReadOnly _linkUpdatesNotifier As Updater.LinkUpdatesNotifier
         Private ReadOnly _openedExcelLinkManagers As OpenedExcelLinkManagers
         Private _unhidePowerPointTextExport As Boolean
         Private _existingUpdates As List(Of LinkInformation)
@@ -44,9 +42,6 @@ Namespace ExcelExport.ExcelLinkManager
             _dispatcher = dispatcher
             _hideTextExportsManager = hideTextExportsManager
             _presentationViewTypeWatcher = presentationViewTypeWatcher
-            _userPromptService = userPromptService
-            _linksBreakerService = linksBreakerService
-            _linkUpdatesNotifier = linkUpdatesNotifier
             _openedExcelLinkManagers = openedExcelLinkManagers
         End Sub
 

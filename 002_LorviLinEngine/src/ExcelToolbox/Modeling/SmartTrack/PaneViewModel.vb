@@ -35,7 +35,12 @@ Namespace ExcelToolbox.Modeling.SmartTrack
         Public ReadOnly Property DefaultBrush As Brush = Brushes.Black
         Public ReadOnly Property ErrorBrush As Brush = Brushes.Red
 
-        Public MustOverride ReadOnly Property FormulaColorBrush As Brush
+        ''' <summary>The brush of the formula under study; the default one unless a pane says otherwise.</summary>
+        Public Overridable ReadOnly Property FormulaColorBrush As Brush
+            Get
+                Return DefaultBrush
+            End Get
+        End Property
 
         ''' <summary>The tree's only top row, as the tree view lists it.</summary>
         Public ReadOnly Property RootNodes As New ObservableCollection(Of NodeViewModel)
@@ -72,7 +77,10 @@ Namespace ExcelToolbox.Modeling.SmartTrack
 
         Protected MustOverride Function GetRootNodeViewModel(range As Microsoft.Office.Interop.Excel.Range) As NodeViewModel
 
-        Friend MustOverride Sub RefreshTree()
+        ''' <summary>Grows the tree again from the audited cell.</summary>
+        Friend Overridable Sub RefreshTree()
+            LoadTreeViewModel()
+        End Sub
 
         ''' <summary>
         ''' Audits the active cell, or the cell audited last when asked and there is one, and grows the

@@ -7,15 +7,5 @@ Namespace ExcelToolbox.Modeling.SmartTrack
         Protected Overrides Function GetRootNodeViewModel(range As Microsoft.Office.Interop.Excel.Range) As NodeViewModel
             Return New NodeViewModel(New RangeNode(range, Nothing), Nothing, Me)
         End Function
-
-        Friend Overrides Sub RefreshTree()
-            LoadTreeViewModel()
-        End Sub
-
-        Public Overrides ReadOnly Property FormulaColorBrush As System.Windows.Media.Brush
-            Get
-                Return DefaultBrush
-            End Get
-        End Property
     End Class
 End Namespace
