@@ -54,6 +54,26 @@ namespace LorviLin.Tests.SupportTool
             Assert.Equal(CheckResult.NoIssue, _domain.InDomain.Check(typeof(OfficeChecker)));
         }
 
+        // An unlicensed user needs to read the repository folder that the settings name.
+        [Fact]
+        public void TheRepositoryFolderMustBeThereToRead()
+        {
+            _domain.InstallAddIn();
+            var repository = Path.Combine(_domain.Folder, "Repository");
+            _domain.InDomain.SetRepositoryPath(repository);
+            try
+            {
+                Assert.Equal(CheckResult.HasIssue, _domain.InDomain.Check("SharedFolderAccess.SharedFolderAccessChecker"));
+
+                Directory.CreateDirectory(repository);
+                Assert.Equal(CheckResult.NoIssue, _domain.InDomain.Check("SharedFolderAccess.SharedFolderAccessChecker"));
+            }
+            finally
+            {
+                _domain.InDomain.SetRepositoryPath(null);
+            }
+        }
+
         string Excel(string fileVersion)
         {
             var folder = Directory.CreateDirectory(Path.Combine(_domain.Folder, fileVersion)).FullName + "/";

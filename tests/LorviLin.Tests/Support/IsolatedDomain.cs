@@ -26,6 +26,17 @@ namespace LorviLin.Tests.SupportTool
             InDomain.KeepRegistryIn(Path.Combine(Folder, "registry"));
         }
 
+        // LorviLin installed for the user as the installer leaves it: the add-in's manifest names the
+        // binaries folder, which holds the engine, and the install folder above it holds the
+        // client's ApplicationSettings.bin.
+        public void InstallAddIn()
+        {
+            var binaries = Directory.CreateDirectory(Path.Combine(Folder, "LorviLin", "Binaries")).FullName;
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ApplicationSettings.bin"), Path.Combine(Folder, "LorviLin", "ApplicationSettings.bin"));
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Jalbera.LorviLin.Engine.dll"), Path.Combine(binaries, "Jalbera.LorviLin.Engine.dll"));
+            InDomain.SetValue(Registry.CurrentUser.Name, @"Software\Microsoft\Office\Excel\Addins\Jalbera.LorviLin.Excel", "Manifest", binaries + "/Jalbera.LorviLin.Excel.vsto|vstolocal");
+        }
+
         // The domain is left to the end of the run: unloading domains can crash Mono's test host.
         public void Dispose()
         {
@@ -45,13 +56,41 @@ namespace LorviLin.Tests.SupportTool
 
         public void SetValue(string hive, string path, string name, object value)
         {
-            using (var key = (hive == Registry.Users.Name ? Registry.Users : Registry.LocalMachine).CreateSubKey(path))
+            using (var key = (hive == Registry.Users.Name ? Registry.Users : hive == Registry.CurrentUser.Name ? Registry.CurrentUser : Registry.LocalMachine).CreateSubKey(path))
                 key.SetValue(name, value);
         }
 
         public CheckResult Check(Type check)
         {
             return ((CheckBase)Activator.CreateInstance(check, new object[] { null })).Check();
+        }
+
+        // A check that Support keeps to itself, by its name under Support.Checks.
+        public CheckResult Check(string check)
+        {
+            return Check(typeof(CheckBase).Assembly.GetType("Support.Checks." + check, true));
+        }
+
+        // The repository path as the user sets it in the add-in's settings; null sets it back.
+        public void SetRepositoryPath(string path)
+        {
+            LorviLin.Engine.Config.AccountSettings.EffectiveSettings.EffectiveSettings.Instance.RepositoryPath = path;
+        }
+
+        // "Test endpoints": the licensing, auto-update and stats checks, against the Local target.
+        public CheckResult[] CheckEndpoints()
+        {
+            EndPoints.TargetEnvironment = TargetEnvironment.Local;
+            return new[] { "LicensingChecker", "AutoUpdateChecker", "SendStatsChecker" }.Select(check => Check("Endpoints." + check)).ToArray();
+        }
+
+        // "Deactivate LorviLin": the keys of LorviLin among the Office add-ins, as the main window
+        // finds them, set to stay unloaded; returns the keys changed.
+        public string[] DeactivateLorviLin()
+        {
+            var lorviLinKeys = OfficeAddinsViewModel.Create().AllAddins.Where(key => key.IsLorviLinKey());
+            var deactivation = typeof(CheckBase).Assembly.GetType("Support.Reactivation.LorviLinDeactivation", true);
+            return ((System.Collections.Generic.List<string>)deactivation.GetMethod("DeactivateKeys").Invoke(null, new object[] { lorviLinKeys })).ToArray();
         }
 
         // The console mode's synchronization (-s -d -l -k), against the storage emulator that the

@@ -1,3 +1,4 @@
+using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -108,8 +109,8 @@ public class RegistryKey : NotifyPropertyChangedBase
 
     public bool IsLorviLinKey()
     {
-        // This is a case-sensitive match against the full path.
-        return FullPath.Contains(LorviLinKeyPartialPath);
+        // Registry key names ignore case.
+        return FullPath.IndexOf(LorviLinKeyPartialPath, StringComparison.OrdinalIgnoreCase) >= 0;
     }
 
     public void SetLoadBehaviorFromRegistry()
