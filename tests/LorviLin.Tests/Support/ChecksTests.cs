@@ -2,6 +2,7 @@ using System;
 using System.CodeDom.Compiler;
 using System.IO;
 using Microsoft.CSharp;
+using Newtonsoft.Json;
 using Support.Checks;
 using Support.Checks.InstallFolderPermissions;
 using Support.Checks.LorviLinInstallChecker;
@@ -54,24 +55,17 @@ namespace LorviLin.Tests.SupportTool
             Assert.Equal(CheckResult.NoIssue, _domain.InDomain.Check(typeof(OfficeChecker)));
         }
 
-        // An unlicensed user needs to read the repository folder that the settings name.
+        // An unlicensed user needs to read the repository folder that the install's settings name.
         [Fact]
         public void TheRepositoryFolderMustBeThereToRead()
         {
             _domain.InstallAddIn();
             var repository = Path.Combine(_domain.Folder, "Repository");
-            _domain.InDomain.SetRepositoryPath(repository);
-            try
-            {
-                Assert.Equal(CheckResult.HasIssue, _domain.InDomain.Check("SharedFolderAccess.SharedFolderAccessChecker"));
+            File.WriteAllText(Path.Combine(_domain.Folder, "LorviLin", "DefaultAccountSettings.json"), JsonConvert.SerializeObject(new { RepositoryPath = repository }));
+            Assert.Equal(CheckResult.HasIssue, _domain.InDomain.Check("SharedFolderAccess.SharedFolderAccessChecker"));
 
-                Directory.CreateDirectory(repository);
-                Assert.Equal(CheckResult.NoIssue, _domain.InDomain.Check("SharedFolderAccess.SharedFolderAccessChecker"));
-            }
-            finally
-            {
-                _domain.InDomain.SetRepositoryPath(null);
-            }
+            Directory.CreateDirectory(repository);
+            Assert.Equal(CheckResult.NoIssue, _domain.InDomain.Check("SharedFolderAccess.SharedFolderAccessChecker"));
         }
 
         string Excel(string fileVersion)

@@ -71,12 +71,6 @@ namespace LorviLin.Tests.SupportTool
             return Check(typeof(CheckBase).Assembly.GetType("Support.Checks." + check, true));
         }
 
-        // The repository path as the user sets it in the add-in's settings; null sets it back.
-        public void SetRepositoryPath(string path)
-        {
-            LorviLin.Engine.Config.AccountSettings.EffectiveSettings.EffectiveSettings.Instance.RepositoryPath = path;
-        }
-
         // "Test endpoints": the licensing, auto-update and stats checks, against the Local target.
         public CheckResult[] CheckEndpoints()
         {
