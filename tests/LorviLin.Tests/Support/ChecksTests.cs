@@ -2,6 +2,7 @@ using System;
 using System.CodeDom.Compiler;
 using System.IO;
 using Microsoft.CSharp;
+using Newtonsoft.Json;
 using Support.Checks;
 using Support.Checks.InstallFolderPermissions;
 using Support.Checks.LorviLinInstallChecker;
@@ -52,6 +53,19 @@ namespace LorviLin.Tests.SupportTool
 
             _domain.InDomain.SetValue(LocalMachine, @"SOFTWARE\Microsoft\Office\16.0\Excel\InstallRoot", "Path", Excel("16.0.4266.1001"));
             Assert.Equal(CheckResult.NoIssue, _domain.InDomain.Check(typeof(OfficeChecker)));
+        }
+
+        // An unlicensed user needs to read the repository folder that the install's settings name.
+        [Fact]
+        public void TheRepositoryFolderMustBeThereToRead()
+        {
+            _domain.InstallAddIn();
+            var repository = Path.Combine(_domain.Folder, "Repository");
+            File.WriteAllText(Path.Combine(_domain.Folder, "LorviLin", "DefaultAccountSettings.json"), JsonConvert.SerializeObject(new { RepositoryPath = repository }));
+            Assert.Equal(CheckResult.HasIssue, _domain.InDomain.Check("SharedFolderAccess.SharedFolderAccessChecker"));
+
+            Directory.CreateDirectory(repository);
+            Assert.Equal(CheckResult.NoIssue, _domain.InDomain.Check("SharedFolderAccess.SharedFolderAccessChecker"));
         }
 
         string Excel(string fileVersion)
