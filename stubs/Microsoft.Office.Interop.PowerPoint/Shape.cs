@@ -438,6 +438,7 @@ namespace Microsoft.Office.Interop.PowerPoint
     public class TextFrame
     {
         internal string text = "";
+        internal MsoLanguageID language = MsoLanguageID.msoLanguageIDEnglishUS;
         internal readonly Dictionary<(int, int), ActionSettings> textActions = new Dictionary<(int, int), ActionSettings>();
         internal readonly Dictionary<(int, int), Font> textFonts = new Dictionary<(int, int), Font>();
         readonly Shape shape;
@@ -508,7 +509,8 @@ namespace Microsoft.Office.Interop.PowerPoint
         public ParagraphFormat ParagraphFormat => paragraphFormat ?? (paragraphFormat = new ParagraphFormat());
         public ActionSettings ActionSettings => frame.textActions.TryGetValue((start, Length), out var settings) ? settings : frame.textActions[(start, Length)] = new ActionSettings(this);
         public int IndentLevel { get; set; } = 1;
-        public MsoLanguageID LanguageID { get; set; } = MsoLanguageID.msoLanguageIDEnglishUS;
+        /// <summary>The proofing language, one for the whole frame here.</summary>
+        public MsoLanguageID LanguageID { get => frame.language; set => frame.language = value; }
         public float BoundLeft => frame.Owner.Left + frame.MarginLeft;
         public float BoundTop => frame.Owner.Top + frame.MarginTop;
         public float BoundWidth => frame.Owner.Width - frame.MarginLeft - frame.MarginRight;

@@ -15,6 +15,7 @@ Namespace Start
     ''' ribbon stays deactivated; the jobs are tried behind that check, at the engine members the
     ''' controls call.
     ''' </summary>
+    <Collection("Add-in")>
     Public Class AddInStartTests
         Private Shared Function Load(addIn As AddInBase, ribbonId As String) As (Ribbon As IRibbonExtensibility, Xml As XDocument)
             Config.LocalSettings.UserSettings.Instance.TargetEnvironment = LorviLin.Common.Config.TargetEnvironment.Local

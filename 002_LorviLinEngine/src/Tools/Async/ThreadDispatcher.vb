@@ -4,7 +4,8 @@ Imports System.Windows.Threading
 Namespace Tools.Async
     ''' <summary>
     ''' Runs delegates on the thread of a WPF dispatcher (the Office main thread for the engine's),
-    ''' waiting for them. A call made on that thread runs at once.
+    ''' waiting for them (at Send priority, through the overloads Mono's WindowsBase has too). A call
+    ''' made on that thread runs at once.
     ''' </summary>
     Public Class ThreadDispatcher
         Implements IThreadDispatcher
@@ -19,13 +20,13 @@ Namespace Tools.Async
             If _dispatcher.CheckAccess() Then
                 action()
             Else
-                _dispatcher.Invoke(action)
+                _dispatcher.Invoke(DispatcherPriority.Send, action)
             End If
         End Sub
 
         Public Function Dispatch(Of T)(func As Func(Of T)) As T Implements IThreadDispatcher.Dispatch
             If _dispatcher.CheckAccess() Then Return func()
-            Return _dispatcher.Invoke(func)
+            Return DirectCast(_dispatcher.Invoke(DispatcherPriority.Send, func), T)
         End Function
 
         Public Function DispatchAsync(asyncAction As Func(Of Task)) As Task Implements IThreadDispatcher.DispatchAsync
