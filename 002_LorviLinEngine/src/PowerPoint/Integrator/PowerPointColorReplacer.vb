@@ -71,7 +71,8 @@ Namespace PowerPoint.Integrator
                 Next
             End If
             ApplyInForeColorAndBackColorProperties(shape.Fill)
-            ApplyInForeColorAndBackColorProperties(shape.Line)
+            ' An outline is no FillFormat: the replacer's line member skips the fill's checks.
+            DirectCast(Replacer, Tools.Office.FormatColorReplacer).ReplaceInLineFormat(shape.Line)
             If shape.HasTextFrame = MsoTriState.msoTrue Then
                 Dim text = shape.TextFrame.TextRange
                 For run = 1 To text.Runs().Count
