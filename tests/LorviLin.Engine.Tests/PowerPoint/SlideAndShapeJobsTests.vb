@@ -5,11 +5,11 @@ Imports Xunit
 Namespace PowerPoint
     ''' <summary>
     ''' PowerPoint jobs run from the add-in's start, at the engine members their ribbon controls
-    ''' call: sort table rows (J33), change slide layout (J18), change proofing language (J29) and
-    ''' toggle font (J40).
+    ''' call: sort table rows (J33), change slide layout (J18), change proofing language (J29),
+    ''' toggle font (J40) and apply the master's format (J35).
     ''' </summary>
     <Collection("Add-in")>
-    Public Class SortTableChangeLayoutAndLanguageTests
+    Public Class SlideAndShapeJobsTests
         Private ReadOnly _application As New Application()
         Private ReadOnly _presentation As Presentation = _application.Presentations.Add()
         Private ReadOnly _slide As Slide = _presentation.Slides.AddSlide(1, _presentation.SlideMaster.CustomLayouts(2))
@@ -78,6 +78,20 @@ Namespace PowerPoint
 
             Engine.PowerPoint.ToggleFont()
             Assert.Equal(fonts(1), box.TextFrame.TextRange.Font.Name)
+        End Sub
+
+        <Fact>
+        Public Sub ApplyMasterFormatGivesTheSelectedShapesTheFormatOfTheMastersBodyPlaceholder()
+            Dim body = _presentation.SlideMaster.Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderBody, 40, 120, 880, 400)
+            body.Fill.ForeColor.RGB = &H336699
+            body.Line.Weight = 3
+            Dim box = _slide.Shapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 10, 10, 100, 50)
+            box.Select()
+            LoadAddIn(_application)
+
+            Engine.PowerPoint.TryApplyMasterFormat()
+
+            Assert.Equal((&H336699, 3.0F), (box.Fill.ForeColor.RGB, box.Line.Weight))
         End Sub
     End Class
 End Namespace
