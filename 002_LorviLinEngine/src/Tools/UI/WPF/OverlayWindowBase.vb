@@ -18,6 +18,10 @@ Namespace Tools.UI.WPF
             ShowActivated = False
             Topmost = True
             AddHandler MouseMove, AddressOf HighlightForm_MouseMove
+            ' The theme's brushes, which the overlays' shapes name by key.
+            Resources.MergedDictionaries.Add(New LorviLin.Common.Wpf.SharedResourceDictionary With {
+                .Source = New Uri("/Jalbera.LorviLin.Engine;component/Tools/LorviLinTheme/Colors.xaml", UriKind.Relative)
+            })
         End Sub
 
         ''' <summary>
