@@ -299,7 +299,8 @@ namespace Microsoft.Office.Interop.Word
             if (MatchCase != null) this.MatchCase = Convert.ToBoolean(MatchCase);
             if (MatchWholeWord != null) this.MatchWholeWord = Convert.ToBoolean(MatchWholeWord);
             if (MatchWildcards != null) this.MatchWildcards = Convert.ToBoolean(MatchWildcards);
-            var pattern = this.MatchWildcards ? new System.Text.RegularExpressions.Regex(WildcardsToRegex(what)) : null;
+            var pattern = this.MatchWildcards ? new System.Text.RegularExpressions.Regex(WildcardsToRegex(what))
+                : what.Contains("^$") || what.Contains("^#") ? new System.Text.RegularExpressions.Regex(SpecialCharactersToRegex(what)) : null;
             var replace = Replace == null ? WdReplace.wdReplaceNone : (WdReplace)Convert.ToInt32(Replace);
             var comparison = this.MatchCase ? StringComparison.Ordinal : StringComparison.OrdinalIgnoreCase;
             var scope = range.IsFindHit ? new Range(range.story, range.End, range.story.Text.Length) : range.Duplicate;
@@ -362,6 +363,10 @@ namespace Microsoft.Office.Interop.Word
             }
             return pattern.ToString();
         }
+
+        /// <summary>Word's codes out of wildcards: ^$ any letter, ^# any digit; the rest as it is.</summary>
+        static string SpecialCharactersToRegex(string text) =>
+            System.Text.RegularExpressions.Regex.Escape(text).Replace(@"\^\$", @"\p{L}").Replace(@"\^\#", @"\d");
 
         static bool IsWholeWord(string text, int at, int length) =>
             (at == 0 || !char.IsLetterOrDigit(text[at - 1])) && (at + length >= text.Length || !char.IsLetterOrDigit(text[at + length]));

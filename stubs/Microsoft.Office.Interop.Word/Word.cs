@@ -1,7 +1,7 @@
 // Stands in for Word (Microsoft.Office.Interop.Word): Office is a host these machines lack. A plain in-memory object
 // model: the application holds its documents, windows and selection; a document holds its text (paragraphs end with
 // a carriage return), bookmarks, fields, tables and shapes. There is no page layout: what needs pages, rendering, the
-// clipboard, reading or writing .docx files or printing throws NotSupportedException.
+// clipboard or printing throws NotSupportedException. A document's file keeps its text and custom XML parts (DocumentFile).
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -82,6 +82,7 @@ namespace Microsoft.Office.Interop.Word
         public event ApplicationEvents4_WindowDeactivateEventHandler WindowDeactivate;
         public event ApplicationEvents4_WindowSelectionChangeEventHandler WindowSelectionChange;
 
+        internal void OnDocumentOpen(Document document) { DocumentOpen?.Invoke(document); DocumentChange?.Invoke(); }
         internal void OnNewDocument(Document document) { NewDocument?.Invoke(document); DocumentChange?.Invoke(); }
         internal void OnSelectionChange(Selection selection) => WindowSelectionChange?.Invoke(selection);
 
@@ -133,6 +134,7 @@ namespace Microsoft.Office.Interop.Word
         public Document Add(object Template = null, object NewTemplate = null, object DocumentType = null, object Visible = null)
         {
             var document = Keep(new Document(application, "Document" + (++created)));
+            if (Template != null && Template != System.Reflection.Missing.Value && Template.ToString().Length > 0) DocumentFile.Read(document, Template.ToString());
             if (Visible == null || Convert.ToBoolean(Visible)) document.NewWindow();
             application.OnNewDocument(document);
             return document;
@@ -140,8 +142,18 @@ namespace Microsoft.Office.Interop.Word
 
         public Document Open(object FileName, object ConfirmConversions = null, object ReadOnly = null, object AddToRecentFiles = null, object PasswordDocument = null,
             object PasswordTemplate = null, object Revert = null, object WritePasswordDocument = null, object WritePasswordTemplate = null, object Format = null,
-            object Encoding = null, object Visible = null, object OpenAndRepair = null, object DocumentDirection = null, object NoEncodingDialog = null, object XMLTransform = null) =>
-            throw StandIn.Cannot("read the document file " + FileName);
+            object Encoding = null, object Visible = null, object OpenAndRepair = null, object DocumentDirection = null, object NoEncodingDialog = null, object XMLTransform = null)
+        {
+            var path = System.IO.Path.GetFullPath(FileName.ToString());
+            var document = new Document(application, System.IO.Path.GetFileName(path));
+            DocumentFile.Read(document, path);
+            document.Locate(path);
+            document.ReadOnly = ReadOnly != null && Convert.ToBoolean(ReadOnly);
+            Keep(document);
+            if (Visible == null || Convert.ToBoolean(Visible)) document.NewWindow();
+            application.OnDocumentOpen(document);
+            return document;
+        }
 
         public void Close(object SaveChanges = null, object OriginalFormat = null, object RouteDocument = null) { foreach (var document in items.ToList()) document.Close(SaveChanges); }
         internal void Forget(Document document) => items.Remove(document);
@@ -231,8 +243,16 @@ namespace Microsoft.Office.Interop.Word
 
         public void Save() { if (Path.Length == 0) throw StandIn.Cannot("save a document that has no file"); SaveAs(FullName); }
 
-        public void SaveAs(object FileName = null, object FileFormat = null, object LockComments = null, object Password = null, object AddToRecentFiles = null, object WritePassword = null, object ReadOnlyRecommended = null, object EmbedTrueTypeFonts = null, object SaveNativePictureFormat = null, object SaveFormsData = null, object SaveAsAOCELetter = null, object Encoding = null, object InsertLineBreaks = null, object AllowSubstitutions = null, object LineEnding = null, object AddBiDiMarks = null) =>
-            throw StandIn.Cannot("write the document file " + (FileName ?? FullName));
+        /// <summary>Writes the document's file (a name alone goes beside the document, else in the current folder) and names the document after it.</summary>
+        public void SaveAs(object FileName = null, object FileFormat = null, object LockComments = null, object Password = null, object AddToRecentFiles = null, object WritePassword = null, object ReadOnlyRecommended = null, object EmbedTrueTypeFonts = null, object SaveNativePictureFormat = null, object SaveFormsData = null, object SaveAsAOCELetter = null, object Encoding = null, object InsertLineBreaks = null, object AllowSubstitutions = null, object LineEnding = null, object AddBiDiMarks = null)
+        {
+            var path = System.IO.Path.GetFullPath(System.IO.Path.Combine(Path, (FileName ?? FullName).ToString()));
+            DocumentFile.Write(this, path);
+            Locate(path);
+            Saved = true;
+        }
+
+        internal void Locate(string path) { Path = System.IO.Path.GetDirectoryName(path); Name = System.IO.Path.GetFileName(path); }
 
         public void SaveAs2(object FileName = null, object FileFormat = null, object LockComments = null, object Password = null, object AddToRecentFiles = null, object WritePassword = null, object ReadOnlyRecommended = null, object EmbedTrueTypeFonts = null, object SaveNativePictureFormat = null, object SaveFormsData = null, object SaveAsAOCELetter = null, object Encoding = null, object InsertLineBreaks = null, object AllowSubstitutions = null, object LineEnding = null, object AddBiDiMarks = null, object CompatibilityMode = null) =>
             SaveAs(FileName);
