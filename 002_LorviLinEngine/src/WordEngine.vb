@@ -134,7 +134,7 @@ Public Class WordEngine
                Sub()
                    Dim optionSet As AutoFillOptionSet = Nothing
                    If AutoFillOptionSet.TryLoad(Application.ActiveDocument, optionSet) Then
-                       AutoFillUserForm.Launch(autoDocPaneManager, optionSet, Application.ActiveDocument)
+                       LaunchAutoFillPanel(autoDocPaneManager, optionSet, Application.ActiveDocument)
                        opened = True
                    End If
                End Sub)
@@ -152,12 +152,17 @@ Public Class WordEngine
                    Dim document = Application.Documents.Add(optionSet.TemplatePath)
                    Dim newOptionSet As AutoFillOptionSet = Nothing
                    If AutoFillOptionSet.TryLoad(document, newOptionSet) Then
-                       If openDocumentOnContinue Then AutoFillUserForm.Launch(autoDocPaneManager, newOptionSet, document)
+                       If openDocumentOnContinue Then LaunchAutoFillPanel(autoDocPaneManager, newOptionSet, document)
                        regenerated = True
                    End If
                End Sub)
         Return regenerated
     End Function
+
+    ''' <summary>The fill-in panel (a form that holds WPF) opened, its class loaded only then.</summary>
+    Private Shared Sub LaunchAutoFillPanel(autoDocPaneManager As WordPanePerWindowWrapper(Of AutoFillUserForm), optionSet As AutoFillOptionSet, document As MsWord.Document)
+        AutoFillUserForm.Launch(autoDocPaneManager, optionSet, document)
+    End Sub
 
     ''' <summary>Shows or hides the SmartCheck pane of the active window; True when it is shown.</summary>
     Public Function TryToToggleSmartCheckTaskPane(paneManager As WordPanePerWindowWrapper(Of SmartCheckForm)) As Boolean Implements IWordEngine.TryToToggleSmartCheckTaskPane
