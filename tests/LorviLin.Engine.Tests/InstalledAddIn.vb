@@ -5,6 +5,8 @@ Imports Xunit.Sdk
 Imports LorviLin.Common.Config
 
 <Assembly: TestFramework("LorviLin.Engine.Tests.InstalledAddIn", "LorviLin.Engine.Tests")>
+' The add-in's engine is one per process (Engine.Instance): the tests that load it run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' Runs the tests on an installed add-in, as the installer leaves it: the add-in's manifest in the
