@@ -9,11 +9,12 @@ namespace LorviLin.Common.Extensions
     public static class ZipArchiveExtensions
     {
         /// <summary>
-        /// A new entry; an entry of that name already in the archive stops it.
+        /// A new entry; an entry of that name already in the archive stops it (an archive being
+        /// created can't be read, so there it is not looked for).
         /// </summary>
         public static ZipArchiveEntry CreateEntryOrThrow(this ZipArchive archive, string entryName, CompressionLevel compressionLevel = CompressionLevel.Optimal)
         {
-            if (archive.GetEntry(entryName) != null)
+            if (archive.Mode != ZipArchiveMode.Create && archive.GetEntry(entryName) != null)
             {
                 throw new IOException($"The archive already holds an entry named {entryName}.");
             }

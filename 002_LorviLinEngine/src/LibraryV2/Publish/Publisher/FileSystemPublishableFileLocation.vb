@@ -30,6 +30,8 @@ Namespace LibraryV2.Publish.Publisher
             ' FileInfo.MoveTo fails if the destination exists, so the old distant file is deleted
             ' first.
             File.SaferDelete()
+            ' Read again: the archive was written after the last look, and Mono's MoveTo trusts it.
+            LocalTemporaryFile.Refresh()
             LocalTemporaryFile.MoveTo(_path)
         End Sub
 
