@@ -1,12 +1,19 @@
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Threading
+Imports System.Threading.Tasks
 Imports LorviLin.Common.Event
 Imports LorviLin.Engine.Config.UpdateSystem
 Imports LorviLin.Engine.Config.UpdateSystem.Controllers.BackendControllers
 Imports LorviLin.Engine.OfficeAddin.TemplatesAndStylesChange
+Imports LorviLin.Engine.TemplatesAndStyles.Infra
 Imports LorviLin.Engine.TemplatesAndStyles.Infra.Events
+Imports LorviLin.Engine.Tools.NinjectHelpers
+Imports LorviLin.Engine.Tools.OfficeWrapper.OfficeWindow
+Imports LorviLin.Engine.Tools.UI.WPF.Toasters
+Imports LorviLin.Engine.Tools.UI.WPF.Toasters.ViewModels
 Imports Xunit
+Imports MsPowerPoint = Microsoft.Office.Interop.PowerPoint
 
 Namespace Core
     Public Class CustomizationTests
@@ -92,6 +99,42 @@ Namespace Core
             Assert.Equal(exported, back.ExportDate)
             Assert.True(back.ContainsCustomizationParts)
             Assert.ThrowsAny(Of Newtonsoft.Json.JsonException)(Function() SharePointCustomizationInformationSerializer.Deserialize("not json"))
+        End Sub
+
+        Private Class ToasterRecorder
+            Implements IToasterDisplayer
+            Public ReadOnly Shown As New List(Of ToasterViewModel)
+            Public Sub Display(toasterViewModel As ToasterViewModel, Optional window As IOfficeWindow = Nothing) Implements IToasterDisplayer.Display
+                Shown.Add(toasterViewModel)
+            End Sub
+            Public Function DisplayWithSpinner(toasterWithSpinnerViewModel As ToasterWithSpinnerViewModel, Optional window As IOfficeWindow = Nothing) As Task(Of ICompletableToaster) Implements IToasterDisplayer.DisplayWithSpinner
+                Throw New NotSupportedException()
+            End Function
+        End Class
+
+        ''' <summary>Job: a new presentation, while a downloaded customization waits to be installed, brings the "new templates and styles" notice, once an interval.</summary>
+        <Fact>
+        Public Sub ANewPresentationWhileACustomizationWaitsToBeInstalledBringsTheNewTemplatesNotice()
+            Dim toasters As New ToasterRecorder()
+            NinjectKernel.Kernel.Rebind(Of TemplatesAndStylesOutdatedEventProcessor)().ToConstant(New TemplatesAndStylesOutdatedEventProcessor(toasters, NinjectKernel.Get(Of IEventDispatcher)(), New CustomizationRetrievalService(), TimeSpan.FromHours(1)))
+            Dim application As New MsPowerPoint.Application()
+            Dim addIn As New OfficeAddin.PowerPointAddIn.ThisAddIn(application)
+            Config.LocalSettings.UserSettings.Instance.TargetEnvironment = LorviLin.Common.Config.TargetEnvironment.Local
+            addIn.GetRibbonExtensibility()
+            addIn.OnStartup()
+            Dim pending = LorviLin.Common.Config.FileSystem.PendingUpdates.CreateSubdirectory("1")
+            Try
+                application.Presentations.Add()
+                Assert.Empty(toasters.Shown)
+
+                File.WriteAllText(Path.Combine(pending.FullName, Customization.JsonCustomizationContentFile), Newtonsoft.Json.JsonConvert.SerializeObject(New With {.ClientCode = Config.ClientSettings.ClientSettingsHelper.GetClientCode(), .Name = "Brand", .Version = "1.0.0.0", .User = "jane", .ExportDate = Date.Today}))
+                application.Presentations.Add()
+                application.Presentations.Add()
+
+                Assert.Single(toasters.Shown)
+            Finally
+                pending.Delete(True)
+            End Try
         End Sub
 
         <Fact>

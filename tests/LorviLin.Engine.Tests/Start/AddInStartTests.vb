@@ -86,6 +86,16 @@ Namespace Start
             Assert.Equal(0, addIn.CustomTaskPanes.Count)
         End Sub
 
+        ''' <summary>Job: the search bar (Ctrl+Space) offers the features the add-in binds, PowerPoint's Library (Logos Finder) among them.</summary>
+        <Fact>
+        Public Sub TheSearchBarOffersTheLibrarysLogosFinderInPowerPoint()
+            Load(New PowerPointAddIn.ThisAddIn(New MsPowerPoint.Application()), "Microsoft.PowerPoint.Presentation")
+
+            Dim features = Ninject.ResolutionExtensions.GetAll(Of SearchBar.ISearchFeature)(Global.LorviLin.Engine.Tools.NinjectHelpers.NinjectKernel.Kernel).Select(Function(feature) feature.SearchFeatureProperties).ToList()
+
+            Assert.Contains(features, Function(feature) feature.Name = "Logos Finder" AndAlso feature.QuickAccessKey = "LOG")
+        End Sub
+
         <Fact>
         Public Sub SpreadWidthGivesTheSelectedShapesTheFirstOnesWidth()
             Dim application As New MsPowerPoint.Application()

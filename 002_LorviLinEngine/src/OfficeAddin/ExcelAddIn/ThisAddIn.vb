@@ -3,6 +3,8 @@ Imports LorviLin.Engine.Tools.ShortCuts
 Imports LorviLin.Engine.CrossAppMarshaling
 Imports LorviLin.Engine.ImportExcel
 Imports LorviLin.Engine.OfficeAddin.LorviLinAddIn
+Imports LorviLin.Engine.Onboarding.Infra.Events
+Imports LorviLin.Engine.TemplatesAndStyles.Infra.Event_Sources
 
 Namespace OfficeAddin.ExcelAddIn
     ''' <summary>
@@ -30,11 +32,15 @@ Namespace OfficeAddin.ExcelAddIn
             Return New ExcelEngine(Application, CustomTaskPanes)
         End Function
 
-        ''' <summary>The engine formats the charts the user makes, as chart objects or chart sheets.</summary>
+        ''' <summary>
+        ''' The engine formats the charts the user makes, as chart objects or chart sheets; a new
+        ''' workbook brings the "new templates and styles" notice.
+        ''' </summary>
         Public Overrides Sub SpecificAddInStartup()
             AddHandler Application.WorkbookNewChart, AddressOf Engine.OnWorkbookNewChart
             AddHandler Application.WorkbookNewSheet, AddressOf Engine.OnWorkbookNewSheet
             ExportID.AddWorkbookHandlers(Application)
+            StartTemplatesAndStylesNotice(Of WorkbookCreated)(Function(dispatcher) New WorkbookCreatedEventSource(Application, dispatcher))
         End Sub
 
         Public Overrides Sub SpecificAddInShutdown()

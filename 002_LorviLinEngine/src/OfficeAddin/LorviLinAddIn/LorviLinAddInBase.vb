@@ -2,15 +2,21 @@ Imports Microsoft.Office.Core
 Imports Microsoft.Office.Tools
 Imports LorviLin.Common.Enums
 Imports LorviLin.Engine.Tools.ShortCuts
+Imports LorviLin.Common.Event
 Imports LorviLin.Common.Logging
+Imports LorviLin.Common.SharePoint.Authentication
+Imports LorviLin.Common.SharePoint.DocumentLibrary
 Imports LorviLin.Engine.Config.AccountSettings.EffectiveSettings
 Imports LorviLin.Engine.OfficeAddin.ApplicationSpecificUpdater
+Imports LorviLin.Engine.TemplatesAndStyles.Infra
+Imports LorviLin.Engine.Tools.NinjectHelpers
 
 Namespace OfficeAddin.LorviLinAddIn
     ''' <summary>
     ''' What the add-in class of each host (ThisAddIn) shares. Office makes it with its Application,
-    ''' asks it for its ribbon and starts it; at start it creates the host's engine, the shortcuts,
-    ''' what the host adds (SpecificAddInStartup) and the updates run in the background.
+    ''' asks it for its ribbon and starts it; at start it creates the host's engine, the SharePoint
+    ''' access the libraries share, the shortcuts, what the host adds (SpecificAddInStartup) and the
+    ''' updates run in the background.
     ''' </summary>
     Public MustInherit Class LorviLinAddInBase(Of TApplication, TEngine As IEngine, TRibbon As {LorviLinRibbon, IRibbonExtensibility, IRibbonUpdater})
         Inherits AddInBase
@@ -40,6 +46,7 @@ Namespace OfficeAddin.LorviLinAddIn
             Log.Info($"LorviLin for {_host} starting")
             _Engine = DirectCast(CreateCodeEngine(), TEngine)
             _OAuth2ServiceFactory = New OAuth2ServiceFactory(EffectiveSettings.Instance)
+            SharePointService.SetFactoryMethod(Function() New SharePointService(New SharePointContextFactory(New InteractiveAuthenticationBehavior(), EffectiveSettings.Instance.SharePointApp.Convert())))
             InitializeShortCuts()
             SpecificAddInStartup()
             _LorviLinAsyncUpdater = New LorviLinAsyncUpdater(Ribbon, AddressOf CreateSpecificUpdater)
@@ -70,6 +77,16 @@ Namespace OfficeAddin.LorviLinAddIn
         End Sub
 
         Public MustOverride Sub SpecificAddInStartup() Implements ILorviLinAddIn.SpecificAddInStartup
+
+        ''' <summary>
+        ''' Starts the "new templates and styles" notice of the host: its source dispatches TEvent (a
+        ''' new presentation, workbook or document) to the processor, which shows the notice while
+        ''' customizations wait to be installed.
+        ''' </summary>
+        Protected Shared Sub StartTemplatesAndStylesNotice(Of TEvent As IEvent)(createSource As Func(Of IEventDispatcher, IEventSource))
+            createSource(NinjectKernel.Get(Of IEventDispatcher)()).Initialize()
+            NinjectKernel.Get(Of TemplatesAndStylesOutdatedEventProcessor)().Bind(Of TEvent)()
+        End Sub
 
         Public Overridable Sub SpecificAddInShutdown() Implements ILorviLinAddIn.SpecificAddInShutdown
         End Sub

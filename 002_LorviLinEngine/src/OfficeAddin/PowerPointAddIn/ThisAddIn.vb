@@ -4,6 +4,8 @@ Imports LorviLin.Common.Logging
 Imports LorviLin.Engine.CrossAppMarshaling
 Imports LorviLin.Engine.OfficeAddin.ApplicationSpecificUpdater
 Imports LorviLin.Engine.OfficeAddin.LorviLinAddIn
+Imports LorviLin.Engine.Onboarding.Infra.Events
+Imports LorviLin.Engine.TemplatesAndStyles.Infra.Event_Sources
 Imports LorviLin.Engine.Tools.NinjectHelpers
 
 Namespace OfficeAddin.PowerPointAddIn
@@ -36,9 +38,13 @@ Namespace OfficeAddin.PowerPointAddIn
             Return NinjectKernel.Get(Of PowerPointSpecificUpdater)()
         End Function
 
-        ''' <summary>PowerPoint closes the add-in's panes once the last visible presentation is gone.</summary>
+        ''' <summary>
+        ''' PowerPoint closes the add-in's panes once the last visible presentation is gone, and a new
+        ''' presentation brings the "new templates and styles" notice.
+        ''' </summary>
         Public Overrides Sub SpecificAddInStartup()
             AddHandler Engine.LorviLinExitRequired, AddressOf OnLorviLinExitRequired
+            StartTemplatesAndStylesNotice(Of PresentationCreated)(Function(dispatcher) New PresentationCreatedEventSource(Application, dispatcher))
         End Sub
 
         Public Overrides Sub SpecificAddInShutdown()

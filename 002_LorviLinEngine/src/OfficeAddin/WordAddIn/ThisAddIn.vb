@@ -4,7 +4,9 @@ Imports LorviLin.Common.Event
 Imports LorviLin.Engine.Config.LocalSettings
 Imports LorviLin.Engine.CrossAppMarshaling
 Imports LorviLin.Engine.OfficeAddin.LorviLinAddIn
+Imports LorviLin.Engine.Onboarding.Infra.Events
 Imports LorviLin.Engine.Onboarding.Infra.EventSources
+Imports LorviLin.Engine.TemplatesAndStyles.Infra.Event_Sources
 Imports LorviLin.Engine.Word.TextLinkHighlight
 
 Namespace OfficeAddin.WordAddIn
@@ -36,9 +38,11 @@ Namespace OfficeAddin.WordAddIn
 
         ''' <summary>
         ''' Word's start, once one document is open, goes through the dispatcher to the text links'
-        ''' highlighting, switched on the first time.
+        ''' highlighting, switched on the first time; a new document brings the "new templates and
+        ''' styles" notice.
         ''' </summary>
         Public Overrides Sub SpecificAddInStartup()
+            StartTemplatesAndStylesNotice(Of DocumentCreated)(Function(dispatcher) New DocumentCreatedEventSource(Application, dispatcher))
             Dim textHighlight As New TextHighlightEventProcessor(EventDispatcher, New TextLinkHightlightService(Application), SystemState.Instance)
             textHighlight.Initialize()
             Dim wordStarted As New WordStartedEventSource(Application, EventDispatcher)

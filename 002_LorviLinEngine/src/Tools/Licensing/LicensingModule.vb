@@ -21,6 +21,7 @@ Namespace Tools.Licensing
             ' SystemState holds at that moment.
             Bind(Of IUserDeactivationState)().ToMethod(Function() Config.LocalSettings.SystemState.Instance.UserCheckState)
             Bind(Of UpdateLicenseProcess)().ToSelf
+            Bind(Of IOptionSystem)().To(Of OptionSystemWrapper)
         End Sub
 
         ''' <summary>

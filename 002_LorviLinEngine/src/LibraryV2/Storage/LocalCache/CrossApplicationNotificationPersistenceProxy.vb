@@ -19,14 +19,13 @@ Friend Class CrossApplicationNotificationPersistenceProxy
         _notificationFileRelativePath = notificationFileRelativePath
         _localContentManager = localContentManager
         _notificationPersistenceFactory = notificationPersistenceFactory
-        ' Only Excel, All and PowerPoint get a persistence, so SaveForApp with any other type
-        ' throws KeyNotFoundException. File paths are resolved once here, so later cache directory
+        ' Each host with a library cache (Excel, Word, PowerPoint) gets a persistence. File paths are resolved once here, so later cache directory
         ' changes are not picked up.
         _notificationsPersistences = _
             (New List(Of OfficeAppType) From
                 {
                     OfficeAppType.Excel,
-                    OfficeAppType.All,
+                    OfficeAppType.Word,
                     OfficeAppType.PowerPoint
                 }).ToDictionary(
                 Function(type) type,
