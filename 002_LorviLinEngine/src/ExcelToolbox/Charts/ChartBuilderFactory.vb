@@ -10,6 +10,9 @@ Namespace ExcelToolbox.Charts
                     Return New Waterfall.WaterfallBuilder()
                 Case Charting.ChartType.OldStackedWaterfall
                     Return New Waterfall.OldStackedWaterfallBuilder()
+                Case Charting.ChartType.StackedWaterfall
+                    ' A new stacked waterfall shows every segment: neither pillars nor variations consolidated.
+                    Return New Waterfall.StackedWaterfallBuilder(New Excel.Charts.StackedWaterfallOptions(), New Excel.Charts.Waterfall.StackedWaterfallCreatedNotifier())
                 Case Else
                     Throw New NotSupportedException($"No chart builder creates a {type} chart.")
             End Select
