@@ -1,5 +1,4 @@
 Imports LorviLin.Engine.OfficeAddin
-Imports Microsoft.Office.Tools
 Imports MsExcel = Microsoft.Office.Interop.Excel
 
 Namespace Excel
@@ -15,12 +14,7 @@ Namespace Excel
         Protected Sub New()
             Workbook = Application.Workbooks.Add()
             Sheet = CType(Workbook.Worksheets(1), MsExcel.Worksheet)
-            Config.LocalSettings.UserSettings.Instance.TargetEnvironment = LorviLin.Common.Config.TargetEnvironment.Local
-            Dim addIn As New ExcelAddIn.ThisAddIn(Application)
-            Dim ribbon = addIn.GetRibbonExtensibility()
-            Dim ribbonXml = System.Xml.Linq.XDocument.Parse(ribbon.GetCustomUI("Microsoft.Excel.Workbook"))
-            addIn.OnStartup()
-            ribbon.GetType().GetMethod(ribbonXml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
+            Load(New ExcelAddIn.ThisAddIn(Application), "Microsoft.Excel.Workbook")
         End Sub
     End Class
 End Namespace

@@ -11,7 +11,6 @@ Imports LorviLin.Engine.LibraryV2.Storage.Synchronization
 Imports LorviLin.Engine.LibraryV2.Storage.Word.Document
 Imports LorviLin.Engine.OfficeAddin
 Imports LorviLin.Engine.Tools.NinjectHelpers
-Imports Microsoft.Office.Tools
 Imports Xunit
 Imports MsWord = Microsoft.Office.Interop.Word
 
@@ -37,11 +36,7 @@ Namespace Library
             Dim document = application.Documents.Add()
             document.Content.Text = "Quarterly report" & vbCr & "Sales grew." & vbCr
             document.SaveAs2(IO.Path.Combine(folder.FullName, "Report.docx"))
-            Dim addIn As New WordAddIn.ThisAddIn(application)
-            Dim ribbon = addIn.GetRibbonExtensibility()
-            Dim xml = XDocument.Parse(ribbon.GetCustomUI("Microsoft.Word.Document"))
-            addIn.OnStartup()
-            ribbon.GetType().GetMethod(xml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
+            Load(New WordAddIn.ThisAddIn(application), "Microsoft.Word.Document")
 
             ' The stored item as StoredDocumentFactory makes it, but for the thumbnail and page count, which need rendering.
             Dim stored As New StoredDocument(Guid.NewGuid().ToString(), "Report", document.Content.Text, "tester", Date.UtcNow, Guid.NewGuid().ToString(), {}, 1, New Tags())

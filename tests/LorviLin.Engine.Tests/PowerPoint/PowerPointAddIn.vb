@@ -1,6 +1,3 @@
-Imports System.Xml.Linq
-Imports LorviLin.Engine.OfficeAddin
-Imports Microsoft.Office.Tools
 Imports MsPowerPoint = Microsoft.Office.Interop.PowerPoint
 
 Namespace PowerPoint
@@ -11,12 +8,7 @@ Namespace PowerPoint
     ''' </summary>
     Friend Module PowerPointAddIn
         Friend Sub LoadAddIn(application As MsPowerPoint.Application)
-            Config.LocalSettings.UserSettings.Instance.TargetEnvironment = LorviLin.Common.Config.TargetEnvironment.Local
-            Dim addIn As New OfficeAddin.PowerPointAddIn.ThisAddIn(application)
-            Dim ribbon = addIn.GetRibbonExtensibility()
-            Dim xml = XDocument.Parse(ribbon.GetCustomUI("Microsoft.PowerPoint.Presentation"))
-            addIn.OnStartup()
-            ribbon.GetType().GetMethod(xml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
+            Load(New OfficeAddin.PowerPointAddIn.ThisAddIn(application), "Microsoft.PowerPoint.Presentation")
         End Sub
     End Module
 End Namespace

@@ -17,15 +17,6 @@ Namespace Start
     ''' </summary>
     <Collection("Add-in")>
     Public Class AddInStartTests
-        Private Shared Function Load(addIn As AddInBase, ribbonId As String) As (Ribbon As IRibbonExtensibility, Xml As XDocument)
-            Config.LocalSettings.UserSettings.Instance.TargetEnvironment = LorviLin.Common.Config.TargetEnvironment.Local
-            Dim ribbon = addIn.GetRibbonExtensibility()
-            Dim xml = XDocument.Parse(ribbon.GetCustomUI(ribbonId))
-            addIn.OnStartup()
-            ribbon.GetType().GetMethod(xml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
-            Return (ribbon, xml)
-        End Function
-
         Private Shared Function LoadHost(host As String) As (Ribbon As IRibbonExtensibility, Xml As XDocument)
             Select Case host
                 Case "PowerPoint"

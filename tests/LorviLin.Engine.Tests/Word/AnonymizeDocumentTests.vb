@@ -1,6 +1,5 @@
 Imports System.Xml.Linq
 Imports LorviLin.Engine.OfficeAddin
-Imports Microsoft.Office.Tools
 Imports Xunit
 Imports MsWord = Microsoft.Office.Interop.Word
 
@@ -18,11 +17,7 @@ Namespace Word
                 Dim original = application.Documents.Add()
                 original.Content.Text = "Q3 Sales: 2024" & vbCr
                 original.SaveAs2(IO.Path.Combine(folder.FullName, "Report.docx"))
-                Dim addIn As New WordAddIn.ThisAddIn(application)
-                Dim ribbon = addIn.GetRibbonExtensibility()
-                Dim xml = XDocument.Parse(ribbon.GetCustomUI("Microsoft.Word.Document"))
-                addIn.OnStartup()
-                ribbon.GetType().GetMethod(xml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
+                Load(New WordAddIn.ThisAddIn(application), "Microsoft.Word.Document")
 
                 Engine.Word.AnonymizeDocument()
 

@@ -1,7 +1,6 @@
 Imports System.Xml.Linq
 Imports LorviLin.Engine.OfficeAddin
 Imports LorviLin.Engine.WordToolbox.Template
-Imports Microsoft.Office.Tools
 Imports Xunit
 Imports MsWord = Microsoft.Office.Interop.Word
 
@@ -25,11 +24,7 @@ Namespace Word
                 optionSet.TemplatePath = template.FullName
                 optionSet.SaveTo(template)
                 template.Close()
-                Dim addIn As New WordAddIn.ThisAddIn(application)
-                Dim ribbon = addIn.GetRibbonExtensibility()
-                Dim xml = XDocument.Parse(ribbon.GetCustomUI("Microsoft.Word.Document"))
-                addIn.OnStartup()
-                ribbon.GetType().GetMethod(xml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
+                Load(New WordAddIn.ThisAddIn(application), "Microsoft.Word.Document")
 
                 Assert.True(Engine.Word.RegenerateAutodocFromTemplate(Nothing, optionSet, openDocumentOnContinue:=False))
 
@@ -48,11 +43,7 @@ Namespace Word
         Public Sub ADocumentWithoutOptionsOpensNoFillInPanel()
             Dim application As New MsWord.Application()
             application.Documents.Add().Content.Text = "Plain text" & vbCr
-            Dim addIn As New WordAddIn.ThisAddIn(application)
-            Dim ribbon = addIn.GetRibbonExtensibility()
-            Dim xml = XDocument.Parse(ribbon.GetCustomUI("Microsoft.Word.Document"))
-            addIn.OnStartup()
-            ribbon.GetType().GetMethod(xml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
+            Load(New WordAddIn.ThisAddIn(application), "Microsoft.Word.Document")
 
             Assert.False(Engine.Word.OpenAndLoadAutoFillPanel(Nothing))
         End Sub

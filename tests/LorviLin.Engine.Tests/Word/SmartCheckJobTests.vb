@@ -4,7 +4,6 @@ Imports LorviLin.Engine.OfficeAddin
 Imports LorviLin.Engine.WordToolbox.SmartCheck
 Imports LorviLin.Engine.WordToolbox.SmartCheck.UI
 Imports LorviLin.Engine.WordToolbox.SmartCheck.Warnings
-Imports Microsoft.Office.Tools
 Imports Xunit
 Imports MsWord = Microsoft.Office.Interop.Word
 
@@ -19,12 +18,7 @@ Namespace Word
             Dim application As New MsWord.Application()
             Dim document = application.Documents.Add()
             document.Content.Text = text
-            Dim addIn As New WordAddIn.ThisAddIn(application)
-            Config.LocalSettings.UserSettings.Instance.TargetEnvironment = LorviLin.Common.Config.TargetEnvironment.Local
-            Dim ribbon = addIn.GetRibbonExtensibility()
-            Dim xml = XDocument.Parse(ribbon.GetCustomUI("Microsoft.Word.Document"))
-            addIn.OnStartup()
-            ribbon.GetType().GetMethod(xml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
+            Load(New WordAddIn.ThisAddIn(application), "Microsoft.Word.Document")
             Options.Instance.PlaceholderChecker = False
             Return document
         End Function

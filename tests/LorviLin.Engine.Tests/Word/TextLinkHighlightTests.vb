@@ -1,7 +1,6 @@
 Imports System.Xml.Linq
 Imports LorviLin.Engine.Config.LocalSettings
 Imports LorviLin.Engine.OfficeAddin
-Imports Microsoft.Office.Tools
 Imports Xunit
 Imports MsWord = Microsoft.Office.Interop.Word
 
@@ -14,11 +13,7 @@ Namespace Word
         Private Shared Function StartWord() As MsWord.Document
             Dim application As New MsWord.Application()
             Dim document = application.Documents.Add()
-            Dim addIn As New WordAddIn.ThisAddIn(application)
-            Dim ribbon = addIn.GetRibbonExtensibility()
-            Dim xml = XDocument.Parse(ribbon.GetCustomUI("Microsoft.Word.Document"))
-            addIn.OnStartup()
-            ribbon.GetType().GetMethod(xml.Root.Attribute("onLoad").Value).Invoke(ribbon, {New LoadedRibbonUI()})
+            Load(New WordAddIn.ThisAddIn(application), "Microsoft.Word.Document")
             Return document
         End Function
 
